@@ -1,0 +1,44 @@
+Option Strict On
+
+Imports System.Data
+Imports System.Data.SqlClient
+
+Public Module OperatingExpenseHelper
+
+    ''' <summary>
+    ''' Creates the list of "بند الصرف" items (the target of an operating-expense disbursement)
+    ''' with default items when it does not exist yet.
+    ''' </summary>
+    Public Sub EnsureOperatingExpenseSchema(connectionString As String)
+        ' Default items are inserted only when the table is first created. Items deleted later are
+        ' never re-added.
+        Using cn As New SqlConnection(connectionString)
+            cn.Open()
+            Using cmd As New SqlCommand("
+IF OBJECT_ID(N'dbo.OperatingExpense', N'U') IS NULL
+BEGIN
+    CREATE TABLE dbo.OperatingExpense (
+        ExpenseID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+        ExpenseName NVARCHAR(150) NOT NULL UNIQUE
+    );
+    INSERT INTO dbo.OperatingExpense(ExpenseName) VALUES
+        (N'كهرباء'), (N'مياه'), (N'إيجار'), (N'تليفون وإنترنت'),
+        (N'مرتبات الموظفين'), (N'إصلاح وصيانة'), (N'أدوات مكتبية'),
+        (N'مواد نظافة'), (N'شحن بضاعة'), (N'دعاية وإعلان'), (N'مصروفات نثرية');
+END", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Function GetOperatingExpenses(connectionString As String) As DataTable
+        ' This runs the schema check on every load, which costs an extra connection each time.
+        EnsureOperatingExpenseSchema(connectionString)
+        Dim dt As New DataTable()
+        Using da As New SqlDataAdapter("SELECT ExpenseID, ExpenseName FROM dbo.OperatingExpense ORDER BY ExpenseName", connectionString)
+            da.Fill(dt)
+        End Using
+        Return dt
+    End Function
+
+End Module
