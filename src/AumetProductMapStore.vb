@@ -27,7 +27,7 @@ Public NotInheritable Class AumetProductMapStore
             "IF COL_LENGTH('" & Table & "','AumetRaw') IS NULL ALTER TABLE " & Table & " ADD AumetRaw NVARCHAR(MAX) NULL;",
             "IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name='IX_CodnaAumetProductMap_Aumet' AND object_id=OBJECT_ID(N'" & Table & "')) CREATE INDEX IX_CodnaAumetProductMap_Aumet ON " & Table & "(AumetProductID);"
         }
-        For Each sql In ddl
+        For Each sql As String In ddl
             Using c As New SqlCommand(sql, cn) : c.ExecuteNonQuery() : End Using
         Next
         ' This is set only after every statement has succeeded, so a failed setup is tried again

@@ -125,7 +125,7 @@ Public NotInheritable Class FenvizoAumetOrders
             "IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name='IX_FenvizoAumetOrderItems_Product' AND object_id=OBJECT_ID(N'dbo.FenvizoAumetOrderItems')) CREATE INDEX IX_FenvizoAumetOrderItems_Product ON dbo.FenvizoAumetOrderItems(ProductID, CreatedAt);",
             "IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name='IX_FenvizoAumetOrderItems_Batch' AND object_id=OBJECT_ID(N'dbo.FenvizoAumetOrderItems')) CREATE INDEX IX_FenvizoAumetOrderItems_Batch ON dbo.FenvizoAumetOrderItems(BatchKey);"}
 
-        For Each sql In statements
+        For Each sql As String In statements
             Using cmd As New SqlCommand(sql, connection)
                 cmd.ExecuteNonQuery()
             End Using

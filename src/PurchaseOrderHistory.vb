@@ -95,7 +95,7 @@ Public Module PurchaseOrderHistory
             command.ExecuteNonQuery()
         End Using
         ' Adding SourceName as NOT NULL with a default fills existing rows with that default.
-        For Each sql In {"IF COL_LENGTH('dbo.WhatsAppPurchaseOrderHistory','SourceName') IS NULL ALTER TABLE dbo.WhatsAppPurchaseOrderHistory ADD SourceName NVARCHAR(50) NOT NULL CONSTRAINT DF_WhatsAppPurchaseOrder_Source DEFAULT(N'واتس اب');",
+        For Each sql As String In {"IF COL_LENGTH('dbo.WhatsAppPurchaseOrderHistory','SourceName') IS NULL ALTER TABLE dbo.WhatsAppPurchaseOrderHistory ADD SourceName NVARCHAR(50) NOT NULL CONSTRAINT DF_WhatsAppPurchaseOrder_Source DEFAULT(N'واتس اب');",
                          "IF COL_LENGTH('dbo.WhatsAppPurchaseOrderHistory','EstimatedTotal') IS NULL ALTER TABLE dbo.WhatsAppPurchaseOrderHistory ADD EstimatedTotal DECIMAL(18,2) NULL;"}
             Using command As New SqlClient.SqlCommand(sql, connection)
                 command.ExecuteNonQuery()

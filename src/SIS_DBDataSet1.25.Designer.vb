@@ -222,7 +222,7 @@ Partial Public Class SIS_DBDataSet1
     '''<summary>
     '''Represents the strongly named DataTable class.
     '''</summary>
-    <Global.Serializable(),  _
+    <Global.System.Serializable(),  _
      Global.System.Xml.Serialization.XmlSchemaProviderAttribute("GetTypedTableSchema")>  _
     Partial Public Class SubCategoryDataTable
         Inherits Global.System.Data.TypedTableBase(Of SubCategoryRow)

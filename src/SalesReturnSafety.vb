@@ -209,7 +209,7 @@ Public Module EmployeeCustomerLinkGuard
                 ' CREATE TRIGGER must begin its own batch, hence one command per statement. The
                 ' whole upgrade commits or fails together. Dropping first lets a rerun replace the
                 ' triggers.
-                For Each sql In {
+                For Each sql As String In {
 "IF COL_LENGTH('dbo.Employee','LinkedCustomerID') IS NULL ALTER TABLE dbo.Employee ADD LinkedCustomerID INT NULL;",
 "IF COL_LENGTH('dbo.Employee','CustomerLinkLocked') IS NULL ALTER TABLE dbo.Employee ADD CustomerLinkLocked bit NOT NULL CONSTRAINT DF_Employee_CustomerLinkLocked DEFAULT(0);
 IF COL_LENGTH('dbo.Employee','CustomerLinkedAt') IS NULL ALTER TABLE dbo.Employee ADD CustomerLinkedAt datetime NULL;",

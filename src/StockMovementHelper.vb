@@ -333,7 +333,7 @@ END;"
                 ' MovementDate and only then made NOT NULL. SQL Server cannot add a NOT NULL
                 ' column without a default to a table that has rows. AccountingStockValue holds at
                 ' most one row per movement, since MovementID is its key.
-                Const schemaSql As String = "IF NOT EXISTS (SELECT 1 FROM sys.tables WHERE name = 'StockMovement')" &
+                Dim schemaSql As String = "IF NOT EXISTS (SELECT 1 FROM sys.tables WHERE name = 'StockMovement')" &
                                             " BEGIN" &
                                             " CREATE TABLE dbo.StockMovement (" &
                                             "  MovementID INT IDENTITY(1,1) NOT NULL PRIMARY KEY," &

@@ -13,13 +13,6 @@ Partial Public Class frmDataMigrationCenter
         ''' Flags recording which source tables and columns were found; CanImportProducts is derived
         ''' from them.
         ''' </summary>
-        Public Property HasItemsTable As Boolean
-        Public Property HasCatNamesTable As Boolean
-        Public Property HasItemCode As Boolean
-        Public Property HasCatCode As Boolean
-        Public Property HasCatNameAr As Boolean
-        Public Property HasDirectProductNameAr As Boolean
-        Public Property HasDirectProductNameEn As Boolean
         ''' <summary>
         ''' The column-name properties have no initializer, so each is Nothing until set.
         ''' </summary>
@@ -166,7 +159,6 @@ Partial Public Class frmDataMigrationCenter
         Public Property CustomerCode As String = ""
         Public Property CustomerName As String = ""
         Public Property OpeningBalance As Decimal
-        Public Property OpeningBalanceType As String = ""
 
     End Class
 

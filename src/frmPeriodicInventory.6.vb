@@ -325,7 +325,7 @@ Partial Public Class frmPeriodicInventory
         ' A line that matches an existing row is skipped in two cases. Without prompting, it
         ' always is, and the existing row gets the focus. With prompting, it is skipped only for
         ' FocusExisting or IgnoreNew. Any other answer falls through and adds a second row.
-        For Each data In dataList
+        For Each data As ProductAuditLookupData In dataList
             Dim existingRow As DataGridViewRow = FindExistingRow(data.ProductId, data.CurrentExpiryKey, targetRow)
             If existingRow IsNot Nothing Then
                 If promptForDuplicates Then

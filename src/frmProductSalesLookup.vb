@@ -937,7 +937,7 @@ Public Class frmProductSalesLookup
     ''' </summary>
     Private Async Sub FillGrid(sql As String, configure As Action(Of SqlCommand), totalCount As Integer)
         Dim isAutomatic = _lookupTrigger IsNot Nothing AndAlso _lookupTrigger.IsAutomatic
-        Dim stopwatch = Diagnostics.Stopwatch.StartNew()
+        Dim stopwatch = System.Diagnostics.Stopwatch.StartNew()
         dgw.Enabled = False
         Try
             Dim table As DataTable = Await _lookupQuery.LoadAsync(ModCS.cs, sql, configure)

@@ -4,7 +4,6 @@ Imports System.Linq
 Partial Public Class frmPurchaseInvoiceAdjustment
     Inherits System.Windows.Forms.Form
 
-    Public Property CurrentUserId As String
 
     Private Sub LoadLastAdjustmentInfo(purchaseId As Integer)
         lblLastModifiedByValue.Text = "-"

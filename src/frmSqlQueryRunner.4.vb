@@ -3,7 +3,6 @@ Imports System.Data.SqlClient
 Partial Public Class frmSqlQueryRunner
     Inherits System.Windows.Forms.Form
 
-    Private Const AccessPassword As String = "CHANGE_ME_PASSWORD"
 
     Private Sub ApplyStockComparisonFilter()
         If _stockComparisonTable Is Nothing Then

@@ -1,0 +1,18 @@
+#!/usr/bin/env bash
+# Builds the program and its tests, runs the tests under Mono inside Xvfb and prints
+# "N passed, N failed". Exits non-zero when a test fails or the build breaks.
+set -uo pipefail
+cd "$(dirname "$0")/.."
+export DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1 DOTNET_CLI_USE_MSBUILD_SERVER=0 NUGET_CERT_REVOCATION_MODE=offline MONO_IOMAP=all
+dotnet build -c Release tests/SalesandInventorySystem.Tests.vbproj -nologo -v q -clp:NoSummary || exit 1
+runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+out="tests/bin/results"; mkdir -p "$out"; rm -f "$out/xunit.xml"
+export HOME_FOR_TESTS="$(mktemp -d)"
+HOME="$HOME_FOR_TESTS" xvfb-run -a -s "-screen 0 1280x1024x24" \
+  mono "$runner" tests/bin/Release/net48/SalesandInventorySystem.Tests.dll -noshadow -parallel none -xml "$out/xunit.xml" "$@"
+rc=$?
+[ -f "$out/xunit.xml" ] || { echo "0 passed, 1 failed (no test results)"; exit 1; }
+attrs=$(grep -o '<assembly [^>]*>' "$out/xunit.xml")
+num() { echo "$attrs" | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | awk '{s+=$1} END {print s+0}'; }
+echo "$(num passed) passed, $(( $(num failed) + $(num errors) )) failed"
+exit $rc
