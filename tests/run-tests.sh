@@ -5,11 +5,14 @@ set -uo pipefail
 cd "$(dirname "$0")/.."
 export DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1 DOTNET_CLI_USE_MSBUILD_SERVER=0 NUGET_CERT_REVOCATION_MODE=offline MONO_IOMAP=all
 dotnet build -c Release tests/SalesandInventorySystem.Tests.vbproj -nologo -v q -clp:NoSummary || exit 1
-runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+# The runner is copied beside the program so that Application.StartupPath (where the program keeps
+# AppSettings.ini) is the test output folder.
+bin=tests/bin/Release/net48
+cp -u "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$bin"/
 out="tests/bin/results"; mkdir -p "$out"; rm -f "$out/xunit.xml"
 export HOME_FOR_TESTS="$(mktemp -d)"
 HOME="$HOME_FOR_TESTS" xvfb-run -a -s "-screen 0 1280x1024x24" \
-  mono "$runner" tests/bin/Release/net48/SalesandInventorySystem.Tests.dll -noshadow -parallel none -xml "$out/xunit.xml" "$@"
+  mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/xunit.xml" "$@"
 rc=$?
 [ -f "$out/xunit.xml" ] || { echo "0 passed, 1 failed (no test results)"; exit 1; }
 attrs=$(grep -o '<assembly [^>]*>' "$out/xunit.xml")
