@@ -67,6 +67,22 @@ Public NotInheritable Class AumetCatalogStore
         Return Path.Combine(CatalogFolder(), "aumet-catalog.sqlite")
     End Function
 
+    ''' <summary>
+    ''' Opens the store for use beside other open connections: the file is switched to WAL when it
+    ''' can be, and a locked database is waited on for up to the given seconds instead of five.
+    ''' </summary>
+    Shared Function OpenShared(file As String, busySeconds As Integer) As AumetCatalogStore
+        Dim store As New AumetCatalogStore(file)
+        Try
+            store.UseWriteAheadLog()
+            store.Query("PRAGMA busy_timeout=" & (Math.Max(0, busySeconds) * 1000).ToString(Globalization.CultureInfo.InvariantCulture))
+        Catch
+            store.Dispose()
+            Throw
+        End Try
+        Return store
+    End Function
+
     Private Shared Sub MoveFolderContents(source As String, target As String)
         For Each oldFile In Directory.GetFiles(source, "*", SearchOption.AllDirectories)
             ' This is the path relative to the source. For a source of "C:\A", the file

@@ -305,9 +305,9 @@ Partial Public Class AumetProductLinkPanel
     Private Sub UpdateSummary()
         ' The counts cover every loaded row, not only the visible ones. "Not linked" is the
         ' remainder: 100 rows with 60 linked, 10 in review and 5 excluded leaves 25.
-        Dim auto As Integer = rows.Count(Function(r) r.State = "auto" OrElse r.State = "confirmed")
-        Dim review As Integer = rows.Count(Function(r) r.State = "review")
-        Dim excluded As Integer = rows.Count(Function(r) r.State = "excluded")
+        Dim auto As Integer = rows.Where(Function(r) r.State = "auto" OrElse r.State = "confirmed").Count()
+        Dim review As Integer = rows.Where(Function(r) r.State = "review").Count()
+        Dim excluded As Integer = rows.Where(Function(r) r.State = "excluded").Count()
         lblSummary.Text = String.Format("الإجمالي {0:N0} · مربوط {1:N0} · مراجعة {2:N0} · مش مربوط {3:N0} · مش على أوميت {4:N0}",
                                         rows.Count, auto, review, rows.Count - auto - review - excluded, excluded)
     End Sub

@@ -9,7 +9,7 @@ Public NotInheritable Class AumetProductMapStore
     Private Sub New()
     End Sub
 
-    Private Const Table As String = "dbo.CodnaAumetProductMap"
+    Private Const Table As String = "dbo.FenvizoAumetProductMap"
     Private Shared ready As Boolean = False
 
     Friend Shared Function Open() As SqlConnection

@@ -7,8 +7,8 @@ Imports Newtonsoft.Json
 Public NotInheritable Class CodnaPlatformReceiving
 
     Public Const PlatformAumet As String = "aumet"
-    Const LinkTable As String = "dbo.CodnaSupplierPlatformLink"
-    Const ReceiptTable As String = "dbo.CodnaPlatformReceipt"
+    Const LinkTable As String = "dbo.FenvizoSupplierPlatformLink"
+    Const ReceiptTable As String = "dbo.FenvizoPlatformReceipt"
     Private Shared schemaReady As Boolean = False
 
     ''' <summary>أسباب الخصم/الفرق التي تظهر للمستخدم في التسوية.</summary>
@@ -26,9 +26,9 @@ Public NotInheritable Class CodnaPlatformReceiving
         ' an existing database changes nothing.
         If Not schemaReady Then
             For Each s As String In {
-"IF OBJECT_ID(N'dbo.CodnaSupplierPlatformLink',N'U') IS NULL CREATE TABLE dbo.CodnaSupplierPlatformLink (Platform NVARCHAR(30) NOT NULL, ExternalKey NVARCHAR(100) NOT NULL, ExternalName NVARCHAR(250) NULL, SupplierID INT NOT NULL, UpdatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaSupplierPlatformLink_UpdatedAt DEFAULT(GETDATE()), CONSTRAINT PK_CodnaSupplierPlatformLink PRIMARY KEY (Platform, ExternalKey));",
-"IF OBJECT_ID(N'dbo.CodnaPlatformReceipt',N'U') IS NULL CREATE TABLE dbo.CodnaPlatformReceipt (ReceiptID INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Platform NVARCHAR(30) NOT NULL, OrderKey NVARCHAR(100) NOT NULL, SupplierID INT NULL, CreatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaPlatformReceipt_CreatedAt DEFAULT(GETDATE()), UserName NVARCHAR(150) NULL, Status NVARCHAR(100) NOT NULL, LinesJson NVARCHAR(MAX) NOT NULL);",
-"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name='IX_CodnaPlatformReceipt_Order' AND object_id=OBJECT_ID(N'dbo.CodnaPlatformReceipt')) CREATE INDEX IX_CodnaPlatformReceipt_Order ON dbo.CodnaPlatformReceipt(Platform, OrderKey);"}
+"IF OBJECT_ID(N'dbo.FenvizoSupplierPlatformLink',N'U') IS NULL CREATE TABLE dbo.FenvizoSupplierPlatformLink (Platform NVARCHAR(30) NOT NULL, ExternalKey NVARCHAR(100) NOT NULL, ExternalName NVARCHAR(250) NULL, SupplierID INT NOT NULL, UpdatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaSupplierPlatformLink_UpdatedAt DEFAULT(GETDATE()), CONSTRAINT PK_CodnaSupplierPlatformLink PRIMARY KEY (Platform, ExternalKey));",
+"IF OBJECT_ID(N'dbo.FenvizoPlatformReceipt',N'U') IS NULL CREATE TABLE dbo.FenvizoPlatformReceipt (ReceiptID INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Platform NVARCHAR(30) NOT NULL, OrderKey NVARCHAR(100) NOT NULL, SupplierID INT NULL, CreatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaPlatformReceipt_CreatedAt DEFAULT(GETDATE()), UserName NVARCHAR(150) NULL, Status NVARCHAR(100) NOT NULL, LinesJson NVARCHAR(MAX) NOT NULL);",
+"IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name='IX_CodnaPlatformReceipt_Order' AND object_id=OBJECT_ID(N'dbo.FenvizoPlatformReceipt')) CREATE INDEX IX_CodnaPlatformReceipt_Order ON dbo.FenvizoPlatformReceipt(Platform, OrderKey);"}
                 Using c As New SqlCommand(s, cn) : c.ExecuteNonQuery() : End Using
             Next
             ' This is set only after all three statements succeed. If any one throws, the next
@@ -56,7 +56,7 @@ Public NotInheritable Class CodnaPlatformReceiving
     Public Shared Function FindLinkedSupplier(platform As String, externalKey As String) As Integer
         ' A blank key gives 0, the same result as a key with no link row.
         If String.IsNullOrWhiteSpace(externalKey) Then Return 0
-        Using cn = Open(), c As New SqlCommand("SELECT SupplierID FROM dbo.CodnaSupplierPlatformLink WHERE Platform=@p AND ExternalKey=@k", cn)
+        Using cn = Open(), c As New SqlCommand("SELECT SupplierID FROM dbo.FenvizoSupplierPlatformLink WHERE Platform=@p AND ExternalKey=@k", cn)
             c.Parameters.AddWithValue("@p", platform) : c.Parameters.AddWithValue("@k", externalKey.Trim())
             Dim v = c.ExecuteScalar()
             Return If(v Is Nothing OrElse IsDBNull(v), 0, CInt(v))
@@ -69,7 +69,7 @@ Public NotInheritable Class CodnaPlatformReceiving
         ' This upserts on the primary key (Platform, ExternalKey), so an external key maps to
         ' exactly one supplier. Linking it again overwrites the supplier and name and refreshes
         ' UpdatedAt.
-        Using cn = Open(), c As New SqlCommand("MERGE dbo.CodnaSupplierPlatformLink AS t USING (SELECT @p AS Platform, @k AS ExternalKey) AS s ON t.Platform=s.Platform AND t.ExternalKey=s.ExternalKey WHEN MATCHED THEN UPDATE SET ExternalName=@n, SupplierID=@s, UpdatedAt=GETDATE() WHEN NOT MATCHED THEN INSERT (Platform, ExternalKey, ExternalName, SupplierID) VALUES (@p, @k, @n, @s);", cn)
+        Using cn = Open(), c As New SqlCommand("MERGE dbo.FenvizoSupplierPlatformLink AS t USING (SELECT @p AS Platform, @k AS ExternalKey) AS s ON t.Platform=s.Platform AND t.ExternalKey=s.ExternalKey WHEN MATCHED THEN UPDATE SET ExternalName=@n, SupplierID=@s, UpdatedAt=GETDATE() WHEN NOT MATCHED THEN INSERT (Platform, ExternalKey, ExternalName, SupplierID) VALUES (@p, @k, @n, @s);", cn)
             c.Parameters.AddWithValue("@p", platform) : c.Parameters.AddWithValue("@k", externalKey.Trim())
             c.Parameters.AddWithValue("@n", If(externalName, "")) : c.Parameters.AddWithValue("@s", supplierId)
             c.ExecuteNonQuery()
@@ -77,7 +77,7 @@ Public NotInheritable Class CodnaPlatformReceiving
     End Sub
 
     Public Shared Sub DeleteLink(platform As String, externalKey As String)
-        Using cn = Open(), c As New SqlCommand("DELETE FROM dbo.CodnaSupplierPlatformLink WHERE Platform=@p AND ExternalKey=@k", cn)
+        Using cn = Open(), c As New SqlCommand("DELETE FROM dbo.FenvizoSupplierPlatformLink WHERE Platform=@p AND ExternalKey=@k", cn)
             c.Parameters.AddWithValue("@p", platform) : c.Parameters.AddWithValue("@k", externalKey) : c.ExecuteNonQuery()
         End Using
     End Sub
@@ -85,7 +85,7 @@ Public NotInheritable Class CodnaPlatformReceiving
     Public Shared Function LoadLinks() As DataTable
         Dim dt As New DataTable()
         Using cn = Open(),
-              da As New SqlDataAdapter("SELECT l.Platform, l.ExternalKey, l.ExternalName, l.SupplierID, RTRIM(ISNULL(s.Name,'')) AS SupplierName, l.UpdatedAt FROM dbo.CodnaSupplierPlatformLink l LEFT JOIN dbo.Supplier s ON s.ID=l.SupplierID ORDER BY l.Platform, l.ExternalName", cn)
+              da As New SqlDataAdapter("SELECT l.Platform, l.ExternalKey, l.ExternalName, l.SupplierID, RTRIM(ISNULL(s.Name,'')) AS SupplierName, l.UpdatedAt FROM dbo.FenvizoSupplierPlatformLink l LEFT JOIN dbo.Supplier s ON s.ID=l.SupplierID ORDER BY l.Platform, l.ExternalName", cn)
             da.Fill(dt)
         End Using
         Return dt
@@ -108,7 +108,7 @@ Public NotInheritable Class CodnaPlatformReceiving
         ' Keys compare ordinally, so order keys that differ only in case count as different
         ' orders.
         Dim map As New Dictionary(Of String, PlatformReceiptInfo)(StringComparer.Ordinal)
-        Using cn = Open(), c As New SqlCommand("SELECT ReceiptID, OrderKey, CreatedAt, Status, ISNULL(SupplierID,0) FROM dbo.CodnaPlatformReceipt WHERE Platform=@p ORDER BY ReceiptID", cn)
+        Using cn = Open(), c As New SqlCommand("SELECT ReceiptID, OrderKey, CreatedAt, Status, ISNULL(SupplierID,0) FROM dbo.FenvizoPlatformReceipt WHERE Platform=@p ORDER BY ReceiptID", cn)
             c.Parameters.AddWithValue("@p", platform)
             Using dr = c.ExecuteReader()
                 ' Rows arrive in ascending ReceiptID and each one overwrites its key. An order
@@ -122,7 +122,7 @@ Public NotInheritable Class CodnaPlatformReceiving
     End Function
 
     Public Shared Function SaveReceipt(platform As String, orderKey As String, supplierId As Integer, status As String, lines As List(Of PlatformReceiptLine)) As Integer
-        Using cn = Open(), c As New SqlCommand("INSERT INTO dbo.CodnaPlatformReceipt (Platform, OrderKey, SupplierID, UserName, Status, LinesJson) OUTPUT INSERTED.ReceiptID VALUES (@p, @k, @s, @u, @st, @j)", cn)
+        Using cn = Open(), c As New SqlCommand("INSERT INTO dbo.FenvizoPlatformReceipt (Platform, OrderKey, SupplierID, UserName, Status, LinesJson) OUTPUT INSERTED.ReceiptID VALUES (@p, @k, @s, @u, @st, @j)", cn)
             c.Parameters.AddWithValue("@p", platform) : c.Parameters.AddWithValue("@k", orderKey)
             ' A supplier id of zero or less is stored as NULL, and LoadReceipts reads NULL back as
             ' 0.
@@ -190,7 +190,7 @@ Public NotInheritable Class CodnaPlatformReceiving
         Try
             ' If the map table does not exist, no result set comes back and the lookup yields 0.
             ' Confirmed matches win over auto ones, then the most recently updated.
-            Using cn = Open(), c As New SqlCommand("IF OBJECT_ID(N'dbo.CodnaAumetProductMap',N'U') IS NOT NULL SELECT TOP 1 ProductID FROM dbo.CodnaAumetProductMap WHERE AumetProductID=@a AND MatchState IN ('confirmed','auto') ORDER BY CASE MatchState WHEN 'confirmed' THEN 0 ELSE 1 END, UpdatedAt DESC", cn)
+            Using cn = Open(), c As New SqlCommand("IF OBJECT_ID(N'dbo.FenvizoAumetProductMap',N'U') IS NOT NULL SELECT TOP 1 ProductID FROM dbo.FenvizoAumetProductMap WHERE AumetProductID=@a AND MatchState IN ('confirmed','auto') ORDER BY CASE MatchState WHEN 'confirmed' THEN 0 ELSE 1 END, UpdatedAt DESC", cn)
                 c.Parameters.AddWithValue("@a", aumetProductId.Trim())
                 Dim v = c.ExecuteScalar()
                 Return If(v Is Nothing OrElse IsDBNull(v), 0, CInt(v))

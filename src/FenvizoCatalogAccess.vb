@@ -31,7 +31,24 @@ Public Class FenvizoCatalogAccess
         Public Property RequestId As Integer
         Public Property Status As String
         Public Property CreatedAt As Date
+
+        Public Shared Function Load(connectionString As String) As JoinState
+            Return ReadJoin(connectionString)
+        End Function
     End Class
+
+    ''' <summary>
+    ''' Nothing when no key is stored or the row cannot be read, so callers treat the catalogue as
+    ''' not linked.
+    ''' </summary>
+    Public Shared Function TryCreate(connectionString As String) As FenvizoCatalogAccess
+        Try
+            Dim access = Read(connectionString)
+            If access IsNot Nothing AndAlso Not String.IsNullOrWhiteSpace(access.ApiKey) Then Return access
+        Catch
+        End Try
+        Return Nothing
+    End Function
 
     ''' <summary>
     ''' Returns Nothing when the table or its single row does not exist yet.
@@ -302,6 +319,37 @@ Public Class FenvizoCatalogAccess
         End Using
     End Function
 
+    ''' <summary>
+    ''' Checks the join dialog's fields, sends the request and closes the dialog with OK once the
+    ''' service accepted it; any refusal keeps the dialog open with the reason shown.
+    ''' </summary>
+    Public Shared Async Sub SubmitRequest(connectionString As String, dialog As Form, pharmacyName As String, ownerName As String, mobile As String,
+                                          email As String, address As String, taxId As String, password As String, confirmPassword As String)
+        Dim problem As String = ""
+        If String.IsNullOrWhiteSpace(pharmacyName) OrElse String.IsNullOrWhiteSpace(ownerName) OrElse String.IsNullOrWhiteSpace(mobile) Then
+            problem = "اكتب اسم الصيدلية واسم صاحبها ورقم الموبايل."
+        ElseIf If(password, "").Length < 10 Then
+            problem = "كلمة المرور لازم تكون 10 حروف أو أكتر."
+        ElseIf password <> confirmPassword Then
+            problem = "كلمة المرور وتأكيدها مش متطابقين."
+        End If
+        If problem <> "" Then
+            MessageBox.Show(dialog, problem, "Codna Drug", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End If
+        Dim profile As New PharmacyProfile With {.PharmacyName = pharmacyName.Trim(), .Address = If(address, "").Trim(), .Phone = mobile.Trim(), .Email = If(email, "").Trim(), .TaxId = If(taxId, "").Trim()}
+        dialog.Enabled = False
+        Try
+            Dim message = Await SubmitJoin(connectionString, ownerName.Trim(), profile, profile.Phone, profile.Email, password)
+            MessageBox.Show(dialog, message, "Codna Drug", MessageBoxButtons.OK, MessageBoxIcon.Information)
+            dialog.DialogResult = DialogResult.OK
+        Catch ex As Exception
+            MessageBox.Show(dialog, ex.Message, "Codna Drug", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Finally
+            If Not dialog.IsDisposed Then dialog.Enabled = True
+        End Try
+    End Sub
+
     Public Shared Async Function CheckJoin(connectionString As String) As Task(Of Tuple(Of String, String))
         Dim state = Await Task.Run(Function() ReadJoin(connectionString))
         If state Is Nothing OrElse String.IsNullOrWhiteSpace(state.Token) Then Return Tuple.Create("none", "")
@@ -331,4 +379,13 @@ Public Class FenvizoCatalogAccess
             End Using
         End Using
     End Function
+End Class
+
+''' <summary>The catalogue refused the stored key (HTTP 401): the subscription ended or was revoked.</summary>
+Public Class FenvizoUnauthorizedException
+    Inherits Exception
+
+    Public Sub New(message As String)
+        MyBase.New(message)
+    End Sub
 End Class

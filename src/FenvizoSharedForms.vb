@@ -6,7 +6,7 @@ Public Class FenvizoProductPicker
     Inherits Form
 
     ''' <summary>The chosen product, or Nothing.</summary>
-    Public Property Selected As FenvizoPlatformReceiving.ProductRef
+    Public Property Selected As CodnaPlatformReceiving.ProductRef
 
     Private ReadOnly searchBox As New TextBox() With {.Width = 300}
     Private ReadOnly grid As New DataGridView()
@@ -77,7 +77,7 @@ Public Class FenvizoProductPicker
     Private Sub RunSearch()
         grid.Rows.Clear()
         Try
-            For Each p In FenvizoPlatformReceiving.SearchProducts(searchBox.Text)
+            For Each p In CodnaPlatformReceiving.SearchProducts(searchBox.Text)
                 ' Invariant culture always gives a dot decimal and two places, for example 12.5
                 ' becomes "12.50".
                 Dim idx = grid.Rows.Add(p.Name, p.Code, p.Barcode, p.SellingPrice.ToString("0.00", System.Globalization.CultureInfo.InvariantCulture))
@@ -92,7 +92,7 @@ Public Class FenvizoProductPicker
 
     Private Sub Accept()
         If grid.CurrentRow Is Nothing Then Return
-        Selected = TryCast(grid.CurrentRow.Tag, FenvizoPlatformReceiving.ProductRef)
+        Selected = TryCast(grid.CurrentRow.Tag, CodnaPlatformReceiving.ProductRef)
         ' DialogResult closes the modal form only when the row carries a product.
         If Selected IsNot Nothing Then Me.DialogResult = DialogResult.OK
     End Sub
@@ -149,13 +149,13 @@ Public Class frmSupplierPlatformLinks
 
     Private Sub LoadLinks()
         Try
-            Dim sups As List(Of PlatformSupplier) = FenvizoPlatformReceiving.LoadSuppliers()
+            Dim sups As List(Of PlatformSupplier) = CodnaPlatformReceiving.LoadSuppliers()
             Dim supCol As DataGridViewComboBoxColumn = CType(grid.Columns("colSupplier"), DataGridViewComboBoxColumn)
             ' The supplier list must be bound before rows are added so each SupplierID resolves
             ' against Id.
             supCol.DataSource = sups
             grid.Rows.Clear()
-            For Each dr As System.Data.DataRow In FenvizoPlatformReceiving.LoadLinks().Rows
+            For Each dr As System.Data.DataRow In CodnaPlatformReceiving.LoadLinks().Rows
                 Dim idx = grid.Rows.Add(Convert.ToString(dr("Platform")), Convert.ToString(dr("ExternalName")), CInt(dr("SupplierID")), Convert.ToString(dr("ExternalKey")))
                 ' The external name travels in the Tag because SaveLinks reads it from there, not
                 ' from the cell.
@@ -175,7 +175,7 @@ Public Class frmSupplierPlatformLinks
             For Each row As DataGridViewRow In grid.Rows
                 ' Val of an empty cell gives 0, so a row with no supplier chosen is saved with 0.
                 Dim supplier As Integer = CInt(Val(Convert.ToString(row.Cells("colSupplier").Value)))
-                FenvizoPlatformReceiving.SaveLink(Convert.ToString(row.Cells("colPlatform").Value), Convert.ToString(row.Cells("colKey").Value), Convert.ToString(row.Tag), supplier)
+                CodnaPlatformReceiving.SaveLink(Convert.ToString(row.Cells("colPlatform").Value), Convert.ToString(row.Cells("colKey").Value), Convert.ToString(row.Tag), supplier)
             Next
             MessageBox.Show("اتحفظ.", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
@@ -189,7 +189,7 @@ Public Class frmSupplierPlatformLinks
         Try
             ' The delete is keyed by platform and key. The reload that follows discards any
             ' unsaved edits in other rows.
-            FenvizoPlatformReceiving.DeleteLink(Convert.ToString(grid.CurrentRow.Cells("colPlatform").Value), Convert.ToString(grid.CurrentRow.Cells("colKey").Value))
+            CodnaPlatformReceiving.DeleteLink(Convert.ToString(grid.CurrentRow.Cells("colPlatform").Value), Convert.ToString(grid.CurrentRow.Cells("colKey").Value))
             LoadLinks()
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)

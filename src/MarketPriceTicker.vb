@@ -269,7 +269,7 @@ Public Class MarketPriceTicker
         Try
             ' The catalog is opened off the UI thread. Nothing means the program is not linked to
             ' the service.
-            Dim reader = Await Task.Run(Function() CodnaCatalogAccess.Read(connectionString))
+            Dim reader = Await Task.Run(Function() FenvizoCatalogAccess.Read(connectionString))
             If IsDisposed OrElse version <> loadVersion Then Return
             If reader Is Nothing Then
                 canvas.SetContent("البرنامج مش مربوط بكودنا درج — افتح Codna Items واضغط طلب الانضمام", False)
@@ -313,7 +313,7 @@ Public Class MarketPriceTicker
             Else
                 canvas.SetRuns(runs)
             End If
-        Catch ex As CodnaUnauthorizedException
+        Catch ex As FenvizoUnauthorizedException
             If Not IsDisposed AndAlso version = loadVersion Then canvas.SetContent(ex.Message & " افتح Codna Items لتجديد الربط.", False)
         Catch ex As InvalidOperationException
             If Not IsDisposed AndAlso version = loadVersion Then canvas.SetContent(ex.Message, False)

@@ -39,7 +39,7 @@ Public Module MasterDataPumpHelper
         {"Registration", "ID", "UserLogin"},
         {"Currency", "CurrencyID", "Currency"},
         {"CurrencySettings", "ID", "Currency"},
-        {"CodnaCatalogAccess", "Id", "CodnaAccess"}
+        {"FenvizoCatalogAccess", "Id", "CodnaAccess"}
     }
 
     ''' <summary>
@@ -74,15 +74,15 @@ CREATE TABLE dbo.MasterSyncDirty
     ChangedAt DATETIME2(3) NOT NULL,
     CONSTRAINT PK_MasterSyncDirty PRIMARY KEY (EntityType, EntityKey)
 );")
-                ' the CodnaCatalogAccess table must exist before its trigger can be created
-                Exec(cn, "IF OBJECT_ID('dbo.CodnaCatalogAccess','U') IS NULL CREATE TABLE dbo.CodnaCatalogAccess (Id INT NOT NULL PRIMARY KEY CHECK(Id=1),DatabaseId VARCHAR(36) NOT NULL,ApiKey NVARCHAR(250) NOT NULL);")
+                ' the FenvizoCatalogAccess table must exist before its trigger can be created
+                Exec(cn, "IF OBJECT_ID('dbo.FenvizoCatalogAccess','U') IS NULL CREATE TABLE dbo.FenvizoCatalogAccess (Id INT NOT NULL PRIMARY KEY CHECK(Id=1),DatabaseId VARCHAR(36) NOT NULL,ApiKey NVARCHAR(250) NOT NULL);")
                 ' Each trigger is dropped and recreated, so its column list follows the current
                 ' table schema.
                 For i As Integer = 0 To TriggerSpecs.GetLength(0) - 1
                     CreateTrigger(cn, TriggerSpecs(i, 0), TriggerSpecs(i, 1), TriggerSpecs(i, 2))
                 Next
                 ' seed: stamp the Codna entity dirty whenever the access row exists
-                Exec(cn, "IF EXISTS (SELECT 1 FROM dbo.CodnaCatalogAccess WHERE Id = 1)
+                Exec(cn, "IF EXISTS (SELECT 1 FROM dbo.FenvizoCatalogAccess WHERE Id = 1)
 MERGE dbo.MasterSyncDirty WITH (HOLDLOCK) AS t
 USING (SELECT N'CodnaAccess' AS EntityType, 1 AS EntityKey) s ON t.EntityType = s.EntityType AND t.EntityKey = s.EntityKey
 WHEN MATCHED THEN UPDATE SET ChangedAt = SYSDATETIME()
@@ -228,7 +228,7 @@ USING (
     UNION ALL SELECT N'Warehouse', CAST(WarehouseID AS INT) FROM dbo.Warehouses
     UNION ALL SELECT N'SecurityRole', CAST(RoleID AS INT) FROM dbo.SecurityRole
     UNION ALL SELECT N'Currency', 0 WHERE OBJECT_ID(N'dbo.Currency', N'U') IS NOT NULL
-    UNION ALL SELECT N'CodnaAccess', 1 WHERE OBJECT_ID(N'dbo.CodnaCatalogAccess', N'U') IS NOT NULL AND EXISTS (SELECT 1 FROM dbo.CodnaCatalogAccess WHERE Id = 1)
+    UNION ALL SELECT N'CodnaAccess', 1 WHERE OBJECT_ID(N'dbo.FenvizoCatalogAccess', N'U') IS NOT NULL AND EXISTS (SELECT 1 FROM dbo.FenvizoCatalogAccess WHERE Id = 1)
 ) s ON t.EntityType = s.EntityType AND t.EntityKey = s.EntityKey
 WHEN MATCHED THEN UPDATE SET ChangedAt = SYSDATETIME()
 WHEN NOT MATCHED THEN INSERT (EntityType, EntityKey, ChangedAt) VALUES (s.EntityType, s.EntityKey, SYSDATETIME());", cn)
@@ -301,8 +301,8 @@ WHEN NOT MATCHED THEN INSERT (EntityType, EntityKey, ChangedAt) VALUES (s.Entity
                 End Using
                 Return CurrencyHelper.CreateCurrencySyncPayload(connectionString)
             Case DirtyCodna
-                entityType = "CodnaCatalogAccess"
-                Return CodnaCatalogAccess.CreateSyncPayload(connectionString)
+                entityType = "FenvizoCatalogAccess"
+                Return FenvizoCatalogAccess.CreateSyncPayload(connectionString)
             Case DirtyLogin
                 ' translate the Registration change into dirty Employee rows
                 Using cn As New SqlConnection(connectionString)

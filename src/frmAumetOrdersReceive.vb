@@ -23,7 +23,7 @@ Public Class frmAumetOrdersReceive
     Private Class LineState
         Public AumetProductId As String = ""
         Public Barcode As String = ""
-        Public Product As FenvizoPlatformReceiving.ProductRef
+        Public Product As CodnaPlatformReceiving.ProductRef
         Public Removed As Boolean
     End Class
 
@@ -84,7 +84,7 @@ Public Class frmAumetOrdersReceive
         AddLineColumn("colExpiry", "الصلاحية (MM/yyyy)", 85, False)
         AddLineColumn("colBatch", "التشغيلة", 80, False)
         Dim reasonCol As New DataGridViewComboBoxColumn() With {.Name = "colReason", .HeaderText = "سبب الفرق", .FillWeight = 110, .FlatStyle = FlatStyle.Flat}
-        reasonCol.Items.AddRange(FenvizoPlatformReceiving.DiscrepancyReasons.Cast(Of Object)().ToArray())
+        reasonCol.Items.AddRange(CodnaPlatformReceiving.DiscrepancyReasons.Cast(Of Object)().ToArray())
         gridLines.Columns.Add(reasonCol)
         For Each c As String In {"colReceived", "colBonus", "colPrice", "colExpiry", "colBatch"}
             gridLines.Columns(c).DefaultCellStyle.BackColor = Color.FromArgb(255, 252, 230)
@@ -221,11 +221,11 @@ Public Class frmAumetOrdersReceive
         Try
             ' A failed lookup counts as "not linked" (0). The combo then falls back to a name
             ' suggestion.
-            linkedId = FenvizoPlatformReceiving.FindLinkedSupplier("aumet", currentSupplierKey)
+            linkedId = CodnaPlatformReceiving.FindLinkedSupplier("aumet", currentSupplierKey)
         Catch
         End Try
         Dim match = suppliers.FirstOrDefault(Function(s) s.Id = linkedId)
-        If match Is Nothing Then match = FenvizoPlatformReceiving.SuggestSupplier(distributorName, suppliers)
+        If match Is Nothing Then match = CodnaPlatformReceiving.SuggestSupplier(distributorName, suppliers)
         cboSupplier.SelectedItem = match
         ' Green means a saved link, amber means only a suggestion, and red means no supplier was
         ' found.
@@ -286,7 +286,7 @@ Public Class frmAumetOrdersReceive
         ' as modified.
         Dim modified As Boolean = String.Equals(JText(raw, "is_modified"), "True", StringComparison.OrdinalIgnoreCase)
 
-        Dim product As FenvizoPlatformReceiving.ProductRef = ResolveProduct(aumetId, barcode, aumetName, recent)
+        Dim product As CodnaPlatformReceiving.ProductRef = ResolveProduct(aumetId, barcode, aumetName, recent)
         Dim r As Integer = gridLines.Rows.Add()
         Dim row As DataGridViewRow = gridLines.Rows(r)
         row.Tag = New LineState() With {.AumetProductId = aumetId, .Product = product, .Barcode = barcode, .Removed = removedByDistributor}
@@ -339,11 +339,11 @@ Public Class frmAumetOrdersReceive
     ''' received in the last 90 days. Any exception yields Nothing, and the row asks the user to
     ''' pick.
     ''' </summary>
-    Private Shared Function ResolveProduct(aumetProductId As String, barcode As String, aumetName As String, recent As List(Of FenvizoTrackedLine)) As FenvizoPlatformReceiving.ProductRef
+    Private Shared Function ResolveProduct(aumetProductId As String, barcode As String, aumetName As String, recent As List(Of FenvizoTrackedLine)) As CodnaPlatformReceiving.ProductRef
         Try
-            Dim known As Integer = FenvizoPlatformReceiving.ProductIdForAumetProduct(aumetProductId)
-            If known > 0 Then Return FenvizoPlatformReceiving.LoadProduct(known)
-            Dim byCode = FenvizoPlatformReceiving.FindProductByBarcode(barcode)
+            Dim known As Integer = CodnaPlatformReceiving.ProductIdForAumetProduct(aumetProductId)
+            If known > 0 Then Return CodnaPlatformReceiving.LoadProduct(known)
+            Dim byCode = CodnaPlatformReceiving.FindProductByBarcode(barcode)
             If byCode IsNot Nothing Then Return byCode
             Dim best As FenvizoTrackedLine = Nothing
             Dim bestScore As Double = 0
@@ -355,7 +355,7 @@ Public Class frmAumetOrdersReceive
                 If score > bestScore Then bestScore = score : best = t
             Next
             ' Below 0.85 no guess is made, so a weak name match never fills the product silently.
-            If best IsNot Nothing AndAlso bestScore >= 0.85 Then Return FenvizoPlatformReceiving.LoadProduct(best.ProductId)
+            If best IsNot Nothing AndAlso bestScore >= 0.85 Then Return CodnaPlatformReceiving.LoadProduct(best.ProductId)
         Catch
         End Try
         Return Nothing
@@ -497,14 +497,14 @@ Public Class frmAumetOrdersReceive
         Try
             ' The receipt is recorded as converted before the purchase invoice screen opens. It
             ' stays recorded even if that invoice is never saved.
-            FenvizoPlatformReceiving.SaveReceipt("aumet", currentOrder.OrderId.ToString(Globalization.CultureInfo.InvariantCulture),
+            CodnaPlatformReceiving.SaveReceipt("aumet", currentOrder.OrderId.ToString(Globalization.CultureInfo.InvariantCulture),
                 supplier.Id, "اتحول لفاتورة شراء", lines)
-            FenvizoPlatformReceiving.OpenPurchaseInvoice(supplier, received_lines)
+            CodnaPlatformReceiving.OpenPurchaseInvoice(supplier, received_lines)
             lblStatus.Text = "بعد ما تحفظ فاتورة الشراء: دوس ""أوردرات أوميت (Received Order)"" وأكّد الاستلام في أوميت."
             lblStatus.ForeColor = Color.DarkOrange
             ' Reloaded so that later order loads see this receipt and show the earlier-receipt
             ' warning.
-            receipts = FenvizoPlatformReceiving.LoadReceipts("aumet")
+            receipts = CodnaPlatformReceiving.LoadReceipts("aumet")
             If gridOrders.CurrentRow IsNot Nothing Then
                 gridOrders.CurrentRow.Cells("colReceipt").Value = "اتحول لفاتورة شراء · " & Date.Now.ToString("dd/MM HH:mm", Globalization.CultureInfo.InvariantCulture)
                 gridOrders.CurrentRow.DefaultCellStyle.BackColor = Color.FromArgb(234, 222, 247)
@@ -564,10 +564,10 @@ Public Class frmAumetOrdersReceive
         Try
             ' Suppliers and receipts are loaded before logging in. If they fail, nothing is
             ' fetched from Aumet.
-            suppliers = FenvizoPlatformReceiving.LoadSuppliers()
+            suppliers = CodnaPlatformReceiving.LoadSuppliers()
             cboSupplier.Items.Clear()
             cboSupplier.Items.AddRange(suppliers.Cast(Of Object)().ToArray())
-            receipts = FenvizoPlatformReceiving.LoadReceipts("aumet")
+            receipts = CodnaPlatformReceiving.LoadReceipts("aumet")
         Catch exSupplier As Exception
             lblStatus.Text = "تعذر تحميل الموردين: " & exSupplier.Message
             Return
@@ -657,7 +657,7 @@ Public Class frmAumetOrdersReceive
             Return False
         End If
         Try
-            FenvizoPlatformReceiving.SaveLink("aumet", currentSupplierKey, currentOrder.SellerName, sup.Id)
+            CodnaPlatformReceiving.SaveLink("aumet", currentSupplierKey, currentOrder.SellerName, sup.Id)
             cboSupplier.BackColor = Color.FromArgb(222, 244, 222)
             If showMessage Then lblStatus.Text = String.Format("اتحفظ: ""{0}"" على أوميت = ""{1}"" عندك.", currentOrder.SellerName, sup.Name)
             Return True

@@ -262,7 +262,7 @@ setTab('today');$('q').focus();
         Try
             ' Runs off the UI thread. Nothing here means no catalogue link, which is reported as
             ' an error rather than thrown.
-            Dim access As CodnaCatalogAccess = Await Task.Run(Function() CodnaCatalogAccess.Read(connectionString))
+            Dim access As FenvizoCatalogAccess = Await Task.Run(Function() FenvizoCatalogAccess.Read(connectionString))
             ' The form may have closed or a newer load may have started during the await. Both
             ' must be rechecked after every await.
             If IsDisposed OrElse version <> loadVersion Then Return
@@ -318,7 +318,7 @@ setTab('today');$('q').focus();
             ' period is chosen. A forced refresh replaces the entry.
             cache(periodKey) = payload
             Post(payload)
-        Catch ex As CodnaUnauthorizedException
+        Catch ex As FenvizoUnauthorizedException
             If Not IsDisposed AndAlso version = loadVersion Then
                 Post(New JObject From {{"type", "error"}, {"period", periodKey},
                                        {"message", ex.Message & " جدّد الاشتراك من تبويب Codna Items."}})

@@ -13,11 +13,11 @@ Partial Public Class frmNewItemsAndPrices
         Friend Async Function FetchPageAsync(s As String, pg As Integer) As Task(Of JObject)
             Dim ex As String = Nothing
             Try
-                ' Only CodnaUnauthorizedException leads to renewal and one retry; any other
+                ' Only FenvizoUnauthorizedException leads to renewal and one retry; any other
                 ' exception propagates. The extra two arguments are sent only for the "offers"
                 ' mode, and empty strings otherwise.
                 Return Await jqk.Fetch(jqm.jqc, s, pg, If(jqm.jqc = "offers", jqm.jqd, ""), If(jqm.jqc = "offers", jqm.jqe, ""), jql)
-            Catch gate As CodnaUnauthorizedException
+            Catch gate As FenvizoUnauthorizedException
                 ex = gate.Message
             End Try
             ' Await is not allowed inside a Catch block in VB, so only the message is kept there
@@ -25,7 +25,7 @@ Partial Public Class frmNewItemsAndPrices
             If Not Await jqm.jqf.RefreshCodnaLink(False) Then Throw New InvalidOperationException($"{ex} جدّد الاشتراك: واتساب 01000000000.")
             ' Re-reads access after renewal on a worker thread. If the retry below fails, its
             ' exception propagates, so access is renewed at most once per call.
-            jqk = Await Task.Run(Function() CodnaCatalogAccess.Read(jqm.jqb))
+            jqk = Await Task.Run(Function() FenvizoCatalogAccess.Read(jqm.jqb))
             Return Await jqk.Fetch(jqm.jqc, s, pg, If(jqm.jqc = "offers", jqm.jqd, ""), If(jqm.jqc = "offers", jqm.jqe, ""), jql)
         End Function
     End Class

@@ -22,11 +22,11 @@ Partial Public Class frmNewItemsAndPrices
         Try
             ' The lookups run off the UI thread, and each await resumes on it, so the controls can
             ' be set directly.
-            Dim client As CodnaCatalogAccess = Await Task.Run(
-                Function() CodnaCatalogAccess.TryCreate(cs))
+            Dim client As FenvizoCatalogAccess = Await Task.Run(
+                Function() FenvizoCatalogAccess.TryCreate(cs))
 
-            Dim joinState As CodnaCatalogAccess.JoinState = Await Task.Run(
-                Function() CodnaCatalogAccess.JoinState.Load(cs))
+            Dim joinState As FenvizoCatalogAccess.JoinState = Await Task.Run(
+                Function() FenvizoCatalogAccess.JoinState.Load(cs))
 
             ' With no saved join request, the result rests only on whether catalog access could be
             ' created. The branch check runs only when it could not.
@@ -50,7 +50,7 @@ Partial Public Class frmNewItemsAndPrices
                 Return client IsNot Nothing
             End If
 
-            Dim check = Await CodnaCatalogAccess.CheckJoin(cs)
+            Dim check = Await FenvizoCatalogAccess.CheckJoin(cs)
 
             ' The awaits above let the form close meanwhile, so stop here before any control is
             ' touched; a closed screen reports the catalog as unusable.
@@ -96,8 +96,8 @@ Partial Public Class frmNewItemsAndPrices
 
     ''' <summary>Opens the join dialog and submits the request to Codna drug.</summary>
     Private Async Sub JoinCodna(sender As Object, e As EventArgs)
-        Dim joinState As CodnaCatalogAccess.JoinState = Await Task.Run(
-            Function() CodnaCatalogAccess.JoinState.Load(cs))
+        Dim joinState As FenvizoCatalogAccess.JoinState = Await Task.Run(
+            Function() FenvizoCatalogAccess.JoinState.Load(cs))
         ' An existing request that was not rejected is re-checked instead of being sent again. A
         ' rejected one falls through so a new request can be made.
         If joinState IsNot Nothing AndAlso joinState.Status <> "rejected" Then
@@ -119,7 +119,7 @@ Partial Public Class frmNewItemsAndPrices
         End If
 
         ' Profile fields come prefilled, while owner name and both password boxes start empty.
-        Dim profile As CodnaCatalogAccess.PharmacyProfile = Await Task.Run(Function() Codna.Services.DriveControlService.PendingProfile(cs))
+        Dim profile As FenvizoCatalogAccess.PharmacyProfile = Await Task.Run(Function() Codna.Services.DriveControlService.PendingProfile(cs))
 
         Using dlg As New Form With {
             .Text = "طلب الانضمام لكودنا درج",
@@ -220,7 +220,7 @@ Partial Public Class frmNewItemsAndPrices
 
             AddHandler submitBtn.Click,
                     Sub(s, ev)
-                        CodnaCatalogAccess.SubmitRequest(cs, dlg, pharmacyName.Text, ownerName.Text, phone.Text,
+                        FenvizoCatalogAccess.SubmitRequest(cs, dlg, pharmacyName.Text, ownerName.Text, phone.Text,
                                                          email.Text, address.Text, taxId.Text,
                                                          password.Text, confirmPassword.Text)
                     End Sub

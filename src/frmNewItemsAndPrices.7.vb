@@ -13,7 +13,7 @@ Imports Sales_and_Inventory_System.Theme
 Partial Public Class frmNewItemsAndPrices
     Inherits WeifenLuo.WinFormsUI.Docking.DockContent
 
-    Private Async Function LoadCodnaCategories(access As CodnaCatalogAccess) As Task
+    Private Async Function LoadCodnaCategories(access As FenvizoCatalogAccess) As Task
         Try
             Dim json = Await access.Fetch("categories", "", 1, "", "", "")
             ' The form may have closed during the Await.
@@ -57,8 +57,10 @@ Partial Public Class frmNewItemsAndPrices
             End If
             If access Is Nothing Then Throw New InvalidOperationException(codnaStatus.Text)
             If Not codnaCategoriesLoaded Then Await LoadCodnaCategories(access)
+            Codna_rows.Clear()
             Dim categoryValue As String = If(TryCast(codnaCategory.SelectedItem, CodnaCategoryItem)?.Value, "")
-            Dim fetchMain = Function(query As String, p As Integer) access.Fetch(kind, query, p, categoryValue, distQ, itemQ)
+            Dim fetcher As New acc With {.jqm = New accScope With {.jqb = activeCs, .jqc = kind, .jqd = itemQ, .jqe = distQ, .jqf = Me}, .jqk = access, .jql = categoryValue}
+            Dim fetchMain As Func(Of String, Integer, Task(Of JObject)) = AddressOf fetcher.FetchPageAsync
             If kind = "changes" Then
                 Await BrowseCodnaChanges(fetchMain)
                 Return
@@ -77,6 +79,7 @@ Partial Public Class frmNewItemsAndPrices
             For Each item As JObject In DirectCast(json("data"), JArray)
                 Select Case kind
                     Case "products"
+                        Codna_rows(t.Rows.Count) = New JObject From {{"id", CodnaText(item, "product_id")}, {"name", TwoLines(CodnaText(item, "name_ar"), CodnaText(item, "name_en"))}}
                         t.Rows.Add(CodnaText(item, "product_id"), TwoLines(CodnaText(item, "name_ar"), CodnaText(item, "name_en")), CategoryText(item), CodnaText(item, "barcode"), Money(item, "selling_price"), Money(item, "previous_selling_price"), Money(item, "min_supplier_price"), CodnaText(item, "offers_count"), CodnaText(item, "manufacturer"), CodnaText(item, "ingredients"))
                     Case "offers"
                         Dim attributes = item("attributes")

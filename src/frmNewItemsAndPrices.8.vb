@@ -62,6 +62,7 @@ Partial Public Class frmNewItemsAndPrices
                     If Decimal.TryParse(CodnaText(rowToken, "old_price"), NumberStyles.Any, culture, oldValue) AndAlso Decimal.TryParse(CodnaText(rowToken, "new_price"), NumberStyles.Any, culture, newValue) Then
                         If newValue > oldValue Then scannedPages += 1 Else If newValue < oldValue Then totalRows += 1
                     End If
+                    Codna_rows(grid.Rows.Count) = New JObject From {{"id", CodnaText(rowToken, "product_id")}, {"name", TwoLines(CodnaText(rowToken, "name_ar"), CodnaText(rowToken, "name_en"))}}
                     grid.Rows.Add(CodnaText(rowToken, "product_id"), dayOffset.ToString("dd/MM/yyyy", culture), TwoLines(CodnaText(rowToken, "name_ar"), CodnaText(rowToken, "name_en")), CodnaText(rowToken, "category"), CodnaText(rowToken, "barcode"), CodnaText(rowToken, "manufacturer"), Money(rowToken, "old_price"), Money(rowToken, "new_price"), CodnaText(rowToken, "pct"), Money(rowToken, "pharmacy_old"), Money(rowToken, "pharmacy_new"), CodnaText(rowToken, "distributors"))
                 Next
                 Dim matching As Integer = CInt(response("total"))

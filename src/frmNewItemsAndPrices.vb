@@ -248,7 +248,7 @@ Partial Public Class frmNewItemsAndPrices
 
 #Region "Aumet tab"
 
-    Private Sub InitializeAumet(sender As System.Object, e As System.EventArgs)
+    Private Sub InitializeAumet(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         Dim toolbar As New System.Windows.Forms.FlowLayoutPanel() With {
 .Dock = System.Windows.Forms.DockStyle.Top,
 .Height = 80,
@@ -291,8 +291,8 @@ Partial Public Class frmNewItemsAndPrices
         InitializeAumetPeriod()
         ' aumetTabs (Fill) is added before the toolbar and progress panel so it fills only the
         ' space they leave.
-        tabOnline.Controls.Add(aumetTabs)
-        tabOnline.Controls.Add(toolbar)
+        tabMarkt.Controls.Add(aumetTabs)
+        tabMarkt.Controls.Add(toolbar)
         Dim progressPanel As New System.Windows.Forms.Panel With {.Dock = System.Windows.Forms.DockStyle.Bottom, .Height = 54}
         ' A maximum of 1000 lets progress show in tenths of a percent. For example, 37.5% is a
         ' value of 375.
@@ -301,7 +301,7 @@ Partial Public Class frmNewItemsAndPrices
         progressPanel.Controls.Add(aumetProgressText)
         ' Added last, so the bar docks first at the bottom and the label fills the space above it.
         progressPanel.Controls.Add(aumetProgress)
-        tabOnline.Controls.Add(progressPanel)
+        tabMarkt.Controls.Add(progressPanel)
         aumetCatalogButton = New System.Windows.Forms.Button With {.Text = "تحميل / تحديث كتالوج الأصناف", .AutoSize = True}
         toolbar.Controls.Add(aumetCatalogButton)
         aumetDistributorButton = New System.Windows.Forms.Button With {.Text = "تحميل / تحديث الموزعين فقط", .AutoSize = True}
@@ -353,10 +353,10 @@ Partial Public Class frmNewItemsAndPrices
     Private Function CreateAumetTable(textColumns As String(),
                                       numericColumns As String()) As DataTable
         Dim result As New DataTable()
-        For Each name In textColumns
+        For Each name As String In textColumns
             result.Columns.Add(name, GetType(String))
         Next
-        For Each name In numericColumns
+        For Each name As String In numericColumns
             result.Columns.Add(name, GetType(Decimal))
         Next
         ' The key needs at least one column. Adding a second row with the same id throws, and

@@ -100,7 +100,7 @@ Partial Public Class frmSalesBasedReorder
                 lblAumetStatus.ForeColor = Color.SeaGreen
         End Select
         ' The browser-tool connection is appended whatever the readiness state is.
-        If CodnaAumetBridge.IsToolConnected Then lblAumetStatus.Text &= " · أداة المتصفح متصلة"
+        If FenvizoAumetBridge.IsToolConnected Then lblAumetStatus.Text &= " · أداة المتصفح متصلة"
     End Sub
 
     ''' <summary>
@@ -268,9 +268,9 @@ Partial Public Class frmSalesBasedReorder
         Try
             ' Only orders from the last 45 days count. If the lookup fails, an empty map clears
             ' every cell instead of aborting the refresh.
-            aumetTracking = CodnaAumetOrders.LatestByProduct(Date.Today.AddDays(-45))
+            aumetTracking = FenvizoAumetOrders.LatestByProduct(Date.Today.AddDays(-45))
         Catch
-            aumetTracking = New Dictionary(Of Integer, CodnaTrackedLine)
+            aumetTracking = New Dictionary(Of Integer, FenvizoTrackedLine)
         End Try
         For Each row As DataGridViewRow In dgvReorder.Rows
             If row.IsNewRow Then Continue For
@@ -278,7 +278,7 @@ Partial Public Class frmSalesBasedReorder
             ' Val reads leading digits and gives 0 for text without them. A row with no usable
             ' product ID therefore gets an empty cell with no colour.
             Dim productID = CInt(Val(Convert.ToString(row.Cells("colProductID").Value)))
-            Dim line As CodnaTrackedLine = Nothing
+            Dim line As FenvizoTrackedLine = Nothing
             ' The value, tooltip and colour are all reset, so a product that dropped out of
             ' tracking does not keep its old state.
             If productID <= 0 OrElse Not aumetTracking.TryGetValue(productID, line) Then
@@ -290,11 +290,11 @@ Partial Public Class frmSalesBasedReorder
             ' Once anything has arrived, show received out of requested. Before that, show how
             ' much was added to the cart out of requested.
             If line.ReceivedQty > 0D Then
-                cell.Value = $"{line.StateText} · وصل {CodnaAumetOrders.FormatQty(line.ReceivedQty)} من {CodnaAumetOrders.FormatQty(line.RequestedQty)}"
+                cell.Value = $"{line.StateText} · وصل {FenvizoAumetOrders.FormatQty(line.ReceivedQty)} من {FenvizoAumetOrders.FormatQty(line.RequestedQty)}"
             Else
-                cell.Value = $"{line.StateText} · اتضاف {CodnaAumetOrders.FormatQty(line.AddedQty)} من {CodnaAumetOrders.FormatQty(line.RequestedQty)}"
+                cell.Value = $"{line.StateText} · اتضاف {FenvizoAumetOrders.FormatQty(line.AddedQty)} من {FenvizoAumetOrders.FormatQty(line.RequestedQty)}"
             End If
-            cell.ToolTipText = $"{line.Reference} · {line.CreatedAt:dd/MM HH:mm}{vbCrLf}المطلوب {CodnaAumetOrders.FormatQty(line.RequestedQty)} · اتضاف للكارت {CodnaAumetOrders.FormatQty(line.AddedQty)} · ناقص عند المورد {CodnaAumetOrders.FormatQty(line.ShortAtSupplier)}{vbCrLf}وصل {CodnaAumetOrders.FormatQty(line.ReceivedQty)} · المتبقي {CodnaAumetOrders.FormatQty(line.RemainingQty)}{vbCrLf}{line.Distributor}"
+            cell.ToolTipText = $"{line.Reference} · {line.CreatedAt:dd/MM HH:mm}{vbCrLf}المطلوب {FenvizoAumetOrders.FormatQty(line.RequestedQty)} · اتضاف للكارت {FenvizoAumetOrders.FormatQty(line.AddedQty)} · ناقص عند المورد {FenvizoAumetOrders.FormatQty(line.ShortAtSupplier)}{vbCrLf}وصل {FenvizoAumetOrders.FormatQty(line.ReceivedQty)} · المتبقي {FenvizoAumetOrders.FormatQty(line.RemainingQty)}{vbCrLf}{line.Distributor}"
             cell.Style.BackColor = OrderRowColor(line.State)
         Next
         ApplyRowView()
@@ -340,7 +340,7 @@ Partial Public Class frmSalesBasedReorder
             Dim requestedColor As Color = Color.Empty
             If byState Then
                 Dim productID = CInt(Val(Convert.ToString(item.Cells("colProductID").Value)))
-                Dim line As CodnaTrackedLine = Nothing
+                Dim line As FenvizoTrackedLine = Nothing
                 If productID > 0 AndAlso aumetTracking.TryGetValue(productID, line) Then
                     requestedColor = OrderRowColor(line.State)
                 End If

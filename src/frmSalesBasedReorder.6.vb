@@ -100,8 +100,8 @@ Partial Public Class frmSalesBasedReorder
 
             ' Earlier results are cleared before the new list is published and the tool is opened.
             ClearAumetResults()
-            CodnaAumetOrders.Publish(Actualitems, Nothing)
-            CodnaAumetBridge.OpenTool()
+            FenvizoAumetOrders.Publish(Actualitems, Nothing)
+            FenvizoAumetBridge.OpenTool()
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -1,5 +1,4 @@
 Imports Newtonsoft.Json
-Imports System.Text.Encoding
 
 Partial Public Class frmSalesBasedReorder
     Inherits WeifenLuo.WinFormsUI.Docking.DockContent

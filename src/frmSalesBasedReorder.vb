@@ -102,7 +102,7 @@ Partial Public Class frmSalesBasedReorder
     ''' Cart status lookups ignore letter case.
     ''' </summary>
     Private ReadOnly aumetCartStatus As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-    Private aumetTracking As New Dictionary(Of Integer, CodnaTrackedLine)
+    Private aumetTracking As New Dictionary(Of Integer, FenvizoTrackedLine)
     Private colAumetMatch As DataGridViewTextBoxColumn
     Private colAumetSupplier As DataGridViewTextBoxColumn
     Private colAumetDiscount As DataGridViewTextBoxColumn
@@ -141,9 +141,9 @@ Partial Public Class frmSalesBasedReorder
 
         EnableRequiredQtyEditing()
 
-        AddHandler CodnaAumetBridge.ResultsReceived, AddressOf OnAumetResults
-        AddHandler CodnaAumetBridge.CartStatusReceived, AddressOf OnAumetCartStatus
-        AddHandler CodnaAumetOrders.OrderRecorded, AddressOf OnAumetOrderRecorded
+        AddHandler FenvizoAumetBridge.ResultsReceived, AddressOf OnAumetResults
+        AddHandler FenvizoAumetBridge.CartStatusReceived, AddressOf OnAumetCartStatus
+        AddHandler FenvizoAumetOrders.OrderRecorded, AddressOf OnAumetOrderRecorded
         AddHandler AumetNativeRunner.ProgressChanged, AddressOf OnAumetProgress
         AddHandler AumetWebSession.Changed, AddressOf OnAumetSessionChanged
         AddHandler dgvReorder.CellDoubleClick, AddressOf OnAumetCellDoubleClick
@@ -151,7 +151,7 @@ Partial Public Class frmSalesBasedReorder
 
         ' The event only delivers later results, so take whatever the bridge already holds when
         ' the form opens.
-        aumetLastResults = CodnaAumetBridge.LastResults
+        aumetLastResults = FenvizoAumetBridge.LastResults
         ' Replay the last progress if a run started before this form opened, so the strip shows it
         ' at once.
         If AumetNativeRunner.IsRunning Then
@@ -170,9 +170,9 @@ Partial Public Class frmSalesBasedReorder
     ''' needs a matching removal here. Grid and form handlers die with the form.
     ''' </summary>
     Private Sub OnAumetFormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs)
-        RemoveHandler CodnaAumetBridge.ResultsReceived, AddressOf OnAumetResults
-        RemoveHandler CodnaAumetBridge.CartStatusReceived, AddressOf OnAumetCartStatus
-        RemoveHandler CodnaAumetOrders.OrderRecorded, AddressOf OnAumetOrderRecorded
+        RemoveHandler FenvizoAumetBridge.ResultsReceived, AddressOf OnAumetResults
+        RemoveHandler FenvizoAumetBridge.CartStatusReceived, AddressOf OnAumetCartStatus
+        RemoveHandler FenvizoAumetOrders.OrderRecorded, AddressOf OnAumetOrderRecorded
         RemoveHandler AumetNativeRunner.ProgressChanged, AddressOf OnAumetProgress
         RemoveHandler AumetWebSession.Changed, AddressOf OnAumetSessionChanged
         If aumetStatusTimer IsNot Nothing Then
