@@ -1,0 +1,217 @@
+' Stand-in for the Aumet pharmacy marketplace web API (an online service that can't be had here).
+' It answers, on loopback, the calls the program makes when its [AumetOnlineOrder] BaseUrl setting
+' points here: login by mobile, the pharmacy profile, the distributors, bulk orders (send, list,
+' items, place), product search and offers, the cart, and the pharmacy's orders. The account,
+' distributors and products come from a JSON data file; orders and carts are kept in that file.
+'
+'   mono AumetMarketplaceStandIn.exe --data marketplace.json [--port 8047]
+Imports System.IO
+Imports System.Net
+Imports System.Text
+Imports Newtonsoft.Json.Linq
+
+Public Class Marketplace
+    Private ReadOnly listener As New HttpListener()
+    Private ReadOnly dataFile As String
+    Private ReadOnly data As JObject
+    Private ReadOnly tokens As New HashSet(Of String)
+    Private ReadOnly gate As New Object
+
+    Public ReadOnly Property BaseUrl As String
+
+    Public Sub New(dataFile As String, port As Integer)
+        Me.dataFile = dataFile
+        data = JObject.Parse(File.ReadAllText(dataFile))
+        For Each key In {"bulk_orders", "orders"}
+            If data(key) Is Nothing Then data(key) = New JArray
+        Next
+        If data("carts") Is Nothing Then data("carts") = New JObject
+        BaseUrl = "http://127.0.0.1:" & port
+        listener.Prefixes.Add(BaseUrl & "/")
+    End Sub
+
+    Public Sub Start()
+        listener.Start()
+        Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Public Sub [Stop]()
+        listener.Close()
+    End Sub
+
+    Private Sub Serve()
+        While listener.IsListening
+            Dim context As HttpListenerContext
+            Try
+                context = listener.GetContext()
+            Catch
+                Return
+            End Try
+            Dim status = 200, body As JToken
+            Try
+                Dim request = context.Request
+                Dim text = New StreamReader(request.InputStream, Encoding.UTF8).ReadToEnd()
+                SyncLock gate
+                    body = Answer(request.HttpMethod, request.Url.AbsolutePath, request.QueryString,
+                                  If(request.Headers("Authorization"), ""), If(text = "", New JObject, JToken.Parse(text)), status)
+                End SyncLock
+            Catch ex As Exception
+                status = 400 : body = New JObject From {{"message", ex.Message}}
+            End Try
+            Dim bytes = Encoding.UTF8.GetBytes(body.ToString(Newtonsoft.Json.Formatting.None))
+            context.Response.StatusCode = status
+            context.Response.ContentType = "application/json; charset=utf-8"
+            context.Response.OutputStream.Write(bytes, 0, bytes.Length)
+            context.Response.Close()
+        End While
+    End Sub
+
+    Private Function Fail(ByRef status As Integer, code As Integer, message As String) As JToken
+        status = code
+        Return New JObject From {{"message", message}}
+    End Function
+
+    Private Function Answer(method As String, path As String, query As Specialized.NameValueCollection, auth As String, body As JToken, ByRef status As Integer) As JToken
+        Dim account = CType(data("account"), JObject)
+        Dim parts = path.Trim("/"c).Split("/"c)
+        If method = "POST" AndAlso path = "/api/users/login-by-mobile-number" Then
+            If CStr(body("mobile")) <> CStr(account("mobile")) OrElse CStr(body("password")) <> CStr(account("password")) Then Return Fail(status, 401, "Invalid mobile or password")
+            Dim token = Guid.NewGuid().ToString("N")
+            tokens.Add(token)
+            Return New JObject From {{"data", New JObject From {{"access_token", token}}}}
+        End If
+        If Not auth.StartsWith("Bearer ") OrElse Not tokens.Contains(auth.Substring(7)) Then Return Fail(status, 401, "Unauthenticated.")
+        Dim pharmacyId = CInt(account("pharmacy_id"))
+        Select Case True
+            Case path = "/api/auth/me"
+                Return New JObject From {{"data", New JObject From {{"name", account("owner")}, {"mobile", account("mobile")},
+                    {"entity", New JObject From {{"id", pharmacyId}, {"name", account("pharmacy_name")}, {"serial", account("serial")}, {"type", "pharmacy"}}}}}}
+            Case parts.Length = 4 AndAlso parts(1) = "entity" AndAlso parts(3) = "all-distributors"
+                If CInt(parts(2)) <> pharmacyId Then Return Fail(status, 404, "No query results for model [App\Models\Entity] " & parts(2))
+                Return Page(CType(data("distributors"), JArray), query, "per_page")
+            Case method = "POST" AndAlso path = "/erp/bulk-order"
+                Dim id = data("bulk_orders").Count() + 1
+                data("bulk_orders").Value(Of JArray).Add(New JObject From {{"id", id}, {"pharmacy_id", body("pharmacy_id")}, {"created_at", Now.ToString("yyyy-MM-dd HH:mm:ss")},
+                    {"products", body("products")}, {"distributors", If(body("distributors"), New JArray)}})
+                Save()
+                Return New JObject From {{"data", New JObject From {{"redirect_url", BaseUrl & "/pharmacy/bulk-order?bulk_order_id=" & id}}}}
+            Case parts.Length = 4 AndAlso parts(1) = "bulk-order" AndAlso parts(3) = "list"
+                Return New JObject From {{"data", New JArray(data("bulk_orders").Where(Function(b) CInt(b("pharmacy_id")) = CInt(parts(2))).Select(
+                    Function(b) New JObject From {{"id", b("id")}, {"created_at", b("created_at")}, {"items_count", b("products").Count()}, {"status", If(BulkItems(b).All(Function(i) CStr(i("status")) = "placed"), "placed", "pending")}}))}}
+            Case parts.Length = 4 AndAlso parts(1) = "bulk-order" AndAlso parts(2) = "items"
+                Dim bulk = data("bulk_orders").FirstOrDefault(Function(b) CStr(b("id")) = parts(3))
+                If bulk Is Nothing Then Return Fail(status, 404, "Bulk order not found")
+                Return New JObject From {{"data", New JArray(BulkItems(bulk))}}
+            Case parts.Length = 4 AndAlso parts(1) = "bulk-order" AndAlso parts(2) = "place-order" AndAlso method = "POST"
+                Return PlaceOrder(CInt(parts(3)), status)
+            Case path = "/api/products"
+                Return Products(query)
+            Case parts.Length = 5 AndAlso parts(1) = "v2" AndAlso parts(2) = "cart" AndAlso parts(4) = "items"
+                Return CartItems(method, parts(3), body)
+            Case path = "/api/order"
+                Return New JObject From {{"data", data("orders")}}
+            Case parts.Length = 3 AndAlso parts(1) = "order"
+                Dim order = data("orders").FirstOrDefault(Function(o) CStr(o("id")) = parts(2))
+                If order Is Nothing Then Return Fail(status, 404, "Order not found")
+                Return New JObject From {{"data", order}}
+        End Select
+        Return Fail(status, 404, "Not found")
+    End Function
+
+    Private Shared Function Page(list As JArray, query As Specialized.NameValueCollection, sizeKey As String) As JObject
+        Dim size = Math.Max(1, CInt(If(query(sizeKey), "20")))
+        Dim pageNo = Math.Max(1, CInt(If(query("page"), "1")))
+        Return New JObject From {{"data", New JArray(list.Skip((pageNo - 1) * size).Take(size))},
+            {"additional", New JObject From {{"numPages", Math.Max(1, CInt(Math.Ceiling(list.Count / size)))}, {"pagination", New JObject From {{"per_page", size}}}}}}
+    End Function
+
+    ''' <summary>A bulk order is split into one linked order per distributor that sells its products.</summary>
+    Private Function BulkItems(bulk As JToken) As List(Of JObject)
+        Dim chosen = bulk("distributors").Select(Function(d) CInt(d("distributor_id"))).ToList()
+        Dim items As New List(Of JObject)
+        For Each line In bulk("products")
+            Dim product = FindProduct(line)
+            Dim offer = If(product Is Nothing, Nothing, product("offers").Where(Function(o) chosen.Count = 0 OrElse chosen.Contains(CInt(o("entity_id")))).OrderBy(Function(o) CDec(o("best_price"))).FirstOrDefault())
+            Dim distributor = If(offer Is Nothing, Nothing, data("distributors").FirstOrDefault(Function(d) CInt(d("id")) = CInt(offer("entity_id"))))
+            Dim itemId = CInt(bulk("id")) * 1000 + items.Count + 1
+            Dim placed = data("orders").Any(Function(o) CInt(o("bulk_item_id")) = itemId)
+            items.Add(New JObject From {{"id", itemId}, {"product_name_ar", line("product_name_ar")}, {"product_name_en", line("product_name_en")}, {"quantity", line("quantity")},
+                {"seller", New JObject From {{"name", If(distributor Is Nothing, "", CStr(distributor("name")))}}},
+                {"status", If(offer Is Nothing, "unavailable", If(placed, "placed", "linked"))}, {"offer", offer}, {"item_code", line("item_code")}})
+        Next
+        Return items
+    End Function
+
+    Private Function FindProduct(line As JToken) As JToken
+        Return data("products").FirstOrDefault(Function(p) CStr(p("barcode")) <> "" AndAlso CStr(p("barcode")) = CStr(line("Barcode")) OrElse
+            String.Equals(CStr(p("name_en")), CStr(line("product_name_en")), StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    Private Function PlaceOrder(itemId As Integer, ByRef status As Integer) As JToken
+        Dim item = data("bulk_orders").SelectMany(Function(b) BulkItems(b)).FirstOrDefault(Function(i) CInt(i("id")) = itemId)
+        If item Is Nothing OrElse item("offer").Type = JTokenType.Null Then Return Fail(status, 422, "Item can't be ordered")
+        If CStr(item("status")) = "placed" Then Return Fail(status, 422, "Already placed")
+        Dim qty = CDec(item("quantity")), price = CDec(item("offer")("best_price"))
+        Dim order As New JObject From {{"id", data("orders").Count() + 7001}, {"bulk_item_id", itemId}, {"status", "pending"}, {"created_at", Now.ToString("yyyy-MM-dd HH:mm:ss")},
+            {"seller", item("seller")}, {"total", qty * price},
+            {"items", New JArray(New JObject From {{"id", itemId}, {"item_code", item("item_code")}, {"product_name_ar", item("product_name_ar")}, {"product_name_en", item("product_name_en")},
+                {"quantity", qty}, {"unit_price", price}, {"barcode", FindProduct(New JObject From {{"product_name_en", item("product_name_en")}})?("barcode")}})}}
+        data("orders").Value(Of JArray).Add(order)
+        Save()
+        Return New JObject From {{"data", order}}
+    End Function
+
+    ''' <summary>Catalogue search by name or barcode ("s" or "task"), or the live offers of one product.</summary>
+    Private Function Products(query As Specialized.NameValueCollection) As JToken
+        Dim rows As New JArray
+        Dim term = If(query("s"), If(query("task"), "")).Trim()
+        For Each product In data("products")
+            If query("product_id") IsNot Nothing Then
+                If CStr(product("id")) <> query("product_id") Then Continue For
+                For Each offer In product("offers")
+                    Dim distributor = data("distributors").FirstOrDefault(Function(d) CInt(d("id")) = CInt(offer("entity_id")))
+                    rows.Add(New JObject From {{"id", offer("id")}, {"product_id", product("id")}, {"entity_id", offer("entity_id")}, {"seller_id", offer("entity_id")}, {"status", 1},
+                        {"stock", offer("stock")}, {"unit_price", offer("unit_price")}, {"best_price", offer("best_price")}, {"discounts", If(offer("discounts"), New JArray)},
+                        {"entity", New JObject From {{"id", offer("entity_id")}, {"name", distributor?("name")}}}})
+                Next
+            ElseIf term = "ad" OrElse term = "" OrElse CStr(product("barcode")) = term OrElse (CStr(product("name_en")) & " " & CStr(product("name_ar"))).IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0 Then
+                rows.Add(New JObject From {{"product_id", product("id")}, {"product_name_en", product("name_en")}, {"product_name_ar", product("name_ar")}, {"name", product("name_en")},
+                    {"bar_code", product("barcode")}, {"barcode", product("barcode")}, {"unit_price", product("offers").Min(Function(o) CDec(o("unit_price")))}})
+            End If
+        Next
+        Return Page(rows, query, "result_per_page")
+    End Function
+
+    Private Function CartItems(method As String, cartId As String, body As JToken) As JToken
+        Dim carts = CType(data("carts"), JObject)
+        If carts(cartId) Is Nothing Then carts(cartId) = New JObject
+        Dim cart = CType(carts(cartId), JObject)
+        If method = "POST" Then
+            Dim offerId = CStr(body("entity_product_id"))
+            If Not data("products").SelectMany(Function(p) p("offers")).Any(Function(o) CStr(o("id")) = offerId) Then Return New JObject From {{"success", False}, {"message", "Offer not found"}}
+            cart(offerId) = CDec(body("quantity"))
+            Save()
+            Return New JObject From {{"success", True}}
+        End If
+        Return New JObject From {{"data", New JObject From {{"sellers", New JArray(New JObject From {{"items", New JArray(cart.Properties().Select(
+            Function(p) New JObject From {{"entityProduct", New JObject From {{"id", p.Name}}}, {"quantity", p.Value}}))}})}}}}
+    End Function
+
+    Private Sub Save()
+        File.WriteAllText(dataFile, data.ToString())
+    End Sub
+
+    Public Shared Function Main(args As String()) As Integer
+        Dim file = "marketplace.json", port = 8047
+        For i = 0 To args.Length - 2
+            If args(i) = "--data" Then file = args(i + 1)
+            If args(i) = "--port" Then port = CInt(args(i + 1))
+        Next
+        Dim server As New Marketplace(file, port)
+        server.Start()
+        Console.WriteLine("Aumet marketplace stand-in on " & server.BaseUrl & ", data in " & Path.GetFullPath(file))
+        Threading.Thread.Sleep(Threading.Timeout.Infinite)
+        Return 0
+    End Function
+End Class
