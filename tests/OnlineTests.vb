@@ -33,4 +33,41 @@ Public Class OnlineTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CatalogAccess_FetchAsksTheCatalogueWithTheStoredKey()
+        Using service As New HttpsInterceptor(Function(r) Tuple.Create(200, "{""data"":[{""product_id"":""P1""}],""total"":1}"))
+            Dim access As New FenvizoCatalogAccess With {.ApiKey = "key-1", .DatabaseId = "db-1"}
+            Dim json = access.Fetch("products", "panadol 500", 2, "", "", "analgesics").GetAwaiter().GetResult()
+            Assert.Equal("P1", CStr(json("data")(0)("product_id")))
+            Dim request = Assert.Single(service.Requests)
+            Assert.Equal("drugs.catalog.example:443", request.Host)
+            Assert.Equal("/api/v1/catalog?per_page=100&page=2&q=panadol%20500&cat=analgesics", request.PathAndQuery)
+            Assert.Equal("key-1", request.Headers("X-API-Key"))
+            Assert.Equal("db-1", request.Headers("X-Fenvizo-Database-Id"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CatalogAccess_RevokedKeyIsTheUnauthorizedError()
+        Using service As New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
+            Dim access As New FenvizoCatalogAccess With {.ApiKey = "old", .DatabaseId = "db-1"}
+            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() access.Fetch("offers", "", 1, "P1", "D1").GetAwaiter().GetResult())
+            Assert.IsType(Of FenvizoUnauthorizedException)(ex)
+            Assert.Contains("product_id=P1&distributor_id=D1", Assert.Single(service.Requests).PathAndQuery)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CatalogAccess_FetchChangesWalksEveryDayAndPage()
+        ' 150 changes on each day: two pages of 100 per day, newest day first.
+        Using service As New HttpsInterceptor(Function(r) Tuple.Create(200, "{""data"":[{""product_id"":""" & r.PathAndQuery & """}],""total"":150}"))
+            Dim access As New FenvizoCatalogAccess With {.ApiKey = "key-1", .DatabaseId = "db-1"}
+            Dim rows = access.FetchChanges(#2024-05-01#, #2024-05-02#).GetAwaiter().GetResult()
+            Assert.Equal({"2024-05-02&cat=|1", "2024-05-02&cat=|2", "2024-05-01&cat=|1", "2024-05-01&cat=|2"},
+                         rows.Select(Function(x) CStr(x.Value("product_id")).Split({"&date="}, StringSplitOptions.None)(1) & "|" &
+                                                 CStr(x.Value("product_id")).Split({"&page="}, StringSplitOptions.None)(1).Split("&"c)(0)).ToArray())
+            Assert.Equal(#2024-05-02#, rows(0).Key)
+        End Using
+    End Sub
+
 End Class
