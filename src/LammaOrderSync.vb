@@ -122,26 +122,17 @@ Public Module LammaOrderSync
         Dim conf = LammaClient.TryLoadConfig()
         If conf Is Nothing OrElse Not conf.Enabled OrElse Not conf.HasKey Then Return 0
 
-        ' Item1 is the service id, Item2 is the stage, and Item3 is the formatted local order
-        ' number.
-        Dim todo As New List(Of Tuple(Of String, String, String))()
+        ' Item1 is the service id, Item2 is the stage, and Item3 is the invoice number.
+        Dim todo As List(Of Tuple(Of String, String, String))
         Using cn As New SqlConnection(connectionString)
             cn.Open()
-            Using cmd As New SqlCommand(
-                "SELECT LammaOrderId, LammaStage, OrderNo FROM dbo.[Order] " &
-                "WHERE LammaOrderId IS NOT NULL AND ISNULL(LammaStage,'') IN (N'ready_for_delivery',N'out_for_delivery')", cn)
-                Using r = cmd.ExecuteReader()
-                    While r.Read()
-                        todo.Add(Tuple.Create(r.GetString(0), If(r.IsDBNull(1), "", r.GetString(1)), WhatsAppOrderInbox.FormatOrderNo(r.GetInt32(2))))
-                    End While
-                End Using
-            End Using
+            todo = WhatsAppOrderInbox.LoadPendingStages(cn)
             ' All rows are read first so the reader is closed before updates run on the same
             ' connection.
             For Each x In todo
                 Try
                     Await LammaClient.PushStageAsync(conf, x.Item1, x.Item2, x.Item3)
-                    Using upd As New SqlCommand("UPDATE dbo.[Order] SET LammaStage=@S WHERE LammaOrderId=@Id", cn)
+                    Using upd As New SqlCommand("UPDATE dbo.LammaOrderStage SET Stage=@S, PushedAt=GETDATE() WHERE LammaOrderId=@Id; IF @@ROWCOUNT = 0 INSERT dbo.LammaOrderStage(LammaOrderId, Stage) VALUES (@Id, @S);", cn)
                         upd.Parameters.AddWithValue("@S", x.Item2)
                         upd.Parameters.AddWithValue("@Id", x.Item1)
                         upd.ExecuteNonQuery()
