@@ -41,4 +41,32 @@ END", cn)
         Return dt
     End Function
 
+    ''' <summary>
+    ''' Adds an item when expenseId is 0, else renames the item. Movements already saved keep the
+    ''' name they were recorded with.
+    ''' </summary>
+    Public Sub SaveOperatingExpense(connectionString As String, expenseId As Integer, expenseName As String)
+        Dim name As String = If(expenseName, "").Trim()
+        If name = "" Then Throw New InvalidOperationException("اكتب اسم المصروف.")
+
+        EnsureOperatingExpenseSchema(connectionString)
+        Using cn As New SqlConnection(connectionString)
+            cn.Open()
+            Using dup As New SqlCommand("SELECT COUNT(*) FROM dbo.OperatingExpense WHERE ExpenseName = @Name AND ExpenseID <> @ID", cn)
+                dup.Parameters.AddWithValue("@Name", name)
+                dup.Parameters.AddWithValue("@ID", expenseId)
+                If Convert.ToInt32(dup.ExecuteScalar()) > 0 Then Throw New InvalidOperationException("يوجد بند مصروف بنفس الاسم.")
+            End Using
+
+            Dim sql As String = If(expenseId = 0,
+                "INSERT INTO dbo.OperatingExpense(ExpenseName) VALUES (@Name)",
+                "UPDATE dbo.OperatingExpense SET ExpenseName = @Name WHERE ExpenseID = @ID")
+            Using cmd As New SqlCommand(sql, cn)
+                cmd.Parameters.AddWithValue("@Name", name)
+                cmd.Parameters.AddWithValue("@ID", expenseId)
+                If cmd.ExecuteNonQuery() = 0 Then Throw New InvalidOperationException("بند المصروف غير موجود.")
+            End Using
+        End Using
+    End Sub
+
 End Module
