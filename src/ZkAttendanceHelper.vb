@@ -125,7 +125,12 @@ Public Module ZkAttendanceHelper
 
         ' With throwOnError False, a missing registration gives Nothing, which becomes a readable
         ' message instead of an exception.
-        Dim comType = Type.GetTypeFromProgID("zkemkeeper.ZKEM.1", throwOnError:=False)
+        Dim comType As Type = Nothing
+        Try
+            comType = Type.GetTypeFromProgID("zkemkeeper.ZKEM.1", throwOnError:=False)
+        Catch ex As NotImplementedException
+            ' A runtime without COM activation (Mono) has no registered SDK either.
+        End Try
         If comType Is Nothing Then
             Throw New InvalidOperationException("مكتبة ZKTeco Standalone SDK ذات 32 بت غير مثبتة. ثبّتها على الكمبيوتر أولًا ثم اختبر الاتصال.")
         End If

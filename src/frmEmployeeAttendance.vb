@@ -189,6 +189,68 @@ Public Class frmEmployeeAttendance
         End If
     End Sub
 
+    ''' <summary>
+    ''' Opens a session for an active employee. A second check-in while one session is still open is
+    ''' refused, whatever day that session began.
+    ''' </summary>
+    Private Sub RegisterCheckIn(employeeCode As String)
+        If employeeCode = "" Then
+            ShowCheckInStatus("اكتب كود الموظف أولًا.", False)
+            txtCheckInCode.Focus()
+            Exit Sub
+        End If
+
+        Dim employee = GetEmployeeByCode(employeeCode)
+        If employee Is Nothing Then
+            ShowCheckInStatus("لا يوجد موظف نشط بالكود " & employeeCode & ".", False)
+            txtCheckInCode.SelectAll()
+            txtCheckInCode.Focus()
+            Exit Sub
+        End If
+
+        Try
+            Using cn As New SqlConnection(cs)
+                cn.Open()
+                Using tr = cn.BeginTransaction()
+                    If GetOpenAttendanceId(cn, tr, employee.EmployeeID, employee.EmployeeCode) > 0 Then
+                        tr.Rollback()
+                        ShowCheckInStatus("الموظف " & employee.FullName & " مسجل حضوره بالفعل، يجب تسجيل الانصراف أولًا.", False)
+                        txtCheckInCode.SelectAll()
+                        txtCheckInCode.Focus()
+                        Exit Sub
+                    End If
+
+                    Dim insertQuery As String =
+"INSERT INTO dbo.EmployeeAttendance
+    (EmployeeID, EmployeeCode, FullName, JobTitle, WorkDate, CheckInTime, CheckInByUserID, DeviceName, CreatedAt)
+VALUES
+    (@EmployeeID, @EmployeeCode, @FullName, @JobTitle, CAST(GETDATE() AS DATE), GETDATE(), @UserID, @DeviceName, GETDATE());"
+
+                    Using cmd As New SqlCommand(insertQuery, cn, tr)
+                        cmd.Parameters.AddWithValue("@EmployeeID", employee.EmployeeID)
+                        cmd.Parameters.AddWithValue("@EmployeeCode", employee.EmployeeCode)
+                        cmd.Parameters.AddWithValue("@FullName", employee.FullName)
+                        cmd.Parameters.AddWithValue("@JobTitle", employee.JobTitle)
+                        cmd.Parameters.AddWithValue("@UserID", (CurrentUserId & "").Trim())
+                        cmd.Parameters.AddWithValue("@DeviceName", Environment.MachineName)
+                        cmd.ExecuteNonQuery()
+                    End Using
+
+                    tr.Commit()
+                End Using
+            End Using
+
+            LogFunc((CurrentUserId & "").Trim(), "تسجيل حضور للموظف " & employee.EmployeeCode & " - " & employee.FullName)
+            ShowCheckInStatus("تم تسجيل حضور " & employee.FullName & " بنجاح.", True)
+            txtCheckInCode.Text = ""
+            LoadCheckInGrid()
+            LoadReportGrid()
+            txtCheckInCode.Focus()
+        Catch ex As Exception
+            ShowCheckInStatus(ex.Message, False)
+        End Try
+    End Sub
+
     Private Sub RegisterCheckOut(employeeCode As String)
         If employeeCode = "" Then
             ShowCheckOutStatus("اكتب كود الموظف أولًا.", False)

@@ -181,6 +181,13 @@ Partial Public Class frmEmployeeEditor
             tblSalesLimits.ResumeLayout()
         End Try
     End Sub
+    ''' <summary>
+    ''' A percent is capped at 100; a fixed amount per invoice keeps the wide cap.
+    ''' </summary>
+    Private Sub OnSellerCommissionTypeChanged()
+        If _cboCommissionType Is Nothing OrElse _nudCommission Is Nothing Then Return
+        _nudCommission.Maximum = If(_cboCommissionType.SelectedIndex = 1, 1000000D, 100D)
+    End Sub
     Private Sub ApplyInvoiceDiscountLimitUiState()
         If nudMaxDiscountPercent Is Nothing Then Return
         Dim limitEnabled = _chkUseInvoiceDiscountLimit IsNot Nothing AndAlso _chkUseInvoiceDiscountLimit.Checked
