@@ -141,7 +141,7 @@ Public Module Ddl
                 Dim exprToks = el.GetRange(i + 1, p.Pos - i - 1)
                 Dim t As SqlType = Nothing
                 c.DefaultSql = Rewriter.Expression(s, exprToks, t)
-                c.DefaultTsql = "(" & TsqlText(exprToks) & ")"
+                c.DefaultTsql = "(" & CompactText(exprToks) & ")"
                 c.DefaultName = If(constraintName, DefaultName(table, c.Name))
                 constraintName = Nothing
                 i = p.Pos
@@ -447,7 +447,7 @@ Public Module Ddl
             If ci Is Nothing Then Throw New TsqlError(1752, $"Column '{col}' in table '{ti.Name}' is invalid for creating a default constraint.")
             If ci.DefaultName IsNot Nothing Then Throw New TsqlError(1781, $"Column already has a DEFAULT bound to it.")
             EditColumn(s, ti.Name, ci.Name, Function(old) SetDefault(old, sql))
-            Meta(s, "default", ti.Name, If(cname, DefaultName(ti.Name, col)), ci.Name, "(" & TsqlText(exprToks) & ")")
+            Meta(s, "default", ti.Name, If(cname, DefaultName(ti.Name, col)), ci.Name, "(" & CompactText(exprToks) & ")")
             Return
         End If
         Dim open = el.FindIndex(j, Function(x) x.IsOp("("))
@@ -459,7 +459,7 @@ Public Module Ddl
             End If
             Dim nm = IndexName(s, ti.Name, If(cname, If(k.IsWord("PRIMARY"), "PK_", "UQ_") & ti.Name))
             s.Exec($"CREATE UNIQUE INDEX {Quote(nm)} ON {Quote(ti.Name)} ({String.Join(",", cols)})")
-            If cname IsNot Nothing AndAlso nm <> cname Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("PRIMARY"), "PK", "UQ"), nm)
+            If cname IsNot Nothing Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("PRIMARY"), "PK", "UQ"), nm)
             Return
         End If
         If cname IsNot Nothing Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("CHECK"), "C", "F"), "")

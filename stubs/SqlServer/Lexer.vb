@@ -210,6 +210,11 @@ Public Module Lexer
         Return sb.ToString()
     End Function
 
+    ''' <summary>Compact T-SQL text for stored definitions, e.g. "(getdate())".</summary>
+    Public Function CompactText(tokens As IEnumerable(Of Token)) As String
+        Return TsqlText(tokens).Replace("( ", "(").Replace(" )", ")").Replace(" (", "(").Replace(" ,", ",")
+    End Function
+
     ''' <summary>Index of the token closing the parenthesis opened at index open.</summary>
     Public Function MatchParen(toks As IList(Of Token), open As Integer) As Integer
         Dim depth = 0

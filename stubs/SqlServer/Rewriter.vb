@@ -84,6 +84,7 @@ Public Class Rewriter
             End If
             i += 1
         End While
+        Applies.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
         While i < t.Count
@@ -116,6 +117,14 @@ Public Class Rewriter
                     End While
                     t.Insert(k, New Token(TokKind.Ident, "LIMIT"))
                     t.InsertRange(k + 1, limitToks)
+                    Dim partEnd = k + 1 + limitToks.Count
+                    Dim inUnion = (partEnd < t.Count AndAlso t(partEnd).IsWord("UNION", "EXCEPT", "INTERSECT")) OrElse (i > 0 AndAlso t(i - 1).IsWord("UNION", "ALL", "EXCEPT", "INTERSECT"))
+                    If inUnion Then
+                        ' SQLite allows LIMIT only after the whole compound select: make this part a sub-select
+                        t.Insert(partEnd, New Token(TokKind.Op, ")"))
+                        t.InsertRange(i, {New Token(TokKind.Ident, "SELECT"), New Token(TokKind.Op, "*"), New Token(TokKind.Ident, "FROM"), New Token(TokKind.Op, "(")})
+                        i += 4
+                    End If
                 End If
             End If
             i += 1

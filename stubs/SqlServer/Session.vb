@@ -58,6 +58,10 @@ Public Class Session
             cmd.CommandText = "PRAGMA busy_timeout = 20000; PRAGMA journal_mode = WAL; PRAGMA foreign_keys = ON;"
             cmd.ExecuteNonQuery()
         End Using
+        ' "x" must always be an identifier (an unknown column is an error, not a string)
+        Dim ignored As Integer
+        raw.sqlite3_db_config(cn.Handle, 1013, 0, ignored)
+        raw.sqlite3_db_config(cn.Handle, 1014, 0, ignored)
         Return cn
     End Function
 
@@ -71,6 +75,11 @@ Public Class Session
         SqlFunctions.Register(Cn, Me)
         Database = Databases.CanonicalName(name) : DbPath = p
         Attached.Clear()
+        ' msdb (backup history) is reachable by three-part names even inside transactions
+        If Not Database.Equals("msdb", StringComparison.OrdinalIgnoreCase) Then
+            Exec($"ATTACH DATABASE {Lexer.StrLit(Databases.PathOf("msdb"))} AS ""db_msdb""")
+            Attached.Add("db_msdb")
+        End If
     End Sub
 
     Public Sub Close()
@@ -386,12 +395,15 @@ Public Class Session
         If m.Success Then Return New TsqlError(CInt(m.Groups(1).Value), m.Groups(2).Value)
         m = RegularExpressions.Regex.Match(msg, "no such table: (?:\w+\.)?(.+)$")
         If m.Success Then Return New TsqlError(208, $"Invalid object name '{m.Groups(1).Value}'.")
-        m = RegularExpressions.Regex.Match(msg, "no such column: (.+)$")
-        If m.Success Then Return New TsqlError(207, $"Invalid column name '{m.Groups(1).Value.Split("."c).Last()}'.")
+        m = RegularExpressions.Regex.Match(msg, "no such column: ""?([^"" ]+)""?")
+        If m.Success Then Return New TsqlError(207, $"Invalid column name '{m.Groups(1).Value.Split("."c).Last().Trim(""""c)}'.")
         m = RegularExpressions.Regex.Match(msg, "UNIQUE constraint failed: (\w+)\.")
         If m.Success OrElse msg.StartsWith("UNIQUE constraint failed") Then
             Dim tbl = If(m.Success, m.Groups(1).Value, "")
-            If msg.Contains("index '") Then Return New TsqlError(2601, $"Cannot insert duplicate key row in object 'dbo.{tbl}' with unique index. ({msg})", 14)
+            Dim colsPart = msg.Substring(msg.IndexOf(":"c) + 1).Split(","c).Select(Function(x) x.Trim().Split("."c).Last()).ToList()
+            Dim byIndex = tbl <> "" AndAlso Catalog.Rows(Cn, $"PRAGMA index_list({Lexer.Quote(tbl)})").Any(Function(ix) CStr(ix(3)) = "c" AndAlso CLng(ix(2)) = 1 AndAlso
+                Catalog.Rows(Cn, $"PRAGMA index_info({Lexer.Quote(CStr(ix(1)))})").Select(Function(x) CStr(If(x(2), ""))).SequenceEqual(colsPart, StringComparer.OrdinalIgnoreCase))
+            If byIndex OrElse msg.Contains("index '") Then Return New TsqlError(2601, $"Cannot insert duplicate key row in object 'dbo.{tbl}' with unique index. ({msg})", 14)
             Return New TsqlError(2627, $"Violation of PRIMARY KEY or UNIQUE KEY constraint on 'dbo.{tbl}'. Cannot insert duplicate key in object 'dbo.{tbl}'. ({msg})", 14)
         End If
         If msg.Contains("FOREIGN KEY constraint failed") Then Return New TsqlError(547, "The statement conflicted with the FOREIGN KEY constraint.")

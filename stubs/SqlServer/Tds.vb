@@ -387,7 +387,7 @@ Public Class TdsReader
                     Case &H24 : Return New Guid(Take(16)).ToString().ToUpperInvariant()
                     Case &H28
                         Dim d = Take(3)
-                        Return Values.DateText(Date.MinValue.AddDays(d(0) Or (d(1) << 8) Or (d(2) << 16)), True)
+                        Return Values.DateText(Date.MinValue.AddDays(CInt(d(0)) Or (CInt(d(1)) << 8) Or (CInt(d(2)) << 16)), True)
                     Case &H29
                         Dim d = Take(len)
                         Dim tk = 0L
@@ -398,7 +398,7 @@ Public Class TdsReader
                         Dim tlen = If(w.Code = &H2B, len - 5, len - 3)
                         Dim tk = 0L
                         For i = tlen - 1 To 0 Step -1 : tk = (tk << 8) Or d(i) : Next
-                        Dim days = d(tlen) Or (d(tlen + 1) << 8) Or (d(tlen + 2) << 16)
+                        Dim days = CInt(d(tlen)) Or (CInt(d(tlen + 1)) << 8) Or (CInt(d(tlen + 2)) << 16)
                         Return Values.DateText(Date.MinValue.AddDays(days).AddTicks(CLng(tk * Math.Pow(10, 7 - w.Scale))), False)
                     Case Else ' numeric / decimal
                         Dim sign = B()
@@ -482,7 +482,7 @@ Public Class TdsReader
 
     Private Shared Function DecodeAnsi(raw As Byte(), collation As Byte()) As String
         Try
-            If collation IsNot Nothing AndAlso collation.Length >= 2 AndAlso (collation(0) Or ((collation(1) And &HF) << 8)) = &H401 Then
+            If collation IsNot Nothing AndAlso collation.Length >= 2 AndAlso (CInt(collation(0)) Or ((CInt(collation(1)) And &HF) << 8)) = &H401 Then
                 Return Encoding.GetEncoding(1256).GetString(raw)
             End If
         Catch
