@@ -47,6 +47,17 @@ Public Class Scope
     Public ReadOnly Entries As New List(Of Tuple(Of String, Func(Of String, SqlType)))
     Public ReadOnly Ctes As New Dictionary(Of String, Dictionary(Of String, SqlType))(StringComparer.OrdinalIgnoreCase)
 
+    Public ReadOnly Tables As New Dictionary(Of String, TableInfo)(StringComparer.OrdinalIgnoreCase)
+
+    Public Function TableOf(aliasName As String) As TableInfo
+        Dim s = Me
+        While s IsNot Nothing
+            If s.Tables.ContainsKey(aliasName) Then Return s.Tables(aliasName)
+            s = s.Parent
+        End While
+        Return Nothing
+    End Function
+
     Public Function Cte(name As String) As Dictionary(Of String, SqlType)
         Dim s = Me
         While s IsNot Nothing

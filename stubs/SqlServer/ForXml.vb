@@ -17,8 +17,9 @@ Public Module ForXml
         Dim fromIdx = Interpreter.FindTop(body, listEnd, Function(t) t.IsWord("FROM"))
         Dim expanded As New List(Of List(Of Token))
         For Each it In items
-            If it.Count > 0 AndAlso it.Last().IsOp("*") AndAlso fromIdx >= 0 Then
-                Dim ti = rw.LookupTable(Ddl.NameParts(body, fromIdx + 1))
+            If it.Count > 0 AndAlso it.Last().IsOp("*") Then
+                Dim ti = If(it.Count >= 3, rw.AliasTable(it(it.Count - 3).Text), Nothing)
+                If ti Is Nothing AndAlso fromIdx >= 0 Then ti = rw.LookupTable(Ddl.NameParts(body, fromIdx + 1))
                 If ti IsNot Nothing Then
                     For Each c In ti.Columns
                         Dim colToks As New List(Of Token)(it.Take(it.Count - 1))

@@ -36,7 +36,7 @@ Public Module Merge
             i = close + 1
         End If
         i += 1 ' ON
-        Dim firstWhen = Interpreter.FindTop(t, i, Function(x) x.IsWord("WHEN"))
+        Dim firstWhen = NextClause(t, i)
         Dim cond = t.GetRange(i, firstWhen - i)
         ' materialise the source
         s.Exec("DROP TABLE IF EXISTS temp.""#merge_src""")
@@ -75,7 +75,7 @@ Public Module Merge
         Dim w = firstWhen
         Dim actions As New List(Of String)
         While w >= 0 AndAlso w < t.Count
-            Dim nextWhen = Interpreter.FindTop(t, w + 1, Function(x) x.IsWord("WHEN", "OUTPUT") OrElse x.IsOp(";"))
+            Dim nextWhen = NextClause(t, w + 1)
             Dim clause = t.GetRange(w, If(nextWhen < 0, t.Count, nextWhen) - w)
             Dim thenIdx = clause.FindIndex(Function(x) x.IsWord("THEN"))
             Dim header = clause.Take(thenIdx).ToList()
@@ -115,6 +115,20 @@ Public Module Merge
         s.RowCount = total
         s.EmitCount(total, &HC5)
     End Sub
+
+    ''' <summary>Next WHEN [NOT] MATCHED / OUTPUT / ; at depth 0, skipping CASE ... END.</summary>
+    Private Function NextClause(t As List(Of Token), start As Integer) As Integer
+        Dim depth = 0, caseDepth = 0
+        For i = start To t.Count - 1
+            If t(i).IsOp("(") Then depth += 1
+            If t(i).IsOp(")") Then depth -= 1
+            If depth <> 0 Then Continue For
+            If t(i).IsWord("CASE") Then caseDepth += 1
+            If t(i).IsWord("END") AndAlso caseDepth > 0 Then caseDepth -= 1
+            If caseDepth = 0 AndAlso (t(i).IsWord("WHEN", "OUTPUT") OrElse t(i).IsOp(";")) Then Return i
+        Next
+        Return -1
+    End Function
 
     Private Sub RunText(s As Session, interp As Interpreter, sql As String)
         Dim savedOut = s.Out

@@ -391,6 +391,7 @@ Public Class Rewriter
         End If
         Dim ti = LookupTable(parts)
         If ti Is Nothing Then Return
+        scope.Tables(aliasName) = ti
         scope.Entries.Add(Tuple.Create(aliasName, CType(Function(col As String)
                                                              Dim c = ti.Column(col)
                                                              Return If(c Is Nothing, Nothing, c.Type)
@@ -696,6 +697,10 @@ Public Class Rewriter
         If ForXml.IsForXmlPath(toks) Then Return ForXml.Rewrite(Me, toks)
         Dim r As New Rewriter(s, scope)
         Return r.Statement(toks)
+    End Function
+
+    Public Function AliasTable(aliasName As String) As TableInfo
+        Return scope.TableOf(aliasName)
     End Function
 
     Public Function SubRewriter() As Rewriter
