@@ -5,6 +5,16 @@ set -uo pipefail
 cd "$(dirname "$0")/.."
 export DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1 DOTNET_CLI_USE_MSBUILD_SERVER=0 NUGET_CERT_REVOCATION_MODE=offline MONO_IOMAP=all
 dotnet build -c Release tests/SalesandInventorySystem.Tests.vbproj -nologo -v q -clp:NoSummary || exit 1
+dotnet build -c Release stubs/SqlServer/SqlServerStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
+
+# The SQL Server stand-in, on a free loopback port with a fresh data folder; the tests find it
+# through SQL_STANDIN_PORT and reach it through the program's own settings.
+export SQL_STANDIN_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+sqldata=$(mktemp -d)
+dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data "$sqldata" --port "$SQL_STANDIN_PORT" --ssrp-port 0 >"$sqldata/standin.log" 2>&1 &
+sqlpid=$!
+trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$SQL_STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48
