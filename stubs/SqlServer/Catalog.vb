@@ -136,7 +136,7 @@ Public Module Catalog
             End SyncLock
         End If
         Dim t = LoadTable(cn, name, schema)
-        If schema = "main" Then
+        If schema = "main" AndAlso t IsNot Nothing Then
             SyncLock cache
                 If Not cache.ContainsKey(path) Then cache(path) = New Dictionary(Of String, TableInfo)(StringComparer.OrdinalIgnoreCase)
                 cache(path)(key) = t

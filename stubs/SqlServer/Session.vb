@@ -251,6 +251,8 @@ Public Class Session
     Public Sub CommitAll()
         Exec("COMMIT")
         TranCount = 0
+        ' shapes other sessions cached while this transaction's DDL was invisible to them
+        Catalog.Invalidate(DbPath)
         Out.EnvChangeBin(9, Nothing, BitConverter.GetBytes(tranDescriptor))
     End Sub
 
