@@ -48,6 +48,7 @@ Public Class Scope
     Public ReadOnly Ctes As New Dictionary(Of String, Dictionary(Of String, SqlType))(StringComparer.OrdinalIgnoreCase)
 
     Public ReadOnly Tables As New Dictionary(Of String, TableInfo)(StringComparer.OrdinalIgnoreCase)
+    Public ReadOnly Sources As New List(Of TableInfo)   ' FROM sources in order; Nothing for derived ones
 
     Public Function TableOf(aliasName As String) As TableInfo
         Dim s = Me

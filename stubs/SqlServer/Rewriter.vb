@@ -267,7 +267,17 @@ Public Class Rewriter
                 aliasName = t(i).Text : i += 1
             End If
             If n.Kind = NK.Star Then
-                hasStar = True
+                ' expand the types of * / t.* when every source is a known table
+                Dim starTables = If(n.Parts.Count = 0, scope.Sources.ToList(), New List(Of TableInfo) From {scope.TableOf(n.Parts.Last().Text)})
+                If starTables.Count > 0 AndAlso starTables.All(Function(x) x IsNot Nothing) Then
+                    For Each st In starTables
+                        For Each c In st.Columns
+                            hints.Add(c.Type) : names.Add(c.Name)
+                        Next
+                    Next
+                Else
+                    hasStar = True
+                End If
                 sb.Append(" " & Emit(n))
             Else
                 Dim ty = TypeOf_(n)
@@ -337,6 +347,7 @@ Public Class Rewriter
                             colNames = SplitCommas(t, q + 2, c2).Select(Function(x) x.Last().Text).ToList()
                         End If
                         If inner.Count > 0 AndAlso inner(0).IsWord("SELECT", "WITH") Then
+                            scope.Sources.Add(Nothing)
                             Dim d = DerivedTypes(inner, colNames)
                             scope.Entries.Add(Tuple.Create(derivedAlias, CType(Function(col As String) If(d.ContainsKey(col), d(col), Nothing), Func(Of String, SqlType))))
                         End If
@@ -386,12 +397,14 @@ Public Class Rewriter
     Private Sub AddTableToScope(parts As List(Of Token), aliasName As String)
         Dim cte = If(parts.Count = 1, scope.Cte(parts(0).Text), Nothing)
         If cte IsNot Nothing Then
+            scope.Sources.Add(Nothing)
             scope.Entries.Add(Tuple.Create(aliasName, CType(Function(col As String) If(cte.ContainsKey(col), cte(col), Nothing), Func(Of String, SqlType))))
             Return
         End If
         Dim ti = LookupTable(parts)
         If ti Is Nothing Then Return
         scope.Tables(aliasName) = ti
+        scope.Sources.Add(ti)
         scope.Entries.Add(Tuple.Create(aliasName, CType(Function(col As String)
                                                              Dim c = ti.Column(col)
                                                              Return If(c Is Nothing, Nothing, c.Type)
