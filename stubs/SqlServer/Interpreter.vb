@@ -475,7 +475,10 @@ Public Class Interpreter
         If fromIdx > 0 AndAlso target.Count = 1 Then
             Dim fromEnd = If(whereIdx > 0, whereIdx, endIdx)
             Dim ref = FindTableRef(t, fromIdx, fromEnd, target(0).Text)
-            If ref IsNot Nothing Then
+            Dim direct = If(ref Is Nothing, Nothing, UpdateWithoutSelfJoin(t, verbIdx, setIdx, fromIdx, fromEnd, whereIdx, endIdx, ref, target(0).Text))
+            If direct IsNot Nothing Then
+                t = direct
+            ElseIf ref IsNot Nothing Then
                 Dim aliasName = target(0).Text
                 Dim res As New List(Of Token)(t.Take(verbIdx + 1))
                 res.AddRange(ref.Item3.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})))
@@ -512,6 +515,71 @@ Public Class Interpreter
         End If
         If topToks IsNot Nothing Then t = LimitByRowid(t, verbIdx, target, topToks)
         Return t
+    End Function
+
+    ''' <summary>
+    ''' UPDATE alias ... FROM T alias [INNER] JOIN ...: SQLite's UPDATE ... FROM joins the target
+    ''' implicitly, so T leaves the FROM list and its join condition moves to WHERE. Returns Nothing
+    ''' for shapes this cannot express (the target followed by an outer join).
+    ''' </summary>
+    Private Shared Function UpdateWithoutSelfJoin(t As List(Of Token), verbIdx As Integer, setIdx As Integer, fromIdx As Integer, fromEnd As Integer, whereIdx As Integer, endIdx As Integer, ref As Tuple(Of Integer, Integer, List(Of Token)), aliasName As String) As List(Of Token)
+        Dim isJoinWord = Function(x As Token) x.IsWord("JOIN", "INNER", "LEFT", "RIGHT", "FULL", "CROSS")
+        Dim joinCond As New List(Of Token)
+        Dim fromToks As New List(Of Token)
+        Dim refStart = ref.Item1, refEnd = ref.Item2
+        If refStart = fromIdx + 1 Then
+            Dim k = refEnd + 1
+            If k >= fromEnd Then
+                ' only the target: no FROM at all
+            ElseIf t(k).IsOp(",") Then
+                fromToks.AddRange(t.GetRange(k + 1, fromEnd - k - 1))
+            ElseIf t(k).IsWord("JOIN") OrElse (t(k).IsWord("INNER") AndAlso t(k + 1).IsWord("JOIN")) Then
+                If t(k).IsWord("INNER") Then k += 1
+                Dim onIdx = FindTop(t, k + 1, Function(x) x.IsWord("ON"))
+                If onIdx < 0 OrElse onIdx >= fromEnd Then Return Nothing
+                Dim condEnd = FindTop(t, onIdx + 1, Function(x) isJoinWord(x) OrElse x.IsWord("WHERE"))
+                If condEnd < 0 OrElse condEnd > fromEnd Then condEnd = fromEnd
+                fromToks.AddRange(t.GetRange(k + 1, onIdx - k - 1))
+                joinCond.AddRange(t.GetRange(onIdx + 1, condEnd - onIdx - 1))
+                fromToks.AddRange(t.GetRange(condEnd, fromEnd - condEnd))
+            Else
+                Return Nothing
+            End If
+        Else
+            Dim j = refStart - 1
+            If t(j).IsOp(",") Then
+                fromToks.AddRange(t.GetRange(fromIdx + 1, j - fromIdx - 1))
+                fromToks.AddRange(t.GetRange(refEnd + 1, fromEnd - refEnd - 1))
+            ElseIf t(j).IsWord("JOIN") Then
+                Dim joinStart = j
+                While joinStart - 1 > fromIdx AndAlso t(joinStart - 1).IsWord("INNER", "LEFT", "OUTER", "RIGHT")
+                    joinStart -= 1
+                End While
+                Dim onIdx = refEnd + 1
+                If onIdx >= fromEnd OrElse Not t(onIdx).IsWord("ON") Then Return Nothing
+                Dim condEnd = FindTop(t, onIdx + 1, Function(x) isJoinWord(x) OrElse x.IsWord("WHERE"))
+                If condEnd < 0 OrElse condEnd > fromEnd Then condEnd = fromEnd
+                joinCond.AddRange(t.GetRange(onIdx + 1, condEnd - onIdx - 1))
+                fromToks.AddRange(t.GetRange(fromIdx + 1, joinStart - fromIdx - 1))
+                fromToks.AddRange(t.GetRange(condEnd, fromEnd - condEnd))
+            Else
+                Return Nothing
+            End If
+        End If
+        Dim res As New List(Of Token)(t.Take(verbIdx + 1))
+        res.AddRange(ref.Item3.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})))
+        res.Add(New Token(TokKind.Ident, "AS")) : res.Add(New Token(TokKind.QIdent, aliasName))
+        res.AddRange(t.GetRange(setIdx, fromIdx - setIdx))
+        If fromToks.Count > 0 Then res.Add(New Token(TokKind.Ident, "FROM")) : res.AddRange(fromToks)
+        Dim conds As New List(Of List(Of Token))
+        If joinCond.Count > 0 Then conds.Add(joinCond)
+        If whereIdx > 0 Then conds.Add(t.GetRange(whereIdx + 1, endIdx - whereIdx - 1))
+        For c = 0 To conds.Count - 1
+            res.Add(New Token(TokKind.Ident, If(c = 0, "WHERE", "AND")))
+            res.Add(New Token(TokKind.Op, "(")) : res.AddRange(conds(c)) : res.Add(New Token(TokKind.Op, ")"))
+        Next
+        res.AddRange(t.Skip(endIdx))
+        Return res
     End Function
 
     ''' <summary>UPDATE/DELETE TOP (n): restrict to the first n matching rowids.</summary>
