@@ -506,6 +506,7 @@ Public Class Rewriter
                 If n.Neg Then t = SqlType.Higher(t, TypeOf_(n.Args.Last()))
                 Return t
             Case NK.Subq
+                If ForXml.IsForXmlPath(n.Toks) Then Return SqlType.NVarCharMax
                 Try
                     Dim r As New Rewriter(s, scope) With {.recordTop = True}
                     r.Statement(n.Toks)

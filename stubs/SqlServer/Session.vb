@@ -333,7 +333,7 @@ Public Class Session
                             t = SqlType.Parse(decls(i))
                         End If
                     End If
-                    If t Is Nothing AndAlso hints IsNot Nothing AndAlso i < hints.Count Then t = hints(i)
+                    If t Is Nothing AndAlso hints IsNot Nothing AndAlso i < hints.Count AndAlso Fits(hints(i), res.Rows, i) Then t = hints(i)
                     If t Is Nothing Then t = TypeFromValues(res.Rows, i)
                     res.Columns.Add(New ResultColumn(name, t))
                 Next
@@ -358,6 +358,23 @@ Public Class Session
             raw.sqlite3_bind_text(st, i, Convert.ToString(v, Values.Inv))
         End If
     End Sub
+
+    ''' <summary>False when an inferred type cannot hold the values SQLite produced (then the values decide).</summary>
+    Private Shared Function Fits(t As SqlType, rows As List(Of Object()), i As Integer) As Boolean
+        If t Is Nothing Then Return False
+        If Not (t.IsNumeric OrElse t.IsDate OrElse t.Name = "uniqueidentifier") Then Return True
+        Dim d As Double, dt As Date, g As Guid
+        For Each r In rows
+            Dim v = r(i)
+            If TypeOf v Is Byte() Then Return False
+            If TypeOf v IsNot String Then Continue For
+            Dim s = CStr(v).Trim()
+            If t.IsNumeric AndAlso Not Double.TryParse(s, Globalization.NumberStyles.Float, Values.Inv, d) AndAlso Not (t.Name = "bit" AndAlso (s.Equals("true", StringComparison.OrdinalIgnoreCase) OrElse s.Equals("false", StringComparison.OrdinalIgnoreCase))) Then Return False
+            If t.IsDate AndAlso Not Values.TryDate(s, dt) Then Return False
+            If t.Name = "uniqueidentifier" AndAlso Not Guid.TryParse(s, g) Then Return False
+        Next
+        Return True
+    End Function
 
     Private Shared ReadOnly DateLike As New RegularExpressions.Regex("^\d{4}-\d{2}-\d{2} \d{2}:\d{2}:\d{2}(\.\d+)?$")
 
@@ -427,12 +444,21 @@ Public Class Session
     ' ---- results ----
 
     Public Sub EmitRowset(res As QueryResult)
-        Out.ColMetadata(res.Columns)
+        ' encoded aside first, so a value that cannot be converted raises an error, not a torn stream
+        Dim w As New TdsWriter()
+        w.ColMetadata(res.Columns)
         If Not FmtOnly Then
-            For Each r In res.Rows
-                Out.Row(res.Columns, r)
-            Next
+            Try
+                For Each r In res.Rows
+                    w.Row(res.Columns, r)
+                Next
+            Catch ex As TsqlError
+                Throw
+            Catch ex As Exception
+                Throw New TsqlError(8114, "Error converting a result value: " & ex.Message)
+            End Try
         End If
+        Out.Bytes(w.ToArray())
         Out.Done(If(InRpc, &HFF, &HFD), &H11, &HC1, If(FmtOnly, 0, res.Rows.Count))
     End Sub
 
