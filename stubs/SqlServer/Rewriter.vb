@@ -158,7 +158,6 @@ Public Class Rewriter
             End If
             If k.IsWord("INTO") AndAlso i > 0 AndAlso t(i - 1).IsWord("INSERT") Then
                 sb.Append(" INTO ")
-                Dim p As New ExprParser(t, i + 1)
                 Dim nameNode = New Node(NK.Name)
                 Dim j = i + 1
                 If t(j).Kind = TokKind.Var Then

@@ -162,7 +162,6 @@ Public Class TdsWriter
                 Catch ex As OverflowException
                     scaled = 0
                 End Try
-                Dim bits = Decimal.GetBits(scaled)
                 B(17) : B(If(scaled < 0, 0, 1))
                 Dim mag = Decimal.GetBits(Math.Abs(scaled))
                 I32(mag(0)) : I32(mag(1)) : I32(mag(2)) : I32(0)
