@@ -1,0 +1,32 @@
+Partial Public Class frmPurchaseEntry
+    ' Columns the purchase screen reads and writes that no schema step of the program adds.
+    Private Shared ReadOnly RuntimeSchemaStatements As String() = {
+        "IF COL_LENGTH('dbo.Stock','FinanceAccountID') IS NULL ALTER TABLE dbo.Stock ADD FinanceAccountID INT NULL;",
+        "IF COL_LENGTH('dbo.Stock','FinanceMovementID') IS NULL ALTER TABLE dbo.Stock ADD FinanceMovementID INT NULL;",
+        "IF COL_LENGTH('dbo.Stock','EmployeeID') IS NULL ALTER TABLE dbo.Stock ADD EmployeeID INT NULL;",
+        "IF COL_LENGTH('dbo.Stock','EmployeeSerial') IS NULL ALTER TABLE dbo.Stock ADD EmployeeSerial NVARCHAR(50) NULL;",
+        "IF COL_LENGTH('dbo.Stock','PurchaseSaveState') IS NULL ALTER TABLE dbo.Stock ADD PurchaseSaveState INT NULL;",
+        "IF COL_LENGTH('dbo.Stock_Product','ExpiryDate') IS NULL ALTER TABLE dbo.Stock_Product ADD ExpiryDate DATETIME NULL;",
+        "IF COL_LENGTH('dbo.Stock_Product','SellingPrice') IS NULL ALTER TABLE dbo.Stock_Product ADD SellingPrice DECIMAL(18,2) NULL;"
+    }
+
+    Private Shared _runtimeSchemaReady As Boolean
+
+    Public Shared ReadOnly Property RuntimeSchemaReady As Boolean
+        Get
+            Return _runtimeSchemaReady
+        End Get
+    End Property
+
+    Public Shared Sub MarkRuntimeSchemaReadyFromStamp()
+        _runtimeSchemaReady = True
+    End Sub
+
+    Public Shared Sub WarmUpRuntimeSchema(Optional connectionString As String = Nothing)
+        If _runtimeSchemaReady Then Return
+        ' The working connection (ModCS.cs) becomes the default once ModCS joins the build.
+        If connectionString Is Nothing Then Throw New InvalidOperationException("لا يوجد اتصال بقاعدة البيانات.")
+        frmPOS.ExecuteRuntimeSchemaStatements(connectionString, RuntimeSchemaStatements)
+        _runtimeSchemaReady = True
+    End Sub
+End Class
