@@ -442,7 +442,10 @@ Public NotInheritable Class LicenseService
     End Function
 
     Private Shared Function GetEffectiveServerUrl() As String
-        Return GetDefaultServerUrl()
+        ' The LicenseServerUrl setting, when set, is the address asked; every request still
+        ' passes TryValidateBaseUrl against the built-in address.
+        Dim configured As String = If(ReadLocalLicenseState().LicenseServerUrl, "").Trim()
+        Return If(configured <> "", configured, GetDefaultServerUrl())
     End Function
 
     Private Shared Sub EnsureTls12()
