@@ -344,6 +344,8 @@ Public Class Interpreter
                 Return
             End If
         ElseIf verb = "UPDATE" Then
+            toks = AssignUpdateVariables(toks, verbIdx)
+            If toks.Count = 0 Then s.EmitCount(0, CurCmd(verb)) : Return
             toks = RewriteUpdate(toks, verbIdx)
         ElseIf verb = "DELETE" Then
             toks = RewriteDelete(toks, verbIdx)
