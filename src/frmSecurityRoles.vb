@@ -151,6 +151,8 @@ Public Class frmSecurityRoles
     Private Sub LoadRoles(Optional selectedRoleId As Integer = 0)
         Dim dtRoles As DataTable = EmployeeHelper.GetSecurityRolesTable(cs)
         _rolesListBinding.DataSource = dtRoles
+        ' Mono binds a grid's columns only to the list its source holds when DataSource is set.
+        dgvRolesList.DataSource = Nothing : dgvRolesList.DataSource = _rolesListBinding
 
         ' The default 0 leaves the list with nothing selected.
         If selectedRoleId > 0 Then
@@ -216,6 +218,7 @@ Public Class frmSecurityRoles
         Next
 
         _roleScreensBinding.DataSource = screenTable
+        dgvRoleScreens.DataSource = Nothing : dgvRoleScreens.DataSource = _roleScreensBinding
         ' The new table starts unfiltered, then the current search text is applied again and the
         ' count refreshed.
         _roleScreensBinding.RemoveFilter()
