@@ -47,6 +47,14 @@ Public Module StockMovementHelper
         InventoryIncrease = 10
         InventoryDecrease = 11
         ExpiredWriteOff = 12
+        ' Names some callers use for the kinds above; they share their values.
+        AdjustmentSurplus = StockSettlementIncrease
+        AdjustmentIn = StockSettlementIncrease
+        AdjustmentDeficit = StockSettlementDecrease
+        BatchUsed = StockSettlementDecrease
+        SalesDecrease = Sale
+        PosSoldFromTransferPurchase = Sale
+        PurchaseReturnDecrease = PurchaseReturn
     End Enum
 
     ''' <summary>
