@@ -1,0 +1,216 @@
+Imports System.Data.SqlClient
+Imports System.Net
+Imports System.Reflection
+Imports Codna.ErpTls.Lamma
+Imports Newtonsoft.Json.Linq
+Imports Sales_and_Inventory_System
+
+' WhatsApp messaging and orders (issue 15), on the SQL Server stand-in and the Lamma service
+' stand-in (stubs/LammaService, started here on a free port).
+Public Class WhatsAppFixture
+    Implements IDisposable
+
+    Public ReadOnly Cs As String
+    Public ReadOnly LammaUrl As String
+    Public Const DashboardKey As String = "lk_tests_dashboard"
+    Public Const PharmacyPhone As String = "01000000009"
+    Private ReadOnly _lamma As Process
+    Private ReadOnly _savedConnection As String = Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString
+
+    Public Sub New()
+        Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
+        Exec(server & "Initial Catalog=master", "IF DB_ID('WhatsAppTests') IS NULL CREATE DATABASE WhatsAppTests")
+        Cs = server & "Initial Catalog=WhatsAppTests"
+        Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString = Cs
+        Exec(Cs, "
+CREATE TABLE dbo.Company (ID INT IDENTITY(1,1) PRIMARY KEY, CompanyName NCHAR(200) NOT NULL, Address NVARCHAR(250) NOT NULL, ContactNo NCHAR(150) NOT NULL, EmailID NCHAR(150) NOT NULL);
+INSERT dbo.Company (CompanyName, Address, ContactNo, EmailID) VALUES (N'صيدلية النور', N'شارع الجامعة', N'" & PharmacyPhone & "', N'');
+CREATE TABLE dbo.Product (PID INT IDENTITY(1,1) PRIMARY KEY, ProductCode NVARCHAR(50), Barcode NVARCHAR(50), ProductName NVARCHAR(250), ScientificName NVARCHAR(250), Category NVARCHAR(100), ProductOrigin NVARCHAR(50), SellingPrice DECIMAL(18,2), LargeUnitName NVARCHAR(50), MediumUnitName NVARCHAR(50), SmallUnitName NVARCHAR(50), LargeUnitQty DECIMAL(18,4), MediumUnitQty DECIMAL(18,4), SmallUnitQty DECIMAL(18,4), MediumUnitSaleExtra DECIMAL(18,2), SmallUnitSaleExtra DECIMAL(18,2), IsActive BIT, IsDeleted BIT, IsStopped BIT, IsServiceProduct BIT);
+CREATE TABLE dbo.StockMovement (ID INT IDENTITY(1,1) PRIMARY KEY, ProductID INT, SignedQty DECIMAL(18,4));
+CREATE TABLE dbo.Customer (ID INT IDENTITY(1,1) PRIMARY KEY, CustomerID NVARCHAR(50), [Name] NVARCHAR(150), ContactNo NVARCHAR(50), ContactNo2 NVARCHAR(50), Address NVARCHAR(250), State NVARCHAR(100), City NVARCHAR(100));
+CREATE TABLE dbo.LedgerBook (ID INT IDENTITY(1,1) PRIMARY KEY, PartyID NVARCHAR(50), Debit DECIMAL(18,2), Credit DECIMAL(18,2));")
+
+        Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim root = AppDomain.CurrentDomain.BaseDirectory
+        While Not IO.Directory.Exists(IO.Path.Combine(root, "stubs"))
+            root = IO.Path.GetDirectoryName(root.TrimEnd(IO.Path.DirectorySeparatorChar))
+        End While
+        Dim dll = IO.Path.Combine(root, "stubs", "LammaService", "bin", "Release", "net10.0", "LammaService.dll")
+        _lamma = Process.Start(New ProcessStartInfo("dotnet", """" & dll & """ --port " & port & " --key " & DashboardKey) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        _lamma.StandardOutput.ReadLine()
+        LammaUrl = "http://127.0.0.1:" & port & "/api"
+        Dim cfg = LammaClient.LoadConfig()
+        cfg.BaseUrl = LammaUrl
+        LammaClient.SaveConfig(cfg, "tests")
+    End Sub
+
+    Public Shared Sub Exec(cs As String, sql As String)
+        Using cn As New SqlConnection(cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Function Scalar(sql As String) As Object
+        Using cn As New SqlConnection(Cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>A call to the Lamma stand-in, as the pharmacy's phone or a customer makes it (or with the pharmacy's key).</summary>
+    Public Function Lamma(method As String, path As String, Optional body As JObject = Nothing, Optional key As String = "") As JToken
+        Using web As New WebClient() With {.Encoding = Text.Encoding.UTF8}
+            web.Headers("X-API-Key") = key
+            web.Headers("Content-Type") = "application/json"
+            Dim text = If(method = "GET", web.DownloadString(LammaUrl & path), web.UploadString(LammaUrl & path, method, If(body, New JObject()).ToString()))
+            Return JToken.Parse(text)
+        End Using
+    End Function
+
+    ''' <summary>The pharmacy's number linked on Lamma and the link enabled, as the settings screen leaves it.</summary>
+    Public Function EnsureLinked() As LammaClient.LammaConfig
+        Dim cfg = LammaClient.LoadConfig()
+        Dim linked = cfg.Enabled AndAlso cfg.HasKey AndAlso
+            LammaClient.GetChannelsAsync(cfg.BaseUrl, cfg.ApiKey).Result.Any(Function(c) c.Id = cfg.ChannelId AndAlso c.IsConnected)
+        If Not linked Then
+            cfg.ApiKey = DashboardKey
+            cfg.ChannelId = LammaClient.PickChannel(LammaClient.GetChannelsAsync(cfg.BaseUrl, cfg.ApiKey).Result, "").Id
+            cfg.Enabled = True
+            LammaClient.SaveConfig(cfg, "tests")
+            LammaClient.ConnectAsync(cfg, PharmacyPhone).Wait()
+            Lamma("POST", "/device/link", New JObject From {{"code", LammaClient.GetLinkAsync(cfg).Result.PairingCode}})
+        End If
+        Return LammaClient.LoadConfig()
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString = _savedConnection
+        Try
+            _lamma.Kill()
+        Catch
+        End Try
+    End Sub
+End Class
+
+''' <summary>
+''' Answers the program's message boxes while a screen runs: keeps each text and presses OK or Yes.
+''' (Mono's MessageBox is a form of its own, holding its text in msgbox_text.)
+''' </summary>
+Friend Class MessageBoxAnswers
+    Implements IDisposable
+
+    Public ReadOnly Texts As New List(Of String)
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+
+    Public Sub New()
+        _timer.Start()
+    End Sub
+
+    Private Sub Answer(sender As Object, e As EventArgs) Handles _timer.Tick
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+            Texts.Add(CStr(box.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(box)))
+            Dim button = box.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "OK" OrElse b.Text = "Yes")
+            If button IsNot Nothing Then button.PerformClick() Else box.Close()
+        Next
+    End Sub
+
+    ''' <summary>Runs the UI's message loop until the condition holds.</summary>
+    Public Shared Sub Pump(done As Func(Of Boolean), Optional seconds As Integer = 30)
+        Dim deadline = Date.Now.AddSeconds(seconds)
+        While Not done()
+            If Date.Now > deadline Then Throw New TimeoutException("the screen did not finish")
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        End While
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class
+
+Public Class WhatsAppTests
+    Implements IClassFixture(Of WhatsAppFixture)
+
+    Private ReadOnly _fx As WhatsAppFixture
+
+    Public Sub New(fx As WhatsAppFixture)
+        _fx = fx
+    End Sub
+
+    Private Shared Sub SetGuard(Optional dailyLimit As Integer = 150, Optional quietFrom As String = "00:00", Optional quietTo As String = "00:00")
+        WhatsAppGuard.SaveGuardSettings(New WhatsAppGuard.GuardSettings With {
+            .DailyLimit = dailyLimit, .MinDelaySec = 0, .MaxDelaySec = 0, .QuietFrom = quietFrom, .QuietTo = quietTo})
+    End Sub
+
+    ' J-C03: a number put on the opt-out list in the protection screen is refused afterwards.
+    <Fact>
+    Public Sub ProtectionScreenOptOutRefusesLaterSends()
+        SetGuard()
+        Using frm As New frmWhatsAppProtection(), answers As New MessageBoxAnswers()
+            frm.Show()
+            frm.tabs.SelectedTab = frm.tabOptOut
+            frm.txtAddPhone.Text = "0111 222 3334"
+            frm.btnAddOptOut.PerformClick()
+            Assert.Empty(answers.Texts)
+            Assert.Contains(frm.dgvOptOut.Rows.Cast(Of DataGridViewRow)(), Function(r) CStr(r.Cells(frm.colOptKey.Index).Value) = "1112223334")
+        End Using
+        Dim decision = WhatsAppGuard.CheckAllowed("201112223334", WhatsAppGuard.KindManual)
+        Assert.False(decision.Allowed)
+        Assert.False(decision.Deferred)
+    End Sub
+
+    <Fact>
+    Public Sub QuietHoursDeferAutomaticMessagesOnly()
+        Dim now = Date.Now
+        SetGuard(quietFrom:=now.AddMinutes(-30).ToString("HH:mm"), quietTo:=now.AddMinutes(30).ToString("HH:mm"))
+        Dim sale = WhatsAppGuard.CheckAllowed("201234567890", WhatsAppGuard.KindSale)
+        Assert.False(sale.Allowed)
+        Assert.True(sale.Deferred)
+        Assert.True(WhatsAppGuard.CheckAllowed("201234567890", WhatsAppGuard.KindTest).Allowed)
+        ' A window across midnight: 22:00-09:00 holds 23:30 and 08:59 but not 09:00.
+        Dim s As New WhatsAppGuard.GuardSettings With {.QuietFrom = "22:00", .QuietTo = "09:00"}
+        Assert.True(WhatsAppGuard.IsQuietNow(s, Date.Today.AddHours(23.5)))
+        Assert.True(WhatsAppGuard.IsQuietNow(s, Date.Today.AddHours(8).AddMinutes(59)))
+        Assert.False(WhatsAppGuard.IsQuietNow(s, Date.Today.AddHours(9)))
+        SetGuard()
+    End Sub
+
+    <Fact>
+    Public Sub DailyLimitCountsSentMessagesButNotTests()
+        SetGuard(dailyLimit:=WhatsAppGuard.CountSentToday() + 1)
+        WhatsAppGuard.RecordSend("201234567891", WhatsAppGuard.KindTest, "لمّة", "sent", "", "اختبار")
+        WhatsAppGuard.RecordSend("201234567891", WhatsAppGuard.KindSale, "لمّة", "failed", "x", "بيع")
+        Assert.True(WhatsAppGuard.CheckAllowed("201234567892", WhatsAppGuard.KindSale).Allowed)
+        WhatsAppGuard.RecordSend("201234567891", WhatsAppGuard.KindSale, "لمّة", "sent", "", "بيع")
+        Dim decision = WhatsAppGuard.CheckAllowed("201234567892", WhatsAppGuard.KindWelcome)
+        Assert.False(decision.Allowed)
+        Assert.True(decision.Deferred)
+        ' Manual messages are the user's own and pass the cap.
+        Assert.True(WhatsAppGuard.CheckAllowed("201234567892", WhatsAppGuard.KindManual).Allowed)
+        SetGuard()
+    End Sub
+
+    <Fact>
+    Public Sub OptOutRepliesOnLammaJoinTheList()
+        Dim cfg = _fx.EnsureLinked()
+        For Each reply In {New With {.Phone = "201550001111", .Text = "إيقاف"}, New With {.Phone = "201550002222", .Text = "ممكن أعرف ميعاد إيقاف العرض؟"}}
+            _fx.Lamma("POST", "/device/inbound", New JObject From {{"channelId", cfg.ChannelId}, {"phone", reply.Phone}, {"name", "عميل"}, {"text", reply.Text}})
+        Next
+        Dim added = WhatsAppGuard.ScanLammaOptOutsAsync().Result
+        Assert.True(WhatsAppGuard.IsOptedOut("01550001111"))
+        Assert.False(WhatsAppGuard.IsOptedOut("01550002222"))
+        Assert.Single(added.Where(Function(a) a.Contains("201550001111")))
+    End Sub
+
+End Class
