@@ -213,4 +213,33 @@ Public Class WhatsAppTests
         Assert.Single(added.Where(Function(a) a.Contains("201550001111")))
     End Sub
 
+    ' The catalogue and customer sync the main menu runs: changes only after the first run, and a
+    ' stopped item is withdrawn.
+    <Fact>
+    Public Sub CatalogueSyncSendsChangesAndWithdrawsStoppedItems()
+        Dim cfg = _fx.EnsureLinked()
+        WhatsAppFixture.Exec(_fx.Cs, "
+INSERT dbo.Product (ProductCode, ProductName, SellingPrice, LargeUnitName, SmallUnitName, LargeUnitQty, MediumUnitQty, SmallUnitQty) VALUES (N'SYNC1', N'بانادول', 60, N'علبة', N'شريط', 1, 1, 3);
+INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 7 FROM dbo.Product WHERE ProductCode = N'SYNC1';
+INSERT dbo.Customer (CustomerID, [Name], ContactNo, Address, City) VALUES (N'C-SYNC', N'منى', N'01009998887', N'شارع 9', N'الجيزة');
+INSERT dbo.LedgerBook (PartyID, Debit, Credit) VALUES (N'C-SYNC', 100, 30);")
+        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'SYNC1'"))
+        LammaCatalogSync.SyncAsync(_fx.Cs).Wait()
+        Dim catalog As JArray = _fx.Lamma("GET", "/catalog", key:=cfg.ApiKey)
+        Dim item = catalog.Single(Function(x) CStr(x("id")) = pid)
+        Assert.Equal("2 علبة + 1 شريط", CStr(item("stockText")))
+        Assert.Equal({60D, 20D}, item("units").Select(Function(u) CDec(u("price"))).ToArray())
+        Dim customers As JArray = _fx.Lamma("GET", "/customers", key:=cfg.ApiKey)
+        Dim customer = customers.Single(Function(x) CStr(x("id")) = "C-SYNC")
+        Assert.Equal(70D, CDec(customer("balance")))
+
+        Assert.Equal(0, LammaCatalogSync.SyncAsync(_fx.Cs).Result.Sent)
+        WhatsAppFixture.Exec(_fx.Cs, "UPDATE dbo.Product SET SellingPrice = 66 WHERE ProductCode = N'SYNC1'")
+        Assert.Equal(1, LammaCatalogSync.SyncAsync(_fx.Cs).Result.Sent)
+        WhatsAppFixture.Exec(_fx.Cs, "UPDATE dbo.Product SET IsStopped = 1 WHERE ProductCode = N'SYNC1'")
+        Assert.Equal(1, LammaCatalogSync.SyncAsync(_fx.Cs).Result.Removed)
+        catalog = _fx.Lamma("GET", "/catalog", key:=cfg.ApiKey)
+        Assert.DoesNotContain(catalog, Function(x) CStr(x("id")) = pid)
+    End Sub
+
 End Class
