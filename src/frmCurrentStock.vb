@@ -232,7 +232,7 @@ Public Class frmCurrentStock
         Dim userId As String = ""
 
         Try
-            userId = (If(userId, "")).Trim()
+            userId = (If(CurrentUserId, "")).Trim()
         Catch
             userId = ""
         End Try
@@ -263,7 +263,7 @@ Public Class frmCurrentStock
         Dim userType As String = ""
 
         Try
-            userType = (If(userType, "")).Trim()
+            userType = (If(CurrentUserType, "")).Trim()
         Catch
             userType = ""
         End Try
@@ -1092,7 +1092,7 @@ Public Class frmCurrentStock
         e.ThrowException = False
     End Sub
 
-    Private Sub dgw_RowPostPaint(sender As Object, e As DataGridViewRowPostPaintEventArgs)
+    Private Sub dgw_RowPostPaint(sender As Object, e As DataGridViewRowPostPaintEventArgs) Handles dgw.RowPostPaint
         Dim strRowNumber As String = (e.RowIndex + 1).ToString()
         Dim size As SizeF = e.Graphics.MeasureString(strRowNumber, Font)
         If dgw.RowHeadersWidth < Convert.ToInt32((size.Width + 20)) Then
@@ -1196,7 +1196,7 @@ Public Class frmCurrentStock
         txtExpiryFilter.Text = (If(txtExpiryFilter.Text, "")).Trim()
     End Sub
 
-    Private Sub dgw_MouseDoubleClick(sender As Object, e As MouseEventArgs)
+    Private Sub dgw_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles dgw.MouseDoubleClick
         SelectCurrentStockRow()
     End Sub
 
@@ -1280,7 +1280,7 @@ Public Class frmCurrentStock
         End Try
     End Sub
 
-    Private Sub dgw_KeyDown(sender As Object, e As KeyEventArgs)
+    Private Sub dgw_KeyDown(sender As Object, e As KeyEventArgs) Handles dgw.KeyDown
         If e.KeyCode = Keys.Enter Then
             e.Handled = True
             SelectCurrentStockRow()

@@ -120,7 +120,7 @@ Public Class frmPeriodicInventoryRecord
         If Not EmployeeHelper.CurrentUserUsesEmployeeSecurity(cs, userId) Then Return True
 
         Try
-            Dim security As UserSecuritySettings = EmployeeHelper.GetUserSecurity(cs, userId)
+            Dim security As EmployeeHelper.UserSecurityInfo = EmployeeHelper.GetUserSecurity(cs, userId)
             Return security.PermissionKeys.Contains(DeletePendingAuditsPermissionKey)
         Catch
             Return False

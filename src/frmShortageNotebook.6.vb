@@ -277,6 +277,13 @@ Partial Public Class frmShortageNotebook
         End If
     End Sub
 
+    ''' <summary>
+    ''' Commits a ticked checkbox cell at once, so CellValueChanged saves it without leaving the cell.
+    ''' </summary>
+    Private Sub CompleteGridEditCommit(sender As Object, e As EventArgs)
+        If dgwShortage.IsCurrentCellDirty Then dgwShortage.CommitEdit(DataGridViewDataErrorContexts.Commit)
+    End Sub
+
     Private Sub pnlFilters_Paint(sender As Object, e As PaintEventArgs) Handles pnlFilters.Paint
 
     End Sub
