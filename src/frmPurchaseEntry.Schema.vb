@@ -7,7 +7,16 @@ Partial Public Class frmPurchaseEntry
         "IF COL_LENGTH('dbo.Stock','EmployeeSerial') IS NULL ALTER TABLE dbo.Stock ADD EmployeeSerial NVARCHAR(50) NULL;",
         "IF COL_LENGTH('dbo.Stock','PurchaseSaveState') IS NULL ALTER TABLE dbo.Stock ADD PurchaseSaveState INT NULL;",
         "IF COL_LENGTH('dbo.Stock_Product','ExpiryDate') IS NULL ALTER TABLE dbo.Stock_Product ADD ExpiryDate DATETIME NULL;",
-        "IF COL_LENGTH('dbo.Stock_Product','SellingPrice') IS NULL ALTER TABLE dbo.Stock_Product ADD SellingPrice DECIMAL(18,2) NULL;"
+        "IF COL_LENGTH('dbo.Stock_Product','SellingPrice') IS NULL ALTER TABLE dbo.Stock_Product ADD SellingPrice DECIMAL(18,2) NULL;",
+        "IF COL_LENGTH('dbo.Stock','FinanceAccountName') IS NULL ALTER TABLE dbo.Stock ADD FinanceAccountName NVARCHAR(150) NULL;",
+        "IF COL_LENGTH('dbo.Stock','CashUserName') IS NULL ALTER TABLE dbo.Stock ADD CashUserName NVARCHAR(100) NULL;",
+        "IF COL_LENGTH('dbo.Stock','DeviceName') IS NULL ALTER TABLE dbo.Stock ADD DeviceName NVARCHAR(100) NULL;",
+        "IF COL_LENGTH('dbo.Stock','ItemsCount') IS NULL ALTER TABLE dbo.Stock ADD ItemsCount INT NULL;",
+        "IF COL_LENGTH('dbo.Stock_Product','BonusQty') IS NULL ALTER TABLE dbo.Stock_Product ADD BonusQty DECIMAL(18,4) NULL;",
+        "IF COL_LENGTH('dbo.Stock_Product','DiscountPer') IS NULL ALTER TABLE dbo.Stock_Product ADD DiscountPer DECIMAL(18,4) NOT NULL CONSTRAINT DF_Stock_Product_DiscountPer DEFAULT(0);",
+        "IF COL_LENGTH('dbo.Stock_Product','DiscountAmount') IS NULL ALTER TABLE dbo.Stock_Product ADD DiscountAmount DECIMAL(18,2) NOT NULL CONSTRAINT DF_Stock_Product_DiscountAmount DEFAULT(0);",
+        "IF COL_LENGTH('dbo.Stock_Product','VATPer') IS NULL ALTER TABLE dbo.Stock_Product ADD VATPer DECIMAL(18,4) NOT NULL CONSTRAINT DF_Stock_Product_VATPer DEFAULT(0);",
+        "IF COL_LENGTH('dbo.Stock_Product','VATAmount') IS NULL ALTER TABLE dbo.Stock_Product ADD VATAmount DECIMAL(18,2) NOT NULL CONSTRAINT DF_Stock_Product_VATAmount DEFAULT(0);"
     }
 
     Private Shared _runtimeSchemaReady As Boolean
