@@ -6,6 +6,7 @@ Partial Public Class frmMainMenu
     Private WithEvents WhatsAppProtectionToolStripMenuItem As New ToolStripMenuItem("الحماية من الحظر (واتساب)") With {.Name = "WhatsAppProtectionToolStripMenuItem"}
 
     Private Sub frmMainMenu_WhatsAppLoad(sender As Object, e As EventArgs) Handles MyBase.Load
+        WebView2PaintFilter.Install()
         Dim items = CType(اعدادتالواتسابToolStripMenuItem.OwnerItem, ToolStripMenuItem).DropDownItems
         items.Insert(items.IndexOf(اعدادتالواتسابToolStripMenuItem) + 1, WhatsAppProtectionToolStripMenuItem)
     End Sub
