@@ -85,6 +85,7 @@ Public Class Rewriter
             i += 1
         End While
         Applies.Rewrite(t)
+        ValuesAlias.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
         While i < t.Count
