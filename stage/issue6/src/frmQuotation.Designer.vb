@@ -137,9 +137,12 @@ Partial Class frmQuotation
         Me.ResumeLayout(False)
     End Sub
 
+    ''' <summary>A caption and its field, kept together when the band wraps.</summary>
     Private Shared Sub AddField(band As FlowLayoutPanel, caption As String, field As Control)
-        band.Controls.Add(New Label() With {.Text = caption, .AutoSize = True, .Margin = New Padding(6, 8, 2, 3)})
-        band.Controls.Add(field)
+        Dim pair As New FlowLayoutPanel() With {.AutoSize = True, .WrapContents = False, .FlowDirection = FlowDirection.RightToLeft, .Margin = New Padding(0)}
+        pair.Controls.Add(New Label() With {.Text = caption, .AutoSize = True, .Margin = New Padding(6, 8, 2, 3)})
+        pair.Controls.Add(field)
+        band.Controls.Add(pair)
     End Sub
 
     Friend WithEvents tabMain As TabControl
