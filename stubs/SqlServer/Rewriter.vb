@@ -84,6 +84,7 @@ Public Class Rewriter
             End If
             i += 1
         End While
+        ApplyStar.Expand(t, s)
         Applies.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
