@@ -145,8 +145,8 @@ Partial Public Class frmDataMigrationCenter
             Dim englishNames = englishResult.Names
             ' Codes found in just one file. They feed the log and the confirmation text, and
             ' they don't change what gets merged.
-            Dim onlyEnglish As Integer = englishNames.Keys.Count(Function(code) Not arabicNames.ContainsKey(code))
-            Dim onlyArabic As Integer = arabicNames.Keys.Count(Function(code) Not englishNames.ContainsKey(code))
+            Dim onlyEnglish As Integer = englishNames.Keys.AsEnumerable().Count(Function(code) Not arabicNames.ContainsKey(code))
+            Dim onlyArabic As Integer = arabicNames.Keys.AsEnumerable().Count(Function(code) Not englishNames.ContainsKey(code))
 
             AppendLog("الإجمالي بعد الدمج: " & merged.Count.ToString("N0", CultureInfo.InvariantCulture) & " صنف (في الإنجليزي بس: " & onlyEnglish.ToString("N0", CultureInfo.InvariantCulture) & "، في العربي بس: " & onlyArabic.ToString("N0", CultureInfo.InvariantCulture) & ").", False)
 

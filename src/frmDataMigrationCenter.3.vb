@@ -104,7 +104,7 @@ Partial Public Class frmDataMigrationCenter
         Dim cultureInfo As CultureInfo = CultureInfo.InvariantCulture
         ' The multi-address count comes from the whole sheet, so it includes customers skipped as
         ' missing.
-        AppendLog(String.Format(cultureInfo, "عناوين العملاء: {0:N0} عنوان لـ {1:N0} عميل ({2:N0} عميل ليهم أكتر من عنوان).", addressesImported, customersWithAddresses, addressesByCode.Values.Count(Function(list) list.Count > 1)), False)
+        AppendLog(String.Format(cultureInfo, "عناوين العملاء: {0:N0} عنوان لـ {1:N0} عميل ({2:N0} عميل ليهم أكتر من عنوان).", addressesImported, customersWithAddresses, addressesByCode.Values.AsEnumerable().Count(Function(list) list.Count > 1)), False)
         If missingCustomers > 0 Then AppendLog(String.Format(cultureInfo, "- {0:N0} كود في شيت العناوين مش موجود في العملاء، اتساب.", missingCustomers), False)
     End Sub
 
@@ -144,8 +144,8 @@ Partial Public Class frmDataMigrationCenter
         Dim cultureInfo As CultureInfo = CultureInfo.InvariantCulture
         AppendLog("", False)
         AppendLog("===== معاينة RX =====", False)
-        AppendLog(String.Format(cultureInfo, "الأصناف: {0:N0} · لها رصيد: {1:N0} · بدون سعر بيع: {2:N0} · بدون سعر شراء: {3:N0} · لها صلاحية: {4:N0}", items.Count, items.Count(Function(i) i.StockLarge > 0D), items.Count(Function(i) ParseFlexibleDecimal(i.Row.SellPriceText, 0D) <= 0D), items.Count(Function(i) ParseFlexibleDecimal(i.Row.PharmPriceText, 0D) <= 0D), items.Count(Function(i) i.HasExpiry)), False)
-        Dim noPrice As Integer = items.Count(Function(i) i.EstimatedCost)
+        AppendLog(String.Format(cultureInfo, "الأصناف: {0:N0} · لها رصيد: {1:N0} · بدون سعر بيع: {2:N0} · بدون سعر شراء: {3:N0} · لها صلاحية: {4:N0}", items.Count, items.AsEnumerable().Count(Function(i) i.StockLarge > 0D), items.AsEnumerable().Count(Function(i) ParseFlexibleDecimal(i.Row.SellPriceText, 0D) <= 0D), items.AsEnumerable().Count(Function(i) ParseFlexibleDecimal(i.Row.PharmPriceText, 0D) <= 0D), items.AsEnumerable().Count(Function(i) i.HasExpiry)), False)
+        Dim noPrice As Integer = items.AsEnumerable().Count(Function(i) i.EstimatedCost)
         If noPrice > 0 Then AppendLog(String.Format(cultureInfo, "- {0:N0} صنف من غير سعر شراء خدوا تكلفة تقديرية = {1:0}% من سعر البيع (مكتوب في وصف الصنف).", noPrice, 77.00D), False)
         ' Lists stocked items that have no purchase price, showing at most 20 of them.
         Dim missingBoth As List(Of RxItem) = items.Where(Function(i) i.StockLarge > 0D AndAlso ParseFlexibleDecimal(i.Row.PharmPriceText, 0D) <= 0D).ToList()
@@ -155,7 +155,7 @@ Partial Public Class frmDataMigrationCenter
                 AppendLog("    " & item.Row.ProductCode & " · " & SafePreviewText(If(item.Row.NameEn <> "", item.Row.NameEn, item.Row.NameAr)), False)
             Next
         End If
-        Dim negativeStock As Integer = items.Count(Function(i) i.StockLarge < 0D)
+        Dim negativeStock As Integer = items.AsEnumerable().Count(Function(i) i.StockLarge < 0D)
         If negativeStock > 0 Then AppendLog(String.Format(cultureInfo, "- {0:N0} صنف رصيده بالسالب، مش هيتنقل له رصيد.", negativeStock), False)
         AppendLog("- الأصناف اللي ليها صلاحية بتنزل برصيد صلاحيته " & RxDefaultExpiry.ToString("dd/MM/yyyy", cultureInfo) & "، والباقي من غير تاريخ.", False)
         AppendLog(String.Format(cultureInfo, "- كود الصنف = SKU. أقصى طول لكود الصنف في القاعدة: {0} حرف.", _rxCodeMax), False)

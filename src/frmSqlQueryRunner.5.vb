@@ -532,7 +532,7 @@ Partial Public Class frmSqlQueryRunner
 
     End Sub
 
-    Private Sub frmSqlQueryRunner_Load(sender As Object, e As EventArgs)
+    Private Sub frmSqlQueryRunner_Load(sender As Object, e As EventArgs) Handles MyBase.Load
 
         ' Access is requested only when it has not been granted in this session of the form. A
         ' refusal closes the form before any database work.
@@ -559,7 +559,7 @@ Partial Public Class frmSqlQueryRunner
 
     End Sub
 
-    Private Sub frmSqlQueryRunner_FormClosed(sender As Object, e As FormClosedEventArgs)
+    Private Sub frmSqlQueryRunner_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' Clearing the flag makes the next opening ask for access again.
         accessGranted = False
     End Sub
