@@ -226,6 +226,9 @@ Public Class frmCurrencies
                 Dim rowIndex As Integer = grid.Rows.Add(cur.CurrencyCode, cur.NameAr, cur.NameEn, cur.Symbol, cur.Rate.ToString("0.######", Globalization.CultureInfo.InvariantCulture), cur.MarkupPercent.ToString("0.##", Globalization.CultureInfo.InvariantCulture), StepText(cur.RoundingStep), LanguageTexts(CInt(cur.ReceiptLanguage)), cur.IsActive, "1")
                 grid.Rows(rowIndex).Cells("colCode").Style.BackColor = Color.Gainsboro ' existing code is locked
             Next
+            ' Under Mono, Rows.Add starts editing the first cell before its value is set; leaving
+            ' that edit open would write the empty editor text over the loaded code.
+            grid.CancelEdit()
             ' SelectedIndex is the enum value, so the item order in the constructor must match
             ' these enums.
             cmbReturnMode.SelectedIndex = CInt(data.Item2.ReturnRateMode)

@@ -12,7 +12,8 @@ Partial Class frmFinanceMovement
     Private _savingMovement As Boolean
     Private _editingMovementId As Integer
     Private _editingMovementDate As Date
-    Private _isLoading As Boolean
+    ' True until Load has bound the defaults, so the designer's initial radio check loads nothing.
+    Private _isLoading As Boolean = True
     ''' <summary>
     ''' Set while a combo's source is rebound. Selection handlers then skip the balance refresh, and
     ''' the filter does not re-enter itself.
