@@ -1,0 +1,175 @@
+Imports System.Data.SqlClient
+Imports System.Reflection
+Imports Sales_and_Inventory_System
+
+' Products, stock, warehouses and inventory counts (issue 9), on the SQL Server stand-in. The
+' database is made by the program's own first-run setup; the screens are opened from the main
+' menu's items.
+Public Class StockFixture
+    Implements IDisposable
+
+    Public ReadOnly Cs As String
+    Private ReadOnly _savedConnection As String
+
+    Public Sub New()
+        Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
+        Using cn As New SqlConnection(server & "Initial Catalog=master")
+            cn.Open()
+            Using cmd As New SqlCommand("IF DB_ID('StockTests') IS NOT NULL DROP DATABASE StockTests; CREATE DATABASE StockTests", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        _savedConnection = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", server & "Initial Catalog=StockTests")
+        Cs = ModCS.cs
+        ' The base script, then the schema steps of the program that the stock screens stand on.
+        Dim script = IO.File.ReadAllText(IO.Path.Combine(Application.StartupPath, "db_schema.sql"))
+        For Each batch In Text.RegularExpressions.Regex.Split(script, "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline)
+            If batch.Trim() <> "" Then Exec(batch)
+        Next
+        Using answers As New MessageBoxAnswers()
+            Dim steps As Func(Of Boolean)() = {
+                Function() EmployeeHelper.EnsureEmployeeSchema(Cs),
+                Function() DatabaseUpgradeHelper.EnsureProductMetadataSchema(Cs),
+                Function() DatabaseUpgradeHelper.EnsureProductAdvancedFlagsSchema(Cs),
+                Function() DatabaseUpgradeHelper.EnsureCategoryRelationshipSchema(Cs, True),
+                Function() ProductDealingHelper.UpgradeProductDealing40(Cs),
+                Function() WarehouseHelper.EnsureWarehouseSchema(Cs),
+                Function() StockMovementHelper.EnsureStockMovementSchema(Cs),
+                Function() StockMovementHelper.EnsureStockAdjustmentSchema(Cs),
+                Function() InvoiceLifecycle.UpgradeInvoiceLifecycle30(Cs),
+                Function() ProductBarcodeHelper.UpgradeProductBarcodes41(Cs)}
+            For Each [step] In steps
+                If Not [step]() Then Throw New InvalidOperationException(String.Join(" | ", answers.Texts))
+            Next
+            ProductUnitHelper.EnsureProductUnitSchema()
+            InitialDatabaseSetupHelper.ResetToDefaultWarehouses(Cs)
+        End Using
+    End Sub
+
+    Public Sub Exec(sql As String, ParamArray args As Object())
+        Using cn As New SqlConnection(Cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                For i = 0 To args.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
+                Next
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+    End Sub
+
+    Public Function Scalar(sql As String, ParamArray args As Object()) As Object
+        Using cn As New SqlConnection(Cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                For i = 0 To args.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock.</summary>
+    Public Function AddProduct(code As String, name As String, Optional cost As Decimal = 10D, Optional price As Decimal = 15D) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, 0, 2, 20)",
+             id, code, name, cost, price, "B" & code)
+        ProductUnitHelper.InvalidateProductUnitCaches(id)
+        Return id
+    End Function
+
+    ''' <summary>Stock put in through the program's own movement entry (an opening balance).</summary>
+    Public Sub AddStock(productId As Integer, qtyBase As Decimal, Optional warehouseId As Integer = 1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(Cs, productId, qtyBase, Date.Now, WarehouseName(warehouseId), warehouseId:=warehouseId, referenceId:=warehouseId)
+    End Sub
+
+    Public Function WarehouseName(warehouseId As Integer) As String
+        Return CStr(Scalar("SELECT WarehouseName FROM dbo.Warehouses WHERE WarehouseID=@p0", warehouseId))
+    End Function
+
+    Public Function Balance(productId As Integer, Optional warehouseId As Integer = 1) As Decimal
+        Return CDec(Scalar("SELECT ISNULL(SUM(SignedQty),0) FROM dbo.StockMovement WHERE ProductID=@p0 AND WarehouseID=@p1", productId, warehouseId))
+    End Function
+
+    ''' <summary>The main menu as the login leaves it: the admin signed in.</summary>
+    Public Function OpenMainMenu() As frmMainMenu
+        Dim menu As New frmMainMenu()
+        menu.lblUser.Text = "admin"
+        menu.lblUserType.Text = "Admin"
+        menu.Show()
+        Application.DoEvents()
+        Return menu
+    End Function
+
+    ''' <summary>Clicks a main-menu item and returns the screen it opened.</summary>
+    Public Shared Function Click(Of T As Form)(menu As frmMainMenu, itemName As String) As T
+        FindItem(menu.MenuStrip1.Items, itemName).PerformClick()
+        Application.DoEvents()
+        Return Application.OpenForms.OfType(Of T)().Last()
+    End Function
+
+    Private Shared Function FindItem(items As ToolStripItemCollection, name As String) As ToolStripMenuItem
+        For Each item In items.OfType(Of ToolStripMenuItem)()
+            If item.Name = name Then Return item
+            Dim inner = FindItem(item.DropDownItems, name)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    ' A control or field of a screen (WithEvents controls are properties).
+    Public Shared Function Field(Of T)(target As Object, name As String) As T
+        Const flags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+        Dim p = target.GetType().GetProperty(name, flags)
+        If p IsNot Nothing Then Return CType(p.GetValue(target), T)
+        Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
+    End Function
+
+    Public Shared Sub Invoke(target As Object, name As String, ParamArray args As Object())
+        target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", _savedConnection)
+    End Sub
+End Class
+
+Public Class StockTests
+    Implements IClassFixture(Of StockFixture)
+
+    Private ReadOnly _fx As StockFixture
+
+    Public Sub New(fx As StockFixture)
+        _fx = fx
+    End Sub
+
+    ' J-E01: the stock screen lists the main warehouse's balance and saves an edited quantity as a
+    ' stock adjustment with its movement.
+    <Fact>
+    Public Sub CurrentStockAdjustsAnEditedQuantity()
+        Dim pid = _fx.AddProduct("CS1", "Current stock item")
+        _fx.AddStock(pid, 200D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+            Dim warehouses = StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse")
+            WarehouseHelper.SelectWarehouseInCombo(warehouses, 1, _fx.WarehouseName(1))
+            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS1"
+            Application.DoEvents()
+            Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgw")
+            Assert.Equal(1, grid.Rows.Count)
+            Assert.Equal(10D, CDec(grid.Rows(0).Cells("Column7").Value))
+            grid.Rows(0).Cells("colNewQty").Value = 8D
+            Using answers As New MessageBoxAnswers()
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+            End Using
+            Assert.Equal(160D, _fx.Balance(pid))
+            Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockAdjustmentDetails WHERE ProductID=@p0 AND QtyBefore=10 AND QtyAfter=8", pid)))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+End Class
