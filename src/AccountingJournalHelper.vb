@@ -5,6 +5,13 @@ Public Module AccountingJournalHelper
 
     Public Const JournalUserTextSql As String = "COALESCE(NULLIF(j.LoggedInUser,N''),CASE WHEN j.CreatedBy IN(N'AUTO-ACCOUNTING',N'DATA-MIGRATION') THEN N'—' ELSE j.CreatedBy END)"
 
+    ' Return journals as derived tables: revision 1 comes from AccountingReturnPosting, later revisions
+    ' from AccountingReturnCorrection; the current journal is each return's highest revision; reversals
+    ' of either come from AccountingReturnReversal and AccountingReturnCorrectionReversal.
+    Public Const ReturnJournalUnionSql As String = "(SELECT ReturnID,InvoiceID,SaleJournalID,1 AS RevisionNo,JournalID,SourceHash,PrefixHash,SourceSnapshot,ReviewedBy,ReviewedAt FROM dbo.AccountingReturnPosting UNION ALL SELECT ReturnID,InvoiceID,SaleJournalID,RevisionNo,JournalID,SourceHash,PrefixHash,SourceSnapshot,ReviewedBy,ReviewedAt FROM dbo.AccountingReturnCorrection)"
+    Public Const CurrentReturnJournalSql As String = "(SELECT v.* FROM " & ReturnJournalUnionSql & " v WHERE NOT EXISTS(SELECT 1 FROM " & ReturnJournalUnionSql & " n WHERE n.ReturnID=v.ReturnID AND n.RevisionNo>v.RevisionNo))"
+    Public Const ReturnReversalUnionSql As String = "(SELECT ReturnID,OriginalJournalID,ReversalJournalID,Reason,ReviewedBy,ReviewedAt FROM dbo.AccountingReturnReversal UNION ALL SELECT ReturnID,OriginalJournalID,ReversalJournalID,Reason,ReviewedBy,ReviewedAt FROM dbo.AccountingReturnCorrectionReversal)"
+
     ' Not a trusted system column: data can be copied from another DB, so the column's
     ' values can belong to different users. For the "who clicked post" cell we keep the
     ' name seen at post time inside the app (login + host).
