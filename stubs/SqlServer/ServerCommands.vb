@@ -106,6 +106,7 @@ Public Module ServerCommands
                     Case "DATABASE"
                         Dim name = NameValue(interp, toks(2))
                         If name.Equals(s.Database, StringComparison.OrdinalIgnoreCase) Then Throw New TsqlError(3101, "Exclusive access could not be obtained because the database is in use.")
+                        RestoreExclusive.WaitForExclusiveUse(s, name)
                         Databases.Restore(name, path)
                         s.WriteInfo($"RESTORE DATABASE successfully processed.")
                     Case Else ' RESTORE LOG etc.
