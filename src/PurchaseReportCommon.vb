@@ -77,8 +77,8 @@ Public Module PurchaseReportCommon
 
     ''' <summary>معرّف المستودع المختار عندما يشمل النطاق كل الفروع، وإلا فارغ.</summary>
     Public Function GetReportHqWarehouseId(combo As ComboBox, scope As BranchScopeHelper.BranchScope) As Integer?
-        ' Only the all-branches scope uses the combo selection; every other scope returns Nothing.
-        If scope.Kind <> BranchScopeHelper.BranchScopeKind.HqAll Then Return Nothing
+        ' Only the head-office scope uses the combo selection; every other scope returns Nothing.
+        If scope.Kind <> BranchScopeHelper.BranchScopeKind.HqOnly Then Return Nothing
         Return WarehouseHelper.GetSelectedWarehouseId(combo)
     End Function
 

@@ -390,7 +390,7 @@ Partial Public Class frmPurchaseOrderHistory
                 ' lines the state is "arrived" even when some lines were closed rather than
                 ' received; the text then says the rest were closed.
                 If linesOfOrder IsNot Nothing AndAlso linesOfOrder.Count > 0 Then
-                    Dim arrivedCount = linesOfOrder.Count(Function(l) l.State = "arrived")
+                    Dim arrivedCount = Enumerable.Count(linesOfOrder, Function(l) l.State = "arrived")
                     Dim open = linesOfOrder.Where(Function(l) l.IsOpen).ToList()
                     If open.Count = 0 Then
                         arrivalText = If(arrivedCount = linesOfOrder.Count,

@@ -70,11 +70,11 @@ Public Class frmSuspendedSaleDeletionsReport
         Controls.Add(toolPanel)
         Controls.Add(titleLabel)
         AcceptButton = searchButton
-        AddHandler searchButton.Click, AddressOf LoadReport
-        AddHandler exportButton.Click, AddressOf ExportReport
-        AddHandler printButton.Click, AddressOf PrintReport
-        AddHandler closeButton.Click, AddressOf Close
-        AddHandler headerGrid.SelectionChanged, AddressOf ShowItemsForSelection
+        AddHandler searchButton.Click, Sub() LoadReport()
+        AddHandler exportButton.Click, Sub() ExportReport()
+        AddHandler printButton.Click, Sub() PrintReport()
+        AddHandler closeButton.Click, Sub() Close()
+        AddHandler headerGrid.SelectionChanged, Sub() ShowItemsForSelection()
         AddHandler Shown, Sub()
                               ' The splitter is set here because the container's real height is
                               ' only known once the form is shown.
@@ -117,7 +117,7 @@ Public Class frmSuspendedSaleDeletionsReport
             Dim current = Convert.ToString(userFilter.SelectedItem)
             userFilter.Items.Clear()
             userFilter.Items.Add(AllText)
-            For Each name In SuspendedSaleDeletionLog.LoadSuspendedSaleDeletionUsers(cs)
+            For Each name As String In SuspendedSaleDeletionLog.LoadSuspendedSaleDeletionUsers(cs)
                 userFilter.Items.Add(name)
             Next
             ' Keeps the previous employee if it still exists after the reload, otherwise falls
