@@ -442,4 +442,168 @@ Public Class FinanceTests
             Assert.Equal("52", CStr(safe.Cells("colAvg").Value))
         End Using
     End Sub
+
+    ' The hand-over is refused while its figures do not hold, and nothing is closed meanwhile.
+    <Fact>
+    Public Sub ShiftCloseRefusesABadHandover()
+        Dim shiftId = OpenShiftWithCashIn("درج الرفض", 911, 400D)
+        Dim destination = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة الاستلام", 0D, True, "")
+        Dim refusals = {
+            New PosShiftHelper.PosShiftCloseRequest With {.ShiftID = shiftId, .RecipientUserID = "cashier7", .RecipientPassword = "pw7", .ActualCashAmount = 400D, .TransferAmount = 450D, .DestinationAccountID = destination},
+            New PosShiftHelper.PosShiftCloseRequest With {.ShiftID = shiftId, .RecipientUserID = "cashier7", .RecipientPassword = "", .ActualCashAmount = 400D},
+            New PosShiftHelper.PosShiftCloseRequest With {.ShiftID = shiftId, .RecipientUserID = "cashier7", .RecipientPassword = "wrong", .ActualCashAmount = 400D},
+            New PosShiftHelper.PosShiftCloseRequest With {.ShiftID = shiftId, .RecipientUserID = "cashier7", .RecipientPassword = "pw7", .ActualCashAmount = 400D, .TransferAmount = 100D}}
+        Dim messages = refusals.Select(Function(r) PosShiftHelper.ClosePosShiftAdvanced(FinanceFixture.Cs, r)).Select(Function(r) If(r.Success, "closed", r.Message)).ToArray()
+        Assert.Equal({"مبلغ التحويل لا يمكن أن يكون أكبر من النقدية الفعلية داخل الدرج.",
+                      "الرجاء إدخال كلمة مرور المستخدم المستلم قبل حفظ تسليم الشيفت.",
+                      "كلمة مرور المستخدم المستلم غير صحيحة.",
+                      "الرجاء اختيار الخزنة أو الحساب المستلم عند وجود مبلغ تحويل."}, messages)
+        Assert.True(IsDBNull(FinanceFixture.Scalar("SELECT ClosedAt FROM dbo.PosShift WHERE ShiftID = " & shiftId)))
+    End Sub
+
+    ' A transfer at hand-over moves that cash into the chosen safe; the rest stays for the next
+    ' shift of the drawer.
+    <Fact>
+    Public Sub ShiftCloseTransfersCashToTheSafe()
+        Dim shiftId = OpenShiftWithCashIn("درج التحويل", 912, 900D)
+        Dim safeId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة التحويل", 0D, True, "")
+        Dim closed = PosShiftHelper.ClosePosShiftAdvanced(FinanceFixture.Cs, New PosShiftHelper.PosShiftCloseRequest With {
+            .ShiftID = shiftId, .ClosedByUserID = "admin", .RecipientUserID = "cashier7", .RecipientPassword = "pw7",
+            .ActualCashAmount = 900D, .TransferAmount = 700D, .DestinationAccountID = safeId, .OpenNextShift = True})
+        Assert.True(closed.Success, closed.Message)
+        Assert.Equal(700D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & safeId)))
+        Assert.Equal(200D, CDec(FinanceFixture.Scalar("SELECT RemainingAmount FROM dbo.PosShift WHERE ShiftID = " & shiftId)))
+        Dim nextShift = PosShiftHelper.GetCurrentOpenShiftId(FinanceFixture.Cs, FinanceRuntimeContext.CurrentPosPointId)
+        Assert.NotEqual(shiftId, nextShift.Value)
+        Assert.Equal(200D, CDec(FinanceFixture.Scalar("SELECT OpeningBalance FROM dbo.PosShift WHERE ShiftID = " & nextShift.Value)))
+    End Sub
+
+    ' Suspended invoices of the shift block the hand-over, or only warn, as the settings say.
+    <Fact>
+    Public Sub ShiftCloseFollowsThePendingInvoiceSetting()
+        Dim shiftId = OpenShiftWithCashIn("درج المعلقات", 913, 100D)
+        FinanceFixture.Scalar("INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance, ShiftID, InvoiceStatus, IsDeliverySuspended) VALUES (91301, N'S-91301', GETDATE(), 913, 50, 0, 50, " & shiftId & ", 0, 1)")
+        Dim request As New PosShiftHelper.PosShiftCloseRequest With {.ShiftID = shiftId, .RecipientUserID = "cashier7", .RecipientPassword = "pw7", .ActualCashAmount = 100D}
+        Try
+            AppRuntimeSettings.SetShiftCloseSuspendedInvoiceMode(ShiftClosePendingInvoiceMode.Block)
+            Dim blocked = PosShiftHelper.ClosePosShiftAdvanced(FinanceFixture.Cs, request)
+            Assert.False(blocked.Success)
+            Assert.False(blocked.RequiresPendingInvoiceConfirmation)
+            Assert.Contains("فواتير معلقة: 1", blocked.Message)
+
+            AppRuntimeSettings.SetShiftCloseSuspendedInvoiceMode(ShiftClosePendingInvoiceMode.Warn)
+            Dim warned = PosShiftHelper.ClosePosShiftAdvanced(FinanceFixture.Cs, request)
+            Assert.True(warned.RequiresPendingInvoiceConfirmation)
+            request.IgnorePendingInvoiceWarnings = True
+            Assert.True(PosShiftHelper.ClosePosShiftAdvanced(FinanceFixture.Cs, request).Success)
+        Finally
+            AppRuntimeSettings.SetShiftCloseSuspendedInvoiceMode(ShiftClosePendingInvoiceMode.Allow)
+        End Try
+    End Sub
+
+    ' A payment larger than the safe holds is refused, and so is a drawer movement without an
+    ' open shift.
+    <Fact>
+    Public Sub MovementRefusesAnOverdraftAndAClosedDrawer()
+        FinanceFixture.Scalar("INSERT INTO dbo.Supplier (ID, SupplierID, Name) VALUES (914, N'S-914', N'مورد الرفض')")
+        Dim safeId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة صغيرة", 0D, True, "")
+        FinanceFixture.Scalar("UPDATE dbo.FinanceAccount SET CurrentBalance = 100 WHERE AccountID = " & safeId)
+        Dim overdraft = FinanceMovementHelper.SaveFinanceMovement(FinanceFixture.Cs, New FinanceMovementSaveRequest With {
+            .MovementDate = Date.Now, .OperationName = "صرف", .FromTypeKey = "SAFE", .FromEntityId = safeId, .FromEntityName = "خزنة صغيرة",
+            .ToTypeKey = "SUPPLIER", .ToEntityId = 914, .ToEntityCode = "S-914", .ToEntityName = "مورد الرفض", .Reason = "دفعة مورد", .Amount = 150D, .UserId = "admin"})
+        Assert.False(overdraft.Success)
+
+        PosShiftHelper.EnsurePosShiftSchema(FinanceFixture.Cs)
+        Dim posId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.PosPoint, "", "درج مقفول", 0D, True, "")
+        Dim closedDrawer = FinanceMovementHelper.SaveFinanceMovement(FinanceFixture.Cs, New FinanceMovementSaveRequest With {
+            .MovementDate = Date.Now, .OperationName = "توريد", .FromTypeKey = "OTHER", .FromEntityCode = "ACCOUNT-NOTIFICATION", .FromEntityName = "تسوية",
+            .ToTypeKey = "POS_POINT", .ToEntityId = posId, .ToEntityName = "درج مقفول", .Reason = "توريد نقدية", .Amount = 50D, .UserId = "admin"})
+        Assert.False(closedDrawer.Success)
+        Assert.Contains("لا يوجد شيفت مفتوح لنقطة البيع «درج مقفول»", closedDrawer.Message)
+        Assert.Equal(100D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & safeId)))
+        Assert.Equal(0, CInt(FinanceFixture.Scalar("SELECT COUNT(*) FROM dbo.FinanceMovement WHERE ToEntityID = 914 OR ToEntityID = " & posId)))
+    End Sub
+
+    ' A salary smaller than the employee's customer debt cannot be approved: the dialog shows the
+    ' shortfall and keeps its approve button off.
+    <Fact>
+    Public Sub SalarySettlementRefusesADebtAboveTheSalary()
+        Dim preview As New EmployeePayrollPreview With {.EmployeeName = "موظف", .CustomerId = 1, .CustomerCode = "C-1", .CustomerName = "عميل", .DebtAmount = 1200D}
+        Using dialog As New frmSalarySettlement(preview, 1000D)
+            Assert.False(dialog.btnConfirm.Enabled)
+            Assert.Equal("الفرق المطلوب سداده أولًا", dialog.lblNetCaption.Text)
+            Assert.Equal("200.00", dialog.lblNetValue.Text)
+            Assert.Equal("المديونية أكبر من مستحق المرتب. سدّد الفرق من حساب العميل أولًا ثم أعد مراجعة الصرف.", dialog.lblHint.Text)
+        End Using
+    End Sub
+
+    ' An account that carries movements can be neither deleted nor deactivated, and the transit
+    ' account's code is reserved.
+    <Fact>
+    Public Sub FinanceAccountInUseStaysActive()
+        Dim safeId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة مستعملة", 0D, True, "")
+        Dim saved = FinanceMovementHelper.SaveFinanceMovement(FinanceFixture.Cs, New FinanceMovementSaveRequest With {
+            .MovementDate = Date.Now, .OperationName = "توريد", .FromTypeKey = "OTHER", .FromEntityCode = "ACCOUNT-NOTIFICATION", .FromEntityName = "تسوية",
+            .ToTypeKey = "SAFE", .ToEntityId = safeId, .ToEntityName = "خزنة مستعملة", .Reason = "توريد نقدية", .Amount = 10D, .UserId = "admin"})
+        Assert.True(saved.Success, saved.Message)
+        Assert.Equal("لا يمكن حذف الحساب لأن له حركات مالية مسجلة.", Assert.Throws(Of ApplicationException)(Sub() FinanceAccountHelper.DeleteFinanceAccount(FinanceFixture.Cs, safeId)).Message)
+        Assert.Equal("لا يمكن إلغاء تنشيط الحساب لأن له حركات مالية مسجلة.", Assert.Throws(Of ApplicationException)(Sub() FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, safeId, FinanceAccountType.Safe, "", "خزنة مستعملة", 0D, False, "", False)).Message)
+        Assert.Throws(Of ApplicationException)(Sub() FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "SYS-CASH-TRANSIT", "وسيط", 0D, True, ""))
+    End Sub
+
+    ' An approved movement that is edited afterwards shows as changed since its review.
+    <Fact>
+    Public Sub CashReviewFlagsAMovementChangedAfterApproval()
+        Dim safeId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة المراجعة", 0D, True, "")
+        Dim saved = FinanceMovementHelper.SaveFinanceMovement(FinanceFixture.Cs, New FinanceMovementSaveRequest With {
+            .MovementDate = Date.Now, .OperationName = "توريد", .FromTypeKey = "OTHER", .FromEntityCode = "ACCOUNT-NOTIFICATION", .FromEntityName = "تسوية",
+            .ToTypeKey = "SAFE", .ToEntityId = safeId, .ToEntityName = "خزنة المراجعة", .Reason = "توريد نقدية", .Amount = 75D, .UserId = "admin"})
+        Assert.True(saved.Success, saved.Message)
+        CashMovementReviewHelper.EnsureCashMovementReviewSchema(FinanceFixture.Cs)
+        Dim review = Function() CashMovementReviewHelper.LoadCashMovementReviews(FinanceFixture.Cs, Date.Today, Date.Today).Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("SourceKind")) = "MOVEMENT" AndAlso CInt(r("SourceID")) = saved.MovementId)
+        Dim row = review()
+        CashMovementReviewHelper.SaveCashMovementReview(FinanceFixture.Cs, "MOVEMENT", saved.MovementId, CStr(row("CurrentHash")), CLng(row("ReviewID")), "تمت المراجعة", "", "admin", "المدير")
+        Assert.Equal("تمت المراجعة", CStr(review()("ReviewStatus")))
+        FinanceFixture.Scalar("UPDATE dbo.FinanceMovement SET Notes = N'عدلت بعد المراجعة' WHERE MovementID = " & saved.MovementId)
+        Assert.Equal("تغيرت بعد المراجعة", CStr(review()("ReviewStatus")))
+    End Sub
+
+    ' Currency moves carry the average cost: a transfer takes its share of the book value, and an
+    ' exchange to pounds books the difference from that cost as gain.
+    <Fact>
+    Public Sub CurrencyMovesCarryTheAverageCost()
+        FinanceFixture.Scalar("UPDATE dbo.Currency SET Rate = 52, IsActive = 1 WHERE CurrencyCode = N'EUR'")
+        CurrencyCashHelper.EnsureCurrencyCashSchema(FinanceFixture.Cs)
+        Dim first = CurrencyCashHelper.CreateCurrencyCashAccount(FinanceFixture.Cs, "EUR", 0, "يورو أ", 0)
+        Dim second = CurrencyCashHelper.CreateCurrencyCashAccount(FinanceFixture.Cs, "EUR", 0, "يورو ب", 0)
+        Dim egpSafe = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة التصريف", 0D, True, "")
+        CurrencyCashHelper.RecordCurrencyOpeningBalance(FinanceFixture.Cs, first, 100D, 52D, "")
+        CurrencyCashHelper.TransferCurrencyCash(FinanceFixture.Cs, first, second, 30D, "")
+        Dim exchanged = CurrencyAccountingHelper.ExchangeCurrencyToEgp(FinanceFixture.Cs, first, 40D, 2200D, egpSafe, "", "admin")
+        Assert.Equal(2080D, exchanged.CostEgp)
+        Assert.Equal(120D, exchanged.GainEgp)
+        Dim balances = Function(id As Integer) CStr(FinanceFixture.Scalar("SELECT CAST(CAST(ForeignBalance AS DECIMAL(18,2)) AS NVARCHAR(30)) + N'/' + CAST(CAST(CurrentBalance AS DECIMAL(18,2)) AS NVARCHAR(30)) FROM dbo.FinanceAccount WHERE AccountID = " & id))
+        Assert.Equal("30.00/1560.00", balances(second))
+        Assert.Equal("30.00/1560.00", balances(first))
+        Assert.Equal(2200D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & egpSafe)))
+        Assert.Throws(Of InvalidOperationException)(Sub() CurrencyAccountingHelper.ExchangeCurrencyToEgp(FinanceFixture.Cs, first, 31D, 1600D, egpSafe, "", "admin"))
+    End Sub
+
+    ' Currency rows are checked before anything is saved, and prices round to the currency's step.
+    <Fact>
+    Public Sub CurrencyRulesHoldBeforeSaving()
+        Dim valid = Function() New CurrencyHelper.CurrencyInfo With {.CurrencyCode = "USD", .NameAr = "دولار", .NameEn = "Dollar", .Rate = 50D, .RoundingStep = 0.5D, .IsActive = True}
+        Dim check = Function(change As Action(Of CurrencyHelper.CurrencyInfo)) As String
+                        Dim c = valid()
+                        change(c)
+                        Return CurrencyHelper.ValidateCurrencies({c})
+                    End Function
+        Assert.Equal("", check(Sub(c) c.MarkupPercent = 100D))
+        Assert.Contains("3 حروف", check(Sub(c) c.CurrencyCode = "US1"))
+        Assert.Contains("قبل ما تفعّلها", check(Sub(c) c.Rate = 0D))
+        Assert.Contains("من 0 لـ 100", check(Sub(c) c.MarkupPercent = 101D))
+        Assert.Contains("غير مسموح", check(Sub(c) c.RoundingStep = 0.2D))
+        Assert.Equal("العملة USD متكررة.", CurrencyHelper.ValidateCurrencies({valid(), valid()}))
+        Assert.Equal(3D, CurrencyHelper.RoundToStep(CurrencyHelper.EgpToForeign(CurrencyHelper.ApplyForeignMarkup(100D, 10D), 40D), 0.5D))
+    End Sub
 End Class
