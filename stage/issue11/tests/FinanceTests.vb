@@ -110,6 +110,12 @@ End Class
 Public Class FinanceTests
     Implements IClassFixture(Of FinanceFixture)
 
+    ' Types the file name into Mono's save dialog and presses Save.
+    Private Shared Sub SaveAs(dialog As Form, file As String)
+        FinanceUi.All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
+        FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+    End Sub
+
     ' Picks the row of an entity combo the way a user picks it from its list.
     Private Shared Sub Pick(combo As ComboBox, entityId As Integer)
         combo.SelectedIndex = combo.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("EntityID")) = entityId)
@@ -167,17 +173,29 @@ Public Class FinanceTests
             Dim frm = ui.Open(Of frmFinanceAccounts)(ui.Menu.البنوكالخزننقاطالبيعToolStripMenuItem1)
             frm.dgvAccounts.CurrentCell = frm.dgvAccounts.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("AccountID").Value) = safeId).Cells(0)
             Dim summary As String = ""
+            Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
             ui.OnDialog = Sub(dialog)
-                              Dim search = FinanceUi.Field(Of Button)(dialog, "search"), export = FinanceUi.Field(Of Button)(dialog, "export")
-                              FinanceUi.WaitFor(Function() search.Enabled)
-                              search.PerformClick()
-                              FinanceUi.WaitFor(Function() export.Enabled)
-                              summary = FinanceUi.Field(Of Label)(dialog, "summary").Text
-                              dialog.Close()
+                              If TypeOf dialog Is frmFinanceAccountStatement Then
+                                  Dim search = FinanceUi.Field(Of Button)(dialog, "search"), export = FinanceUi.Field(Of Button)(dialog, "export")
+                                  FinanceUi.WaitFor(Function() search.Enabled)
+                                  search.PerformClick()
+                                  FinanceUi.WaitFor(Function() export.Enabled)
+                                  summary = FinanceUi.Field(Of Label)(dialog, "summary").Text
+                                  export.PerformClick()
+                                  dialog.Close()
+                              Else
+                                  SaveAs(dialog, file)
+                              End If
                           End Sub
             frm.Controls.OfType(Of Button)().First(Function(b) b.Text = "كشف حساب / إكسيل").PerformClick()
             Assert.Contains("المنصرف: 200.00", summary)
             Assert.Contains("آخر الفترة: 800.00", summary)
+            Assert.Contains("تم تصدير كشف الحساب إلى إكسيل.", ui.Messages)
+            Using book As New ClosedXML.Excel.XLWorkbook(file)
+                Dim sheet = book.Worksheet("كشف الحساب")
+                Assert.Equal("كشف حساب: SAFE-STMT - خزنة الكشف", sheet.Cell(1, 1).GetString())
+                Assert.Equal(200D, sheet.Cell(sheet.LastRowUsed().RowNumber(), 6).GetValue(Of Decimal)())
+            End Using
         End Using
     End Sub
 
@@ -378,10 +396,7 @@ Public Class FinanceTests
             Assert.Equal(2500D, CDec(line.Cells("القيمة").Value))
 
             Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-            ui.OnDialog = Sub(dialog)
-                              FinanceUi.All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
-                              FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
-                          End Sub
+            ui.OnDialog = Sub(dialog) SaveAs(dialog, file)
             ' The stand-in's objects are not COM objects, so the screen's closing
             ' Marshal.ReleaseComObject calls refuse them once the workbook is written.
             Record.Exception(Sub() FinanceUi.Field(Of Button)(frm, "btnExportExcel").PerformClick())
