@@ -453,7 +453,8 @@ CREATE TABLE dbo.LedgerBook (
     Label NCHAR(200) NOT NULL,
     Debit DECIMAL(18,2) NOT NULL,
     Credit DECIMAL(18,2) NOT NULL,
-    PartyID NCHAR(20) NULL
+    PartyID NCHAR(20) NULL,
+    Manual_Inv NVARCHAR(50) NULL
 );
 GO
 
