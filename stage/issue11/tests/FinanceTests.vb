@@ -295,8 +295,8 @@ Public Class FinanceTests
         Return shiftId
     End Function
 
-    ' J-G07: counting 1000 in a drawer that should hold 1020 shows -20, and saving closes the
-    ' shift with that difference once the receiver's password checks.
+    ' J-G07: the details dialog shows 1020 expected in the drawer, counting 1000 shows -20, and
+    ' saving closes the shift with that difference once the receiver's password checks.
     <Fact>
     Public Sub PosShiftCloseRecordsTheDrawerShortfall()
         Using ui As New FinanceUi()
@@ -304,6 +304,14 @@ Public Class FinanceTests
             Dim frm = ui.Open(Of frmPosShiftClose)(ui.Menu.PosShiftCloseMenuItem)
             frm.txtActualCash.Text = "1000"
             Assert.Equal("-20.00", frm.txtDifference.Text)
+            Dim expected As String = ""
+            ui.OnDialog = Sub(dialog)
+                              Dim lines = dialog.Controls.OfType(Of DataGridView)().First()
+                              expected = CStr(lines.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("Movement").Value) = "إجمالي نقدية الدرج").Cells("Amount").Value)
+                              dialog.Close()
+                          End Sub
+            frm.btnDetails.PerformClick()
+            Assert.Equal("1020.00", expected)
             frm.cmbReceiverUser.SelectedValue = "cashier7"
             frm.txtCurrentPassword.Text = "pw7"
             frm.btnSave.PerformClick()
