@@ -568,6 +568,8 @@ Public Class Interpreter
                 Return Nothing
             End If
         End If
+        Dim targetConds As New List(Of List(Of Token))
+        UpdateJoinTarget.MoveTargetConditions(fromToks, aliasName, targetConds)
         Dim res As New List(Of Token)(t.Take(verbIdx + 1))
         res.AddRange(ref.Item3.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})))
         res.Add(New Token(TokKind.Ident, "AS")) : res.Add(New Token(TokKind.QIdent, aliasName))
@@ -576,6 +578,7 @@ Public Class Interpreter
         Dim conds As New List(Of List(Of Token))
         If joinCond.Count > 0 Then conds.Add(joinCond)
         If whereIdx > 0 Then conds.Add(t.GetRange(whereIdx + 1, endIdx - whereIdx - 1))
+        conds.AddRange(targetConds)
         For c = 0 To conds.Count - 1
             res.Add(New Token(TokKind.Ident, If(c = 0, "WHERE", "AND")))
             res.Add(New Token(TokKind.Op, "(")) : res.AddRange(conds(c)) : res.Add(New Token(TokKind.Op, ")"))

@@ -30,20 +30,14 @@ Public Class StockFixture
         Using answers As New MessageBoxAnswers()
             Dim steps As Func(Of Boolean)() = {
                 Function() EmployeeHelper.EnsureEmployeeSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureProductMetadataSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureProductAdvancedFlagsSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureCategoryRelationshipSchema(Cs, True),
-                Function() ProductDealingHelper.UpgradeProductDealing40(Cs),
-                Function() WarehouseHelper.EnsureWarehouseSchema(Cs),
-                Function() StockMovementHelper.EnsureStockMovementSchema(Cs),
-                Function() StockMovementHelper.EnsureStockAdjustmentSchema(Cs),
-                Function() InvoiceLifecycle.UpgradeInvoiceLifecycle30(Cs),
-                Function() ProductBarcodeHelper.UpgradeProductBarcodes41(Cs)}
+                Function() FinanceAccountHelper.EnsureFinanceAccountSchema(Cs),
+                Function() DatabaseUpgradeHelper.EnsureClientDatabaseUpToDate(Cs)}
             For Each [step] In steps
                 If Not [step]() Then Throw New InvalidOperationException(String.Join(" | ", answers.Texts))
             Next
-            ProductUnitHelper.EnsureProductUnitSchema()
             InitialDatabaseSetupHelper.ResetToDefaultWarehouses(Cs)
+            InitialDatabaseSetupHelper.SeedRequiredData(Cs)
+            ProductUnitHelper.EnsureProductUnitSchema()
         End Using
     End Sub
 
@@ -136,6 +130,33 @@ Public Class StockFixture
     End Sub
 End Class
 
+' Drives the first modal dialog of type T that opens while it lives (its handler runs once).
+Friend Class ModalDriver(Of T As Form)
+    Implements IDisposable
+
+    Private ReadOnly _act As Action(Of T)
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+    Public Done As Boolean
+
+    Public Sub New(act As Action(Of T))
+        _act = act
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
+        Dim dlg = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+        If dlg Is Nothing OrElse Done Then Return
+        Done = True
+        _timer.Stop()
+        _act(dlg)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class
+
 Public Class StockTests
     Implements IClassFixture(Of StockFixture)
 
@@ -167,6 +188,142 @@ Public Class StockTests
             End Using
             Assert.Equal(160D, _fx.Balance(pid))
             Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockAdjustmentDetails WHERE ProductID=@p0 AND QtyBefore=10 AND QtyAfter=8", pid)))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E02: the bulk dialog sets every listed row's new quantity; saving posts it.
+    <Fact>
+    Public Sub BulkUpdateSetsTheListedQuantities()
+        Dim pid = _fx.AddProduct("BU1", "Bulk item")
+        _fx.AddStock(pid, 100D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "BU1"
+            Using answers As New MessageBoxAnswers(), driver As New ModalDriver(Of frmStockBulkUpdateDialog)(
+                    Sub(dlg)
+                        StockFixture.Field(Of CheckBox)(dlg, "chkUpdateExpiry").Checked = False
+                        StockFixture.Field(Of CheckBox)(dlg, "chkUpdateQty").Checked = True
+                        StockFixture.Field(Of TextBox)(dlg, "txtQtyTo").Text = "3"
+                        StockFixture.Field(Of Button)(dlg, "btnOk").PerformClick()
+                    End Sub)
+                StockFixture.Field(Of Button)(screen, "btnBulkUpdate").PerformClick()
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+            End Using
+            Assert.Equal(60D, _fx.Balance(pid))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E03: item movement lists the product's movements with the running balance.
+    <Fact>
+    Public Sub ItemMovementListsMovementsWithRunningBalance()
+        Dim pid = _fx.AddProduct("IM1", "Movement item")
+        _fx.AddStock(pid, 40D)
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.StockSettlementDecrease, pid, 10D, Date.Now, _fx.WarehouseName(1), warehouseId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmItemMovement)(menu, "حركةصنفToolStripMenuItem")
+            StockFixture.Field(Of TextBox)(screen, "txtProductCode").Text = "IM1"
+            StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+            Dim grid = StockFixture.Field(Of DataGridView)(screen, "DataGridView1")
+            Assert.Equal(2, grid.Rows.Count)
+            ' 40 tablets in, 10 out: 30 tablets are 1.5 boxes (20 tablets a box).
+            Assert.Equal(1.5D, Decimal.Parse(StockFixture.Field(Of TextBox)(screen, "txtCurrentBalance").Text.Split(" "c)(0), Globalization.CultureInfo.InvariantCulture))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E04: a scanned item counted 5 boxes against 7 is saved final; the difference is posted.
+    <Fact>
+    Public Sub PeriodicInventoryFinalSavePostsTheDifference()
+        Dim pid = _fx.AddProduct("PI1", "Counted item")
+        _fx.AddStock(pid, 140D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                StockFixture.Field(Of TextBox)(screen, "txtScan").Text = "BPI1"
+                StockFixture.Invoke(screen, "txtScan_KeyDown", StockFixture.Field(Of TextBox)(screen, "txtScan"), New KeyEventArgs(Keys.Enter))
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+                Assert.Equal(7D, CDec(Val(row.Cells("colCurrentQty").Value)))
+                row.Cells("colNewQty").Value = "5"
+                StockFixture.Field(Of Button)(screen, "btnSaveFinal").PerformClick()
+            End Using
+            Assert.Equal(100D, _fx.Balance(pid))
+            Assert.Equal(0, CInt(_fx.Scalar("SELECT TOP 1 StatusID FROM dbo.PeriodicInventoryHeader ORDER BY AuditID DESC")))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' Opens the count screen from the menu, scans the item, enters the counted boxes and saves.
+    Private Function Count(menu As frmMainMenu, barcode As String, countedBoxes As String, final As Boolean) As frmPeriodicInventory
+        Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+        Dim scan = StockFixture.Field(Of TextBox)(screen, "txtScan")
+        scan.Text = barcode
+        StockFixture.Invoke(screen, "txtScan_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+        Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+        grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colBarcode").Value) = barcode).Cells("colNewQty").Value = countedBoxes
+        StockFixture.Field(Of Button)(screen, If(final, "btnSaveFinal", "btnSaveSuspended")).PerformClick()
+        Return screen
+    End Function
+
+    ' J-E05: a suspended count is reopened from the count records.
+    <Fact>
+    Public Sub SuspendedCountReopensFromTheRecords()
+        Dim pid = _fx.AddProduct("PR1", "Suspended count item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Count(menu, "BPR1", "2", False).Close()
+                Dim auditId = CInt(_fx.Scalar("SELECT MAX(AuditID) FROM dbo.PeriodicInventoryHeader WHERE StatusID=1"))
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                Using driver As New ModalDriver(Of frmPeriodicInventoryRecord)(
+                        Sub(records)
+                            Dim list = StockFixture.Field(Of DataGridView)(records, "dgw")
+                            list.CurrentCell = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("colAuditId").Value) = auditId).Cells("colAuditId")
+                            StockFixture.Field(Of Button)(records, "btnOpen").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnRestore").PerformClick()
+                End Using
+                Assert.Equal(auditId.ToString(), StockFixture.Field(Of TextBox)(screen, "txtAuditId").Text)
+                Dim row = StockFixture.Field(Of DataGridView)(screen, "dgwAudit").Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+                Assert.Equal(2D, CDec(Val(row.Cells("colNewQty").Value)))
+            End Using
+            Assert.Equal(60D, _fx.Balance(pid))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E06: the count report shows the last final count of an item with its value difference.
+    <Fact>
+    Public Sub CountReportShowsTheCountedDifference()
+        Dim pid = _fx.AddProduct("RP1", "Reported count item", cost:=20D)
+        _fx.AddStock(pid, 80D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Count(menu, "BRP1", "3", True).Close()
+                Dim report = StockFixture.Click(Of frmPeriodicInventoryReport)(menu, "PeriodicInventoryReportToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtSearch").Text = "RP1"
+                StockFixture.Field(Of Button)(report, "btnGetData").PerformClick()
+                Dim data = CType(StockFixture.Field(Of DataGridView)(report, "dgw").DataSource, DataTable)
+                Dim line = data.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("كود الصنف")) = "RP1")
+                ' 4 boxes counted as 3: one box of cost 20 lost.
+                Assert.Equal(-1D, CDec(line("الفرق")))
+                Assert.Equal(-20D, CDec(line("فرق القيمة")))
+            End Using
         Finally
             menu.Close()
         End Try
