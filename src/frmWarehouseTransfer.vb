@@ -1693,13 +1693,21 @@ Public Class frmWarehouseTransfer
     ''' Only unit and quantity changes trigger a row refresh. Other cells are set in code.
     ''' </summary>
     Private Sub dgvDetails_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvDetails.CellValueChanged
-        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse _refreshingDetailRow Then Return
         Dim columnName As String = dgvDetails.Columns(e.ColumnIndex).Name
         If columnName = "colTransferUnit" OrElse columnName = "colTransferQty" Then
-            RefreshDetailRow(dgvDetails.Rows(e.RowIndex))
+            ' Mono raises CellValueChanged again when RefreshDetailRow writes back an equal value.
+            _refreshingDetailRow = True
+            Try
+                RefreshDetailRow(dgvDetails.Rows(e.RowIndex))
+            Finally
+                _refreshingDetailRow = False
+            End Try
             UpdateTotals()
         End If
     End Sub
+
+    Private _refreshingDetailRow As Boolean
 
     Private Sub dgvDetails_KeyDown(sender As Object, e As KeyEventArgs) Handles dgvDetails.KeyDown
         If e.KeyCode = Keys.Insert AndAlso Not _isReviewMode Then

@@ -157,6 +157,33 @@ Friend Class ModalDriver(Of T As Form)
     End Sub
 End Class
 
+' Answers every warehouse password prompt that opens with the same password.
+Friend Class RepeatingPrompt
+    Implements IDisposable
+
+    Private ReadOnly _password As String
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+    Public Count As Integer
+
+    Public Sub New(password As String)
+        _password = password
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
+        For Each dlg In Application.OpenForms.OfType(Of WarehousePasswordPromptDialog)().Where(Function(f) f.Visible).ToList()
+            Count += 1
+            dlg.Password = _password
+            dlg.AcceptButton.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class
+
 Public Class StockTests
     Implements IClassFixture(Of StockFixture)
 
@@ -323,6 +350,139 @@ Public Class StockTests
                 ' 4 boxes counted as 3: one box of cost 20 lost.
                 Assert.Equal(-1D, CDec(line("الفرق")))
                 Assert.Equal(-20D, CDec(line("فرق القيمة")))
+            End Using
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E07: a new warehouse is saved, then locked with a password.
+    <Fact>
+    Public Sub WarehouseMasterSavesAndLocksAWarehouse()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmWarehouseMaster)(menu, "ترميزمراكزالبيعToolStripMenuItem1")
+                StockFixture.Field(Of TextBox)(screen, "txtWarehouseName").Text = "مخزن الاختبار"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Dim id = CInt(_fx.Scalar("SELECT WarehouseID FROM dbo.Warehouses WHERE WarehouseName=N'مخزن الاختبار'"))
+                Dim list = StockFixture.Field(Of DataGridView)(screen, "dgw")
+                list.CurrentCell = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells(0).Value) = id).Cells(1)
+                StockFixture.Invoke(screen, "dgw_MouseDoubleClick", list, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+                Using driver As New ModalDriver(Of WarehouseSetPasswordDialog)(
+                        Sub(dlg)
+                            StockFixture.Field(Of TextBox)(dlg, "txtNew").Text = "s3cret"
+                            StockFixture.Field(Of TextBox)(dlg, "txtConfirm").Text = "s3cret"
+                            dlg.AcceptButton.PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnToggleLock").PerformClick()
+                End Using
+                Dim info = WarehouseLockHelper.GetWarehouseLockInfo(_fx.Cs, id)
+                Assert.True(info.IsLocked)
+                Assert.True(WarehouseLockHelper.VerifyWarehousePassword("s3cret", info.PasswordHash))
+                WarehouseLockHelper.RemoveWarehouseLock(_fx.Cs, id)
+            End Using
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' A locked warehouse opens to its password only: three wrong tries refuse, the right one is
+    ' remembered by the screen that asked.
+    <Fact>
+    Public Sub LockedWarehouseAsksForItsPassword()
+        Dim id = CInt(_fx.Scalar("SELECT WarehouseID FROM dbo.Warehouses WHERE WarehouseID=2"))
+        WarehouseLockHelper.LockWarehouseWithPassword(_fx.Cs, id, "1234")
+        Try
+            Using owner As New Form()
+                Using wrong As New RepeatingPrompt("9999"), answers As New MessageBoxAnswers()
+                    Assert.False(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                    Assert.Equal(3, wrong.Count)
+                End Using
+                Using right As New RepeatingPrompt("1234")
+                    Assert.True(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                End Using
+                ' The screen that was told the password is not asked again.
+                Assert.True(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                Assert.Throws(Of ArgumentException)(Sub() WarehouseLockHelper.ChangeWarehousePassword(_fx.Cs, id, " 12 "))
+            End Using
+        Finally
+            WarehouseLockHelper.RemoveWarehouseLock(_fx.Cs, id)
+        End Try
+    End Sub
+
+    ' Issues one box of a product from the main warehouse to the sub warehouse on the transfer screen.
+    Private Function Transfer(menu As frmMainMenu, pid As Integer, code As String) As String
+        Dim screen = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbFromWarehouse"), 1, _fx.WarehouseName(1))
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbToWarehouse"), 2, _fx.WarehouseName(2))
+        screen.AddSelectedTransferProduct(pid, code, "", "")
+        Dim lines = StockFixture.Field(Of DataGridView)(screen, "dgvDetails")
+        lines.Rows(0).Cells("colTransferQty").Value = 1D
+        StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+        screen.Close()
+        Return CStr(_fx.Scalar("SELECT TOP 1 TransferNo FROM dbo.BranchStockTransfer ORDER BY 1 DESC"))
+    End Function
+
+    ' J-E08: an issue voucher takes the quantity out of the source warehouse.
+    <Fact>
+    Public Sub WarehouseTransferIssuesTheQuantity()
+        Dim pid = _fx.AddProduct("WT1", "Transferred item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT1")
+                Assert.False(String.IsNullOrEmpty(transferNo))
+            End Using
+            Assert.Equal(40D, _fx.Balance(pid, 1))
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E09: the transfer records list today's voucher and open it on the transfer screen.
+    <Fact>
+    Public Sub TransferRecordsOpenAVoucher()
+        Dim pid = _fx.AddProduct("WT2", "Recorded transfer item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT2")
+                Dim screen = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+                Using driver As New ModalDriver(Of frmWarehouseTransferRecord)(
+                        Sub(records)
+                            Dim list = StockFixture.Field(Of DataGridView)(records, "dgw")
+                            Dim row = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
+                            list.ClearSelection()
+                            row.Selected = True
+                            StockFixture.Field(Of Button)(records, "btnOpenTransfer").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnLoadPrevious").PerformClick()
+                End Using
+                Assert.Equal(transferNo, StockFixture.Field(Of TextBox)(screen, "txtTransferNo").Text.Trim())
+                Assert.Equal(1, StockFixture.Field(Of DataGridView)(screen, "dgvDetails").Rows.Count)
+            End Using
+        Finally
+            menu.Close()
+        End Try
+    End Sub
+
+    ' J-E10: the transfers report lists the voucher's line.
+    <Fact>
+    Public Sub TransfersReportListsTheVoucherLine()
+        Dim pid = _fx.AddProduct("WT3", "Reported transfer item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT3")
+                Dim report = StockFixture.Click(Of frmStockTransfersReport)(menu, "StockTransfersReportToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "Reported transfer"
+                StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
+                Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
             End Using
         Finally
             menu.Close()
