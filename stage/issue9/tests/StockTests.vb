@@ -121,6 +121,19 @@ Public Class StockFixture
         Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
     End Function
 
+    ' Disposes every open window, owned ones first: Mono cannot finalize a form that still has an
+    ' owner.
+    Public Shared Sub CloseAll()
+        For Each f In Application.OpenForms.Cast(Of Form)().OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
+            f.Owner = Nothing
+            Try
+                f.Dispose()
+            Catch ex As InvalidOperationException
+                ' Mono tears a grid's columns down before its SelectionChanged handlers.
+            End Try
+        Next
+    End Sub
+
     Public Shared Sub Invoke(target As Object, name As String, ParamArray args As Object())
         target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
     End Sub
@@ -136,6 +149,7 @@ Friend Class ModalDriver(Of T As Form)
 
     Private ReadOnly _act As Action(Of T)
     Private WithEvents _timer As New Timer With {.Interval = 50}
+    Private _dialog As T
     Public Done As Boolean
 
     Public Sub New(act As Action(Of T))
@@ -148,12 +162,16 @@ Friend Class ModalDriver(Of T As Form)
         If dlg Is Nothing OrElse Done Then Return
         Done = True
         _timer.Stop()
+        _dialog = dlg
         _act(dlg)
     End Sub
 
+    ' A dialog its screen leaves undisposed is disposed here: Mono cannot finalize a form that
+    ' still has an owner.
     Public Sub Dispose() Implements IDisposable.Dispose
         _timer.Stop()
         _timer.Dispose()
+        If _dialog IsNot Nothing AndAlso Not _dialog.IsDisposed Then _dialog.Dispose()
     End Sub
 End Class
 
@@ -216,7 +234,7 @@ Public Class StockTests
             Assert.Equal(160D, _fx.Balance(pid))
             Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockAdjustmentDetails WHERE ProductID=@p0 AND QtyBefore=10 AND QtyAfter=8", pid)))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -242,7 +260,7 @@ Public Class StockTests
             End Using
             Assert.Equal(60D, _fx.Balance(pid))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -262,7 +280,7 @@ Public Class StockTests
             ' 40 tablets in, 10 out: 30 tablets are 1.5 boxes (20 tablets a box).
             Assert.Equal(1.5D, Decimal.Parse(StockFixture.Field(Of TextBox)(screen, "txtCurrentBalance").Text.Split(" "c)(0), Globalization.CultureInfo.InvariantCulture))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -287,7 +305,7 @@ Public Class StockTests
             Assert.Equal(100D, _fx.Balance(pid))
             Assert.Equal(0, CInt(_fx.Scalar("SELECT TOP 1 StatusID FROM dbo.PeriodicInventoryHeader ORDER BY AuditID DESC")))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -329,7 +347,7 @@ Public Class StockTests
             End Using
             Assert.Equal(60D, _fx.Balance(pid))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -352,7 +370,7 @@ Public Class StockTests
                 Assert.Equal(-20D, CDec(line("فرق القيمة")))
             End Using
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -383,7 +401,7 @@ Public Class StockTests
                 WarehouseLockHelper.RemoveWarehouseLock(_fx.Cs, id)
             End Using
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -437,7 +455,7 @@ Public Class StockTests
             End Using
             Assert.Equal(40D, _fx.Balance(pid, 1))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -465,7 +483,7 @@ Public Class StockTests
                 Assert.Equal(1, StockFixture.Field(Of DataGridView)(screen, "dgvDetails").Rows.Count)
             End Using
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
         End Try
     End Sub
 
@@ -485,7 +503,159 @@ Public Class StockTests
                 Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
             End Using
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E12: a unit is added to the unit master; a unit a product uses cannot be deleted.
+    <Fact>
+    Public Sub UnitMasterAddsAUnitAndKeepsUsedOnes()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmUnitMaster)(menu, "UnitMasterToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtArabicName").Text = "كيس"
+                StockFixture.Field(Of TextBox)(screen, "txtEnglishName").Text = "Bag"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Dim bagId = CInt(_fx.Scalar("SELECT UnitID FROM dbo.UnitMaster WHERE EnglishName=N'Bag'"))
+                Assert.Contains(ProductUnitHelper.GetAllUnitDefinitions(), Function(u) u.UnitID = bagId AndAlso u.ArabicName = "كيس")
+
+                ' A second unit of the same name is refused.
+                StockFixture.Field(Of TextBox)(screen, "txtArabicName").Text = "كيس"
+                StockFixture.Field(Of TextBox)(screen, "txtEnglishName").Text = "Sack"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.UnitMaster WHERE EnglishName=N'Sack'")))
+
+                ' Once a product packs in it, deleting it is refused.
+                Dim pid = _fx.AddProduct("UM1", "Bagged item")
+                _fx.Exec("UPDATE dbo.Product SET LargeUnitID=@p0 WHERE PID=@p1", bagId, pid)
+                StockFixture.Field(Of TextBox)(screen, "txtUnitID").Text = bagId.ToString()
+                StockFixture.Field(Of Button)(screen, "btnDelete").Enabled = True
+                StockFixture.Field(Of Button)(screen, "btnDelete").PerformClick()
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.UnitMaster WHERE UnitID=@p0", bagId)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' Opens the product card from the menu.
+    Private Function OpenCard(menu As frmMainMenu) As frmProduct
+        Return StockFixture.Click(Of frmProduct)(menu, "ProductToolStripMenuItem2")
+    End Function
+
+    ' J-E18: a new product saved on the card; a price change on it is logged.
+    <Fact>
+    Public Sub ProductCardSavesAndLogsAPriceChange()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                StockFixture.Field(Of TextBox)(card, "txtProductCode").Text = "PC1"
+                StockFixture.Field(Of TextBox)(card, "txtProductName").Text = "Card item"
+                StockFixture.Field(Of TextBox)(card, "txtBarcode").Text = "6221000000011"
+                StockFixture.Field(Of TextBox)(card, "txtCostPrice").Text = "8"
+                StockFixture.Field(Of TextBox)(card, "txtSellingPrice").Text = "12"
+                StockFixture.Field(Of TextBox)(card, "txtSmallQty").Text = "10"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                Dim pid = CInt(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode=N'PC1'"))
+                Assert.Equal(12D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
+                Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ProductBarcode WHERE ProductID=@p0 AND Barcode=N'6221000000011'", pid)))
+
+                ' Reopened by its barcode, the price is raised and logged.
+                card.Close()
+                card = OpenCard(menu)
+                Dim code = StockFixture.Field(Of TextBox)(card, "txtBarcode")
+                code.Text = "6221000000011"
+                StockFixture.Invoke(card, "LookupBox_KeyDown", code, New KeyEventArgs(Keys.Enter))
+                Assert.Equal("PC1", StockFixture.Field(Of TextBox)(card, "txtProductCode").Text)
+                StockFixture.Field(Of TextBox)(card, "txtSellingPrice").Text = "14"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                Assert.Equal(14D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ProductPriceChangeLog WHERE ProductID=@p0", pid)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' The card refuses a code another product has; a product with movements is stopped rather
+    ' than deleted; one never dealt with is hidden.
+    <Fact>
+    Public Sub ProductCardGuardsCodesAndDealtProducts()
+        Dim used = _fx.AddProduct("PG1", "Dealt item")
+        _fx.AddStock(used, 10D)
+        Dim unused = _fx.AddProduct("PG2", "Never dealt item")
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(unused)
+                StockFixture.Field(Of TextBox)(card, "txtProductCode").Text = "PG1"
+                Assert.Contains("PG1", card.ValidateCard())
+
+                card.LoadProductForEdit(used)
+                StockFixture.Field(Of Button)(card, "btnDelete").PerformClick()
+                Assert.True(ProductDealingHelper.IsProductStopped(_fx.Cs, used))
+                Assert.False(Convert.ToBoolean(_fx.Scalar("SELECT ISNULL(IsDeleted,0) FROM dbo.Product WHERE PID=@p0", used)))
+
+                card.LoadProductForEdit(unused)
+                StockFixture.Field(Of Button)(card, "btnDelete").PerformClick()
+                Assert.True(Convert.ToBoolean(_fx.Scalar("SELECT ISNULL(IsDeleted,0) FROM dbo.Product WHERE PID=@p0", unused)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E13: a second code added on the card's barcodes list finds the product.
+    <Fact>
+    Public Sub ProductBarcodesAddACode()
+        Dim pid = _fx.AddProduct("PB1", "Coded item")
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(pid)
+                Using driver As New ModalDriver(Of frmProductBarcodes)(
+                        Sub(dlg)
+                            Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                            Dim added = grid.Rows(grid.Rows.Add())
+                            added.Cells("colCode").Value = "EXTRA-PB1"
+                            StockFixture.Invoke(dlg, "Grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("colCode").Index, added.Index))
+                            Application.DoEvents()
+                            dlg.Close()
+                        End Sub)
+                    StockFixture.Field(Of Button)(card, "btnBarcodes").PerformClick()
+                End Using
+                Assert.Equal(pid, card.FindProductId("EXTRA-PB1"))
+                Assert.Equal("الكود ده متسجل على صنف تاني:", ProductBarcodeHelper.AddProductBarcode(_fx.Cs, _fx.AddProduct("PB2", "Other"), "EXTRA-PB1").Split(ControlChars.Lf)(0).Trim())
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E21: changing a product's pack size on the card re-settles its stock: the base quantity
+    ' stays, now counted in the new boxes.
+    <Fact>
+    Public Sub UnitChangeResettlesTheStock()
+        Dim pid = _fx.AddProduct("UA1", "Repacked item")
+        _fx.AddStock(pid, 40D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(pid)
+                StockFixture.Field(Of TextBox)(card, "txtSmallQty").Text = "10"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+            End Using
+            Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
+            Assert.Equal(40D, _fx.Balance(pid))
+            Assert.Equal(2, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0 AND ReferenceNo LIKE N'UNIT-ADJ-%'", pid)))
+        Finally
+            StockFixture.CloseAll()
         End Try
     End Sub
 
