@@ -30,20 +30,14 @@ Public Class StockFixture
         Using answers As New MessageBoxAnswers()
             Dim steps As Func(Of Boolean)() = {
                 Function() EmployeeHelper.EnsureEmployeeSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureProductMetadataSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureProductAdvancedFlagsSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureCategoryRelationshipSchema(Cs, True),
-                Function() ProductDealingHelper.UpgradeProductDealing40(Cs),
-                Function() WarehouseHelper.EnsureWarehouseSchema(Cs),
-                Function() StockMovementHelper.EnsureStockMovementSchema(Cs),
-                Function() StockMovementHelper.EnsureStockAdjustmentSchema(Cs),
-                Function() InvoiceLifecycle.UpgradeInvoiceLifecycle30(Cs),
-                Function() ProductBarcodeHelper.UpgradeProductBarcodes41(Cs)}
+                Function() FinanceAccountHelper.EnsureFinanceAccountSchema(Cs),
+                Function() DatabaseUpgradeHelper.EnsureClientDatabaseUpToDate(Cs)}
             For Each [step] In steps
                 If Not [step]() Then Throw New InvalidOperationException(String.Join(" | ", answers.Texts))
             Next
-            ProductUnitHelper.EnsureProductUnitSchema()
             InitialDatabaseSetupHelper.ResetToDefaultWarehouses(Cs)
+            InitialDatabaseSetupHelper.SeedRequiredData(Cs)
+            ProductUnitHelper.EnsureProductUnitSchema()
         End Using
     End Sub
 
@@ -127,12 +121,84 @@ Public Class StockFixture
         Return CType(target.GetType().GetField(name, flags).GetValue(target), T)
     End Function
 
+    ' Disposes every open window, owned ones first: Mono cannot finalize a form that still has an
+    ' owner.
+    Public Shared Sub CloseAll()
+        For Each f In Application.OpenForms.Cast(Of Form)().OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
+            f.Owner = Nothing
+            Try
+                f.Dispose()
+            Catch ex As InvalidOperationException
+                ' Mono tears a grid's columns down before its SelectionChanged handlers.
+            End Try
+        Next
+    End Sub
+
     Public Shared Sub Invoke(target As Object, name As String, ParamArray args As Object())
         target.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(target, args)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", _savedConnection)
+    End Sub
+End Class
+
+' Drives the first modal dialog of type T that opens while it lives (its handler runs once).
+Friend Class ModalDriver(Of T As Form)
+    Implements IDisposable
+
+    Private ReadOnly _act As Action(Of T)
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+    Private _dialog As T
+    Public Done As Boolean
+
+    Public Sub New(act As Action(Of T))
+        _act = act
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
+        Dim dlg = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+        If dlg Is Nothing OrElse Done Then Return
+        Done = True
+        _timer.Stop()
+        _dialog = dlg
+        _act(dlg)
+    End Sub
+
+    ' A dialog its screen leaves undisposed is disposed here: Mono cannot finalize a form that
+    ' still has an owner.
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+        If _dialog IsNot Nothing AndAlso Not _dialog.IsDisposed Then _dialog.Dispose()
+    End Sub
+End Class
+
+' Answers every warehouse password prompt that opens with the same password.
+Friend Class RepeatingPrompt
+    Implements IDisposable
+
+    Private ReadOnly _password As String
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+    Public Count As Integer
+
+    Public Sub New(password As String)
+        _password = password
+        _timer.Start()
+    End Sub
+
+    Private Sub Tick(sender As Object, e As EventArgs) Handles _timer.Tick
+        For Each dlg In Application.OpenForms.OfType(Of WarehousePasswordPromptDialog)().Where(Function(f) f.Visible).ToList()
+            Count += 1
+            dlg.Password = _password
+            dlg.AcceptButton.PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
     End Sub
 End Class
 
@@ -168,7 +234,428 @@ Public Class StockTests
             Assert.Equal(160D, _fx.Balance(pid))
             Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockAdjustmentDetails WHERE ProductID=@p0 AND QtyBefore=10 AND QtyAfter=8", pid)))
         Finally
-            menu.Close()
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E02: the bulk dialog sets every listed row's new quantity; saving posts it.
+    <Fact>
+    Public Sub BulkUpdateSetsTheListedQuantities()
+        Dim pid = _fx.AddProduct("BU1", "Bulk item")
+        _fx.AddStock(pid, 100D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "BU1"
+            Using answers As New MessageBoxAnswers(), driver As New ModalDriver(Of frmStockBulkUpdateDialog)(
+                    Sub(dlg)
+                        StockFixture.Field(Of CheckBox)(dlg, "chkUpdateExpiry").Checked = False
+                        StockFixture.Field(Of CheckBox)(dlg, "chkUpdateQty").Checked = True
+                        StockFixture.Field(Of TextBox)(dlg, "txtQtyTo").Text = "3"
+                        StockFixture.Field(Of Button)(dlg, "btnOk").PerformClick()
+                    End Sub)
+                StockFixture.Field(Of Button)(screen, "btnBulkUpdate").PerformClick()
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+            End Using
+            Assert.Equal(60D, _fx.Balance(pid))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E03: item movement lists the product's movements with the running balance.
+    <Fact>
+    Public Sub ItemMovementListsMovementsWithRunningBalance()
+        Dim pid = _fx.AddProduct("IM1", "Movement item")
+        _fx.AddStock(pid, 40D)
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.StockSettlementDecrease, pid, 10D, Date.Now, _fx.WarehouseName(1), warehouseId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmItemMovement)(menu, "حركةصنفToolStripMenuItem")
+            StockFixture.Field(Of TextBox)(screen, "txtProductCode").Text = "IM1"
+            StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+            Dim grid = StockFixture.Field(Of DataGridView)(screen, "DataGridView1")
+            Assert.Equal(2, grid.Rows.Count)
+            ' 40 tablets in, 10 out: 30 tablets are 1.5 boxes (20 tablets a box).
+            Assert.Equal(1.5D, Decimal.Parse(StockFixture.Field(Of TextBox)(screen, "txtCurrentBalance").Text.Split(" "c)(0), Globalization.CultureInfo.InvariantCulture))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E04: a scanned item counted 5 boxes against 7 is saved final; the difference is posted.
+    <Fact>
+    Public Sub PeriodicInventoryFinalSavePostsTheDifference()
+        Dim pid = _fx.AddProduct("PI1", "Counted item")
+        _fx.AddStock(pid, 140D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                StockFixture.Field(Of TextBox)(screen, "txtScan").Text = "BPI1"
+                StockFixture.Invoke(screen, "txtScan_KeyDown", StockFixture.Field(Of TextBox)(screen, "txtScan"), New KeyEventArgs(Keys.Enter))
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+                Assert.Equal(7D, CDec(Val(row.Cells("colCurrentQty").Value)))
+                row.Cells("colNewQty").Value = "5"
+                StockFixture.Field(Of Button)(screen, "btnSaveFinal").PerformClick()
+            End Using
+            Assert.Equal(100D, _fx.Balance(pid))
+            Assert.Equal(0, CInt(_fx.Scalar("SELECT TOP 1 StatusID FROM dbo.PeriodicInventoryHeader ORDER BY AuditID DESC")))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' Opens the count screen from the menu, scans the item, enters the counted boxes and saves.
+    Private Function Count(menu As frmMainMenu, barcode As String, countedBoxes As String, final As Boolean) As frmPeriodicInventory
+        Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+        Dim scan = StockFixture.Field(Of TextBox)(screen, "txtScan")
+        scan.Text = barcode
+        StockFixture.Invoke(screen, "txtScan_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+        Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+        grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colBarcode").Value) = barcode).Cells("colNewQty").Value = countedBoxes
+        StockFixture.Field(Of Button)(screen, If(final, "btnSaveFinal", "btnSaveSuspended")).PerformClick()
+        Return screen
+    End Function
+
+    ' J-E05: a suspended count is reopened from the count records.
+    <Fact>
+    Public Sub SuspendedCountReopensFromTheRecords()
+        Dim pid = _fx.AddProduct("PR1", "Suspended count item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Count(menu, "BPR1", "2", False).Close()
+                Dim auditId = CInt(_fx.Scalar("SELECT MAX(AuditID) FROM dbo.PeriodicInventoryHeader WHERE StatusID=1"))
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                Using driver As New ModalDriver(Of frmPeriodicInventoryRecord)(
+                        Sub(records)
+                            Dim list = StockFixture.Field(Of DataGridView)(records, "dgw")
+                            list.CurrentCell = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("colAuditId").Value) = auditId).Cells("colAuditId")
+                            StockFixture.Field(Of Button)(records, "btnOpen").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnRestore").PerformClick()
+                End Using
+                Assert.Equal(auditId.ToString(), StockFixture.Field(Of TextBox)(screen, "txtAuditId").Text)
+                Dim row = StockFixture.Field(Of DataGridView)(screen, "dgwAudit").Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+                Assert.Equal(2D, CDec(Val(row.Cells("colNewQty").Value)))
+            End Using
+            Assert.Equal(60D, _fx.Balance(pid))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E06: the count report shows the last final count of an item with its value difference.
+    <Fact>
+    Public Sub CountReportShowsTheCountedDifference()
+        Dim pid = _fx.AddProduct("RP1", "Reported count item", cost:=20D)
+        _fx.AddStock(pid, 80D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Count(menu, "BRP1", "3", True).Close()
+                Dim report = StockFixture.Click(Of frmPeriodicInventoryReport)(menu, "PeriodicInventoryReportToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtSearch").Text = "RP1"
+                StockFixture.Field(Of Button)(report, "btnGetData").PerformClick()
+                Dim data = CType(StockFixture.Field(Of DataGridView)(report, "dgw").DataSource, DataTable)
+                Dim line = data.Rows.Cast(Of DataRow)().Single(Function(r) CStr(r("كود الصنف")) = "RP1")
+                ' 4 boxes counted as 3: one box of cost 20 lost.
+                Assert.Equal(-1D, CDec(line("الفرق")))
+                Assert.Equal(-20D, CDec(line("فرق القيمة")))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E07: a new warehouse is saved, then locked with a password.
+    <Fact>
+    Public Sub WarehouseMasterSavesAndLocksAWarehouse()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmWarehouseMaster)(menu, "ترميزمراكزالبيعToolStripMenuItem1")
+                StockFixture.Field(Of TextBox)(screen, "txtWarehouseName").Text = "مخزن الاختبار"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Dim id = CInt(_fx.Scalar("SELECT WarehouseID FROM dbo.Warehouses WHERE WarehouseName=N'مخزن الاختبار'"))
+                Dim list = StockFixture.Field(Of DataGridView)(screen, "dgw")
+                list.CurrentCell = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells(0).Value) = id).Cells(1)
+                StockFixture.Invoke(screen, "dgw_MouseDoubleClick", list, New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0))
+                Using driver As New ModalDriver(Of WarehouseSetPasswordDialog)(
+                        Sub(dlg)
+                            StockFixture.Field(Of TextBox)(dlg, "txtNew").Text = "s3cret"
+                            StockFixture.Field(Of TextBox)(dlg, "txtConfirm").Text = "s3cret"
+                            dlg.AcceptButton.PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnToggleLock").PerformClick()
+                End Using
+                Dim info = WarehouseLockHelper.GetWarehouseLockInfo(_fx.Cs, id)
+                Assert.True(info.IsLocked)
+                Assert.True(WarehouseLockHelper.VerifyWarehousePassword("s3cret", info.PasswordHash))
+                WarehouseLockHelper.RemoveWarehouseLock(_fx.Cs, id)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' A locked warehouse opens to its password only: three wrong tries refuse, the right one is
+    ' remembered by the screen that asked.
+    <Fact>
+    Public Sub LockedWarehouseAsksForItsPassword()
+        Dim id = CInt(_fx.Scalar("SELECT WarehouseID FROM dbo.Warehouses WHERE WarehouseID=2"))
+        WarehouseLockHelper.LockWarehouseWithPassword(_fx.Cs, id, "1234")
+        Try
+            Using owner As New Form()
+                Using wrong As New RepeatingPrompt("9999"), answers As New MessageBoxAnswers()
+                    Assert.False(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                    Assert.Equal(3, wrong.Count)
+                End Using
+                Using right As New RepeatingPrompt("1234")
+                    Assert.True(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                End Using
+                ' The screen that was told the password is not asked again.
+                Assert.True(WarehouseLockHelper.EnsureWarehouseUnlocked(owner, id))
+                Assert.Throws(Of ArgumentException)(Sub() WarehouseLockHelper.ChangeWarehousePassword(_fx.Cs, id, " 12 "))
+            End Using
+        Finally
+            WarehouseLockHelper.RemoveWarehouseLock(_fx.Cs, id)
+        End Try
+    End Sub
+
+    ' Issues one box of a product from the main warehouse to the sub warehouse on the transfer screen.
+    Private Function Transfer(menu As frmMainMenu, pid As Integer, code As String) As String
+        Dim screen = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbFromWarehouse"), 1, _fx.WarehouseName(1))
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbToWarehouse"), 2, _fx.WarehouseName(2))
+        screen.AddSelectedTransferProduct(pid, code, "", "")
+        Dim lines = StockFixture.Field(Of DataGridView)(screen, "dgvDetails")
+        lines.Rows(0).Cells("colTransferQty").Value = 1D
+        StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+        screen.Close()
+        Return CStr(_fx.Scalar("SELECT TOP 1 TransferNo FROM dbo.BranchStockTransfer ORDER BY 1 DESC"))
+    End Function
+
+    ' J-E08: an issue voucher takes the quantity out of the source warehouse.
+    <Fact>
+    Public Sub WarehouseTransferIssuesTheQuantity()
+        Dim pid = _fx.AddProduct("WT1", "Transferred item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT1")
+                Assert.False(String.IsNullOrEmpty(transferNo))
+            End Using
+            Assert.Equal(40D, _fx.Balance(pid, 1))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E09: the transfer records list today's voucher and open it on the transfer screen.
+    <Fact>
+    Public Sub TransferRecordsOpenAVoucher()
+        Dim pid = _fx.AddProduct("WT2", "Recorded transfer item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT2")
+                Dim screen = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+                Using driver As New ModalDriver(Of frmWarehouseTransferRecord)(
+                        Sub(records)
+                            Dim list = StockFixture.Field(Of DataGridView)(records, "dgw")
+                            Dim row = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
+                            list.ClearSelection()
+                            row.Selected = True
+                            StockFixture.Field(Of Button)(records, "btnOpenTransfer").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnLoadPrevious").PerformClick()
+                End Using
+                Assert.Equal(transferNo, StockFixture.Field(Of TextBox)(screen, "txtTransferNo").Text.Trim())
+                Assert.Equal(1, StockFixture.Field(Of DataGridView)(screen, "dgvDetails").Rows.Count)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E10: the transfers report lists the voucher's line.
+    <Fact>
+    Public Sub TransfersReportListsTheVoucherLine()
+        Dim pid = _fx.AddProduct("WT3", "Reported transfer item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transferNo = Transfer(menu, pid, "WT3")
+                Dim report = StockFixture.Click(Of frmStockTransfersReport)(menu, "StockTransfersReportToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "Reported transfer"
+                StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
+                Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E12: a unit is added to the unit master; a unit a product uses cannot be deleted.
+    <Fact>
+    Public Sub UnitMasterAddsAUnitAndKeepsUsedOnes()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmUnitMaster)(menu, "UnitMasterToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtArabicName").Text = "كيس"
+                StockFixture.Field(Of TextBox)(screen, "txtEnglishName").Text = "Bag"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Dim bagId = CInt(_fx.Scalar("SELECT UnitID FROM dbo.UnitMaster WHERE EnglishName=N'Bag'"))
+                Assert.Contains(ProductUnitHelper.GetAllUnitDefinitions(), Function(u) u.UnitID = bagId AndAlso u.ArabicName = "كيس")
+
+                ' A second unit of the same name is refused.
+                StockFixture.Field(Of TextBox)(screen, "txtArabicName").Text = "كيس"
+                StockFixture.Field(Of TextBox)(screen, "txtEnglishName").Text = "Sack"
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.UnitMaster WHERE EnglishName=N'Sack'")))
+
+                ' Once a product packs in it, deleting it is refused.
+                Dim pid = _fx.AddProduct("UM1", "Bagged item")
+                _fx.Exec("UPDATE dbo.Product SET LargeUnitID=@p0 WHERE PID=@p1", bagId, pid)
+                StockFixture.Field(Of TextBox)(screen, "txtUnitID").Text = bagId.ToString()
+                StockFixture.Field(Of Button)(screen, "btnDelete").Enabled = True
+                StockFixture.Field(Of Button)(screen, "btnDelete").PerformClick()
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.UnitMaster WHERE UnitID=@p0", bagId)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' Opens the product card from the menu.
+    Private Function OpenCard(menu As frmMainMenu) As frmProduct
+        Return StockFixture.Click(Of frmProduct)(menu, "ProductToolStripMenuItem2")
+    End Function
+
+    ' J-E18: a new product saved on the card; a price change on it is logged.
+    <Fact>
+    Public Sub ProductCardSavesAndLogsAPriceChange()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                StockFixture.Field(Of TextBox)(card, "txtProductCode").Text = "PC1"
+                StockFixture.Field(Of TextBox)(card, "txtProductName").Text = "Card item"
+                StockFixture.Field(Of TextBox)(card, "txtBarcode").Text = "6221000000011"
+                StockFixture.Field(Of TextBox)(card, "txtCostPrice").Text = "8"
+                StockFixture.Field(Of TextBox)(card, "txtSellingPrice").Text = "12"
+                StockFixture.Field(Of TextBox)(card, "txtSmallQty").Text = "10"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                Dim pid = CInt(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode=N'PC1'"))
+                Assert.Equal(12D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
+                Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ProductBarcode WHERE ProductID=@p0 AND Barcode=N'6221000000011'", pid)))
+
+                ' Reopened by its barcode, the price is raised and logged.
+                card.Close()
+                card = OpenCard(menu)
+                Dim code = StockFixture.Field(Of TextBox)(card, "txtBarcode")
+                code.Text = "6221000000011"
+                StockFixture.Invoke(card, "LookupBox_KeyDown", code, New KeyEventArgs(Keys.Enter))
+                Assert.Equal("PC1", StockFixture.Field(Of TextBox)(card, "txtProductCode").Text)
+                StockFixture.Field(Of TextBox)(card, "txtSellingPrice").Text = "14"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                Assert.Equal(14D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
+                Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ProductPriceChangeLog WHERE ProductID=@p0", pid)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' The card refuses a code another product has; a product with movements is stopped rather
+    ' than deleted; one never dealt with is hidden.
+    <Fact>
+    Public Sub ProductCardGuardsCodesAndDealtProducts()
+        Dim used = _fx.AddProduct("PG1", "Dealt item")
+        _fx.AddStock(used, 10D)
+        Dim unused = _fx.AddProduct("PG2", "Never dealt item")
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(unused)
+                StockFixture.Field(Of TextBox)(card, "txtProductCode").Text = "PG1"
+                Assert.Contains("PG1", card.ValidateCard())
+
+                card.LoadProductForEdit(used)
+                StockFixture.Field(Of Button)(card, "btnDelete").PerformClick()
+                Assert.True(ProductDealingHelper.IsProductStopped(_fx.Cs, used))
+                Assert.False(Convert.ToBoolean(_fx.Scalar("SELECT ISNULL(IsDeleted,0) FROM dbo.Product WHERE PID=@p0", used)))
+
+                card.LoadProductForEdit(unused)
+                StockFixture.Field(Of Button)(card, "btnDelete").PerformClick()
+                Assert.True(Convert.ToBoolean(_fx.Scalar("SELECT ISNULL(IsDeleted,0) FROM dbo.Product WHERE PID=@p0", unused)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E13: a second code added on the card's barcodes list finds the product.
+    <Fact>
+    Public Sub ProductBarcodesAddACode()
+        Dim pid = _fx.AddProduct("PB1", "Coded item")
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(pid)
+                Using driver As New ModalDriver(Of frmProductBarcodes)(
+                        Sub(dlg)
+                            Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                            Dim added = grid.Rows(grid.Rows.Add())
+                            added.Cells("colCode").Value = "EXTRA-PB1"
+                            StockFixture.Invoke(dlg, "Grid_CellEndEdit", grid, New DataGridViewCellEventArgs(grid.Columns("colCode").Index, added.Index))
+                            Application.DoEvents()
+                            dlg.Close()
+                        End Sub)
+                    StockFixture.Field(Of Button)(card, "btnBarcodes").PerformClick()
+                End Using
+                Assert.Equal(pid, card.FindProductId("EXTRA-PB1"))
+                Assert.Equal("الكود ده متسجل على صنف تاني:", ProductBarcodeHelper.AddProductBarcode(_fx.Cs, _fx.AddProduct("PB2", "Other"), "EXTRA-PB1").Split(ControlChars.Lf)(0).Trim())
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E21: changing a product's pack size on the card re-settles its stock: the base quantity
+    ' stays, now counted in the new boxes.
+    <Fact>
+    Public Sub UnitChangeResettlesTheStock()
+        Dim pid = _fx.AddProduct("UA1", "Repacked item")
+        _fx.AddStock(pid, 40D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(pid)
+                StockFixture.Field(Of TextBox)(card, "txtSmallQty").Text = "10"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+            End Using
+            Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
+            Assert.Equal(40D, _fx.Balance(pid))
+            Assert.Equal(2, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0 AND ReferenceNo LIKE N'UNIT-ADJ-%'", pid)))
+        Finally
+            StockFixture.CloseAll()
         End Try
     End Sub
 
