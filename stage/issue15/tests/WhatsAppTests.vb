@@ -154,6 +154,11 @@ Public Class WhatsAppTests
         _fx = fx
     End Sub
 
+    ''' <summary>A control or field the screen keeps private.</summary>
+    Private Shared Function Inside(Of T)(screen As Object, name As String) As T
+        Return CType(screen.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(screen), T)
+    End Function
+
     Private Shared Sub SetGuard(Optional dailyLimit As Integer = 150, Optional quietFrom As String = "00:00", Optional quietTo As String = "00:00")
         WhatsAppGuard.SaveGuardSettings(New WhatsAppGuard.GuardSettings With {
             .DailyLimit = dailyLimit, .MinDelaySec = 0, .MaxDelaySec = 0, .QuietFrom = quietFrom, .QuietTo = quietTo})
@@ -165,7 +170,7 @@ Public Class WhatsAppTests
         SetGuard()
         Using frm As New frmWhatsAppSetting(), answers As New MessageBoxAnswers()
             frm.Show()
-            Dim method = CType(GetType(frmWhatsAppSetting).GetField("cmbSendMethod", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), ComboBox)
+            Dim method = Inside(Of ComboBox)(frm, "cmbSendMethod")
             method.SelectedIndex = 2
             If Not frm.btnNew.Enabled Then
                 frm.btnDelete.PerformClick()
@@ -249,7 +254,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, Qty, UnitQty, UnitName, TotalA
         WebView2PaintFilter.Install()
         Using frm As New frmWhatsApp()
             frm.Show()
-            Dim status = CType(GetType(frmWhatsApp).GetField("lblStatusValue", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(frm), Label)
+            Dim status = Inside(Of Label)(frm, "lblStatusValue")
             MessageBoxAnswers.Pump(Function() status.Text.StartsWith("تعذر تحميل واتساب ويب"))
         End Using
         Dim cfg = LammaClient.LoadConfig()
