@@ -66,8 +66,8 @@ Public Class frmMainMenu
 
     ''' <summary>
     ''' The work that runs for as long as the main menu is open: automatic backup, the stock file
-    ''' for Talabat, the ERP cloud link, branch synchronisation, the expiry and market price tickers
-    ''' and the warning about an old backup. Each decides from its own settings whether to act.
+    ''' for Talabat, the ERP cloud link, branch synchronisation, the market price ticker and the
+    ''' warning about an old backup. Each decides from its own settings whether to act.
     ''' </summary>
     Private Sub StartBackgroundServices()
         Dim connectionString As String = cs
@@ -76,7 +76,6 @@ Public Class frmMainMenu
         OfflineWebLink.ErpCloudScheduler.Start(connectionString)
         AddHandler _branchSyncTimer.Tick, AddressOf BranchSyncTimer_Tick
         _branchSyncTimer.Start()
-        Controls.Add(New ExpiryTicker With {.Dock = DockStyle.Bottom})
         Controls.Add(New MarketPriceTicker With {.Dock = DockStyle.Bottom})
         DockPanel1.BringToFront()
         ShowBackupWarningIfOverdue(connectionString)
