@@ -39,6 +39,7 @@ Public Class StockFixture
             InitialDatabaseSetupHelper.SeedRequiredData(Cs)
             ProductUnitHelper.EnsureProductUnitSchema()
         End Using
+        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
@@ -68,7 +69,7 @@ Public Class StockFixture
     ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock.</summary>
     Public Function AddProduct(code As String, name As String, Optional cost As Decimal = 10D, Optional price As Decimal = 15D) As Integer
         Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
-        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, 0, 2, 20)",
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, @p3, @p4, @p5, 0, 2, 20)",
              id, code, name, cost, price, "B" & code)
         ProductUnitHelper.InvalidateProductUnitCaches(id)
         Return id
@@ -199,6 +200,24 @@ Friend Class RepeatingPrompt
     Public Sub Dispose() Implements IDisposable.Dispose
         _timer.Stop()
         _timer.Dispose()
+    End Sub
+End Class
+
+' Prints a document onto bitmaps (this machine has no printer), counting the pages drawn.
+Friend Class PageCounter
+    Inherits System.Drawing.Printing.PrintController
+
+    Public Pages As Integer
+    Private _page As System.Drawing.Bitmap
+
+    Public Overrides Function OnStartPage(document As System.Drawing.Printing.PrintDocument, e As System.Drawing.Printing.PrintPageEventArgs) As System.Drawing.Graphics
+        Pages += 1
+        _page = New System.Drawing.Bitmap(Math.Max(1, e.PageBounds.Width), Math.Max(1, e.PageBounds.Height))
+        Return System.Drawing.Graphics.FromImage(_page)
+    End Function
+
+    Public Overrides Sub OnEndPage(document As System.Drawing.Printing.PrintDocument, e As System.Drawing.Printing.PrintPageEventArgs)
+        _page.Dispose()
     End Sub
 End Class
 
@@ -654,6 +673,41 @@ Public Class StockTests
             Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
             Assert.Equal(40D, _fx.Balance(pid))
             Assert.Equal(2, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0 AND ReferenceNo LIKE N'UNIT-ADJ-%'", pid)))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E14: a scanned item's labels (one a box in stock) go to the print preview and render.
+    <Fact>
+    Public Sub BarcodeLabelsPrintToThePreview()
+        Dim pid = _fx.AddProduct("BL1", "Labelled item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmBarcodeLabelPrinting)(menu, "BarcodeLabelPrintingToolStripMenuItem")
+                Dim scan = StockFixture.Field(Of TextBox)(screen, "txtProductCode")
+                scan.Text = "BBL1"
+                StockFixture.Invoke(screen, "txtProductCode_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+                Dim list = StockFixture.Field(Of ListView)(screen, "listView1")
+                Assert.Equal(1, list.Items.Count)
+                list.Items(0).Checked = True
+                Dim labels = 0, pages = 0
+                Using driver As New ModalDriver(Of PrintPreviewDialog)(
+                        Sub(preview)
+                            labels = StockFixture.Field(Of IList)(screen, "_barcodePrintItems").Count
+                            Dim controller As New PageCounter()
+                            preview.Document.PrintController = controller
+                            preview.Document.Print()
+                            pages = controller.Pages
+                            preview.Close()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnGenerateBarcode").PerformClick()
+                End Using
+                Assert.Equal(3, labels)
+                Assert.True(pages >= 1)
+            End Using
         Finally
             StockFixture.CloseAll()
         End Try
