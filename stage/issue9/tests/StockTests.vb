@@ -713,4 +713,146 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' J-E15: an item sold out lately is listed in the shortage notebook; saving its follow-up
+    ' records the requested quantity.
+    <Fact>
+    Public Sub ShortageNotebookListsASoldOutItem()
+        Dim pid = _fx.AddProduct("SN1", "Sold out item")
+        _fx.AddStock(pid, 20D)
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.StockSettlementDecrease, pid, 20D, Date.Now, _fx.WarehouseName(1), warehouseId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmShortageNotebook)(menu, "ShortageNotebookToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtSearch").Text = "SN1"
+                StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwShortage")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colProductID").Value) = pid)
+                Assert.True(CBool(row.Cells("colIsNoStock").Value))
+                grid.CurrentCell = row.Cells("colProductCode")
+                StockFixture.Field(Of Button)(screen, "btnToggleDetails").PerformClick()
+                StockFixture.Field(Of TextBox)(screen, "txtRequestedQty").Text = "5"
+                StockFixture.Field(Of Button)(screen, "btnSaveEntry").PerformClick()
+            End Using
+            Assert.Equal(5D, CDec(_fx.Scalar("SELECT RequestedQty FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E16: the product lookup picks an item by name into the count screen.
+    <Fact>
+    Public Sub ProductLookupPicksAnItemIntoTheCount()
+        Dim pid = _fx.AddProduct("AL1", "Lookup pick item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                Using driver As New ModalDriver(Of frmProductAuditLookup)(
+                        Sub(lookup)
+                            StockFixture.Field(Of TextBox)(lookup, "txtSearch").Text = "Lookup pick"
+                            StockFixture.Field(Of Button)(lookup, "btnSearch").PerformClick()
+                            Dim list = StockFixture.Field(Of DataGridView)(lookup, "dgw")
+                            Dim found = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Visible)
+                            list.CurrentCell = found.Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+                            StockFixture.Field(Of Button)(lookup, "btnSelect").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnAddProduct").PerformClick()
+                End Using
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+                Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E19: the place balance lists the item's balance in each warehouse of this place.
+    <Fact>
+    Public Sub PlaceBalanceListsEachWarehouse()
+        Dim pid = _fx.AddProduct("PP1", "Placed item")
+        _fx.AddStock(pid, 40D, 1)
+        _fx.AddStock(pid, 20D, 2)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPlaceProductBalance)(menu, "PlaceProductBalanceToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtSearch").Text = "PP1"
+                StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+                Dim balance = StockFixture.Field(Of DataGridView)(screen, "gridBalance")
+                Dim products = StockFixture.Field(Of DataGridView)(screen, "gridProducts")
+                MessageBoxAnswers.Pump(Function() products.Rows.Count > 0)
+                ' The item is clicked in the found list.
+                products.ClearSelection()
+                products.Rows(0).Selected = True
+                MessageBoxAnswers.Pump(Function() balance.Rows.Count > 0)
+                Dim qty = Function(warehouse As String) balance.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colWarehouse").Value) = warehouse).Cells("colQty").Value
+                Assert.Equal("40", qty(_fx.WarehouseName(1)))
+                Assert.Equal("20", qty(_fx.WarehouseName(2)))
+                Assert.Equal("60", balance.Rows(balance.Rows.Count - 1).Cells("colQty").Value)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E20: stock expiring next month is in the expiry report and on the main window's ticker.
+    <Fact>
+    Public Sub ExpiringStockShowsInTheReportAndTheTicker()
+        Dim pid = _fx.AddProduct("EX1", "Expiring item")
+        _fx.Exec("UPDATE dbo.Product SET product_has_expire=1 WHERE PID=@p0", pid)
+        Dim expiry = New Date(Date.Today.Year, Date.Today.Month, 15).AddMonths(1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 40D, Date.Now, _fx.WarehouseName(1), expiryDate:=expiry, warehouseId:=1, referenceId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim ticker = menu.Controls.OfType(Of ExpiryTicker)().Single()
+                Dim count = StockFixture.Field(Of Label)(ticker, "countLabel")
+                MessageBoxAnswers.Pump(Function() count.Text <> "—")
+                Assert.True(CInt(count.Text) >= 1)
+
+                Dim report = StockFixture.Click(Of frmExpiryReport)(menu, "expiryReportMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtSearch").Text = "EX1"
+                StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
+                Assert.Equal(1, grid.Rows.Count)
+                Assert.Equal("1", StockFixture.Field(Of TextBox)(report, "txtCount").Text)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E11: the change-place list shows this place as current and probes the other place's
+    ' server (here the same stand-in); choosing the current place is refused.
+    <Fact>
+    Public Sub ChangePlaceListsAndProbesPlaces()
+        Dim server = New SqlConnectionStringBuilder(_fx.Cs).DataSource
+        _fx.Exec("INSERT INTO dbo.Warehouses (WarehouseName, IsActive, WarehouseScope, WarehouseKind, ServerAddress) VALUES (N'فرع الاختبار', 1, N'External', N'Main', @p0); UPDATE dbo.Warehouses SET LocationWarehouseID = WarehouseID WHERE WarehouseName = N'فرع الاختبار';", server)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim states As New List(Of String)
+                Using driver As New ModalDriver(Of frmChangeWarehouse)(
+                        Sub(dlg)
+                            Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                            MessageBoxAnswers.Pump(Function() grid.Rows.Count = 2 AndAlso CStr(grid.Rows(1).Cells("colState").Value) <> "جاري الفحص...")
+                            states.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colName").Value) & ":" & CStr(r.Cells("colState").Value)))
+                            grid.CurrentCell = grid.Rows(0).Cells("colName")
+                            StockFixture.Field(Of Button)(dlg, "btnSelect").PerformClick()
+                            dlg.Close()
+                        End Sub)
+                    StockFixture.Field(Of ToolStripMenuItem)(menu, "ChangeWarehouseToolStripMenuItem").PerformClick()
+                End Using
+                Assert.Equal({_fx.WarehouseName(1) & ":إنت عليه دلوقتي", "فرع الاختبار:"}, states)
+                Assert.Contains("إنت شغال على المكان ده دلوقتي.", answers.Texts)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+            _fx.Exec("DELETE FROM dbo.Warehouses WHERE WarehouseName = N'فرع الاختبار'")
+        End Try
+    End Sub
+
 End Class
