@@ -13,32 +13,14 @@ Public Class StockFixture
 
     Public Sub New()
         Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
-        Using cn As New SqlConnection(server & "Initial Catalog=master")
-            cn.Open()
-            Using cmd As New SqlCommand("IF DB_ID('StockTests') IS NOT NULL DROP DATABASE StockTests; CREATE DATABASE StockTests", cn)
-                cmd.ExecuteNonQuery()
-            End Using
+        Dim created As Boolean, err = "", dbCs = ""
+        Using answers As New MessageBoxAnswers()
+            If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "StockTests") Then Throw New InvalidOperationException(err)
         End Using
         _savedConnection = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
-        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", server & "Initial Catalog=StockTests")
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
-        ' The base script, then the schema steps of the program that the stock screens stand on.
-        Dim script = IO.File.ReadAllText(IO.Path.Combine(Application.StartupPath, "db_schema.sql"))
-        For Each batch In Text.RegularExpressions.Regex.Split(script, "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline)
-            If batch.Trim() <> "" Then Exec(batch)
-        Next
-        Using answers As New MessageBoxAnswers()
-            Dim steps As Func(Of Boolean)() = {
-                Function() EmployeeHelper.EnsureEmployeeSchema(Cs),
-                Function() FinanceAccountHelper.EnsureFinanceAccountSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureClientDatabaseUpToDate(Cs)}
-            For Each [step] In steps
-                If Not [step]() Then Throw New InvalidOperationException(String.Join(" | ", answers.Texts))
-            Next
-            InitialDatabaseSetupHelper.ResetToDefaultWarehouses(Cs)
-            InitialDatabaseSetupHelper.SeedRequiredData(Cs)
-            ProductUnitHelper.EnsureProductUnitSchema()
-        End Using
+        ProductUnitHelper.EnsureProductUnitSchema()
         Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
@@ -852,6 +834,34 @@ Public Class StockTests
         Finally
             StockFixture.CloseAll()
             _fx.Exec("DELETE FROM dbo.Warehouses WHERE WarehouseName = N'فرع الاختبار'")
+        End Try
+    End Sub
+
+    ' Stock is only written where the rules allow: a transfer cannot take more than the balance,
+    ' and a final count must be whole small units.
+    <Fact>
+    Public Sub StockScreensRefuseWhatTheirRulesForbid()
+        Dim pid = _fx.AddProduct("RR1", "Guarded item")
+        _fx.AddStock(pid, 40D)
+        Dim movements = Function() CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0", pid))
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transfer = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(transfer, "cmbFromWarehouse"), 1, _fx.WarehouseName(1))
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(transfer, "cmbToWarehouse"), 2, _fx.WarehouseName(2))
+                transfer.AddSelectedTransferProduct(pid, "RR1", "", "")
+                StockFixture.Field(Of DataGridView)(transfer, "dgvDetails").Rows(0).Cells("colTransferQty").Value = 3D
+                StockFixture.Field(Of Button)(transfer, "btnSave").PerformClick()
+                Assert.Contains(answers.Texts, Function(t) t.StartsWith("الكمية المطلوبة أكبر من الرصيد"))
+
+                Count(menu, "BRR1", "1.03", True)
+                Assert.Contains(answers.Texts, Function(t) t.StartsWith("الكميات دي مش عدد صحيح من الوحدة الصغرى"))
+            End Using
+            Assert.Equal(1, movements())
+            Assert.Equal(40D, _fx.Balance(pid))
+        Finally
+            StockFixture.CloseAll()
         End Try
     End Sub
 
