@@ -649,6 +649,9 @@ Public Class frmWarehouseTransfer
         Dim newRowIndex As Integer = dgvDetails.Rows.Add()
         Dim detailRow As DataGridViewRow = dgvDetails.Rows(newRowIndex)
         PopulateDetailRow(detailRow, batch, useFullAvailableQty)
+        ' Under Mono the new row's code cell may already be in edit mode; its editor would
+        ' otherwise write its empty text back over the code when the edit ends.
+        If dgvDetails.IsCurrentCellInEditMode Then dgvDetails.RefreshEdit()
         RefreshDetailRow(detailRow)
         If focusAddedRow Then
             FocusTransferQtyCell(detailRow)

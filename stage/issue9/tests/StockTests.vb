@@ -498,7 +498,7 @@ Public Class StockTests
             Using answers As New MessageBoxAnswers()
                 Dim transferNo = Transfer(menu, pid, "WT3")
                 Dim report = StockFixture.Click(Of frmStockTransfersReport)(menu, "StockTransfersReportToolStripMenuItem")
-                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "Reported transfer"
+                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "WT3"
                 StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
                 Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
                 Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
