@@ -568,6 +568,7 @@ Public Class Interpreter
                 Return Nothing
             End If
         End If
+        UpdateJoinTarget.MoveTargetConditions(fromToks, aliasName, joinCond)
         Dim res As New List(Of Token)(t.Take(verbIdx + 1))
         res.AddRange(ref.Item3.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})))
         res.Add(New Token(TokKind.Ident, "AS")) : res.Add(New Token(TokKind.QIdent, aliasName))
