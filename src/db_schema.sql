@@ -543,3 +543,40 @@ CREATE TABLE dbo.LocalSmsOutbox (
     LastAttemptAt DATETIME NULL
 );
 GO
+
+CREATE TABLE dbo.Employee (
+    EmployeeID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    EmployeeCode NVARCHAR(30) NOT NULL,
+    FullName NVARCHAR(150) NOT NULL,
+    JobTitle NVARCHAR(100) NULL,
+    Qualification NVARCHAR(100) NULL,
+    NationalId NVARCHAR(30) NULL,
+    MobileNo NVARCHAR(30) NULL,
+    PhoneNo NVARCHAR(30) NULL,
+    EmailAddress NVARCHAR(150) NULL,
+    AddressLine NVARCHAR(250) NULL,
+    BirthDate DATETIME NULL,
+    Gender NVARCHAR(20) NULL,
+    MaritalStatus NVARCHAR(30) NULL,
+    HireDate DATETIME NULL,
+    WorkType NVARCHAR(50) NULL,
+    ShiftName NVARCHAR(100) NULL,
+    Notes NVARCHAR(500) NULL,
+    IsProgramUser BIT NOT NULL CONSTRAINT DF_Employee_IsProgramUser DEFAULT(0),
+    RegistrationID INT NULL,
+    ProgramUserID NVARCHAR(50) NULL,
+    ProgramUserType NVARCHAR(50) NULL,
+    IsDeliveryRepresentative BIT NOT NULL CONSTRAINT DF_Employee_IsDeliveryRepresentative DEFAULT(0),
+    IsActive BIT NOT NULL CONSTRAINT DF_Employee_IsActive DEFAULT(1),
+    IsDeleted BIT NOT NULL CONSTRAINT DF_Employee_IsDeleted DEFAULT(0),
+    MaxDiscountPercent DECIMAL(18,4) NOT NULL CONSTRAINT DF_Employee_MaxDiscountPercent DEFAULT(0),
+    RoleID INT NULL,
+    RoleName NVARCHAR(100) NULL,
+    PermissionKeys NVARCHAR(MAX) NULL,
+    AllowedWarehouseIds NVARCHAR(MAX) NULL,
+    AllowedPosPointIds NVARCHAR(MAX) NULL,
+    AllowedSafeIds NVARCHAR(MAX) NULL,
+    CreatedAt DATETIME NOT NULL CONSTRAINT DF_Employee_CreatedAt DEFAULT(GETDATE()),
+    UpdatedAt DATETIME NULL
+);
+GO
