@@ -629,4 +629,24 @@ Public Class FinanceTests
         Assert.Equal("العملة USD متكررة.", CurrencyHelper.ValidateCurrencies({valid(), valid()}))
         Assert.Equal(3D, CurrencyHelper.RoundToStep(CurrencyHelper.EgpToForeign(CurrencyHelper.ApplyForeignMarkup(100D, 10D), 40D), 0.5D))
     End Sub
+
+    ' A movement whose ledger rows went missing is found by the legacy check and posted again.
+    <Fact>
+    Public Sub MovementRepairRestoresMissingLedgerRows()
+        FinanceFixture.Scalar("INSERT INTO dbo.Supplier (ID, SupplierID, Name) VALUES (915, N'S-915', N'مورد الإصلاح')")
+        Dim safeId = FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.Safe, "", "خزنة الإصلاح", 0D, True, "")
+        FinanceFixture.Scalar("UPDATE dbo.FinanceAccount SET CurrentBalance = 500 WHERE AccountID = " & safeId)
+        Dim saved = FinanceMovementHelper.SaveFinanceMovement(FinanceFixture.Cs, New FinanceMovementSaveRequest With {
+            .MovementDate = Date.Now, .OperationName = "صرف", .FromTypeKey = "SAFE", .FromEntityId = safeId, .FromEntityName = "خزنة الإصلاح",
+            .ToTypeKey = "SUPPLIER", .ToEntityId = 915, .ToEntityCode = "S-915", .ToEntityName = "مورد الإصلاح", .Reason = "دفعة مورد", .Amount = 120D, .UserId = "admin"})
+        Assert.True(saved.Success, saved.Message)
+        Dim ledgerNo = "FM-" & saved.MovementId.ToString("000000")
+        FinanceFixture.Scalar("DELETE FROM dbo.LedgerBook WHERE LedgerNo = N'" & ledgerNo & "'; DELETE FROM dbo.SupplierLedgerBook WHERE LedgerNo = N'" & ledgerNo & "'")
+        Dim ids = {saved.MovementId}
+        Assert.Equal(1, FinanceMovementHelper.AuditAndRepairFinanceMovementLegacyEntries(FinanceFixture.Cs, ids, True).NeedsRepairCount)
+        Assert.Equal(1, FinanceMovementHelper.AuditAndRepairFinanceMovementLegacyEntries(FinanceFixture.Cs, ids, False).RepairedCount)
+        Assert.Equal(0, FinanceMovementHelper.AuditAndRepairFinanceMovementLegacyEntries(FinanceFixture.Cs, ids, True).NeedsRepairCount)
+        Assert.Equal(120D, CDec(FinanceFixture.Scalar("SELECT SUM(Debit) FROM dbo.SupplierLedgerBook WHERE PartyID = N'S-915'")))
+        Assert.Equal(380D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & safeId)))
+    End Sub
 End Class
