@@ -13,32 +13,15 @@ Public Class StockFixture
 
     Public Sub New()
         Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
-        Using cn As New SqlConnection(server & "Initial Catalog=master")
-            cn.Open()
-            Using cmd As New SqlCommand("IF DB_ID('StockTests') IS NOT NULL DROP DATABASE StockTests; CREATE DATABASE StockTests", cn)
-                cmd.ExecuteNonQuery()
-            End Using
+        Dim created As Boolean, err = "", dbCs = ""
+        Using answers As New MessageBoxAnswers()
+            If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "StockTests") Then Throw New InvalidOperationException(err)
         End Using
         _savedConnection = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
-        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", server & "Initial Catalog=StockTests")
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
-        ' The base script, then the schema steps of the program that the stock screens stand on.
-        Dim script = IO.File.ReadAllText(IO.Path.Combine(Application.StartupPath, "db_schema.sql"))
-        For Each batch In Text.RegularExpressions.Regex.Split(script, "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline)
-            If batch.Trim() <> "" Then Exec(batch)
-        Next
-        Using answers As New MessageBoxAnswers()
-            Dim steps As Func(Of Boolean)() = {
-                Function() EmployeeHelper.EnsureEmployeeSchema(Cs),
-                Function() FinanceAccountHelper.EnsureFinanceAccountSchema(Cs),
-                Function() DatabaseUpgradeHelper.EnsureClientDatabaseUpToDate(Cs)}
-            For Each [step] In steps
-                If Not [step]() Then Throw New InvalidOperationException(String.Join(" | ", answers.Texts))
-            Next
-            InitialDatabaseSetupHelper.ResetToDefaultWarehouses(Cs)
-            InitialDatabaseSetupHelper.SeedRequiredData(Cs)
-            ProductUnitHelper.EnsureProductUnitSchema()
-        End Using
+        ProductUnitHelper.EnsureProductUnitSchema()
+        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
@@ -68,7 +51,7 @@ Public Class StockFixture
     ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock.</summary>
     Public Function AddProduct(code As String, name As String, Optional cost As Decimal = 10D, Optional price As Decimal = 15D) As Integer
         Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
-        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, @p3, @p4, @p5, 0, 2, 20)",
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, @p3, @p4, @p5, 0, 2, 20)",
              id, code, name, cost, price, "B" & code)
         ProductUnitHelper.InvalidateProductUnitCaches(id)
         Return id
@@ -199,6 +182,24 @@ Friend Class RepeatingPrompt
     Public Sub Dispose() Implements IDisposable.Dispose
         _timer.Stop()
         _timer.Dispose()
+    End Sub
+End Class
+
+' Prints a document onto bitmaps (this machine has no printer), counting the pages drawn.
+Friend Class PageCounter
+    Inherits System.Drawing.Printing.PrintController
+
+    Public Pages As Integer
+    Private _page As System.Drawing.Bitmap
+
+    Public Overrides Function OnStartPage(document As System.Drawing.Printing.PrintDocument, e As System.Drawing.Printing.PrintPageEventArgs) As System.Drawing.Graphics
+        Pages += 1
+        _page = New System.Drawing.Bitmap(Math.Max(1, e.PageBounds.Width), Math.Max(1, e.PageBounds.Height))
+        Return System.Drawing.Graphics.FromImage(_page)
+    End Function
+
+    Public Overrides Sub OnEndPage(document As System.Drawing.Printing.PrintDocument, e As System.Drawing.Printing.PrintPageEventArgs)
+        _page.Dispose()
     End Sub
 End Class
 
@@ -497,7 +498,7 @@ Public Class StockTests
             Using answers As New MessageBoxAnswers()
                 Dim transferNo = Transfer(menu, pid, "WT3")
                 Dim report = StockFixture.Click(Of frmStockTransfersReport)(menu, "StockTransfersReportToolStripMenuItem")
-                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "Reported transfer"
+                StockFixture.Field(Of TextBox)(report, "txtItem").Text = "WT3"
                 StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
                 Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
                 Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
@@ -654,6 +655,211 @@ Public Class StockTests
             Assert.Equal(10D, ProductUnitHelper.LoadProductUnitInfo(pid).SmallUnitQty)
             Assert.Equal(40D, _fx.Balance(pid))
             Assert.Equal(2, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0 AND ReferenceNo LIKE N'UNIT-ADJ-%'", pid)))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E14: a scanned item's labels (one a box in stock) go to the print preview and render.
+    <Fact>
+    Public Sub BarcodeLabelsPrintToThePreview()
+        Dim pid = _fx.AddProduct("BL1", "Labelled item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmBarcodeLabelPrinting)(menu, "BarcodeLabelPrintingToolStripMenuItem")
+                Dim scan = StockFixture.Field(Of TextBox)(screen, "txtProductCode")
+                scan.Text = "BBL1"
+                StockFixture.Invoke(screen, "txtProductCode_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+                Dim list = StockFixture.Field(Of ListView)(screen, "listView1")
+                Assert.Equal(1, list.Items.Count)
+                list.Items(0).Checked = True
+                Dim labels = 0, pages = 0
+                Using driver As New ModalDriver(Of PrintPreviewDialog)(
+                        Sub(preview)
+                            labels = StockFixture.Field(Of IList)(screen, "_barcodePrintItems").Count
+                            Dim controller As New PageCounter()
+                            preview.Document.PrintController = controller
+                            preview.Document.Print()
+                            pages = controller.Pages
+                            preview.Close()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnGenerateBarcode").PerformClick()
+                End Using
+                Assert.Equal(3, labels)
+                Assert.True(pages >= 1)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E15: an item sold out lately is listed in the shortage notebook; saving its follow-up
+    ' records the requested quantity.
+    <Fact>
+    Public Sub ShortageNotebookListsASoldOutItem()
+        Dim pid = _fx.AddProduct("SN1", "Sold out item")
+        _fx.AddStock(pid, 20D)
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.StockSettlementDecrease, pid, 20D, Date.Now, _fx.WarehouseName(1), warehouseId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmShortageNotebook)(menu, "ShortageNotebookToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtSearch").Text = "SN1"
+                StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwShortage")
+                Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colProductID").Value) = pid)
+                Assert.True(CBool(row.Cells("colIsNoStock").Value))
+                grid.CurrentCell = row.Cells("colProductCode")
+                StockFixture.Field(Of Button)(screen, "btnToggleDetails").PerformClick()
+                StockFixture.Field(Of TextBox)(screen, "txtRequestedQty").Text = "5"
+                StockFixture.Field(Of Button)(screen, "btnSaveEntry").PerformClick()
+            End Using
+            Assert.Equal(5D, CDec(_fx.Scalar("SELECT RequestedQty FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E16: the product lookup picks an item by name into the count screen.
+    <Fact>
+    Public Sub ProductLookupPicksAnItemIntoTheCount()
+        Dim pid = _fx.AddProduct("AL1", "Lookup pick item")
+        _fx.AddStock(pid, 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                Using driver As New ModalDriver(Of frmProductAuditLookup)(
+                        Sub(lookup)
+                            StockFixture.Field(Of TextBox)(lookup, "txtSearch").Text = "Lookup pick"
+                            StockFixture.Field(Of Button)(lookup, "btnSearch").PerformClick()
+                            Dim list = StockFixture.Field(Of DataGridView)(lookup, "dgw")
+                            Dim found = list.Rows.Cast(Of DataGridViewRow)().First(Function(r) r.Visible)
+                            list.CurrentCell = found.Cells.Cast(Of DataGridViewCell)().First(Function(c) c.Visible)
+                            StockFixture.Field(Of Button)(lookup, "btnSelect").PerformClick()
+                        End Sub)
+                    StockFixture.Field(Of Button)(screen, "btnAddProduct").PerformClick()
+                End Using
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
+                Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E19: the place balance lists the item's balance in each warehouse of this place.
+    <Fact>
+    Public Sub PlaceBalanceListsEachWarehouse()
+        Dim pid = _fx.AddProduct("PP1", "Placed item")
+        _fx.AddStock(pid, 40D, 1)
+        _fx.AddStock(pid, 20D, 2)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmPlaceProductBalance)(menu, "PlaceProductBalanceToolStripMenuItem")
+                StockFixture.Field(Of TextBox)(screen, "txtSearch").Text = "PP1"
+                StockFixture.Field(Of Button)(screen, "btnSearch").PerformClick()
+                Dim balance = StockFixture.Field(Of DataGridView)(screen, "gridBalance")
+                Dim products = StockFixture.Field(Of DataGridView)(screen, "gridProducts")
+                MessageBoxAnswers.Pump(Function() products.Rows.Count > 0)
+                ' The item is clicked in the found list.
+                products.ClearSelection()
+                products.Rows(0).Selected = True
+                MessageBoxAnswers.Pump(Function() balance.Rows.Count > 0)
+                Dim qty = Function(warehouse As String) balance.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colWarehouse").Value) = warehouse).Cells("colQty").Value
+                Assert.Equal("40", qty(_fx.WarehouseName(1)))
+                Assert.Equal("20", qty(_fx.WarehouseName(2)))
+                Assert.Equal("60", balance.Rows(balance.Rows.Count - 1).Cells("colQty").Value)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E20: stock expiring next month is in the expiry report and on the main window's ticker.
+    <Fact>
+    Public Sub ExpiringStockShowsInTheReportAndTheTicker()
+        Dim pid = _fx.AddProduct("EX1", "Expiring item")
+        _fx.Exec("UPDATE dbo.Product SET product_has_expire=1 WHERE PID=@p0", pid)
+        Dim expiry = New Date(Date.Today.Year, Date.Today.Month, 15).AddMonths(1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 40D, Date.Now, _fx.WarehouseName(1), expiryDate:=expiry, warehouseId:=1, referenceId:=1)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim ticker = menu.Controls.OfType(Of ExpiryTicker)().Single()
+                Dim count = StockFixture.Field(Of Label)(ticker, "countLabel")
+                MessageBoxAnswers.Pump(Function() count.Text <> "—")
+                Assert.True(CInt(count.Text) >= 1)
+
+                Dim report = StockFixture.Click(Of frmExpiryReport)(menu, "expiryReportMenuItem")
+                StockFixture.Field(Of TextBox)(report, "txtSearch").Text = "EX1"
+                StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
+                Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
+                Assert.Equal(1, grid.Rows.Count)
+                Assert.Equal("1", StockFixture.Field(Of TextBox)(report, "txtCount").Text)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E11: the change-place list shows this place as current and probes the other place's
+    ' server (here the same stand-in); choosing the current place is refused.
+    <Fact>
+    Public Sub ChangePlaceListsAndProbesPlaces()
+        Dim server = New SqlConnectionStringBuilder(_fx.Cs).DataSource
+        _fx.Exec("INSERT INTO dbo.Warehouses (WarehouseName, IsActive, WarehouseScope, WarehouseKind, ServerAddress) VALUES (N'فرع الاختبار', 1, N'External', N'Main', @p0); UPDATE dbo.Warehouses SET LocationWarehouseID = WarehouseID WHERE WarehouseName = N'فرع الاختبار';", server)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim states As New List(Of String)
+                Using driver As New ModalDriver(Of frmChangeWarehouse)(
+                        Sub(dlg)
+                            Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                            MessageBoxAnswers.Pump(Function() grid.Rows.Count = 2 AndAlso CStr(grid.Rows(1).Cells("colState").Value) <> "جاري الفحص...")
+                            states.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colName").Value) & ":" & CStr(r.Cells("colState").Value)))
+                            grid.CurrentCell = grid.Rows(0).Cells("colName")
+                            StockFixture.Field(Of Button)(dlg, "btnSelect").PerformClick()
+                            dlg.Close()
+                        End Sub)
+                    StockFixture.Field(Of ToolStripMenuItem)(menu, "ChangeWarehouseToolStripMenuItem").PerformClick()
+                End Using
+                Assert.Equal({_fx.WarehouseName(1) & ":إنت عليه دلوقتي", "فرع الاختبار:"}, states)
+                Assert.Contains("إنت شغال على المكان ده دلوقتي.", answers.Texts)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+            _fx.Exec("DELETE FROM dbo.Warehouses WHERE WarehouseName = N'فرع الاختبار'")
+        End Try
+    End Sub
+
+    ' Stock is only written where the rules allow: a transfer cannot take more than the balance,
+    ' and a final count must be whole small units.
+    <Fact>
+    Public Sub StockScreensRefuseWhatTheirRulesForbid()
+        Dim pid = _fx.AddProduct("RR1", "Guarded item")
+        _fx.AddStock(pid, 40D)
+        Dim movements = Function() CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.StockMovement WHERE ProductID=@p0", pid))
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim transfer = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(transfer, "cmbFromWarehouse"), 1, _fx.WarehouseName(1))
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(transfer, "cmbToWarehouse"), 2, _fx.WarehouseName(2))
+                transfer.AddSelectedTransferProduct(pid, "RR1", "", "")
+                StockFixture.Field(Of DataGridView)(transfer, "dgvDetails").Rows(0).Cells("colTransferQty").Value = 3D
+                StockFixture.Field(Of Button)(transfer, "btnSave").PerformClick()
+                Assert.Contains(answers.Texts, Function(t) t.StartsWith("الكمية المطلوبة أكبر من الرصيد"))
+
+                Count(menu, "BRR1", "1.03", True)
+                Assert.Contains(answers.Texts, Function(t) t.StartsWith("الكميات دي مش عدد صحيح من الوحدة الصغرى"))
+            End Using
+            Assert.Equal(1, movements())
+            Assert.Equal(40D, _fx.Balance(pid))
         Finally
             StockFixture.CloseAll()
         End Try
