@@ -226,7 +226,8 @@ Partial Public Class frmPurchaseInvoiceAdjustment
     End Function
 
     Private Sub dgvInvoices_SelectionChanged(sender As Object, e As EventArgs) Handles dgvInvoices.SelectionChanged
-        If _isLoading Then Return
+        ' Closing the window clears the grids, which raises this once more.
+        If _isLoading OrElse Disposing OrElse IsDisposed Then Return
         LoadSelectedInvoice()
     End Sub
 
