@@ -12,6 +12,11 @@ Public Class PurchasingTests
 
     Public Sub New(db As StartDatabase)
         _db = db
+        ' These schema steps remember per process that they ran, maybe on another test class's
+        ' database; here they run on this one.
+        For Each flag In {Tuple.Create(GetType(frmPurchaseEntry), "_runtimeSchemaReady"), Tuple.Create(GetType(ProductUnitHelper), "_productSchemaEnsured")}
+            flag.Item1.GetField(flag.Item2, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
+        Next
         AppRuntimeSettings.SetSettingValue("Purchase", "ProductCardUpdateMode", "2")
         ProductUnitHelper.EnsureProductUnitSchema()
         SupplierStatusHelper.EnsureSupplierStatusSchema(_db.ConnectionString)
@@ -90,6 +95,29 @@ Public Class PurchasingTests
         Return Tuple.Create(code, id)
     End Function
 
+    ''' <summary>Acts on a window of type T once it is shown, as a user would on a modal list.</summary>
+    Private Shared Sub WhenShown(Of T As Form)(act As Action(Of T))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim window = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                                   If window Is Nothing Then Return
+                                   timer.Stop()
+                                   timer.Dispose()
+                                   act(window)
+                               End Sub
+        timer.Start()
+    End Sub
+
+    ''' <summary>Picks the supplier in the supplier list with Enter, as the list hands it on.</summary>
+    Private Shared Sub PickInSupplierList(code As String)
+        WhenShown(Of frmSupplierRecord)(
+            Sub(list)
+                list.dgw.CurrentCell = list.dgw.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells(1).Value) = code).Cells(2)
+                GetType(frmSupplierRecord).GetMethod("dgw_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+                    Invoke(list, New Object() {list.dgw, New KeyEventArgs(Keys.Enter)})
+            End Sub)
+    End Sub
+
     Private Shared Function OpenMainMenu() As frmMainMenu
         Dim menu = Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault()
         If menu IsNot Nothing Then Return menu
@@ -141,7 +169,9 @@ Public Class PurchasingTests
         Dim menu = OpenMainMenu()
         Dim screen = OpenPurchaseScreen(menu)
         Assert.Same(menu.DockPanel1, screen.DockPanel)
-        screen.ApplySelectedSupplier(supplier.Item2.ToString(), supplier.Item1, "مورد " & supplier.Item1, "", "")
+        PickInSupplierList(supplier.Item1)
+        screen.btnSelectSupplier.PerformClick()
+        Assert.Equal(supplier.Item1, screen.txtSupplierID.Text)
         Assert.True(screen.AddProductByCode(product.Item1))
         SetLine(screen, 0, "3", "1", "50")
         screen.cmbPurchaseType.SelectedItem = frmPurchaseEntry.PurchaseTypeCredit
@@ -204,11 +234,8 @@ Public Class PurchasingTests
         menu.SupplierPaymentsToolStripMenuItem.PerformClick()
         Dim payment = Application.OpenForms.OfType(Of frmPayment)().Single()
         Try
-            ' As the supplier list hands the chosen supplier over.
-            payment.txtSup_ID.Text = supplier.Item2.ToString()
-            payment.txtSupplierID.Text = supplier.Item1
-            payment.txtSupplierName.Text = "مورد " & supplier.Item1
-            payment.GetSupplierBalance()
+            PickInSupplierList(supplier.Item1)
+            payment.btnSelectSupplier.PerformClick()
             Assert.Equal("300.00", payment.txtBalance.Text)
             payment.txtAmount.Text = "120"
             Dim paymentId = payment.SavePayment()
@@ -361,6 +388,25 @@ Public Class PurchasingTests
         again.AddProductRow(product.Item2.ToString(), product.Item1, "", "", 10, -1D, -1D, -1D, 1D, 1, "", 0D, -1D)
         again.txtInvoiceNo.Text = invoiceNo
         Assert.Contains("مسجل من قبل", again.ValidateInvoice())
+    End Sub
+
+    ' As the platform receiving path fills it: a new invoice, card prices for -1, the platform price.
+    <Fact>
+    Public Sub PlatformReceiptStartsANewInvoiceAtThePlatformPrice()
+        Dim product = NewProduct(50D, 80D, 10D)
+        Scalar("UPDATE dbo.Product SET Discount=5 WHERE PID=@p0", product.Item2)
+        Dim screen = OpenPurchaseScreen(OpenMainMenu())
+        screen.AddProductRow(product.Item2.ToString(), product.Item1, "", "", 50, -1D, -1D, -1D, 1D, 1, "", 0D, -1D)
+        Assert.Same(screen, PurchaseEntryManager.CreateAndShowPurchaseEntry("admin", "Admin", True))
+        Assert.Equal(0, screen.DataGridView1.Rows.Count)
+        screen.AddProductRow(product.Item2.ToString(), product.Item1, "", "", 47.5, -1D, -1D, -1D, 4D, 1, "2031-03-31", 1D, -1D)
+        screen.ApplyPlatformPurchasePrice(product.Item2, 46D)
+        Dim line = screen.ReadLine(screen.DataGridView1.Rows(0))
+        Assert.Equal(46D, line.Price)
+        Assert.Equal(80D, line.SellingPrice)
+        Assert.Equal(5D, line.DiscountPer)
+        Assert.Equal("03/2031", line.ExpiryText)
+        Assert.Equal(50D, line.BaseQty)
     End Sub
 
     <Fact>
