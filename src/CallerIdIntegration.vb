@@ -57,7 +57,7 @@ Public Module CallerIdIntegration
             _listener = New TcpListener(IPAddress.Any, ListeningPort)
             _listener.Start()
 
-            Task.Run(Async Function() Await AcceptLoopAsync(_cancel.Token))
+            Task.Run(Function() AcceptLoopAsync(_cancel.Token))
         Catch ex As Exception
             _lastStartError = ex.Message
             StopListening()
@@ -542,7 +542,7 @@ Public Module CallerIdIntegration
         While Not token.IsCancellationRequested
             Try
                 Dim client As TcpClient = Await _listener.AcceptTcpClientAsync()
-                Dim handlerTask As Task = Task.Run(Async Function() Await HandleClientAsync(client))
+                Dim handlerTask As Task = Task.Run(Function() HandleClientAsync(client))
             Catch ex As ObjectDisposedException
                 Return
             Catch ex As SocketException

@@ -56,4 +56,12 @@ Module ModCS
             Return result
         End Get
     End Property
+
+    ''' <summary>
+    ''' The drug catalogue's access stored in the database of the given connection, or Nothing
+    ''' while the pharmacy is not linked to the catalogue.
+    ''' </summary>
+    Public Function ResolveCodnaCatalogAccess(connectionString As String) As FenvizoCatalogAccess
+        Return FenvizoCatalogAccess.TryCreate(connectionString)
+    End Function
 End Module

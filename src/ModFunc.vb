@@ -39,10 +39,8 @@ Module ModFunc
     ''' <summary>
     ''' Writes one row of the program's operation log. Failures reach the caller.
     ''' </summary>
-    Public Sub LogFunc(ByVal userId As String, ByVal operation As String, Optional ByVal connectionString As String = Nothing)
-        ' The working connection (ModCS.cs) becomes the default once ModCS joins the build.
-        If connectionString Is Nothing Then Throw New InvalidOperationException("لا يوجد اتصال بقاعدة البيانات لتسجيل العملية.")
-        Using cn As New SqlConnection(connectionString)
+    Public Sub LogFunc(ByVal userId As String, ByVal operation As String)
+        Using cn As New SqlConnection(cs)
             cn.Open()
             Using cmd As New SqlCommand("INSERT INTO dbo.Logs(UserID,[Date],Operation) VALUES (@UserID,GETDATE(),@Operation)", cn)
                 cmd.Parameters.AddWithValue("@UserID", If(userId, "").Trim())

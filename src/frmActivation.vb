@@ -55,11 +55,59 @@ Public Class frmActivation
         txtResponsible.Text = My.Settings.ClientResponsible
         txtMobile.Text = My.Settings.ClientMobile
         txtAddress.Text = My.Settings.ClientAddress
-        ' The register and check buttons are joined to LicenseService once it joins the build.
+        AddHandler btnRegister.Click, AddressOf btnRegister_Click
+        AddHandler btnCheck.Click, AddressOf btnCheck_Click
+        ShowLicenseStatus()
     End Sub
 
     Private Shared Sub AddField(layout As TableLayoutPanel, caption As String, box As Control)
         layout.Controls.Add(New Label With {.Text = caption, .AutoSize = True, .Anchor = AnchorStyles.Right})
         layout.Controls.Add(box)
+    End Sub
+
+    Private Sub ShowLicenseStatus()
+        Dim clientId As String = LicenseService.GetLicenseClientId()
+        lblStatus.Text = If(clientId = "", "هذا الجهاز غير مفعّل. أدخل بيانات الصيدلية ثم اضغط تسجيل وتفعيل.",
+                            "رقم العميل: " & clientId & vbCrLf &
+                            "صالح حتى: " & LicenseService.GetLicenseExpiresAtUtcForUi() & vbCrLf &
+                            "آخر تحقق من السيرفر: " & LicenseService.GetLastServerCheckDisplayText())
+    End Sub
+
+    Private Sub btnRegister_Click(sender As Object, e As EventArgs)
+        If txtOrgName.Text.Trim() = "" OrElse txtResponsible.Text.Trim() = "" OrElse txtMobile.Text.Trim() = "" Then
+            MessageBox.Show(Me, "من فضلك أدخل اسم الصيدلية والمسؤول ورقم الموبايل.", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End If
+        Cursor = Cursors.WaitCursor
+        Try
+            If LicenseService.RegisterClient(txtOrgName.Text.Trim(), txtResponsible.Text.Trim(), txtMobile.Text.Trim(), txtAddress.Text.Trim(),
+                                             txtActivationUser.Text.Trim(), txtActivationPassword.Text) Then
+                CloseIfLicensed()
+            End If
+        Finally
+            Cursor = Cursors.Default
+        End Try
+        ShowLicenseStatus()
+    End Sub
+
+    Private Sub btnCheck_Click(sender As Object, e As EventArgs)
+        Cursor = Cursors.WaitCursor
+        Try
+            If LicenseService.TryRecoverFromServer(True) OrElse LicenseService.RefreshFromServer(0, True) Then
+                CloseIfLicensed()
+            Else
+                MessageBox.Show(Me, "تعذر التحقق من الترخيص من السيرفر.", Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            End If
+        Finally
+            Cursor = Cursors.Default
+        End Try
+        ShowLicenseStatus()
+    End Sub
+
+    Private Sub CloseIfLicensed()
+        If LicenseService.IsExpired() Then Return
+        If RequireSuccessfulMonthlyCheck AndAlso LicenseService.IsOnlineCheckDue() Then Return
+        DialogResult = DialogResult.OK
+        Close()
     End Sub
 End Class

@@ -1,4 +1,5 @@
 Public Class frmBranchCashTransfer
+    Inherits Form
 
     Public Property CurrentUserId As String = ""
 

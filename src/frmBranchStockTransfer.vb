@@ -526,6 +526,41 @@ Partial Public Class frmBranchStockTransfer
         End Try
     End Function
 
+    ''' <summary>
+    ''' Loads the selected product's units and its expiry balances in the sending warehouse, then
+    ''' shows them. With no product row or no sending warehouse the balances are cleared.
+    ''' </summary>
+    Private Async Function LoadExpiryAsync() As Task
+        _productId = 0
+        _expiry = Nothing
+        If gridProducts.CurrentRow Is Nothing OrElse cmbFrom.SelectedValue Is Nothing Then
+            ShowExpiry()
+            Return
+        End If
+        Dim pid As Integer = Convert.ToInt32(gridProducts.CurrentRow.Cells("colPid").Value)
+        Dim fromWarehouseId As Integer = Convert.ToInt32(cmbFrom.SelectedValue)
+        _productCode = Convert.ToString(gridProducts.CurrentRow.Cells("colCode").Value)
+        _productName = Convert.ToString(gridProducts.CurrentRow.Cells("colName").Value)
+        _unitInfo = ProductUnitHelper.LoadProductUnitInfo(pid)
+        cmbUnit.Items.Clear()
+        For level = 1 To 3
+            cmbUnit.Items.Add(New UnitItem() With {.Level = level,
+                                                   .Name = ProductUnitHelper.GetUnitNameByLevel(_unitInfo, level),
+                                                   .Factor = ProductUnitHelper.GetFactorToSmall(_unitInfo, level)})
+        Next
+        cmbUnit.SelectedIndex = 0
+        Dim connStr As String = ModCS.cs
+        Try
+            Dim balances As DataTable = Await Task.Run(Function() BranchStockTransferHelper.GetWarehouseExpiryBalances(connStr, pid, fromWarehouseId))
+            _productId = pid
+            _expiry = balances
+        Catch ex As Exception
+            lblStatus.ForeColor = Color.DarkRed
+            lblStatus.Text = "تعذر تحميل الرصيد: " & ex.Message
+        End Try
+        ShowExpiry()
+    End Function
+
     ''' <summary>إرسال المسودة: الكميات بتخرج من مخزن الإرسال وتفضل في الطريق لحد ما الطرف التاني يستلم.</summary>
     Private Async Function SendAsync() As Task
         If _draft.Count = 0 Then

@@ -4,6 +4,6 @@ Partial Public Class frmCompany
     ''' open, so that open does not wait for them.
     ''' </summary>
     Public Shared Sub PrewarmForFirstOpen()
-        ' Filled in once CompanySettingsHelper and ModCS join the build.
+        CompanySettingsHelper.GetCompanySettings(cs)
     End Sub
 End Class

@@ -37,9 +37,7 @@ Partial Public Class frmPOS
     ''' </summary>
     Public Shared Sub WarmUpRuntimeSchema(Optional connectionString As String = Nothing)
         If _runtimeSchemaReady Then Return
-        ' The working connection (ModCS.cs) becomes the default once ModCS joins the build.
-        If connectionString Is Nothing Then Throw New InvalidOperationException("لا يوجد اتصال بقاعدة البيانات.")
-        ExecuteRuntimeSchemaStatements(connectionString, RuntimeSchemaStatements)
+        ExecuteRuntimeSchemaStatements(If(connectionString, cs), RuntimeSchemaStatements)
         _runtimeSchemaReady = True
     End Sub
 

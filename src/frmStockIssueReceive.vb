@@ -228,6 +228,11 @@ Partial Public Class frmStockIssueReceive
         Await LoadVouchersAsync()
     End Function
 
+    ''' <summary>The warehouse chosen in the filter combo; 0 for all warehouses or none.</summary>
+    Private Function SelectedWarehouseId() As Integer
+        Return If(WarehouseHelper.GetSelectedWarehouseId(cmbWarehouse), 0)
+    End Function
+
     Private Async Function LoadVouchersAsync() As Task
         ' A search started during a load is dropped, not queued.
         If _busy Then Return

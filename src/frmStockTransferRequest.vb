@@ -164,6 +164,11 @@ Public Class frmStockTransferRequest
         If cmbSupplier.SelectedIndex < 0 AndAlso cmbSupplier.Items.Count > 0 Then cmbSupplier.SelectedIndex = 0
     End Sub
 
+    ''' <summary>The requesting warehouse chosen in cmbRequester, or 0 when none is chosen.</summary>
+    Private Function RequesterId() As Integer
+        Return If(WarehouseHelper.GetSelectedWarehouseId(cmbRequester), 0)
+    End Function
+
     Private Function SupplierWarehouseId() As Integer
         Dim p = TryCast(cmbSupplier.SelectedItem, Place)
         ' A branch or head-office target, or no selection, gives 0, which means no supplier

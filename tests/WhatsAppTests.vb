@@ -22,13 +22,19 @@ Public Class WhatsAppFixture
         Exec(server & "Initial Catalog=master", "IF DB_ID('WhatsAppTests') IS NULL CREATE DATABASE WhatsAppTests")
         Cs = server & "Initial Catalog=WhatsAppTests"
         Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString = Cs
+        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "AppSettings.ini"), "[Database]" & vbCrLf & "ConnectionString=" & Cs & vbCrLf)
         Exec(Cs, "
 CREATE TABLE dbo.Company (ID INT IDENTITY(1,1) PRIMARY KEY, CompanyName NCHAR(200) NOT NULL, Address NVARCHAR(250) NOT NULL, ContactNo NCHAR(150) NOT NULL, EmailID NCHAR(150) NOT NULL);
 INSERT dbo.Company (CompanyName, Address, ContactNo, EmailID) VALUES (N'صيدلية النور', N'شارع الجامعة', N'" & PharmacyPhone & "', N'');
 CREATE TABLE dbo.Product (PID INT IDENTITY(1,1) PRIMARY KEY, ProductCode NVARCHAR(50), Barcode NVARCHAR(50), ProductName NVARCHAR(250), ScientificName NVARCHAR(250), Category NVARCHAR(100), ProductOrigin NVARCHAR(50), SellingPrice DECIMAL(18,2), LargeUnitName NVARCHAR(50), MediumUnitName NVARCHAR(50), SmallUnitName NVARCHAR(50), LargeUnitQty DECIMAL(18,4), MediumUnitQty DECIMAL(18,4), SmallUnitQty DECIMAL(18,4), MediumUnitSaleExtra DECIMAL(18,2), SmallUnitSaleExtra DECIMAL(18,2), IsActive BIT, IsDeleted BIT, IsStopped BIT, IsServiceProduct BIT);
 CREATE TABLE dbo.StockMovement (ID INT IDENTITY(1,1) PRIMARY KEY, ProductID INT, SignedQty DECIMAL(18,4));
 CREATE TABLE dbo.Customer (ID INT IDENTITY(1,1) PRIMARY KEY, CustomerID NVARCHAR(50), [Name] NVARCHAR(150), ContactNo NVARCHAR(50), ContactNo2 NVARCHAR(50), Address NVARCHAR(250), State NVARCHAR(100), City NVARCHAR(100));
-CREATE TABLE dbo.LedgerBook (ID INT IDENTITY(1,1) PRIMARY KEY, PartyID NVARCHAR(50), Debit DECIMAL(18,2), Credit DECIMAL(18,2));")
+CREATE TABLE dbo.LedgerBook (ID INT IDENTITY(1,1) PRIMARY KEY, PartyID NVARCHAR(50), Debit DECIMAL(18,2), Credit DECIMAL(18,2));
+CREATE TABLE dbo.InvoiceInfo (Inv_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceNo NVARCHAR(50), InvoiceDate DATETIME, GrandTotal DECIMAL(18,2), ExtraCharges DECIMAL(18,2), InvoiceDiscountAmount DECIMAL(18,2), EmployeeSerial NVARCHAR(50));
+CREATE TABLE dbo.Invoice_Product (IP_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceID INT, ProductID INT, Qty DECIMAL(18,4), UnitQty DECIMAL(18,4), UnitName NVARCHAR(50), TotalAmount DECIMAL(18,2));")
+        ' The program's own migrations for customer requests and the WhatsApp order inbox.
+        CustomerRequestHelper.EnsureCustomerRequestSchema(Cs)
+        WhatsAppOrderInbox.EnsureWhatsAppOrderSchema(Cs)
 
         Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
         listener.Start()
@@ -148,9 +154,196 @@ Public Class WhatsAppTests
         _fx = fx
     End Sub
 
+    ''' <summary>A control or field the screen keeps private.</summary>
+    Private Shared Function Inside(Of T)(screen As Object, name As String) As T
+        Return CType(screen.GetType().GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(screen), T)
+    End Function
+
     Private Shared Sub SetGuard(Optional dailyLimit As Integer = 150, Optional quietFrom As String = "00:00", Optional quietTo As String = "00:00")
         WhatsAppGuard.SaveGuardSettings(New WhatsAppGuard.GuardSettings With {
             .DailyLimit = dailyLimit, .MinDelaySec = 0, .MaxDelaySec = 0, .QuietFrom = quietFrom, .QuietTo = quietTo})
+    End Sub
+
+    ' J-C01: in the settings screen, Lamma: a trial account, the number linked by QR, a test message.
+    <Fact>
+    Public Sub SettingsScreenLinksLammaAndSendsTestMessage()
+        SetGuard()
+        Using frm As New frmWhatsAppSetting(), answers As New MessageBoxAnswers()
+            frm.Show()
+            Dim method = Inside(Of ComboBox)(frm, "cmbSendMethod")
+            method.SelectedIndex = 2
+            If Not frm.btnNew.Enabled Then
+                frm.btnDelete.PerformClick()
+                MessageBoxAnswers.Pump(Function() frm.btnNew.Enabled)
+            End If
+            frm.btnNew.PerformClick()
+            MessageBoxAnswers.Pump(Function() frm.lblConnStatus.Text.Contains("انتظار"))
+            Assert.Contains(answers.Texts, Function(t) t.StartsWith("تم تفعيل التجربة"))
+
+            ' The pharmacy's phone scans the QR code shown.
+            Dim cfg = LammaClient.LoadConfig()
+            Dim qr = CStr(_fx.Lamma("GET", "/channels/" & cfg.ChannelId & "/link", key:=cfg.ApiKey)("qr"))
+            _fx.Lamma("POST", "/device/link", New JObject From {{"code", qr}, {"phone", "2" & WhatsAppFixture.PharmacyPhone}})
+            MessageBoxAnswers.Pump(Function() frm.lblConnStatus.Text.Contains("متصل"))
+
+            frm.txtMobileNo.Text = "0101 234 5678"
+            frm.btn_test.PerformClick()
+            MessageBoxAnswers.Pump(Function() answers.Texts.Contains("تم إرسال رسالة الاختبار."))
+        End Using
+        Dim linked = LammaClient.LoadConfig()
+        Assert.True(linked.Enabled)
+        Assert.Equal("2" & WhatsAppFixture.PharmacyPhone, linked.ChannelPhone)
+        Dim conversations As JArray = _fx.Lamma("GET", "/conversations", key:=linked.ApiKey)
+        Dim conversation = conversations.Single(Function(c) CStr(c("phone")) = "201012345678")
+        Assert.StartsWith("رسالة اختبار", CStr(conversation("preview")))
+        Assert.Equal("sent", CStr(_fx.Scalar("SELECT TOP 1 Result FROM dbo.WhatsAppSendLog WHERE Phone = N'201012345678' ORDER BY ID DESC")))
+    End Sub
+
+    ' J-C05: the receipt and the welcome message sent after a sale and a new customer are saved.
+    <Fact>
+    Public Sub SaleAndWelcomeMessagesReachTheCustomer()
+        SetGuard()
+        Dim cfg = _fx.EnsureLinked()
+        WhatsAppFixture.Exec(_fx.Cs, "
+INSERT dbo.Customer (CustomerID, [Name], ContactNo) VALUES (N'C-SALE', N'سارة', N'0101 111 2222');
+INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'SALE1', N'فيتامين سي', 80);
+INSERT dbo.InvoiceInfo (InvoiceNo, InvoiceDate, GrandTotal, ExtraCharges, InvoiceDiscountAmount, EmployeeSerial) VALUES (N'INV-77', '2026-03-10 12:30', 150, 0, 10, N'amr');
+INSERT dbo.Invoice_Product (InvoiceID, ProductID, Qty, UnitQty, UnitName, TotalAmount)
+    SELECT i.Inv_ID, p.PID, 2, 1, N'علبة', 160 FROM dbo.InvoiceInfo i, dbo.Product p WHERE i.InvoiceNo = N'INV-77' AND p.ProductCode = N'SALE1';")
+        Assert.True(WhatsAppHelper.SendSaleWhatsAppAfterSave("C-SALE", "INV-77", 150D))
+        Dim template = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "message.txt")
+        IO.File.WriteAllText(template, "أهلا {customerName}، كود حضرتك عندنا: {customerId} في {shopName}")
+        Try
+            Assert.True(WhatsAppHelper.SendWelcomeWhatsAppAfterSave("C-SALE"))
+        Finally
+            IO.File.Delete(template)
+        End Try
+
+        Dim conversations As JArray = _fx.Lamma("GET", "/conversations", key:=cfg.ApiKey)
+        Dim id = CStr(conversations.Single(Function(c) CStr(c("phone")) = "201011112222")("id"))
+        Dim texts = CType(_fx.Lamma("GET", "/conversations/" & id & "/messages", key:=cfg.ApiKey), JArray).Select(Function(m) CStr(m("text"))).ToList()
+        Assert.Equal(2, texts.Count)
+        Assert.Contains("*رقم الفاتورة* : INV-77", texts(0))
+        Assert.Contains("*(2.00 علبة)* فيتامين سي = *160.00*", texts(0))
+        Assert.Contains("*الخصم* : 10.00", texts(0))
+        Assert.StartsWith("أهلا سارة، كود حضرتك عندنا: C-SALE في صيدلية النور", texts(1))
+        Assert.EndsWith("_" & WhatsAppGuard.OptOutFooter & "_", texts(1))
+        Dim count As Integer, last As Date?
+        Assert.True(WhatsAppHelper.GetCustomerWhatsAppTracking("C-SALE", count, last))
+        Assert.Equal(1, count)
+    End Sub
+
+    ' An opted-out customer gets no message after a sale; the refusal is logged, not reported as a failure.
+    <Fact>
+    Public Sub SaleMessageToOptedOutCustomerIsBlockedAndLogged()
+        SetGuard()
+        Dim cfg = _fx.EnsureLinked()
+        WhatsAppFixture.Exec(_fx.Cs, "INSERT dbo.Customer (CustomerID, [Name], ContactNo) VALUES (N'C-STOP', N'كريم', N'01033334444');")
+        WhatsAppGuard.AddOptOut("+20 103 333 4444", "كريم", "test", "إيقاف", "")
+        Assert.True(WhatsAppHelper.SendSaleWhatsAppAfterSave("C-STOP", "INV-78", 90D))
+        Dim conversations As JArray = _fx.Lamma("GET", "/conversations", key:=cfg.ApiKey)
+        Assert.DoesNotContain(conversations, Function(c) CStr(c("phone")) = "201033334444")
+        Assert.Equal("blocked", CStr(_fx.Scalar("SELECT TOP 1 Result FROM dbo.WhatsAppSendLog WHERE InvoiceNo = N'INV-78' ORDER BY ID DESC")))
+    End Sub
+
+    ' J-C02: the WhatsApp Web window. Without the Edge runtime it shows its own failure, and a
+    ' message sent by the WhatsApp Web method is logged as failed.
+    <Fact>
+    Public Sub WhatsAppWebWindowAndWebSendTakeTheirFailurePath()
+        SetGuard()
+        WebView2PaintFilter.Install()
+        Using frm As New frmWhatsApp()
+            frm.Show()
+            Dim status = Inside(Of Label)(frm, "lblStatusValue")
+            MessageBoxAnswers.Pump(Function() status.Text.StartsWith("تعذر تحميل واتساب ويب"))
+        End Using
+        Dim cfg = LammaClient.LoadConfig()
+        cfg.Enabled = False
+        LammaClient.SaveConfig(cfg, "tests")
+        Dim ini = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "WhatsAppSettings.ini")
+        Dim saved = If(IO.File.Exists(ini), IO.File.ReadAllText(ini), Nothing)
+        IO.File.WriteAllText(ini, "[WhatsApp]" & vbCrLf & "SendMethod=web" & vbCrLf)
+        Try
+            Dim send = WhatsAppHelper.SendCustomMessageAsync("01012345679", "مرحبا من الصيدلية")
+            MessageBoxAnswers.Pump(Function() send.IsCompleted)
+            Assert.False(send.Result)
+        Finally
+            If saved Is Nothing Then IO.File.Delete(ini) Else IO.File.WriteAllText(ini, saved)
+            cfg.Enabled = True
+            LammaClient.SaveConfig(cfg, "tests")
+        End Try
+        Assert.Equal("failed|واتساب ويب", CStr(_fx.Scalar("SELECT TOP 1 Result + N'|' + Method FROM dbo.WhatsAppSendLog WHERE Phone = N'201012345679' ORDER BY ID DESC")))
+    End Sub
+
+    ' The WhatsApp work the main menu runs: a customer's order taken on WhatsApp comes into the
+    ' inbox, is confirmed to Lamma with its number and raises an alert; its stage goes back later.
+    <Fact>
+    Public Sub MainMenuPollingPullsOrdersAndPushesStages()
+        Dim cfg = _fx.EnsureLinked()
+        WhatsAppFixture.Exec(_fx.Cs, "
+INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'ORD1', N'كونجستال', 30);
+INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 5 FROM dbo.Product WHERE ProductCode = N'ORD1';")
+        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'ORD1'"))
+        Dim lammaId = CStr(_fx.Lamma("POST", "/device/order", JObject.Parse("{""channelId"":""" & cfg.ChannelId & """,""phone"":""201066667777"",""contactName"":""هاني"",""fulfillment"":""delivery"",""address"":""شارع 5"",""items"":[{""productId"":""" & pid & """,""name"":""كونجستال"",""quantity"":2},{""name"":""مرهم مش في الكارت"",""quantity"":1}]}"))("id"))
+        Using menu As New frmMainMenu()
+            menu.lblUser.Text = "admin"
+            Dim run = menu.RunWhatsAppBackgroundAsync()
+            MessageBoxAnswers.Pump(Function() run.IsCompleted)
+            run.Wait()
+            Dim orderId = CInt(_fx.Scalar("SELECT ID FROM dbo.WhatsAppOrder WHERE LammaOrderId = N'" & lammaId & "'"))
+            Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(1) FROM dbo.WhatsAppOrderLine WHERE OrderID = " & orderId & " AND AvailableAtReceive = 1")))
+            Dim orders As JArray = _fx.Lamma("GET", "/orders", key:=cfg.ApiKey)
+            Dim order = orders.Single(Function(o) CStr(o("id")) = lammaId)
+            Assert.Equal("received", CStr(order("status")))
+            Assert.Equal(WhatsAppOrderInbox.FormatOrderNo(orderId), CStr(order("orderNo")))
+            Dim toast = Application.OpenForms.OfType(Of frmCustomerRequestToast)().Single()
+            Assert.Contains("هاني", toast.lblTitle.Text)
+            toast.Close()
+
+            Assert.True(WhatsAppOrderInbox.CancelOrder(_fx.Cs, orderId, "العميل لغى", "admin"))
+            run = menu.RunWhatsAppBackgroundAsync()
+            MessageBoxAnswers.Pump(Function() run.IsCompleted)
+            orders = _fx.Lamma("GET", "/orders", key:=cfg.ApiKey)
+            Assert.Equal("cancelled", CStr(orders.Single(Function(o) CStr(o("id")) = lammaId)("stage")))
+        End Using
+    End Sub
+
+    ' J-C04: the orders inbox as the main menu opens it: a line the assistant could not match is
+    ' linked to a product from the card, the missing item becomes a customer request, and the
+    ' available one is what the sales invoice is filled with.
+    <Fact>
+    Public Sub OrdersInboxLinksConvertsAndDraftsTheInvoice()
+        Dim cfg = _fx.EnsureLinked()
+        WhatsAppFixture.Exec(_fx.Cs, "
+INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'INBOX1', N'أوجمنتين', 90), (N'INBOX2', N'شراب توسيفان', 25);
+INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 10 FROM dbo.Product WHERE ProductCode = N'INBOX1';")
+        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'INBOX1'"))
+        Dim lammaId = CStr(_fx.Lamma("POST", "/device/order", JObject.Parse("{""channelId"":""" & cfg.ChannelId & """,""phone"":""201088889999"",""contactName"":""نادية"",""fulfillment"":""pickup"",""items"":[{""productId"":""" & pid & """,""name"":""أوجمنتين"",""quantity"":2},{""name"":""شراب كحة"",""quantity"":1}]}"))("id"))
+        LammaOrderSync.PullAsync(_fx.Cs).Wait()
+        Dim orderId = CInt(_fx.Scalar("SELECT ID FROM dbo.WhatsAppOrder WHERE LammaOrderId = N'" & lammaId & "'"))
+        Dim unlinked = CInt(_fx.Scalar("SELECT ID FROM dbo.WhatsAppOrderLine WHERE OrderID = " & orderId & " AND ProductID IS NULL"))
+
+        Using menu As New frmMainMenu(), answers As New MessageBoxAnswers()
+            menu.lblUser.Text = "admin"
+            menu.OpenWhatsAppOrders(orderId)
+            Dim frm = Application.OpenForms.OfType(Of frmWhatsAppOrders)().Single()
+            Try
+                ' The product lookup hands back the card's product for the line being picked.
+                GetType(frmWhatsAppOrders).GetField("_pickLineId", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(frm, unlinked)
+                frm.SetSelectedLookupProduct("INBOX2", "شراب توسيفان", "")
+                MessageBoxAnswers.Pump(Function() CInt(_fx.Scalar("SELECT ISNULL(ProductID, 0) FROM dbo.WhatsAppOrderLine WHERE ID = " & unlinked)) > 0)
+                Application.DoEvents()
+                Inside(Of Button)(frm, "btnConvert").PerformClick()
+                Assert.Contains(answers.Texts, Function(t) t.StartsWith("اتحول 1 صنف لطلبات عملاء."))
+            Finally
+                frm.Close()
+            End Try
+        End Using
+        Assert.Equal("شراب توسيفان", CStr(_fx.Scalar("SELECT cr.ProductName FROM dbo.CustomerRequest cr JOIN dbo.WhatsAppOrderLine l ON l.CustomerRequestID = cr.ID WHERE l.ID = " & unlinked)))
+        Assert.Equal(WhatsAppOrderInbox.StatusConverted, CInt(_fx.Scalar("SELECT Status FROM dbo.WhatsAppOrder WHERE ID = " & orderId)))
+        Dim draft = WhatsAppOrderInbox.LoadInvoiceDraft(_fx.Cs, orderId)
+        Assert.Equal(2D, draft.Items.Single().BaseQty)
+        Assert.Equal("INBOX1", draft.Items.Single().ProductCode)
     End Sub
 
     ' J-C03: a number put on the opt-out list in the protection screen is refused afterwards.
