@@ -26,13 +26,24 @@ trap 'kill $sqlpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48
 cp -u "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$bin"/
-out="tests/bin/results"; mkdir -p "$out"; rm -f "$out/xunit.xml"
-export HOME_FOR_TESTS="$(mktemp -d)"
-HOME="$HOME_FOR_TESTS" xvfb-run -a -s "-screen 0 1280x1024x24" \
-  mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/xunit.xml" "$@"
-rc=$?
-[ -f "$out/xunit.xml" ] || { echo "0 passed, 1 failed (no test results)"; exit 1; }
-attrs=$(grep -o '<assembly [^>]*>' "$out/xunit.xml")
+out="tests/bin/results"; rm -rf "$out"; mkdir -p "$out"
+# Each test class runs in its own process, as the program runs one process per database: the
+# program keeps per-process caches (schema already prepared, the working connection).
+if [ $# -gt 0 ]; then
+  runs=("all")
+else
+  runs=($(grep -ho '^Public Class [A-Za-z0-9_]*Tests\b' tests/*.vb | awk '{print $3}' | sort -u))
+fi
+rc=0
+for c in "${runs[@]}"; do
+  if [ "$c" = all ]; then filter=("$@"); else filter=(-class "Sales_and_Inventory_System.Tests.$c"); fi
+  # Each process starts as a fresh install: no settings files beside the program, a new profile.
+  rm -rf "$bin"/*.ini "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
+  HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
+    mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
+  [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; }
+done
+attrs=$(cat "$out"/*.xml 2>/dev/null | grep -o '<assembly [^>]*>')
 num() { echo "$attrs" | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | awk '{s+=$1} END {print s+0}'; }
 echo "$(num passed) passed, $(( $(num failed) + $(num errors) )) failed"
 exit $rc
