@@ -12,11 +12,6 @@ Public Class PurchasingTests
 
     Public Sub New(db As StartDatabase)
         _db = db
-        ' These schema steps remember per process that they ran, maybe on another test class's
-        ' database; here they run on this one.
-        For Each flag In {Tuple.Create(GetType(frmPurchaseEntry), "_runtimeSchemaReady"), Tuple.Create(GetType(ProductUnitHelper), "_productSchemaEnsured")}
-            flag.Item1.GetField(flag.Item2, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, False)
-        Next
         AppRuntimeSettings.SetSettingValue("Purchase", "ProductCardUpdateMode", "2")
         ProductUnitHelper.EnsureProductUnitSchema()
         SupplierStatusHelper.EnsureSupplierStatusSchema(_db.ConnectionString)
