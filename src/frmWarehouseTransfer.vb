@@ -649,6 +649,9 @@ Public Class frmWarehouseTransfer
         Dim newRowIndex As Integer = dgvDetails.Rows.Add()
         Dim detailRow As DataGridViewRow = dgvDetails.Rows(newRowIndex)
         PopulateDetailRow(detailRow, batch, useFullAvailableQty)
+        ' Under Mono the new row's code cell may already be in edit mode; its editor would
+        ' otherwise write its empty text back over the code when the edit ends.
+        If dgvDetails.IsCurrentCellInEditMode Then dgvDetails.RefreshEdit()
         RefreshDetailRow(detailRow)
         If focusAddedRow Then
             FocusTransferQtyCell(detailRow)
@@ -1693,13 +1696,21 @@ Public Class frmWarehouseTransfer
     ''' Only unit and quantity changes trigger a row refresh. Other cells are set in code.
     ''' </summary>
     Private Sub dgvDetails_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvDetails.CellValueChanged
-        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 Then Return
+        If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse _refreshingDetailRow Then Return
         Dim columnName As String = dgvDetails.Columns(e.ColumnIndex).Name
         If columnName = "colTransferUnit" OrElse columnName = "colTransferQty" Then
-            RefreshDetailRow(dgvDetails.Rows(e.RowIndex))
+            ' Mono raises CellValueChanged again when RefreshDetailRow writes back an equal value.
+            _refreshingDetailRow = True
+            Try
+                RefreshDetailRow(dgvDetails.Rows(e.RowIndex))
+            Finally
+                _refreshingDetailRow = False
+            End Try
             UpdateTotals()
         End If
     End Sub
+
+    Private _refreshingDetailRow As Boolean
 
     Private Sub dgvDetails_KeyDown(sender As Object, e As KeyEventArgs) Handles dgvDetails.KeyDown
         If e.KeyCode = Keys.Insert AndAlso Not _isReviewMode Then
