@@ -301,6 +301,7 @@ Public Class Interpreter
     ' ================= INSERT / UPDATE / DELETE =================
 
     Private Sub DoDml(input As List(Of Token), verb As String)
+        If verb = "UPDATE" Then input = RewriteCteUpdate(input)
         Dim rwr As New Rewriter(s)
         Dim toks = rwr.Clean(input)
         Dim verbIdx = FindTop(toks, 0, Function(x) x.IsWord(verb))
@@ -743,7 +744,13 @@ Public Class Interpreter
         Dim parts = NameAt(toks, i)
         If parts.Count = 0 Then Throw New TsqlError(102, "Incorrect syntax near 'EXEC'.", 15)
         Dim procName = parts.Last().Text
-        i += Math.Max(1, parts.Count * 2 - 1)
+        ' Each part and the dots after it ("tempdb..sp_tablecollations_100" has two).
+        For Each part In parts
+            i += 1
+            While i < toks.Count AndAlso toks(i).IsOp(".")
+                i += 1
+            End While
+        Next
         ' arguments: [@name =] value [OUTPUT]
         Dim args As New List(Of Tuple(Of String, List(Of Token), Boolean))
         For Each a In SplitCommas(toks, i, toks.Count)
