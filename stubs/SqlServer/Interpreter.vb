@@ -8,7 +8,6 @@ Public Class Interpreter
     Private tableVarCounter As Integer
     Private depth As Integer
     Public Capture As List(Of QueryResult)
-    Private ReadOnly savepoints As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
 
     Private Class ReturnSignal
         Inherits Exception
@@ -150,8 +149,8 @@ Public Class Interpreter
                 s.CommitOne()
             Case "ROLLBACK"
                 Dim name = If(toks.Count > 2, toks(2).Text, If(toks.Count = 2 AndAlso Not toks(1).IsWord("TRAN", "TRANSACTION", "WORK"), toks(1).Text, ""))
-                If name <> "" AndAlso savepoints.Contains(name) Then
-                    s.Exec("ROLLBACK TO " & Lexer.Quote(name))
+                If name <> "" AndAlso s.Savepoints.ContainsKey(name) Then
+                    s.RollbackTo(name)
                 ElseIf s.TranCount = 0 Then
                     Throw New TsqlError(3903, "The ROLLBACK TRANSACTION request has no corresponding BEGIN TRANSACTION.")
                 Else
@@ -160,13 +159,13 @@ Public Class Interpreter
             Case "SAVE"
                 Dim name = toks.Last().Text
                 If s.TranCount = 0 Then s.BeginTran()
-                s.Exec("SAVEPOINT " & Lexer.Quote(name))
-                savepoints.Add(name)
+                s.Savepoints(name) = s.Changes.Count
             Case "USE"
                 Dim old = s.Database
                 s.UseDatabase(toks(1).Text)
                 s.Out.EnvChange(1, s.Database, old)
             Case "CREATE", "ALTER", "DROP", "TRUNCATE" : Ddl.Run(s, Me, toks)
+            Case "DISABLE", "ENABLE" : Triggers.SetEnabled(s, toks)
             Case "BACKUP", "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE" : ServerCommands.Run(s, Me, toks)
             Case "WAITFOR"
             Case Else
@@ -249,25 +248,27 @@ Public Class Interpreter
         Dim items = SplitCommas(toks, listStart, listEnd)
         Dim targets As New List(Of Tuple(Of String, String))
         Dim q As New List(Of Token)(toks.Take(listStart))
+        ' @v += x and @v = @v + x accumulate over the rows: each row gives its x
+        Dim folds As New List(Of Boolean)
         For Each it In items
             targets.Add(Tuple.Create(it(0).Text, it(1).Text))
             If q.Count > listStart Then q.Add(New Token(TokKind.Op, ","))
-            If it(1).Text = "+=" Then
-                q.Add(it(0)) : q.Add(New Token(TokKind.Op, "+")) : q.Add(New Token(TokKind.Op, "("))
-                q.AddRange(it.Skip(2)) : q.Add(New Token(TokKind.Op, ")"))
-            Else
-                q.AddRange(it.Skip(2))
-            End If
+            Dim fold = it(1).Text = "+=" OrElse (it.Count > 4 AndAlso it(2).Kind = TokKind.Var AndAlso it(2).Text.Equals(it(0).Text, StringComparison.OrdinalIgnoreCase) AndAlso it(3).IsOp("+"))
+            folds.Add(fold)
+            q.Add(New Token(TokKind.Op, "(")) : q.AddRange(it.Skip(If(fold AndAlso it(1).Text = "=", 4, 2))) : q.Add(New Token(TokKind.Op, ")"))
         Next
         q.AddRange(toks.Skip(listEnd))
         Dim rw = Rewriter.Query(s, q)
         Dim res = s.Run(rw.Sql, rw.Hints, rw.Names)
-        If res.Rows.Count > 0 Then
-            Dim row = res.Rows.Last()
-            For i = 0 To targets.Count - 1
-                SetVar(targets(i).Item1, row(i))
-            Next
-        End If
+        For i = 0 To targets.Count - 1
+            If folds(i) Then
+                For Each row In res.Rows
+                    SetVar(targets(i).Item1, SqlFunctions.Add(s.Vars(targets(i).Item1).Value, row(i)))
+                Next
+            ElseIf res.Rows.Count > 0 Then
+                SetVar(targets(i).Item1, res.Rows.Last()(i))
+            End If
+        Next
         s.RowCount = res.Rows.Count
     End Sub
 
@@ -280,6 +281,7 @@ Public Class Interpreter
     ''' <summary>Inserts materialised rows into a table (SELECT INTO, INSERT EXEC, OUTPUT INTO, MERGE sources).</summary>
     Public Sub InsertRows(table As String, schema As String, cols As List(Of String), rows As List(Of Object()))
         If rows.Count = 0 Then Return
+        If s.TranCount > 0 Then RowChanges.Ensure(s)
         Dim sql = $"INSERT INTO {Lexer.Quote(schema)}.{Lexer.Quote(table)} ({String.Join(",", cols.Select(Function(c) Lexer.Quote(c)))}) VALUES ({String.Join(",", cols.Select(Function(c, i) "$p" & i.ToString()))})"
         Using cmd = s.Cn.CreateCommand()
             cmd.CommandText = sql
@@ -289,9 +291,11 @@ Public Class Interpreter
                 For i = 0 To cols.Count - 1
                     ps(i).Value = Values.ForSqlite(r(i))
                 Next
+                Dim mark = s.Changes.Count
                 Try
                     cmd.ExecuteNonQuery()
                 Catch ex As Microsoft.Data.Sqlite.SqliteException
+                    s.Changes.RemoveRange(mark, s.Changes.Count - mark)
                     Throw s.MapError(ex.SqliteErrorCode, ex.Message, sql)
                 End Try
             Next
@@ -309,6 +313,7 @@ Public Class Interpreter
         Dim outputInto As List(Of Token) = Nothing
         Dim outputCols As List(Of String) = Nothing
         Dim returning As List(Of Token) = Nothing
+        Dim oldValues As New List(Of Tuple(Of Integer, String))   ' OUTPUT deleted.col of an UPDATE: (position, column)
         If outIdx > 0 Then
             Dim e = FindTop(toks, outIdx + 1, Function(x) x.IsWord("INTO", "VALUES", "SELECT", "FROM", "WHERE", "DEFAULT", "EXEC", "EXECUTE") OrElse x.IsOp(";"))
             If e < 0 Then e = toks.Count
@@ -316,6 +321,7 @@ Public Class Interpreter
             For Each item In SplitCommas(toks, outIdx + 1, e)
                 If returning.Count > 0 Then returning.Add(New Token(TokKind.Op, ","))
                 Dim it As New List(Of Token)(item)
+                If it.Count >= 3 AndAlso verb = "UPDATE" AndAlso it(0).IsWord("DELETED") AndAlso it(1).IsOp(".") Then oldValues.Add(Tuple.Create(returning.Where(Function(x) x.IsOp(",")).Count(), it(2).Text))
                 If it.Count >= 3 AndAlso it(0).IsWord("INSERTED", "DELETED") AndAlso it(1).IsOp(".") Then it.RemoveRange(0, 2)
                 returning.AddRange(it)
             Next
@@ -334,6 +340,7 @@ Public Class Interpreter
             toks.RemoveRange(outIdx, cut - outIdx)
         End If
         Dim targetParts As List(Of Token) = Nothing
+        Dim updated As HashSet(Of String) = Nothing
         If verb = "INSERT" Then
             Dim intoIdx = verbIdx + 1
             targetParts = NameAt(toks, intoIdx + 1)
@@ -346,6 +353,7 @@ Public Class Interpreter
         ElseIf verb = "UPDATE" Then
             toks = AssignUpdateVariables(toks, verbIdx)
             If toks.Count = 0 Then s.EmitCount(0, CurCmd(verb)) : Return
+            updated = Triggers.SetColumns(toks, verbIdx)
             toks = RewriteUpdate(toks, verbIdx)
         ElseIf verb = "DELETE" Then
             toks = RewriteDelete(toks, verbIdx)
@@ -353,6 +361,7 @@ Public Class Interpreter
         If returning IsNot Nothing Then
             toks.Add(New Token(TokKind.Ident, "RETURNING"))
             toks.AddRange(returning)
+            If oldValues.Count > 0 Then toks.AddRange({New Token(TokKind.Op, ","), New Token(TokKind.Ident, "rowid")})
         End If
         Dim rw = Rewriter.Query(s, toks)
         Dim hints As List(Of SqlType) = Nothing, names As List(Of String) = Nothing
@@ -374,18 +383,43 @@ Public Class Interpreter
                 names.Add(nm)
             Next
         End If
-        Dim res = s.Run(rw.Sql, hints, names)
-        Dim count = If(returning IsNot Nothing, res.Rows.Count, res.Changes)
-        s.RowCount = count
-        If verb = "INSERT" AndAlso target IsNot Nothing AndAlso count > 0 AndAlso target.Identity IsNot Nothing Then
-            Dim rowid = s.Run("SELECT last_insert_rowid()", Nothing, Nothing).Rows(0)(0)
-            If target.IdentityRowid Then
-                s.LastIdentity = rowid
-            Else
-                Dim schemaQ = Lexer.Quote(target.Schema)
-                s.LastIdentity = s.Run($"SELECT {Lexer.Quote(target.Identity.Name)} FROM {schemaQ}.{Lexer.Quote(target.Name)} WHERE rowid = {Convert.ToString(rowid)}", Nothing, Nothing).Rows.FirstOrDefault()?(0)
+        ' the program's triggers on the target, and the statement's changed rows they (or OUTPUT deleted.*) need
+        Dim targetOrNone = If(targetParts, TargetOf(toks, verbIdx, verb))
+        Dim tgt = If(targetOrNone.Count = 0, Nothing, rwr.LookupTable(targetOrNone))
+        Dim trigs = If(tgt IsNot Nothing AndAlso tgt.Schema = "main" AndAlso Not tgt.IsView, Triggers.Pending(s, verb, tgt.Name), New List(Of Tuple(Of String, String)))
+        Dim cap = If(trigs.Count > 0 OrElse oldValues.Count > 0, RowChanges.BeginCapture(s), Nothing)
+        Dim res As QueryResult, count As Integer, inTriggers = False
+        Try
+            res = s.Run(rw.Sql, hints, names)
+            count = If(returning IsNot Nothing, res.Rows.Count, res.Changes)
+            s.RowCount = count
+            If verb = "INSERT" AndAlso target IsNot Nothing AndAlso count > 0 AndAlso target.Identity IsNot Nothing Then
+                Dim rowid = s.Run("SELECT last_insert_rowid()", Nothing, Nothing).Rows(0)(0)
+                If target.IdentityRowid Then
+                    s.LastIdentity = rowid
+                Else
+                    Dim schemaQ = Lexer.Quote(target.Schema)
+                    s.LastIdentity = s.Run($"SELECT {Lexer.Quote(target.Identity.Name)} FROM {schemaQ}.{Lexer.Quote(target.Name)} WHERE rowid = {Convert.ToString(rowid)}", Nothing, Nothing).Rows.FirstOrDefault()?(0)
+                End If
             End If
-        End If
+            If cap IsNot Nothing Then cap.EndMark = s.Changes.Count
+            If oldValues.Count > 0 Then
+                Dim before = cap.Rows(s, tgt.Name, "U"c).GroupBy(Function(c) Convert.ToString(c.NewRowid)).ToDictionary(Function(g) g.Key, Function(g) g.First())
+                For Each r In res.Rows
+                    Dim c As RowChange = Nothing
+                    If before.TryGetValue(Convert.ToString(r.Last()), c) Then oldValues.ForEach(Sub(o) r(o.Item1) = c.OldValue(o.Item2))
+                Next
+                res.Rows = res.Rows.Select(Function(r) r.Take(r.Length - 1).ToArray()).ToList()
+                res.Columns.RemoveAt(res.Columns.Count - 1)
+            End If
+            inTriggers = True
+            Triggers.Fire(s, Me, trigs, cap, verb, tgt?.Name, updated, count)
+            RowChanges.EndCapture(s, cap)
+        Catch ex As TsqlError When cap IsNot Nothing
+            ' a failed statement changed nothing; an error in a trigger undoes the whole transaction
+            If s.TranCount > 0 AndAlso (cap.Implicit OrElse inTriggers) Then s.RollbackAll(True)
+            Throw
+        End Try
         If returning IsNot Nothing Then
             If outputInto IsNot Nothing Then
                 Dim tname = outputInto.Last()
@@ -431,7 +465,7 @@ Public Class Interpreter
         Return parts
     End Function
 
-    Private Shared Function TargetOf(t As List(Of Token), verbIdx As Integer, verb As String) As List(Of Token)
+    Public Shared Function TargetOf(t As List(Of Token), verbIdx As Integer, verb As String) As List(Of Token)
         Dim i = verbIdx + 1
         If verb = "DELETE" AndAlso i < t.Count AndAlso t(i).IsWord("FROM") Then i += 1
         Return NameAt(t, i)
@@ -865,7 +899,7 @@ Public Class Interpreter
     End Sub
 
     Private Sub DoRaiserror(toks As List(Of Token))
-        Dim open = FindTop(toks, 1, Function(x) x.IsOp("("))
+        Dim open = If(toks.Count > 1 AndAlso toks(1).IsOp("("), 1, -1)
         Dim close = MatchParen(toks, If(open < 0, 1, open))
         Dim parts = SplitCommas(toks, If(open < 0, 1, open + 1), If(open < 0, toks.Count, close))
         Dim t As SqlType = Nothing
@@ -918,7 +952,6 @@ Public Class Interpreter
         If s.Attached.Contains(aliasName) Then Return aliasName
         Dim p = Databases.PathOf(db)
         If p Is Nothing Then Throw New TsqlError(911, $"Database '{db}' does not exist. Make sure that the name is entered correctly.")
-        If s.TranCount > 0 Then Throw New TsqlError(50000, $"The stand-in cannot open database '{db}' inside a transaction.")
         s.Exec($"ATTACH DATABASE {Lexer.StrLit(p)} AS {Lexer.Quote(aliasName)}")
         s.Attached.Add(aliasName)
         s.Dirty = True

@@ -22,7 +22,8 @@ Public Class BatchParser
     Private Shared ReadOnly StartWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "SELECT", "INSERT", "UPDATE", "DELETE", "MERGE", "IF", "ELSE", "BEGIN", "END", "DECLARE", "SET", "EXEC", "EXECUTE", "PRINT",
         "RETURN", "THROW", "RAISERROR", "WHILE", "USE", "CREATE", "ALTER", "DROP", "TRUNCATE", "COMMIT", "ROLLBACK", "SAVE", "BACKUP",
-        "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE", "WITH", "BREAK", "CONTINUE", "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE"}
+        "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE", "WITH", "BREAK", "CONTINUE", "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE",
+        "DISABLE", "ENABLE"}
 
     Public Sub New(tokens As List(Of Token))
         t = tokens
@@ -107,7 +108,7 @@ Public Class BatchParser
                 If k.IsWord("CASE") Then caseDepth += 1
                 If k.IsWord("END") AndAlso caseDepth > 0 Then
                     caseDepth -= 1
-                ElseIf caseDepth = 0 AndAlso k.Kind = TokKind.Ident AndAlso StartWords.Contains(k.Text) AndAlso i > start Then
+                ElseIf caseDepth = 0 AndAlso k.Kind = TokKind.Ident AndAlso StartWords.Contains(k.Text) AndAlso i > start AndAlso Not (k.IsWord("UPDATE") AndAlso i + 1 < t.Count AndAlso t(i + 1).IsOp("(")) Then
                     Exit While
                 End If
             End If

@@ -16,6 +16,9 @@ Public Class Rewriter
     Private topHints As List(Of SqlType)
     Private topNames As List(Of String)
     Private recordTop As Boolean
+    ' INSERT: the target column types, for the VALUES or SELECT that starts at insertAt
+    Private insertTypes As List(Of SqlType)
+    Private insertAt As Integer = -1
 
     Private Shared ReadOnly HintWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOLOCK", "UPDLOCK", "HOLDLOCK", "ROWLOCK", "READPAST", "TABLOCK", "TABLOCKX", "XLOCK", "PAGLOCK", "READUNCOMMITTED",
@@ -145,11 +148,23 @@ Public Class Rewriter
         Dim firstSelect = True
         While i < t.Count
             Dim k = t(i)
+            If k.IsWord("VALUES") AndAlso i = insertAt Then
+                sb.Append(" VALUES")
+                Do
+                    Dim p As New ExprParser(t, i + 1)
+                    Dim n = p.ParseExpr() : i = p.Pos
+                    Dim items = If(n.Kind = NK.Tuple, n.Args, New List(Of Node) From {If(n.Kind = NK.Paren, n.Args(0), n)})
+                    sb.Append(" (" & String.Join(", ", items.Select(Function(x, j) EmitAs(x, If(j < insertTypes.Count, insertTypes(j), Nothing)))) & ")")
+                    If i < t.Count AndAlso t(i).IsOp(",") Then sb.Append(",") Else Exit Do
+                Loop
+                Continue While
+            End If
             If k.IsWord("SELECT") Then
                 sb.Append(" SELECT")
+                Dim forInsert = i = insertAt
                 i += 1
                 If i < t.Count AndAlso t(i).IsWord("DISTINCT", "ALL") Then sb.Append(" " & t(i).Text) : i += 1
-                i = SelectList(t, i, sb, recordTop AndAlso firstSelect)
+                i = SelectList(t, i, sb, recordTop AndAlso firstSelect, If(forInsert, insertTypes, Nothing))
                 firstSelect = False
                 Continue While
             End If
@@ -172,11 +187,19 @@ Public Class Rewriter
                     End While
                     sb.Append(EmitTableName(nameNode.Parts))
                 End If
+                Dim cols As List(Of List(Of Token)) = Nothing
                 If j < t.Count AndAlso t(j).IsOp("(") AndAlso Not (j + 1 < t.Count AndAlso t(j + 1).IsWord("SELECT", "WITH")) Then
                     Dim close = MatchParen(t, j)
-                    Dim cols = SplitCommas(t, j + 1, close)
+                    cols = SplitCommas(t, j + 1, close)
                     sb.Append(" (" & String.Join(", ", cols.Select(Function(c) Quote(c.Last().Text))) & ")")
                     j = close + 1
+                End If
+                ' string values for date columns are stored converted, as SQL Server converts them
+                Dim ti = LookupTable(If(nameNode.Parts.Count > 0, nameNode.Parts, New List(Of Token) From {t(i + 1)}))
+                If ti IsNot Nothing Then
+                    insertAt = j
+                    insertTypes = If(cols IsNot Nothing, cols.Select(Function(c) ti.Column(c.Last().Text)?.Type).ToList(),
+                                     ti.Columns.Where(Function(c) Not c.IsIdentity).Select(Function(c) c.Type).ToList())
                 End If
                 i = j
                 Continue While
@@ -219,7 +242,7 @@ Public Class Rewriter
             Dim p As New ExprParser(t, targetEnd + 2)
             Dim rhs = p.ParseExpr()
             Dim colName = Quote(target.Text)
-            Dim rhsSql = Emit(rhs)
+            Dim rhsSql = If(op = "=", EmitAs(rhs, scope.Resolve(If(targetEnd > i, t(targetEnd - 2).Text, Nothing), target.Text)), Emit(rhs))
             If op.Length = 2 AndAlso op.EndsWith("=") Then
                 Dim colType = scope.Resolve(Nothing, target.Text)
                 If op = "+=" AndAlso colType IsNot Nothing AndAlso colType.IsString Then
@@ -236,7 +259,7 @@ Public Class Rewriter
     End Function
 
     ''' <summary>Select list up to FROM/INTO/WHERE/...; converts alias = expr, records types and names.</summary>
-    Private Function SelectList(t As List(Of Token), i As Integer, sb As StringBuilder, record As Boolean) As Integer
+    Private Function SelectList(t As List(Of Token), i As Integer, sb As StringBuilder, record As Boolean, Optional targetTypes As List(Of SqlType) = Nothing) As Integer
         Dim hints As New List(Of SqlType), names As New List(Of String)
         Dim hasStar = False
         Dim first = True
@@ -282,9 +305,9 @@ Public Class Rewriter
                 sb.Append(" " & Emit(n))
             Else
                 Dim ty = TypeOf_(n)
+                sb.Append(" " & EmitAs(n, If(targetTypes IsNot Nothing AndAlso hints.Count < targetTypes.Count, targetTypes(hints.Count), Nothing)))
                 hints.Add(ty)
                 names.Add(If(aliasName, If(n.Kind = NK.Name, n.Parts.Last().Text, "")))
-                sb.Append(" " & Emit(n))
                 If aliasName IsNot Nothing Then sb.Append(" AS " & Quote(aliasName))
             End If
             If i < t.Count AndAlso t(i).IsOp(",") Then i += 1 Else Exit While
@@ -420,7 +443,7 @@ Public Class Rewriter
                 If s.Vars.TryGetValue(name, v) AndAlso v.TableName IsNot Nothing Then Return Catalog.GetTable(s.Cn, s.DbPath, v.TableName, "temp")
                 Return Nothing
             End If
-            If name.StartsWith("#") Then Return Catalog.GetTable(s.Cn, s.DbPath, name, "temp")
+            If name.StartsWith("#") OrElse (parts.Count = 1 AndAlso s.TriggerStack.Count > 0 AndAlso (name.Equals("inserted", StringComparison.OrdinalIgnoreCase) OrElse name.Equals("deleted", StringComparison.OrdinalIgnoreCase))) Then Return Catalog.GetTable(s.Cn, s.DbPath, name, "temp")
             If parts.Count >= 2 AndAlso (parts(parts.Count - 2).Text.Equals("sys", StringComparison.OrdinalIgnoreCase) OrElse parts(parts.Count - 2).Text.Equals("INFORMATION_SCHEMA", StringComparison.OrdinalIgnoreCase)) Then
                 Return SystemViews.Shape(parts(parts.Count - 2).Text, name)
             End If
@@ -708,6 +731,13 @@ Public Class Rewriter
         Return ""
     End Function
 
+    ' A value for a column of type ct: a string for a date column converts as SQL Server converts it.
+    Private Function EmitAs(x As Node, ct As SqlType) As String
+        Dim xt = TypeOf_(x)
+        If ct IsNot Nothing AndAlso ct.IsDate AndAlso xt IsNot Nothing AndAlso xt.IsString Then Return $"tsql_convert({Emit(x)}, {StrLit(ct.ToString())}, NULL, '', 0)"
+        Return Emit(x)
+    End Function
+
     Private Function SubquerySql(toks As List(Of Token)) As String
         If ForXml.IsForXmlPath(toks) Then Return ForXml.Rewrite(Me, toks)
         Dim r As New Rewriter(s, scope)
@@ -739,7 +769,7 @@ Public Class Rewriter
             Case "OPTIONS" : Return "5496"
             Case "LOCK_TIMEOUT" : Return "-1"
             Case "NESTLEVEL" : Return "0"
-            Case "PROCID" : Return "0"
+            Case "PROCID" : Return Triggers.ProcId(s)
         End Select
         Return "NULL"
     End Function
@@ -805,7 +835,7 @@ Public Class Rewriter
                  "APP_NAME", "HOST_NAME", "SUSER_SNAME", "SUSER_NAME", "USER_NAME", "ORIGINAL_LOGIN", "SERVERPROPERTY", "DATABASEPROPERTYEX",
                  "IS_SRVROLEMEMBER", "IS_MEMBER", "HAS_PERMS_BY_NAME", "HAS_DBACCESS", "COLUMNPROPERTY", "OBJECTPROPERTY", "OBJECTPROPERTYEX",
                  "INDEXPROPERTY", "IDENT_CURRENT", "IDENT_SEED", "IDENT_INCR", "CHECKSUM", "HASHBYTES", "CONNECTIONPROPERTY", "SESSIONPROPERTY",
-                 "USER_ID", "SUSER_ID", "OBJECT_SCHEMA_NAME", "TRANSLATE", "SMALLDATETIMEFROMPARTS", "DATETRUNC", "STRING_ESCAPE"
+                 "USER_ID", "SUSER_ID", "OBJECT_SCHEMA_NAME", "TRANSLATE", "SMALLDATETIMEFROMPARTS", "DATETRUNC", "STRING_ESCAPE", "TRIGGER_NESTLEVEL"
                 Return $"tsql_{n.Text.ToLowerInvariant()}({Args(n)})"
             Case "SUBSTRING" : Return $"tsql_substring({Args(n)})"
             Case "YEAR", "MONTH", "DAY" : Return $"tsql_datepart('{n.Text.ToLowerInvariant()}', {a(0)})"
@@ -829,6 +859,8 @@ Public Class Rewriter
                 If n.Args.Count = 1 AndAlso n.Args(0).Kind = NK.Star Then Return "0"
                 Return $"tsql_checksum({Args(n)})"
             Case "IIF" : Return $"(CASE WHEN {a(0)} THEN {a(1)} ELSE {a(2)} END)"
+            Case "UPDATE" : Return Triggers.ColumnUpdated(s, n.Args(0).Parts.Last().Text)
+            Case "COLUMNS_UPDATED" : Return Triggers.ColumnsUpdated(s)
             Case "ATN2" : Return $"atan2({Args(n)})"
             Case "STDEV", "STDEVP", "VAR", "VARP" : Return "NULL"
         End Select

@@ -30,6 +30,13 @@ Public Class Session
     Public Vars As New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase)
     Public TranCount As Integer
     Private tranDescriptor As Long
+    Private tranVisible As Boolean
+    ' the open transaction's undo log (RowChanges), its savepoints (name -> log length)
+    Public ReadOnly Changes As New List(Of RowChange)
+    Public ReadOnly Savepoints As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
+    Public Replaying As Boolean
+    Public CaptureVersion As Long = -1
+    Public ReadOnly TriggerStack As New List(Of TriggerFrame)
     Public NoCount, XactAbort, FmtOnly As Boolean
     Public LastIdentity As Object
     Public RowCount As Long
@@ -55,7 +62,7 @@ Public Class Session
         Dim cn As New SqliteConnection(New SqliteConnectionStringBuilder With {.DataSource = path, .Pooling = False}.ToString())
         cn.Open()
         Using cmd = cn.CreateCommand()
-            cmd.CommandText = "PRAGMA busy_timeout = 20000; PRAGMA journal_mode = WAL; PRAGMA foreign_keys = ON;"
+            cmd.CommandText = "PRAGMA busy_timeout = 20000; PRAGMA journal_mode = WAL; PRAGMA synchronous = NORMAL; PRAGMA foreign_keys = ON;"
             cmd.ExecuteNonQuery()
         End Using
         ' "x" must always be an identifier (an unknown column is an error, not a string)
@@ -73,6 +80,8 @@ Public Class Session
         Cn = OpenSqlite(p)
         Catalog.EnsureMetaTable(Cn)
         SqlFunctions.Register(Cn, Me)
+        RowChanges.Register(Cn, Me)
+        CaptureVersion = -1
         Database = Databases.CanonicalName(name) : DbPath = p
         Attached.Clear()
         ' msdb (backup history) is reachable by three-part names even inside transactions
@@ -87,6 +96,7 @@ Public Class Session
             SystemViews.LiveSessions.Remove(Me)
         End SyncLock
         Try
+            If TranCount > 0 Then RollbackAll(False)
             If Cn IsNot Nothing Then Cn.Dispose()
         Catch
         End Try
@@ -215,13 +225,13 @@ Public Class Session
                 Case 8 ' rollback (optionally to a savepoint)
                     Dim name = If(r.AtEnd, "", r.BVarChar())
                     If name <> "" AndAlso TranCount > 0 Then
-                        Exec("ROLLBACK TO " & Lexer.Quote(name))
+                        RollbackTo(name)
                     ElseIf TranCount > 0 Then
                         RollbackAll(True)
                     End If
                 Case 9 ' save
                     Dim name = If(r.AtEnd, "", r.BVarChar())
-                    If TranCount > 0 Then Exec("SAVEPOINT " & Lexer.Quote(name))
+                    If TranCount > 0 Then Savepoints(name) = Changes.Count
             End Select
             Out.Done(&HFD, 0, 0, 0)
         Catch ex As TsqlError
@@ -230,11 +240,13 @@ Public Class Session
         End Try
     End Sub
 
-    Public Sub BeginTran()
+    ''' <summary>notify: False for the transaction the stand-in opens around one statement (the client never sees it).</summary>
+    Public Sub BeginTran(Optional notify As Boolean = True)
         If TranCount = 0 Then
-            Exec("BEGIN")
+            Changes.Clear() : Savepoints.Clear()
             tranDescriptor = (CLng(Spid) << 32) Or (Environment.TickCount And &H7FFFFFFF)
-            Out.EnvChangeBin(8, BitConverter.GetBytes(tranDescriptor), Nothing)
+            tranVisible = notify
+            If notify Then Out.EnvChangeBin(8, BitConverter.GetBytes(tranDescriptor), Nothing)
         End If
         TranCount += 1
     End Sub
@@ -248,22 +260,25 @@ Public Class Session
         End If
     End Sub
 
-    Public Sub CommitAll()
-        Exec("COMMIT")
+    Public Sub CommitAll(Optional notify As Boolean = True)
+        Changes.Clear() : Savepoints.Clear()
         TranCount = 0
-        ' shapes other sessions cached while this transaction's DDL was invisible to them
-        Catalog.Invalidate(DbPath)
-        Out.EnvChangeBin(9, Nothing, BitConverter.GetBytes(tranDescriptor))
+        If notify AndAlso tranVisible Then Out.EnvChangeBin(9, Nothing, BitConverter.GetBytes(tranDescriptor))
     End Sub
 
     Public Sub RollbackAll(notify As Boolean)
         Try
-            Exec("ROLLBACK")
-        Catch
+            RowChanges.Undo(Me, 0)
+        Catch ex As Exception
+            Log($"spid {Spid} rollback: {ex.Message}")
         End Try
+        Savepoints.Clear()
         TranCount = 0
-        If notify AndAlso Out IsNot Nothing Then Out.EnvChangeBin(10, Nothing, BitConverter.GetBytes(tranDescriptor))
-        Catalog.Invalidate(DbPath)
+        If notify AndAlso tranVisible AndAlso Out IsNot Nothing Then Out.EnvChangeBin(10, Nothing, BitConverter.GetBytes(tranDescriptor))
+    End Sub
+
+    Public Sub RollbackTo(name As String)
+        RowChanges.Undo(Me, Savepoints(name))
     End Sub
 
     ' ---- SQLite execution ----
@@ -274,8 +289,10 @@ Public Class Session
 
     ''' <summary>Runs one SQLite statement with the session variables bound. hints type result columns that have no declared type.</summary>
     Public Function Run(sql As String, hints As IList(Of SqlType), names As IList(Of String)) As QueryResult
+        If TranCount > 0 AndAlso Not Replaying Then RowChanges.Ensure(Me)
         Dim db = Cn.Handle
         Dim st As sqlite3_stmt = Nothing
+        Dim mark = Changes.Count
         Dim rc = raw.sqlite3_prepare_v2(db, sql, st)
         If rc <> raw.SQLITE_OK Then Throw MapError(rc, raw.sqlite3_errmsg(db).utf8_to_string(), sql)
         Try
@@ -302,13 +319,7 @@ Public Class Session
                 If rc = raw.SQLITE_ROW Then
                     Dim row = New Object(cols - 1) {}
                     For i = 0 To cols - 1
-                        Select Case raw.sqlite3_column_type(st, i)
-                            Case raw.SQLITE_INTEGER : row(i) = raw.sqlite3_column_int64(st, i)
-                            Case raw.SQLITE_FLOAT : row(i) = raw.sqlite3_column_double(st, i)
-                            Case raw.SQLITE_TEXT : row(i) = raw.sqlite3_column_text(st, i).utf8_to_string()
-                            Case raw.SQLITE_BLOB : row(i) = raw.sqlite3_column_blob(st, i).ToArray()
-                            Case Else : row(i) = Nothing
-                        End Select
+                        row(i) = ColumnValue(st, i)
                     Next
                     res.Rows.Add(row)
                 ElseIf rc = raw.SQLITE_DONE Then
@@ -339,9 +350,23 @@ Public Class Session
                 Next
             End If
             Return res
+        Catch ex As TsqlError
+            ' SQLite undid the failed statement, so its captured rows never changed
+            Changes.RemoveRange(mark, Changes.Count - mark)
+            Throw
         Finally
             raw.sqlite3_finalize(st)
         End Try
+    End Function
+
+    Public Shared Function ColumnValue(st As sqlite3_stmt, i As Integer) As Object
+        Select Case raw.sqlite3_column_type(st, i)
+            Case raw.SQLITE_INTEGER : Return raw.sqlite3_column_int64(st, i)
+            Case raw.SQLITE_FLOAT : Return raw.sqlite3_column_double(st, i)
+            Case raw.SQLITE_TEXT : Return raw.sqlite3_column_text(st, i).utf8_to_string()
+            Case raw.SQLITE_BLOB : Return raw.sqlite3_column_blob(st, i).ToArray()
+        End Select
+        Return Nothing
     End Function
 
     Private Shared Sub Bind(st As sqlite3_stmt, i As Integer, v As Object)

@@ -91,6 +91,7 @@ Public Module SqlFunctions
         cn.CreateAggregate(Of Long, Object)("tsql_checksum_agg", 0L, Function(acc As Long, a As Object()) acc Xor If(N(a(0)), 0L, Values.ToLong(a(0))), Function(acc) CObj(acc))
         ' catalogue and session
         f("tsql_object_id", Function(a) ObjectIdOf(s, a))
+        f("tsql_trigger_nestlevel", Function(a) Triggers.NestLevel(s, a))
         f("tsql_object_name", Function(a) ObjectNameOf(s, a))
         f("tsql_object_schema_name", Function(a) If(N(a(0)), Nothing, "dbo"))
         f("tsql_col_length", Function(a) ColLength(s, a))
@@ -136,7 +137,7 @@ Public Module SqlFunctions
 
     ' ---------------- arithmetic ----------------
 
-    Private Function Add(a As Object, b As Object) As Object
+    Public Function Add(a As Object, b As Object) As Object
         If N(a) OrElse N(b) Then Return Nothing
         If TypeOf a Is String OrElse TypeOf b Is String Then Return Str(a) & Str(b)
         If TypeOf a Is Byte() AndAlso TypeOf b Is Byte() Then Return CType(a, Byte()).Concat(CType(b, Byte())).ToArray()
@@ -479,6 +480,7 @@ Public Module SqlFunctions
         If t.IsInteger Then
             If TypeOf v Is Long Then Return v
             If TypeOf v Is Double Then Return CLng(Math.Truncate(CDbl(v)))
+            If TypeOf v Is Byte() Then Return Values.ToLong(v)
             Dim s = Str(v).Trim()
             Dim l As Long
             If Long.TryParse(s, NumberStyles.AllowLeadingSign Or NumberStyles.AllowLeadingWhite Or NumberStyles.AllowTrailingWhite, Values.Inv, l) Then Return l

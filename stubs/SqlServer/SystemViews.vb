@@ -60,7 +60,7 @@ Public Module SystemViews
         Def("procedures", "name nvarchar(128), object_id int, schema_id int, type char(2), type_desc nvarchar(60), create_date datetime, modify_date datetime",
             Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "P").Select(Function(o) New Object() {o.Name, oid(o.Name), 1L, "P", TypeDesc("P"), Created(s, o.Name), Created(s, o.Name)}))
         Def("triggers", "name nvarchar(128), object_id int, parent_id int, type char(2), is_disabled bit, is_instead_of_trigger bit",
-            Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "TR").Select(Function(o) New Object() {o.Name, oid(o.Name), If(o.Parent Is Nothing, 0L, oid(o.Parent)), "TR", 0L, 0L}))
+            Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "TR").Select(Function(o) New Object() {o.Name, oid(o.Name), If(o.Parent Is Nothing, 0L, oid(o.Parent)), "TR", If(Triggers.IsDisabled(s, o.Name), 1L, 0L), 0L}))
         Def("sql_modules", "object_id int, definition nvarchar(-1)",
             Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Definition IsNot Nothing AndAlso {"P", "FN", "TR", "V"}.Contains(o.Type)).Select(Function(o) New Object() {oid(o.Name), o.Definition}))
         For Each nm In {"columns", "all_columns"}
