@@ -246,16 +246,15 @@ Public Class PurchasingTests
     End Sub
 
     ' J-D03: raising a line discount of an unpaid credit invoice lowers its total; the save asks
-    ' with the new figures. (Its commit is not asserted: the screen logs the change on a second
-    ' connection inside its transaction, which the SQLite-backed stand-in refuses after its lock
-    ' timeout; SQL Server does not block there.)
+    ' with the new figures and commits the new total and the supplier's lower due (the screen
+    ' logs the change on a second connection while its transaction is open).
     <Fact>
     Public Sub PurchaseAdjustmentRecomputesTheInvoiceFromTheNewLineDiscount()
         Dim supplier = NewSupplier()
         Dim product = NewProduct(50D, 80D, 10D)
         Dim menu = OpenMainMenu()
         Dim invoiceNo = Unique("INV")
-        SavePurchase(menu, supplier, product, "3", "50", "0", invoiceNo)
+        Dim stockId = SavePurchase(menu, supplier, product, "3", "50", "0", invoiceNo)
         menu.PurchaseInvoiceAdjustmentToolStripMenuItem.PerformClick()
         Dim adjustment = Application.OpenForms.OfType(Of frmPurchaseInvoiceAdjustment)().Single()
         adjustment.txtInvoiceNoFilter.Text = invoiceNo
@@ -271,6 +270,10 @@ Public Class PurchasingTests
         Assert.Equal("135", CStr(grid.Rows(0).Cells("colItemLineTotal").Value))
         Assert.Equal("135.00", adjustment.lblNewGrandTotalValue.Text)
         Assert.Equal("-15.00", adjustment.lblDifferenceValue.Text)
+        adjustment.btnSaveAdjustments.PerformClick()
+        Assert.Contains("تم حفظ التعديلات بنجاح.", Said())
+        Assert.Equal(135D, CDec(Scalar("SELECT GrandTotal FROM dbo.Stock WHERE ST_ID=@p0", stockId)))
+        Assert.Equal(135D, PurchaseEntryManager.SupplierLedgerBalance(_db.ConnectionString, supplier.Item1))
     End Sub
 
     ' A paid invoice is not open to adjustment.
