@@ -9,10 +9,11 @@
 '   dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data <dir> [--port 1433] [--ssrp-port 1434]
 '
 ' Layout: Program (start, SSRP), TdsConnection (packets, PRELOGIN/LOGIN7, SMP), Session (requests,
-' transactions, results), Interpreter (batches, control flow, variables), Rewriter (T-SQL -> SQLite,
-' expression typing), Ddl (CREATE/ALTER/DROP), Catalog (per-database metadata, sys views),
-' SqlFunctions (T-SQL functions registered in SQLite), ServerCommands (databases, backup, logins),
-' Tds (wire encoding), SqlType, Values, Lexer.
+' transactions, results), RowChanges (undo log, trigger rows), Triggers (AFTER triggers),
+' Interpreter (batches, control flow, variables), Rewriter (T-SQL -> SQLite, expression typing),
+' Ddl (CREATE/ALTER/DROP), Catalog (per-database metadata, sys views), SqlFunctions (T-SQL
+' functions registered in SQLite), ServerCommands (databases, backup, logins), Tds (wire
+' encoding), SqlType, Values, Lexer.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
