@@ -179,7 +179,9 @@ CREATE TABLE dbo.InvoiceInfo (
     ExtraCharges DECIMAL(18,4) NULL,
     SalesReturnStatus INT NULL,
     FinanceAccountID INT NULL,
-    FinanceAccountName NVARCHAR(150) NULL
+    FinanceAccountName NVARCHAR(150) NULL,
+    -- App (delivery platform) orders; the accounting review posts only sales that are not.
+    AppOrderEnabled BIT NOT NULL CONSTRAINT DF_InvoiceInfo_AppOrderEnabled DEFAULT (0)
 );
 GO
 

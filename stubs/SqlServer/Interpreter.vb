@@ -374,7 +374,12 @@ Public Class Interpreter
                 names.Add(nm)
             Next
         End If
-        Dim res = s.Run(rw.Sql, hints, names)
+        Dim firing = Triggers.Prepare(s, verb, toks)
+        Dim res As QueryResult
+        Try
+            res = s.Run(rw.Sql, hints, names)
+        Catch ex As Exception When Triggers.Abandon(s, firing)
+        End Try
         Dim count = If(returning IsNot Nothing, res.Rows.Count, res.Changes)
         s.RowCount = count
         If verb = "INSERT" AndAlso target IsNot Nothing AndAlso count > 0 AndAlso target.Identity IsNot Nothing Then
@@ -386,6 +391,7 @@ Public Class Interpreter
                 s.LastIdentity = s.Run($"SELECT {Lexer.Quote(target.Identity.Name)} FROM {schemaQ}.{Lexer.Quote(target.Name)} WHERE rowid = {Convert.ToString(rowid)}", Nothing, Nothing).Rows.FirstOrDefault()?(0)
             End If
         End If
+        Triggers.Fire(s, firing)
         If returning IsNot Nothing Then
             If outputInto IsNot Nothing Then
                 Dim tname = outputInto.Last()

@@ -107,7 +107,9 @@ Public Class BatchParser
                 If k.IsWord("CASE") Then caseDepth += 1
                 If k.IsWord("END") AndAlso caseDepth > 0 Then
                     caseDepth -= 1
-                ElseIf caseDepth = 0 AndAlso k.Kind = TokKind.Ident AndAlso StartWords.Contains(k.Text) AndAlso i > start Then
+                ElseIf caseDepth = 0 AndAlso k.Kind = TokKind.Ident AndAlso StartWords.Contains(k.Text) AndAlso i > start AndAlso
+                       Not (k.IsWord("UPDATE") AndAlso i + 1 < t.Count AndAlso t(i + 1).IsOp("(")) Then
+                    ' UPDATE( is a trigger's UPDATE(column) test, not a statement
                     Exit While
                 End If
             End If

@@ -739,7 +739,7 @@ Public Class Rewriter
             Case "OPTIONS" : Return "5496"
             Case "LOCK_TIMEOUT" : Return "-1"
             Case "NESTLEVEL" : Return "0"
-            Case "PROCID" : Return "0"
+            Case "PROCID" : Return Triggers.ProcId(s).ToString()
         End Select
         Return "NULL"
     End Function
@@ -832,6 +832,8 @@ Public Class Rewriter
             Case "ATN2" : Return $"atan2({Args(n)})"
             Case "STDEV", "STDEVP", "VAR", "VARP" : Return "NULL"
         End Select
+        Dim inTrigger = Triggers.FuncSql(s, n, a)
+        If inTrigger IsNot Nothing Then Return inTrigger
         ' anything else: same name (SQLite builtins such as ABS, UPPER, COALESCE, aggregates, window functions)
         Dim fname = n.Text
         If n.Parts.Count > 1 Then

@@ -479,6 +479,7 @@ Public Module SqlFunctions
         If t.IsInteger Then
             If TypeOf v Is Long Then Return v
             If TypeOf v Is Double Then Return CLng(Math.Truncate(CDbl(v)))
+            If TypeOf v Is Byte() Then Return Values.ToLong(v)
             Dim s = Str(v).Trim()
             Dim l As Long
             If Long.TryParse(s, NumberStyles.AllowLeadingSign Or NumberStyles.AllowLeadingWhite Or NumberStyles.AllowTrailingWhite, Values.Inv, l) Then Return l
