@@ -3,16 +3,6 @@
 ' stand here only so that the files that name them compile while that work lands, and each one is
 ' deleted from this file when its real class arrives. This file is deleted when it is empty.
 
-Public Class frmCustomerLookup
-    Inherits Form
-    Public Property SelectedCode As String = ""
-    Public Property SelectedName As String = ""
-    Public Property SelectedPhone As String = ""
-    Public Sub SetInitialSearch(text As String)
-        Throw New NotImplementedException("frmCustomerLookup is not written yet.")
-    End Sub
-End Class
-
 Public Class frmCustomerRequests
     Inherits Form
     Public Sub SetSelectedLookupProduct(productCode As String, productName As String, barcode As String)
