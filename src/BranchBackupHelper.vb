@@ -215,7 +215,7 @@ SELECT
     Private Function GetLocalBackupFolder() As String
         ' This path is valid for both SQL Server and this process only because they share the
         ' machine.
-        Return Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), "TorreVelBranchBackup")
+        Return Path.Combine(BranchDatabaseProvisionHelper.SystemDriveRoot(), "TorreVelBranchBackup")
     End Function
 
     Private Sub TakeBackup(ByVal cn As SqlConnection, ByVal kind As Char)

@@ -510,7 +510,7 @@ Public Module BranchDatabaseProvisionHelper
             ' Built from the system drive of the machine running this code, but xp_create_subdir
             ' and BACKUP create and write this folder on the SQL Server machine. The two refer to
             ' the same folder only when both run on one computer.
-            Dim defaultBackupFolder = Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), "TorreVelDbBackups")
+            Dim defaultBackupFolder = Path.Combine(SystemDriveRoot(), "TorreVelDbBackups")
             Dim generatedBackupFile = Path.Combine(defaultBackupFolder, backupFileName)
 
             ' Pooled connections to the temp database would keep it in use during the shrink, the
@@ -649,7 +649,7 @@ Public Module BranchDatabaseProvisionHelper
 
             ' 4) ملف النسخة.
             report("عمل ملف النسخة...")
-            Dim defaultBackupFolder = Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), "TorreVelDbBackups")
+            Dim defaultBackupFolder = Path.Combine(SystemDriveRoot(), "TorreVelDbBackups")
             Dim generatedBackupFile = Path.Combine(defaultBackupFolder, "INV_DB_default_" & timestamp & ".bak")
 
             SqlConnection.ClearAllPools()
@@ -758,7 +758,7 @@ Public Module BranchDatabaseProvisionHelper
 
             Dim timestamp = DateTime.Now.ToString("yyyyMMdd_HHmmss")
             masterConnection = BuildRemoteConnectionString(normalized, localSource, "master")
-            Dim defaultBackupFolder = Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), "TorreVelDbBackups")
+            Dim defaultBackupFolder = Path.Combine(SystemDriveRoot(), "TorreVelDbBackups")
 
             ' Closing brackets are doubled so the name stays inside [ ] in the BACKUP, ALTER and
             ' RESTORE texts below.
@@ -1045,7 +1045,7 @@ Public Module BranchDatabaseProvisionHelper
         Dim hqDbName = (If(sourceBuilder.InitialCatalog, "")).Trim()
         If hqDbName = "" Then Throw New ApplicationException("تعذر تحديد اسم قاعدة البيانات.")
 
-        Dim tempBackupFolder = Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), "TorreVelDbBackups")
+        Dim tempBackupFolder = Path.Combine(SystemDriveRoot(), "TorreVelDbBackups")
         ' The file is named after the temp database, so runs with different timestamps never share
         ' a file.
         Dim tempBackupFile = Path.Combine(tempBackupFolder, tempName & "_source.bak")
@@ -1172,6 +1172,14 @@ Public Module BranchDatabaseProvisionHelper
             End Try
         End Using
     End Sub
+
+    ''' <summary>
+    ''' The root of the system drive, for example "C:\". Mono has no system directory (it is
+    ''' empty), so there the root of the file system is used.
+    ''' </summary>
+    Friend Function SystemDriveRoot() As String
+        Return Path.GetPathRoot(If(Environment.SystemDirectory = "", Path.DirectorySeparatorChar.ToString(), Environment.SystemDirectory))
+    End Function
 
     ''' <summary>
     ''' Each distinct message appears once, outermost first, joined by " | ". Example: "A" wrapping

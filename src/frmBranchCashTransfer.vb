@@ -40,8 +40,11 @@ Public Class frmBranchCashTransfer
         Me.ClientSize = New Size(940, 580)
         Me.StartPosition = FormStartPosition.CenterParent
 
-        Dim sendBar As New FlowLayoutPanel() With {.Dock = DockStyle.Top, .Height = 44, .Padding = New Padding(6), .WrapContents = False}
+        ' The send controls are wider than the window, so the note and the send button take a
+        ' second row.
+        Dim sendBar As New FlowLayoutPanel() With {.Dock = DockStyle.Top, .Height = 80, .Padding = New Padding(6)}
         sendBar.Controls.AddRange(New Control() {Caption("من"), cmbSource, lblSourceBalance, Caption("إلى"), cmbDestination, Caption("المبلغ"), txtAmount, Caption("ملاحظة"), txtNotes, btnSend})
+        sendBar.SetFlowBreak(txtAmount, True)
         Dim receiveBar As New FlowLayoutPanel() With {.Dock = DockStyle.Bottom, .Height = 44, .Padding = New Padding(6), .WrapContents = False}
         receiveBar.Controls.AddRange(New Control() {Caption("التحويل الوارد المحدد:"), cmbReceiveInto, btnReceive, btnReject, btnRefresh})
 

@@ -86,7 +86,7 @@ Public Class frmMainMenu
         _branchSyncRunning = True
         Dim connectionString As String = cs
         Try
-            Await Task.Run(Sub() BranchSyncDispatcherHelper.ProcessPendingBranchSync(connectionString))
+            Await Task.Run(Sub() RunBranchSyncCycle(connectionString))
         Catch ex As Exception
             OpenPerfTrace.LogLine("Background", "branch sync: " & ex.Message)
         Finally

@@ -14,14 +14,19 @@ export SQL_STANDIN_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind((
 sqldata=$(mktemp -d)
 dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data "$sqldata" --port "$SQL_STANDIN_PORT" --ssrp-port 0 >"$sqldata/standin.log" 2>&1 &
 sqlpid=$!
-trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
-for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$SQL_STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
+# A second stand-in on another loopback address, with its own data, is a branch's SQL Server: the
+# branch tests reach it through the address the head office stores for the branch.
+export SQL_STANDIN_BRANCH_ADDRESS=127.0.0.2
+dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data "$sqldata/branch" --address "$SQL_STANDIN_BRANCH_ADDRESS" --port "$SQL_STANDIN_PORT" --ssrp-port 0 >"$sqldata/standin-branch.log" 2>&1 &
+branchpid=$!
+trap 'kill $sqlpid $branchpid 2>/dev/null; rm -rf "$sqldata"' EXIT
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$SQL_STANDIN_PORT) 2>/dev/null && (exec 3<>/dev/tcp/$SQL_STANDIN_BRANCH_ADDRESS/$SQL_STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
 # A PDF printer (CUPS with cups-pdf) for the screens that print or preview; its PDFs land in ~/PDF.
 if command -v cupsd >/dev/null && ! lpstat -p PDF >/dev/null 2>&1; then
   pgrep -x cupsd >/dev/null || { cupsd -f >/dev/null 2>&1 & cupspid=$!; sleep 1; }
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null && lpadmin -d PDF
 fi
-trap 'kill $sqlpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
+trap 'kill $sqlpid $branchpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48

@@ -169,6 +169,7 @@ Public Class Interpreter
             Case "CREATE", "ALTER", "DROP", "TRUNCATE" : Ddl.Run(s, Me, toks)
             Case "BACKUP", "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE" : ServerCommands.Run(s, Me, toks)
             Case "WAITFOR"
+            Case "ENABLE", "DISABLE" ' ENABLE/DISABLE TRIGGER: triggers are stored, not run, so there is nothing to switch
             Case Else
                 Throw New TsqlError(102, $"Incorrect syntax near '{toks(0).Text}'.", 15)
         End Select

@@ -22,7 +22,7 @@ Public Class BatchParser
     Private Shared ReadOnly StartWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "SELECT", "INSERT", "UPDATE", "DELETE", "MERGE", "IF", "ELSE", "BEGIN", "END", "DECLARE", "SET", "EXEC", "EXECUTE", "PRINT",
         "RETURN", "THROW", "RAISERROR", "WHILE", "USE", "CREATE", "ALTER", "DROP", "TRUNCATE", "COMMIT", "ROLLBACK", "SAVE", "BACKUP",
-        "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE", "WITH", "BREAK", "CONTINUE", "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE"}
+        "RESTORE", "DBCC", "GRANT", "DENY", "REVOKE", "WITH", "BREAK", "CONTINUE", "GOTO", "WAITFOR", "OPEN", "CLOSE", "FETCH", "DEALLOCATE", "ENABLE", "DISABLE"}
 
     Public Sub New(tokens As List(Of Token))
         t = tokens
@@ -163,7 +163,7 @@ Public Class BatchParser
                 ElseIf w = "SET" Then
                     If main = "UPDATE" AndAlso Not sawSet Then part = True : sawSet = True
                     If kind = "ALTER" Then part = True
-                ElseIf w = "DROP" OrElse w = "ALTER" Then
+                ElseIf w = "DROP" OrElse w = "ALTER" OrElse w = "ENABLE" OrElse w = "DISABLE" Then
                     If kind = "ALTER" Then part = True
                 ElseIf w = "IF" Then
                     If i + 1 < t.Count AndAlso t(i + 1).IsWord("EXISTS") AndAlso kind = "DROP" Then part = True

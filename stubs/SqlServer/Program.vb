@@ -33,10 +33,11 @@ Module Program
             Select Case a
                 Case "--data" : DataDir = nextArg : i += 1
                 Case "--port" : Port = CInt(nextArg) : i += 1
+                Case "--address" : ListenAddress = IPAddress.Parse(nextArg) : i += 1
                 Case "--ssrp-port" : SsrpPort = CInt(nextArg) : i += 1
                 Case "--verbose", "-v" : Verbose = True
                 Case "--help", "-h"
-                    Console.WriteLine("SqlServerStandIn --data <dir> [--port 1433] [--ssrp-port 1434|0] [--verbose]")
+                    Console.WriteLine("SqlServerStandIn --data <dir> [--address 127.0.0.1] [--port 1433] [--ssrp-port 1434|0] [--verbose]")
                     Return 0
             End Select
         Next
@@ -44,9 +45,9 @@ Module Program
         IO.Directory.CreateDirectory(DataDir)
         Databases.EnsureMaster()
 
-        Dim listener As New TcpListener(IPAddress.Loopback, Port)
+        Dim listener As New TcpListener(ListenAddress, Port)
         listener.Start()
-        Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1:{Port}, data in {DataDir}")
+        Console.WriteLine($"SQL Server stand-in listening on {ListenAddress}:{Port}, data in {DataDir}")
         If SsrpPort > 0 Then
             Dim t As New Thread(AddressOf RunSsrp) With {.IsBackground = True}
             t.Start()
