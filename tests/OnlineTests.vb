@@ -1,9 +1,127 @@
+Imports System.Data.SqlClient
 Imports System.IO
 Imports Newtonsoft.Json.Linq
 Imports Sales_and_Inventory_System
 
-''' <summary>Issue 14: online ordering and drug catalogues.</summary>
+''' <summary>
+''' The online tests' database, made by the program's own first-run setup, and the goods they
+''' order: products, sales and stock put in as the program keeps them.
+''' </summary>
+Public Class OnlineFixture
+    Implements IDisposable
+
+    Public ReadOnly Cs As String
+
+    Public Sub New()
+        Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
+        Dim created As Boolean, err = "", dbCs = ""
+        Using answers As New MessageBoxAnswers()
+            If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "OnlineTests") Then Throw New InvalidOperationException(err)
+        End Using
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
+        Cs = ModCS.cs
+        ProductUnitHelper.EnsureProductUnitSchema()
+        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+    End Sub
+
+    Public Function Scalar(sql As String, ParamArray args As Object()) As Object
+        Using cn As New SqlConnection(Cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                For i = 0 To args.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Public Sub Exec(sql As String, ParamArray args As Object())
+        Scalar(sql, args)
+    End Sub
+
+    ''' <summary>A product sold by the box (one unit), with its stock put in as an opening balance.</summary>
+    Public Function AddProduct(code As String, name As String, barcode As String, cost As Decimal, price As Decimal, stock As Decimal) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode) VALUES (@p0, @p1, @p2, 1, @p3, @p4, @p5)",
+             id, code, name, cost, price, barcode)
+        ProductUnitHelper.InvalidateProductUnitCaches(id)
+        If stock > 0 Then StockMovementHelper.SaveOrReplaceOpeningBalance(Cs, id, stock, Date.Now, "", warehouseId:=1, referenceId:=1)
+        Return id
+    End Function
+
+    ''' <summary>A sales invoice of the given quantity, dated daysAgo days back.</summary>
+    Public Sub AddSale(productId As Integer, qty As Integer, daysAgo As Integer)
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(Inv_ID),0)+1 FROM dbo.InvoiceInfo"))
+        Exec("INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance) VALUES (@p0, @p1, @p2, 1, 0, 0, 0)",
+             id, "T" & id, Date.Today.AddDays(-daysAgo).AddHours(10))
+        Exec("INSERT INTO dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margin, Qty, Amount, DiscountPer, Discount, VATPer, VAT, TotalAmount, UnitQty, BaseQty) " &
+             "VALUES (@p0, @p1, 0, 0, 0, @p2, 0, 0, 0, 0, 0, 0, 1, @p2)", id, productId, qty)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StockFixture.CloseAll()
+    End Sub
+End Class
+
+''' <summary>Issue 14: online ordering and drug catalogues, from the main menu.</summary>
 Public Class OnlineTests
+    Implements IClassFixture(Of OnlineFixture)
+
+    Private ReadOnly _fx As OnlineFixture
+
+    Public Sub New(fx As OnlineFixture)
+        _fx = fx
+    End Sub
+
+    ''' <summary>The main menu as the login leaves it: the admin signed in.</summary>
+    Private Shared Function OpenMainMenu() As frmMainMenu
+        Dim menu = Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault()
+        If menu IsNot Nothing Then Return menu
+        menu = New frmMainMenu()
+        menu.lblUser.Text = "admin"
+        menu.lblUserType.Text = "Admin"
+        menu.Show()
+        Application.DoEvents()
+        Return menu
+    End Function
+
+    ''' <summary>The reorder list of the main menu, searched for one code.</summary>
+    Private Shared Function SearchReorder(code As String) As frmSalesBasedReorder
+        Dim screen = StockFixture.Click(Of frmSalesBasedReorder)(OpenMainMenu(), "SalesBasedReorderMenuItem")
+        screen.txtSearch.Text = code
+        screen.btnSearch.PerformClick()
+        Return screen
+    End Function
+
+    Private Shared Function TickRow(screen As frmSalesBasedReorder, code As String) As DataGridViewRow
+        Dim row = screen.dgvReorder.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colProductCode").Value) = code)
+        row.Cells("colSelect").Value = True
+        Return row
+    End Function
+
+#Region "Jobs"
+    ' J-D04: 60 boxes sold in the last 30 days (2 a day) against 8 in stock: 15 days' cover needs
+    ' 22 more; the ticked item goes to the shortage notebook.
+    <Fact>
+    Public Sub ReorderBySalesListsTheShortageAndSendsItToTheNotebook()
+        Dim pid = _fx.AddProduct("RO1", "Reorder item", "6220000000101", 10D, 15D, 8D)
+        _fx.AddSale(pid, 40, 3)
+        _fx.AddSale(pid, 20, 20)
+        _fx.AddSale(pid, 50, 45)
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("RO1")
+            Dim row = TickRow(screen, "RO1")
+            Assert.Equal("60.00", row.Cells("colSalesQty").Value)
+            Assert.Equal("2.00", row.Cells("colAvgSalesRate").Value)
+            Assert.Equal("22.00", row.Cells("colRequiredQty").Value)
+            Assert.Equal("8.00", row.Cells("colCurrentQty").Value)
+            screen.btnAddToShortage.PerformClick()
+            Assert.Contains("تمت إضافة 1 صنف إلى كشكول النواقص.", answers.Texts)
+        End Using
+        Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
+    End Sub
+#End Region
 
     Private Shared Function TempFile(name As String) As String
         Dim folder = Path.Combine(Path.GetTempPath(), "online-tests-" & Guid.NewGuid().ToString("N"))
