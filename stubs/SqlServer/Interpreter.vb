@@ -628,8 +628,18 @@ Public Class Interpreter
         If endIdx < 0 Then endIdx = t.Count
         Dim cond = If(whereIdx > 0, t.GetRange(whereIdx + 1, endIdx - whereIdx - 1), New List(Of Token))
         Dim res As New List(Of Token)(t.Take(If(whereIdx > 0, whereIdx, endIdx)))
-        res.AddRange(Tokenize("WHERE rowid IN (SELECT rowid FROM"))
-        res.AddRange(target.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})))
+        ' a rewritten UPDATE table AS alias SET ... [FROM others]: the first n rows of the same join
+        Dim setIdx = If(t(verbIdx).IsWord("UPDATE"), FindTop(t, verbIdx, Function(x) x.IsWord("SET")), -1)
+        Dim source = If(setIdx > 0, t.GetRange(verbIdx + 1, setIdx - verbIdx - 1), target.SelectMany(Function(p, k) If(k = 0, {p}, {New Token(TokKind.Op, "."), p})).ToList())
+        Dim rowid = Tokenize(If(source.Count > 1 AndAlso source(source.Count - 2).IsWord("AS"), Render(source.Last()) & ".rowid", "rowid"))
+        Dim fromIdx = If(setIdx > 0, FindTop(t, setIdx, Function(x) x.IsWord("FROM")), -1)
+        res.Add(New Token(TokKind.Ident, "WHERE"))
+        If fromIdx > 0 AndAlso fromIdx < res.Count Then
+            source.Add(New Token(TokKind.Op, ",")) : source.AddRange(t.GetRange(fromIdx + 1, res.Count - 1 - fromIdx - 1))
+            If cond.Count > 0 Then res.Add(New Token(TokKind.Op, "(")) : res.AddRange(cond) : res.AddRange(Tokenize(") AND"))
+        End If
+        res.AddRange(rowid) : res.AddRange(Tokenize("IN (SELECT")) : res.AddRange(rowid) : res.Add(New Token(TokKind.Ident, "FROM"))
+        res.AddRange(source)
         If cond.Count > 0 Then res.Add(New Token(TokKind.Ident, "WHERE")) : res.AddRange(cond)
         res.Add(New Token(TokKind.Ident, "LIMIT")) : res.AddRange(topToks) : res.Add(New Token(TokKind.Op, ")"))
         res.AddRange(t.Skip(endIdx))

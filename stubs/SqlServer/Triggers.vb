@@ -111,13 +111,22 @@ Public Module Triggers
         Return If(s.TriggerStack.Count = 0, "0", Catalog.ObjectId(s.TriggerStack.Last().Name).ToString())
     End Function
 
-    ''' <summary>DISABLE / ENABLE TRIGGER name[, ...] ON table.</summary>
+    ''' <summary>DISABLE / ENABLE TRIGGER name[, ...] | ALL ON table; inside a transaction a rollback switches back.</summary>
     Public Sub SetEnabled(s As Session, toks As List(Of Token))
         Dim onIdx = Interpreter.FindTop(toks, 2, Function(x) x.IsWord("ON"))
-        For Each item In SplitCommas(toks, 2, If(onIdx < 0, toks.Count, onIdx))
-            Dim name = item.Last().Text
+        Dim names = SplitCommas(toks, 2, If(onIdx < 0, toks.Count, onIdx)).Select(Function(item) item.Last().Text).ToList()
+        If names.Count = 1 AndAlso names(0).Equals("ALL", StringComparison.OrdinalIgnoreCase) AndAlso onIdx > 0 Then
+            names = Catalog.Rows(s.Cn, $"SELECT name FROM {Catalog.MetaTable} WHERE kind = 'module' AND col = 'TR' AND tbl = $1", Ddl.NameParts(toks, onIdx + 1).Last().Text).Select(Function(r) CStr(r(0))).ToList()
+        End If
+        For Each name In names
+            Dim was = RowChanges.ReadRows(s.Cn, $"SELECT rowid, * FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = {StrLit(name)}")
             Catalog.Exec(s.Cn, $"DELETE FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = $1", name)
             If toks(0).IsWord("DISABLE") Then Catalog.Exec(s.Cn, $"INSERT INTO {Catalog.MetaTable}(kind, name) VALUES ('disabled', $1)", name)
+            If s.TranCount = 0 Then Continue For
+            For Each r In was.Item2
+                s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "D"c, .OldRowid = r(0), .Names = was.Item1.Skip(1).ToArray(), .Values = r.Skip(1).ToArray()})
+            Next
+            If toks(0).IsWord("DISABLE") Then s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "I"c, .NewRowid = Catalog.Scalar(s.Cn, "SELECT last_insert_rowid()")})
         Next
     End Sub
 
