@@ -1,164 +1,136 @@
-' AFTER triggers. CREATE TRIGGER ... ON table AFTER|FOR INSERT, UPDATE, DELETE is stored by Ddl; here
-' each INSERT, UPDATE or DELETE on such a table catches the rows it touches through SQLite TEMP
-' triggers, then runs every T-SQL trigger body of that event with inserted and deleted as temp
-' tables. The statement and its triggers succeed or roll back together; an error in a trigger also
-' ends the caller's transaction, as on SQL Server. Inside a body TRIGGER_NESTLEVEL, UPDATE(column),
-' COLUMNS_UPDATED() and @@PROCID answer for the running trigger. A trigger does not fire itself
-' again (RECURSIVE_TRIGGERS is OFF on a new database); other triggers nest.
-Imports System.Runtime.CompilerServices
+' The program's triggers (CREATE TRIGGER ... ON t AFTER INSERT, UPDATE, DELETE AS ...), kept in the
+' catalogue by Ddl, run as SQL Server runs AFTER triggers: once per INSERT, UPDATE or DELETE
+' statement, right after it and inside its transaction, with the statement's rows in the inserted
+' and deleted tables (TEMP tables of the session, filled from RowChanges), UPDATE(col) and
+' COLUMNS_UPDATED() from its SET list, @@PROCID and TRIGGER_NESTLEVEL. A trigger does not fire
+' itself again (RECURSIVE_TRIGGERS OFF); an error in a trigger rolls the transaction back and ends
+' the batch. DISABLE/ENABLE TRIGGER switch one off and on.
+Public Class TriggerFrame
+    Public Name As String
+    Public Table As String
+    Public Updated As HashSet(Of String)   ' the SET list of an UPDATE; Nothing: every column
+End Class
 
 Public Module Triggers
-    Public Class Firing
-        Public Id As Integer
-        Public Verb As String
-        Public Table As String
-        Public Columns As List(Of Object())             ' PRAGMA table_info rows: cid, name, type, ...
-        Public Bodies As New List(Of Tuple(Of String, List(Of Token)))
-        Public Updated As HashSet(Of String)            ' Nothing: every column (INSERT, DELETE)
-    End Class
-
-    Private Class Frame
-        Public Name As String
-        Public F As Firing
-    End Class
-
-    Private ReadOnly Stacks As New ConditionalWeakTable(Of Session, List(Of Frame))
-    Private counter As Integer
-
-    Private Function StackOf(s As Session) As List(Of Frame)
-        Return Stacks.GetValue(s, Function(k) New List(Of Frame))
-    End Function
-
-    Private Function Temp(f As Firing, what As String) As String
-        Return "#__trg" & f.Id.ToString() & what
-    End Function
-
-    ''' <summary>Before the statement: the triggers it fires and the capture of its rows; Nothing when none.</summary>
-    Public Function Prepare(s As Session, verb As String, toks As List(Of Token)) As Firing
-        Dim verbIdx = Interpreter.FindTop(toks, 0, Function(x) x.IsWord(verb))
-        Dim i = verbIdx + 1
-        If verb = "INSERT" AndAlso i < toks.Count AndAlso toks(i).IsWord("INTO") Then i += 1
-        If verb = "DELETE" AndAlso i < toks.Count AndAlso toks(i).IsWord("FROM") Then i += 1
-        Dim parts = Ddl.NameParts(toks, i)
-        If parts.Count = 0 OrElse parts.Last().Text.StartsWith("#") OrElse parts.Last().Kind = TokKind.Var Then Return Nothing
-        Dim table = parts.Last().Text
-        Dim running = StackOf(s)
-        Dim f As New Firing With {.Verb = verb, .Table = table}
-        For Each r In Catalog.Rows(s.Cn, $"SELECT name, info FROM {Catalog.MetaTable} WHERE kind = 'module' AND col = 'TR' AND tbl = $1 ORDER BY created", table)
-            Dim name = CStr(r(0))
-            If running.Any(Function(x) x.Name.Equals(name, StringComparison.OrdinalIgnoreCase)) Then Continue For
-            Dim def = Tokenize(CStr(r(1)))
-            Dim onIdx = def.FindIndex(Function(x) x.IsWord("ON"))
-            Dim k = onIdx + 1 + Ddl.NameParts(def, onIdx + 1).Count * 2 - 1
-            If k >= def.Count OrElse Not def(k).IsWord("AFTER", "FOR") Then Continue For
-            Dim asIdx = def.FindIndex(k, Function(x) x.IsWord("AS"))
-            If Not def.Skip(k).Take(asIdx - k).Any(Function(x) x.IsWord(verb)) Then Continue For
-            Dim body = def.Skip(asIdx + 1).Select(Function(x) If(x.IsWord("inserted", "deleted") AndAlso Not PrecededByDot(def, x), New Token(TokKind.Ident, "#__trg{0}" & x.Text.ToLowerInvariant()), x)).ToList()
-            f.Bodies.Add(Tuple.Create(name, body))
+    ''' <summary>The enabled triggers of a table for INSERT, UPDATE or DELETE, in creation order: (name, body).</summary>
+    Public Function Pending(s As Session, verb As String, table As String) As List(Of Tuple(Of String, String))
+        Dim list As New List(Of Tuple(Of String, String))
+        If table Is Nothing Then Return list
+        Dim self = If(s.TriggerStack.Count > 0, s.TriggerStack.Last().Name, "")
+        For Each r In Catalog.Rows(s.Cn, $"SELECT name, info FROM {Catalog.MetaTable} m WHERE kind = 'module' AND col = 'TR' AND tbl = $1 AND NOT EXISTS (SELECT 1 FROM {Catalog.MetaTable} d WHERE d.kind = 'disabled' AND d.name = m.name) ORDER BY rowid", table)
+            Dim toks = Tokenize(CStr(r(1)))
+            Dim onIdx = toks.FindIndex(Function(x) x.IsWord("ON"))
+            Dim asIdx = toks.FindIndex(onIdx, Function(x) x.IsWord("AS"))
+            Dim events = toks.GetRange(onIdx, asIdx - onIdx)
+            If CStr(r(0)).Equals(self, StringComparison.OrdinalIgnoreCase) OrElse events.Any(Function(x) x.IsWord("INSTEAD")) OrElse Not events.Any(Function(x) x.IsWord(verb)) Then Continue For
+            list.Add(Tuple.Create(CStr(r(0)), TsqlText(toks.Skip(asIdx + 1))))
         Next
-        If f.Bodies.Count = 0 Then Return Nothing
-        f.Id = Threading.Interlocked.Increment(counter)
-        f.Columns = Catalog.Rows(s.Cn, $"PRAGMA main.table_info({Quote(table)})")
-        If verb = "UPDATE" Then
-            Dim setIdx = Interpreter.FindTop(toks, verbIdx, Function(x) x.IsWord("SET"))
-            Dim setEnd = Interpreter.FindTop(toks, setIdx, Function(x) x.IsWord("FROM", "WHERE", "RETURNING") OrElse x.IsOp(";"))
-            f.Updated = New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-            For Each item In SplitCommas(toks, setIdx + 1, If(setEnd < 0, toks.Count, setEnd))
-                Dim eq = item.FindIndex(Function(x) x.IsOp("="))
-                If eq > 0 Then f.Updated.Add(item(eq - 1).Text)
-            Next
+        Return list
+    End Function
+
+    ''' <summary>Runs the triggers after their statement (the rows it changed are in the capture's window).</summary>
+    Public Sub Fire(s As Session, interp As Interpreter, list As List(Of Tuple(Of String, String)), cap As StatementCapture, verb As String, table As String, updated As HashSet(Of String), count As Long)
+        If list.Count = 0 Then Return
+        Dim depth = s.TriggerStack.Count, identity = s.LastIdentity
+        If depth > 0 Then
+            ' the outer trigger's inserted/deleted step aside while this statement's triggers run
+            s.Exec($"ALTER TABLE temp.inserted RENAME TO ""inserted~{depth}""")
+            s.Exec($"ALTER TABLE temp.deleted RENAME TO ""deleted~{depth}""")
         End If
-        Dim cols = String.Join(", ", f.Columns.Select(Function(c) Quote(CStr(c(1))) & " " & Convert.ToString(c(2))))
-        Dim target = "main." & Quote(table)
-        s.Exec("SAVEPOINT " & Quote(Temp(f, "")))
-        s.Exec($"CREATE TEMP TABLE {Quote(Temp(f, "inserted"))} ({cols})")
-        s.Exec($"CREATE TEMP TABLE {Quote(Temp(f, "deleted"))} ({cols})")
-        s.Exec($"CREATE TEMP TABLE {Quote(Temp(f, "rows"))} (r INTEGER)")
-        If verb <> "DELETE" Then s.Exec($"CREATE TEMP TRIGGER {Quote(Temp(f, "new"))} AFTER {verb} ON {target} BEGIN INSERT INTO {Quote(Temp(f, "rows"))} (r) VALUES (NEW.rowid); END")
-        If verb <> "INSERT" Then s.Exec($"CREATE TEMP TRIGGER {Quote(Temp(f, "old"))} AFTER {verb} ON {target} BEGIN INSERT INTO {Quote(Temp(f, "deleted"))} VALUES ({String.Join(", ", f.Columns.Select(Function(c) "OLD." & Quote(CStr(c(1)))))}); END")
-        Return f
-    End Function
-
-    Private Function PrecededByDot(toks As List(Of Token), t As Token) As Boolean
-        Dim i = toks.IndexOf(t)
-        Return i > 0 AndAlso toks(i - 1).IsOp(".")
-    End Function
-
-    ''' <summary>The statement failed: its rows and the capture go. Returns False so the error goes on.</summary>
-    Public Function Abandon(s As Session, f As Firing) As Boolean
-        If f IsNot Nothing Then
-            Try
-                s.Exec("ROLLBACK TO " & Quote(Temp(f, "")))
-                s.Exec("RELEASE " & Quote(Temp(f, "")))
-            Catch
-            End Try
-        End If
-        Return False
-    End Function
-
-    ''' <summary>After the statement: runs the trigger bodies on the caught rows.</summary>
-    Public Sub Fire(s As Session, f As Firing)
-        If f Is Nothing Then Return
-        Dim savedCount = s.RowCount, savedIdentity = s.LastIdentity, savedNoCount = s.NoCount
-        Dim stack = StackOf(s)
         Try
-            s.Exec($"DROP TRIGGER IF EXISTS temp.{Quote(Temp(f, "new"))}")
-            s.Exec($"DROP TRIGGER IF EXISTS temp.{Quote(Temp(f, "old"))}")
-            If f.Verb <> "DELETE" Then
-                s.Exec($"INSERT INTO temp.{Quote(Temp(f, "inserted"))} SELECT {String.Join(", ", f.Columns.Select(Function(c) Quote(CStr(c(1)))))} FROM main.{Quote(f.Table)} WHERE rowid IN (SELECT r FROM temp.{Quote(Temp(f, "rows"))})")
-            End If
-            For Each b In f.Bodies
-                Dim body = b.Item2.Select(Function(x) If(x.Text.StartsWith("#__trg{0}"), New Token(TokKind.Ident, Temp(f, x.Text.Substring(9))), x))
-                stack.Add(New Frame With {.Name = b.Item1, .F = f})
+            Dim cols = Catalog.Rows(s.Cn, $"PRAGMA main.table_xinfo({Quote(table)})").Select(Function(r) Tuple.Create(Quote(CStr(r(1))), CStr(If(r(2), "")))).ToList()
+            For Each t In {"inserted", "deleted"}
+                s.Exec($"CREATE TEMP TABLE {t} ({String.Join(", ", cols.Select(Function(c) c.Item1 & " " & c.Item2))})")
+            Next
+            Dim newRows = cap.Rows(s, table, If(verb = "DELETE", "-"c, verb(0))).Select(Function(c) Convert.ToString(c.NewRowid)).Distinct().ToList()
+            Dim names = String.Join(", ", cols.Select(Function(c) c.Item1))
+            If newRows.Count > 0 Then s.Exec($"INSERT INTO temp.inserted ({names}) SELECT {names} FROM main.{Quote(table)} WHERE rowid IN ({String.Join(",", newRows)})")
+            Dim seen As New HashSet(Of String)
+            Dim old = cap.Rows(s, table, If(verb = "INSERT", "-"c, verb(0))).Where(Function(x) x.Names IsNot Nothing AndAlso seen.Add(Convert.ToString(x.OldRowid))).ToList()
+            If old.Count > 0 Then interp.InsertRows("deleted", "temp", old(0).Names.ToList(), old.Select(Function(c) c.Values).ToList())
+            For Each trg In list
+                s.TriggerStack.Add(New TriggerFrame With {.Name = trg.Item1, .Table = table, .Updated = updated})
+                Dim noCount = s.NoCount
+                s.RowCount = count
                 Try
-                    s.Interp.RunNested(TsqlText(body), New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase))
+                    interp.RunNested(trg.Item2, New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase))
                 Finally
-                    stack.RemoveAt(stack.Count - 1)
+                    s.NoCount = noCount
+                    s.TriggerStack.RemoveAt(s.TriggerStack.Count - 1)
                 End Try
+                If s.TranCount = 0 Then Throw New TsqlError(3609, "The transaction ended in the trigger. The batch has been aborted.")
             Next
-            For Each t In {"inserted", "deleted", "rows"}
-                s.Exec($"DROP TABLE IF EXISTS temp.{Quote(Temp(f, t))}")
-            Next
-            s.Exec("RELEASE " & Quote(Temp(f, "")))
-        Catch
-            Abandon(s, f)
-            If s.TranCount > 0 Then s.RollbackAll(True)
-            Throw
         Finally
-            s.RowCount = savedCount : s.LastIdentity = savedIdentity : s.NoCount = savedNoCount
+            s.Exec("DROP TABLE IF EXISTS temp.inserted")
+            s.Exec("DROP TABLE IF EXISTS temp.deleted")
+            If depth > 0 Then
+                s.Exec($"ALTER TABLE temp.""inserted~{depth}"" RENAME TO inserted")
+                s.Exec($"ALTER TABLE temp.""deleted~{depth}"" RENAME TO deleted")
+            End If
+            s.RowCount = count : s.LastIdentity = identity
         End Try
     End Sub
 
-    ''' <summary>@@PROCID: the running trigger's object id, 0 outside a trigger.</summary>
-    Public Function ProcId(s As Session) As Long
-        Dim stack = StackOf(s)
-        Return If(stack.Count = 0, 0L, Catalog.ObjectId(stack.Last().Name))
+    ''' <summary>The columns an UPDATE's SET list names (UPDATE(col) inside its triggers).</summary>
+    Public Function SetColumns(t As List(Of Token), verbIdx As Integer) As HashSet(Of String)
+        Dim cols As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim setIdx = Interpreter.FindTop(t, verbIdx, Function(x) x.IsWord("SET"))
+        Dim endIdx = Interpreter.FindTop(t, setIdx + 1, Function(x) x.IsWord("FROM", "WHERE", "OUTPUT") OrElse x.IsOp(";"))
+        For Each item In SplitCommas(t, setIdx + 1, If(endIdx < 0, t.Count, endIdx))
+            Dim eq = item.FindIndex(Function(x) x.Kind = TokKind.Op AndAlso x.Text.EndsWith("="))
+            If eq > 0 AndAlso item(eq - 1).Kind <> TokKind.Var Then cols.Add(item(eq - 1).Text)
+        Next
+        Return cols
     End Function
 
-    ''' <summary>SQLite text for TRIGGER_NESTLEVEL, UPDATE(column) and COLUMNS_UPDATED(); Nothing for other functions.</summary>
-    Public Function FuncSql(s As Session, n As Node, arg As Func(Of Integer, String)) As String
-        Dim stack = StackOf(s)
-        Dim current = If(stack.Count = 0, Nothing, stack.Last().F)
-        Select Case n.Text
-            Case "TRIGGER_NESTLEVEL"
-                If n.Args.Count = 0 Then Return stack.Count.ToString()
-                Dim counts = stack.GroupBy(Function(x) Catalog.ObjectId(x.Name)).ToList()
-                If counts.Count = 0 Then Return "0"
-                Return $"(CASE {arg(0)} {String.Join(" ", counts.Select(Function(g) $"WHEN {g.Key} THEN {g.Count()}"))} ELSE 0 END)"
-            Case "UPDATE"
-                If current Is Nothing OrElse n.Args.Count <> 1 Then Return "0"
-                Dim a = n.Args(0)
-                Dim col = If(a.Parts.Count > 0, a.Parts.Last().Text, a.Text)
-                Return If(current.Updated Is Nothing OrElse current.Updated.Contains(col), "1", "0")
-            Case "COLUMNS_UPDATED"
-                If current Is Nothing Then Return "NULL"
-                Dim bytes = New Byte((current.Columns.Count + 7) \ 8 - 1) {}
-                For Each c In current.Columns
-                    Dim id = CInt(c(0))
-                    If current.Updated Is Nothing OrElse current.Updated.Contains(CStr(c(1))) Then bytes(id \ 8) = bytes(id \ 8) Or CByte(1 << (id Mod 8))
-                Next
-                Return "X'" & Convert.ToHexString(bytes) & "'"
-        End Select
-        Return Nothing
+    ''' <summary>UPDATE(col) inside a trigger: 1 when its statement set the column (every column for an INSERT).</summary>
+    Public Function ColumnUpdated(s As Session, col As String) As String
+        Dim f = s.TriggerStack.LastOrDefault()
+        Return If(f IsNot Nothing AndAlso (f.Updated Is Nothing OrElse f.Updated.Contains(col)), "1", "0")
+    End Function
+
+    ''' <summary>COLUMNS_UPDATED(): a bit per column_id, set for the columns ColumnUpdated names.</summary>
+    Public Function ColumnsUpdated(s As Session) As String
+        Dim f = s.TriggerStack.LastOrDefault()
+        If f Is Nothing Then Return "NULL"
+        Dim ti = Catalog.GetTable(s.Cn, s.DbPath, f.Table)
+        Dim bits = New Byte((ti.Columns.Count - 1) \ 8) {}
+        For Each c In ti.Columns.Where(Function(x) f.Updated Is Nothing OrElse f.Updated.Contains(x.Name))
+            bits((c.Ordinal - 1) \ 8) = bits((c.Ordinal - 1) \ 8) Or CByte(1 << ((c.Ordinal - 1) Mod 8))
+        Next
+        Return "X'" & Convert.ToHexString(bits) & "'"
+    End Function
+
+    ''' <summary>TRIGGER_NESTLEVEL([object_id]): how many triggers (of that one) are running.</summary>
+    Public Function NestLevel(s As Session, a As Object()) As Object
+        If a.Length = 0 OrElse Values.IsNull(a(0)) Then Return CLng(s.TriggerStack.Count)
+        Return CLng(s.TriggerStack.LongCount(Function(f) Catalog.ObjectId(f.Name) = Values.ToLong(a(0))))
+    End Function
+
+    Public Function ProcId(s As Session) As String
+        Return If(s.TriggerStack.Count = 0, "0", Catalog.ObjectId(s.TriggerStack.Last().Name).ToString())
+    End Function
+
+    ''' <summary>DISABLE / ENABLE TRIGGER name[, ...] | ALL ON table; inside a transaction a rollback switches back.</summary>
+    Public Sub SetEnabled(s As Session, toks As List(Of Token))
+        Dim onIdx = Interpreter.FindTop(toks, 2, Function(x) x.IsWord("ON"))
+        Dim names = SplitCommas(toks, 2, If(onIdx < 0, toks.Count, onIdx)).Select(Function(item) item.Last().Text).ToList()
+        If names.Count = 1 AndAlso names(0).Equals("ALL", StringComparison.OrdinalIgnoreCase) AndAlso onIdx > 0 Then
+            names = Catalog.Rows(s.Cn, $"SELECT name FROM {Catalog.MetaTable} WHERE kind = 'module' AND col = 'TR' AND tbl = $1", Ddl.NameParts(toks, onIdx + 1).Last().Text).Select(Function(r) CStr(r(0))).ToList()
+        End If
+        For Each name In names
+            Dim was = RowChanges.ReadRows(s.Cn, $"SELECT rowid, * FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = {StrLit(name)}")
+            Catalog.Exec(s.Cn, $"DELETE FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = $1", name)
+            If toks(0).IsWord("DISABLE") Then Catalog.Exec(s.Cn, $"INSERT INTO {Catalog.MetaTable}(kind, name) VALUES ('disabled', $1)", name)
+            If s.TranCount = 0 Then Continue For
+            For Each r In was.Item2
+                s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "D"c, .OldRowid = r(0), .Names = was.Item1.Skip(1).ToArray(), .Values = r.Skip(1).ToArray()})
+            Next
+            If toks(0).IsWord("DISABLE") Then s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "I"c, .NewRowid = Catalog.Scalar(s.Cn, "SELECT last_insert_rowid()")})
+        Next
+    End Sub
+
+    Public Function IsDisabled(s As Session, name As String) As Boolean
+        Return Catalog.Scalar(s.Cn, $"SELECT 1 FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = $1", name) IsNot Nothing
     End Function
 End Module
