@@ -31,7 +31,7 @@ Public Module SmsLocalIntegration
         MobileLinkDeviceIntegration.ResolveSmsRoute(deviceId, simSlot)
         Using con As New SqlConnection(ModCS.cs)
             con.Open()
-            Using cmd As New SqlCommand("INSERT INTO dbo.LocalSmsOutbox(PhoneNumber,MessageText,CustomerCode,CustomerName,InvoiceNo,RequestedBy,SimSlot,TargetDeviceId) VALUES(@Phone,@Message,@Code,@Name,@Invoice,@By,@Sim,@Device); SELECT CAST(SCOPE_IDENTITY() AS INT);", con)
+            Using cmd As New SqlCommand("INSERT INTO dbo.LocalSmsOutbox(PhoneNumber,MessageText,CustomerCode,CustomerName,InvoiceNo,RequestedBy,Status,SimSlot,TargetDeviceId) VALUES(@Phone,@Message,@Code,@Name,@Invoice,@By,N'Pending',@Sim,@Device); SELECT CAST(SCOPE_IDENTITY() AS INT);", con)
                 cmd.Parameters.AddWithValue("@Phone", If(phone, "").Trim())
                 cmd.Parameters.AddWithValue("@Message", If(message, "").Trim())
                 cmd.Parameters.AddWithValue("@Code", If(customerCode, "").Trim())

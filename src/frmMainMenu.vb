@@ -67,7 +67,8 @@ Public Class frmMainMenu
     ''' <summary>
     ''' The work that runs for as long as the main menu is open: automatic backup, the stock file
     ''' for Talabat, the ERP cloud link, branch synchronisation, the market price ticker and the
-    ''' warning about an old backup. Each decides from its own settings whether to act.
+    ''' warning about an old backup; each decides from its own settings whether to act. The caller-ID
+    ''' listener waits for the calls and SMS polls of the pharmacy's phone.
     ''' </summary>
     Private Sub StartBackgroundServices()
         Dim connectionString As String = cs
@@ -79,6 +80,7 @@ Public Class frmMainMenu
         Controls.Add(New MarketPriceTicker With {.Dock = DockStyle.Bottom})
         DockPanel1.BringToFront()
         ShowBackupWarningIfOverdue(connectionString)
+        CallerIdIntegration.Start()
     End Sub
 
     Private Async Sub BranchSyncTimer_Tick(sender As Object, e As EventArgs)
@@ -104,6 +106,7 @@ Public Class frmMainMenu
     Private Sub frmMainMenu_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         _clock.Stop()
         _branchSyncTimer.Stop()
+        CallerIdIntegration.StopListening()
     End Sub
 
     Private Sub التفعيلToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles التفعيلToolStripMenuItem.Click

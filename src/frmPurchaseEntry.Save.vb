@@ -244,7 +244,10 @@ Partial Public Class frmPurchaseEntry
     Private Sub RunAfterSaveSteps(stockId As Integer, invoiceNo As String, userId As String)
         Dim steps As New List(Of KeyValuePair(Of String, Action)) From {
             New KeyValuePair(Of String, Action)("كشكول النواقص", Sub() ShortageNotebookHelper.ReceivePurchaseIntoShortageNotebook(cs, stockId, userId, invoiceNo)),
-            New KeyValuePair(Of String, Action)("طلبات العملاء", Sub() CustomerRequestHelper.MarkCustomerRequestsArrivedForPurchase(cs, stockId, userId)),
+            New KeyValuePair(Of String, Action)("طلبات العملاء", Sub()
+                                                                    Dim arrived = CustomerRequestHelper.MarkCustomerRequestsArrivedForPurchase(cs, stockId, userId)
+                                                                    Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault()?.ShowArrivedCustomerRequests(arrived)
+                                                                End Sub),
             New KeyValuePair(Of String, Action)("مزامنة الفروع", Sub() BranchOperationalSyncHelper.TryQueueBranchDocument(cs, BranchOperationalSyncHelper.BranchDocumentKind.Purchase, stockId))}
         For Each stepItem In steps
             Try

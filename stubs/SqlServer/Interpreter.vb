@@ -302,7 +302,7 @@ Public Class Interpreter
 
     Private Sub DoDml(input As List(Of Token), verb As String)
         Dim rwr As New Rewriter(s)
-        Dim toks = rwr.Clean(input)
+        Dim toks = CteUpdate.Inline(rwr.Clean(input))
         Dim verbIdx = FindTop(toks, 0, Function(x) x.IsWord(verb))
         ' OUTPUT clause -> RETURNING (and OUTPUT ... INTO target)
         Dim outIdx = FindTop(toks, verbIdx, Function(x) x.IsWord("OUTPUT"))

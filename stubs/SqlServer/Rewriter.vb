@@ -86,6 +86,7 @@ Public Class Rewriter
         End While
         ApplyStar.Expand(t, s)
         Applies.Rewrite(t)
+        ValuesRows.Rewrite(t)
         ValuesAlias.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
