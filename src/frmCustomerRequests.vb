@@ -5,7 +5,7 @@ Imports System.Data.SqlClient
 ''' arrived, notified, delivered, cancelled), customer, phone or product. From here a request is
 ''' registered or edited (frmCustomerRequestEntry), a deposit is taken, customers are told on
 ''' WhatsApp or marked as told by phone, requests are delivered, turned into a sales invoice or
-''' cancelled, and each request's history is shown.
+''' cancelled, each request's history is shown, and the requests' settings are kept.
 ''' </summary>
 Public Class frmCustomerRequests
     Inherits Form
@@ -29,6 +29,7 @@ Public Class frmCustomerRequests
     Friend ReadOnly btnInvoice As New Button With {.Text = "فاتورة بيع"}
     Friend ReadOnly btnCancel As New Button With {.Text = "إلغاء الطلب"}
     Friend ReadOnly btnHistory As New Button With {.Text = "سجل الطلب"}
+    Friend ReadOnly btnSettings As New Button With {.Text = "إعدادات الطلبات"}
     Friend ReadOnly lblStatus As New Label With {.Dock = DockStyle.Bottom, .Height = 26, .TextAlign = ContentAlignment.MiddleRight}
     Private _productId As Integer?
 
@@ -45,7 +46,7 @@ Public Class frmCustomerRequests
         filters.Controls.AddRange({New Label With {.Text = "الحالة", .AutoSize = True}, cmbStatus, New Label With {.Text = "بحث", .AutoSize = True}, txtSearch,
                                    New Label With {.Text = "الصنف", .AutoSize = True}, txtProduct, btnProduct, btnClearProduct, btnRefresh})
         Dim actions As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .Height = 44, .Padding = New Padding(4)}
-        actions.Controls.AddRange({btnNew, btnEdit, numDeposit, btnDeposit, btnNotify, btnNotified, btnDelivered, btnInvoice, btnCancel, btnHistory})
+        actions.Controls.AddRange({btnNew, btnEdit, numDeposit, btnDeposit, btnNotify, btnNotified, btnDelivered, btnInvoice, btnCancel, btnHistory, btnSettings})
         For Each b As Button In filters.Controls.OfType(Of Button)().Concat(actions.Controls.OfType(Of Button)())
             b.AutoSize = True
         Next
@@ -69,6 +70,7 @@ Public Class frmCustomerRequests
         AddHandler btnInvoice.Click, AddressOf btnInvoice_Click
         AddHandler btnCancel.Click, AddressOf btnCancel_Click
         AddHandler btnHistory.Click, AddressOf btnHistory_Click
+        AddHandler btnSettings.Click, Sub() ShowSettings()
         AddHandler Load, Sub() If CustomerRequestHelper.EnsureCustomerRequestSchema(cs) Then LoadRequests()
     End Sub
 
@@ -271,6 +273,46 @@ Public Class frmCustomerRequests
             history.LoadHistory(CInt(row("ID")), CStr(row("CustomerName")) & " — " & CStr(row("ProductName")))
             history.ShowDialog(Me)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' The requests' settings: the days before a reminder and before an arrived request lapses, the
+    ''' shortage notebook, the arrival notice (shown here, sent by itself, its text and the words
+    ''' that confirm it) and what a sale of a missing item offers.
+    ''' </summary>
+    Private Sub ShowSettings()
+        Dim mode = CustomerRequestHelper.GetCustomerRequestArrivalMode(cs)
+        Dim reminder As New NumericUpDown With {.Maximum = 365D, .Value = Math.Min(365, CustomerRequestHelper.GetCustomerRequestReminderDays(cs))}
+        Dim expire As New NumericUpDown With {.Maximum = 365D, .Value = Math.Min(365, CustomerRequestHelper.GetCustomerRequestExpireDays(cs))}
+        Dim toShortage As New CheckBox With {.Text = "الصنف المطلوب يتضاف لكشكول النواقص", .AutoSize = True, .Checked = CustomerRequestHelper.GetCustomerRequestAddToShortage(cs)}
+        Dim showMessage As New CheckBox With {.Text = "تنبيه عند وصول طلب", .AutoSize = True, .Checked = CustomerRequestHelper.ArrivalModeShowsMessage(mode)}
+        Dim autoSend As New CheckBox With {.Text = "إبلاغ العميل بالوصول تلقائيًا", .AutoSize = True, .Checked = CustomerRequestHelper.ArrivalModeAutoSends(mode)}
+        Dim shortage As New ComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList}
+        shortage.Items.AddRange({"سؤال", "فتح الكشكول مباشرة", "مقفول"})
+        shortage.SelectedIndex = CustomerRequestHelper.GetCustomerRequestShortageMode(cs)
+        Dim template As New TextBox With {.Multiline = True, .Height = 130, .Text = CustomerRequestHelper.GetCustomerRequestArrivalTemplate(cs)}
+        Dim words As New TextBox With {.Text = CustomerRequestHelper.GetCustomerRequestConfirmWords(cs)}
+        Using dialog As New Form With {.Text = btnSettings.Text, .RightToLeft = RightToLeft.Yes, .RightToLeftLayout = True, .StartPosition = FormStartPosition.CenterParent, .ClientSize = New Size(620, 430), .Font = Font}
+            Dim fields As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .Padding = New Padding(8)}
+            Dim captions As String() = {"تذكير العميل بعد (يوم)", "إلغاء الطلب الواصل بعد (يوم)", "", "", "", "بيع صنف ناقص", "رسالة الوصول (" & CustomerRequestHelper.ArrivalTemplateVariables & ")", "كلمات التأكيد"}
+            Dim boxes As Control() = {reminder, expire, toShortage, showMessage, autoSend, shortage, template, words}
+            For i As Integer = 0 To boxes.Length - 1
+                fields.Controls.Add(New Label With {.Text = captions(i), .AutoSize = True})
+                boxes(i).Dock = DockStyle.Fill
+                fields.Controls.Add(boxes(i))
+            Next
+            Dim ok As New Button With {.Text = "حفظ", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
+            dialog.Controls.AddRange({fields, ok})
+            dialog.AcceptButton = ok
+            If dialog.ShowDialog(Me) <> DialogResult.OK Then Return
+        End Using
+        CustomerRequestHelper.SetCustomerRequestReminderDays(cs, CInt(reminder.Value))
+        CustomerRequestHelper.SetCustomerRequestExpireDays(cs, CInt(expire.Value))
+        CustomerRequestHelper.SetCustomerRequestAddToShortage(cs, toShortage.Checked)
+        CustomerRequestHelper.SetCustomerRequestArrivalMode(cs, CustomerRequestHelper.ArrivalModeFromOptions(showMessage.Checked, autoSend.Checked))
+        CustomerRequestHelper.SetCustomerRequestShortageMode(cs, shortage.SelectedIndex)
+        CustomerRequestHelper.SetCustomerRequestArrivalTemplate(cs, template.Text)
+        CustomerRequestHelper.SetCustomerRequestConfirmWords(cs, words.Text)
     End Sub
 
 End Class

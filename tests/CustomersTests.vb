@@ -185,6 +185,15 @@ Public Class CustomersTests
             list.cmsCustomerActions.Items("mnuCustomerLedger").PerformClick()
         End Using
         Assert.Equal(120D, CDec(statement.Rows.Cast(Of DataRow)().Last()("RunningBalance")))
+
+        Dim added = Unique("سامي جديد ")
+        Using New ModalDriver(Of frmCustomer)(Sub(card)
+                                                  card.txtCustomerName.Text = added
+                                                  card.btnSave.PerformClick()
+                                              End Sub)
+            list.btnAddCustomer.PerformClick()
+        End Using
+        Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.Customer WHERE RTRIM([Name])=@p0", added)))
     End Sub
 
     ' J-B02: the customer card from the menu saves a customer with a credit opening balance; the
@@ -676,6 +685,31 @@ Public Class CustomersTests
         Dim sale = Application.OpenForms.OfType(Of frmPOS)().Single()
         Assert.Equal(customer, sale.txtCustomerID.Text)
         Assert.Equal({product.Item1}, Rows(sale.DataGridView1, "colCode").Where(Function(c) c <> ""))
+    End Sub
+
+    ' The requests' settings from the requests screen: with 3 days before an arrived request
+    ' lapses, the menu's upkeep cancels one that arrived 5 days ago, unless it has a deposit.
+    <Fact>
+    Public Sub UpkeepCancelsArrivedRequestsPastTheSetDaysUnlessHeldByADeposit()
+        Dim product = NewProduct("مسكن")
+        Dim plain = NewRequest("", Unique("زياد "), product, "مسكن", 1D)
+        Dim held = NewRequest("", Unique("ليلى "), product, "مسكن", 1D)
+        _fx.Exec("UPDATE dbo.CustomerRequest SET Status=1, ArrivedAt=DATEADD(DAY,-5,GETDATE()), DepositAmount=CASE WHEN ID=@p1 THEN 20 ELSE 0 END WHERE ID IN (@p0,@p1)", plain, held)
+        Dim menu = OpenMenu()
+        Dim requests = StockFixture.Click(Of frmCustomerRequests)(menu, "CustomerRequestsToolStripMenuItem")
+        Using WhenShown(Function(f) f.Text = requests.btnSettings.Text,
+                        Sub(settings)
+                            Dim numbers = settings.Controls(0).Controls.OfType(Of NumericUpDown)().ToList()
+                            numbers(0).Value = 0D
+                            numbers(1).Value = 3D
+                            settings.AcceptButton.PerformClick()
+                        End Sub)
+            requests.btnSettings.PerformClick()
+        End Using
+        Assert.Equal(3, CustomerRequestHelper.GetCustomerRequestExpireDays(_fx.Cs))
+        StockFixture.Invoke(menu, "_customerRequestsTimer_Tick", Nothing, EventArgs.Empty)
+        MessageBoxAnswers.Pump(Function() CInt(_fx.Scalar("SELECT Status FROM dbo.CustomerRequest WHERE ID=@p0", plain)) = CustomerRequestHelper.RequestCancelled)
+        Assert.Equal(CustomerRequestHelper.RequestArrived, CInt(_fx.Scalar("SELECT Status FROM dbo.CustomerRequest WHERE ID=@p0", held)))
     End Sub
 #End Region
 
