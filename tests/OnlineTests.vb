@@ -21,6 +21,8 @@ Public Class OnlineFixture
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
         ProductUnitHelper.EnsureProductUnitSchema()
+        ' A fresh install has sent no online order yet.
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "aumet_order_tracking_history.json"))
         Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
@@ -59,8 +61,33 @@ Public Class OnlineFixture
              "VALUES (@p0, @p1, 0, 0, 0, @p2, 0, 0, 0, 0, 0, 0, 1, @p2)", id, productId, qty)
     End Sub
 
+    Private _market As Process
+    Private _marketUrl As String
+
+    ''' <summary>The marketplace stand-in (stubs/AumetMarketplace) on a free port, on a copy of its sample data.</summary>
+    Public Function MarketplaceUrl() As String
+        If _market IsNot Nothing Then Return _marketUrl
+        Dim root = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(root, "stubs"))
+            root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Dim data = Path.Combine(Path.GetTempPath(), "marketplace-" & Guid.NewGuid().ToString("N") & ".json")
+        File.Copy(Path.Combine(root, "stubs", "AumetMarketplace", "marketplace.json"), data)
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Dim exe = Path.Combine(root, "stubs", "AumetMarketplace", "bin", "Release", "net48", "AumetMarketplaceStandIn.exe")
+        _market = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --data """ & data & """ --port " & port) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        _market.StandardOutput.ReadLine()
+        _marketUrl = "http://127.0.0.1:" & port
+        Return _marketUrl
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         StockFixture.CloseAll()
+        If _market IsNot Nothing Then _market.Kill()
     End Sub
 End Class
 
@@ -94,6 +121,17 @@ Public Class OnlineTests
         Return screen
     End Function
 
+    ''' <summary>Acts on the dialog T that open shows, as a user would. Mono may fail to dispose a
+    ''' grid whose selected rows were cleared; the dialog is gone all the same.</summary>
+    Private Shared Sub WithDialog(Of T As Form)(act As Action(Of T), open As Action)
+        Dim driver As New ModalDriver(Of T)(act)
+        open()
+        Try
+            driver.Dispose()
+        Catch ex As InvalidOperationException
+        End Try
+    End Sub
+
     Private Shared Function TickRow(screen As frmSalesBasedReorder, code As String) As DataGridViewRow
         Dim row = screen.dgvReorder.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colProductCode").Value) = code)
         row.Cells("colSelect").Value = True
@@ -120,6 +158,56 @@ Public Class OnlineTests
             Assert.Contains("تمت إضافة 1 صنف إلى كشكول النواقص.", answers.Texts)
         End Using
         Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
+    End Sub
+
+    ' J-D05: the ticked reorder item sent as a bulk order: login and profile, the pharmacy's
+    ' distributors, the order to the chosen one, and its tracking row with the redirect URL.
+    <Fact>
+    Public Sub OnlineOrderLogsInLoadsDistributorsAndTracksTheSentOrder()
+        Dim pid = _fx.AddProduct("OO1", "Panadol 500mg 24 tab", "6221234567890", 30D, 40D, 0D)
+        _fx.AddSale(pid, 9, 2)
+        Dim url = _fx.MarketplaceUrl()
+        Dim profile = "", tracking = "", distributors As New List(Of String)
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("OO1")
+            TickRow(screen, "OO1")
+            WithDialog(Of frmAumetOnlineOrder)(
+                Sub(dlg)
+                    dlg.txtBaseUrl.Text = url
+                    dlg.txtMobile.Text = "01000000001"
+                    dlg.txtPassword.Text = "pharmacy-pass"
+                    dlg.btnConnectApi.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    profile = dlg.txtPharmacyName.Text & "|" & dlg.lblPharmacyIdValue.Text
+                    dlg.tabMain.SelectedTab = dlg.tabDistributors
+                    dlg.btnLoadDistributors.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    For Each r As DataGridViewRow In dlg.dgvDistributors.Rows
+                        distributors.Add(CStr(r.Cells("colDistributorName").Value))
+                        r.Cells("colSelectDistributor").Value = CStr(r.Cells("colDistributorId").Value) = "12"
+                    Next
+                    dlg.tabMain.SelectedTab = dlg.tabOrderStatus
+                    dlg.btnSendOrder.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    tracking = dlg.txtTrackingUrl.Text
+
+                    dlg.Close()
+                End Sub, Sub() StockFixture.Invoke(screen, "OpenAumetBulkOrder", Nothing, EventArgs.Empty))
+            Assert.Contains("تم إرسال الطلب أون لاين بنجاح.", answers.Texts)
+        End Using
+        Assert.Equal("Sample Pharmacy|501", profile)
+        Assert.Equal({"Delta Pharma", "Nile Drug Store"}, distributors.ToArray())
+        Assert.Matches("^" & url & "/pharmacy/bulk-order\?bulk_order_id=\d+$", tracking)
+        Dim sent = AumetOnlineOrderService.LoadOrderTrackingHistory().First()
+        Assert.Equal(tracking, sent.RedirectUrl)
+        Assert.Equal("Nile Drug Store", sent.SupplierNames)
+        ' 9 sold in 30 days cover 15 days with 4.5, ordered as 5 boxes at the card's cost of 30.
+        Assert.Equal(150D, sent.EstimatedTotal.Value)
+        Dim settings = AumetOnlineOrderService.LoadSettings()
+        Dim line = Assert.Single(Task.Run(Async Function() Await AumetOnlineOrderService.GetBulkOrderItemsAsync(
+            settings, 501, CInt(sent.BulkOrderId), Await AumetOnlineOrderService.LoginAsync(settings))).Result)
+        Assert.Equal("Nile Drug Store", line.SellerName)
+        Assert.Equal(5D, line.Quantity)
     End Sub
 #End Region
 

@@ -7,6 +7,7 @@ export DOTNET_CLI_TELEMETRY_OPTOUT=1 DOTNET_NOLOGO=1 DOTNET_CLI_USE_MSBUILD_SERV
 dotnet build -c Release tests/SalesandInventorySystem.Tests.vbproj -nologo -v q -clp:NoSummary || exit 1
 dotnet build -c Release stubs/SqlServer/SqlServerStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
 dotnet build -c Release stubs/LammaService/LammaService.vbproj -nologo -v q -clp:NoSummary || exit 1
+dotnet build -c Release stubs/AumetMarketplace/AumetMarketplaceStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
 
 # The SQL Server stand-in, on a free loopback port with a fresh data folder; the tests find it
 # through SQL_STANDIN_PORT and reach it through the program's own settings.

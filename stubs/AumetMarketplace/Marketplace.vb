@@ -85,7 +85,7 @@ Public Class Marketplace
         Dim pharmacyId = CInt(account("pharmacy_id"))
         Select Case True
             Case path = "/api/auth/me"
-                Return New JObject From {{"data", New JObject From {{"name", account("owner")}, {"mobile", account("mobile")},
+                Return New JObject From {{"data", New JObject From {{"pharmacy_name", account("pharmacy_name")}, {"name", account("owner")}, {"mobile", account("mobile")},
                     {"entity", New JObject From {{"id", pharmacyId}, {"name", account("pharmacy_name")}, {"serial", account("serial")}, {"type", "pharmacy"}}}}}}
             Case parts.Length = 4 AndAlso parts(1) = "entity" AndAlso parts(3) = "all-distributors"
                 If CInt(parts(2)) <> pharmacyId Then Return Fail(status, 404, "No query results for model [App\Models\Entity] " & parts(2))
