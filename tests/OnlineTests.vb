@@ -85,6 +85,34 @@ Public Class OnlineFixture
         Return _marketUrl
     End Function
 
+    ''' <summary>The pharmacy's marketplace login, as the online order screen saves it.</summary>
+    Public Function MarketSettings() As AumetOnlineOrderSettings
+        Dim settings As New AumetOnlineOrderSettings With {.BaseUrl = MarketplaceUrl(), .Mobile = "01000000001", .Password = "pharmacy-pass", .PharmacyId = 501}
+        AumetOnlineOrderService.SaveSettings(settings)
+        Return settings
+    End Function
+
+    ''' <summary>A bulk order of one catalogue product sent to one distributor and placed there;
+    ''' returns the pharmacy order it became.</summary>
+    Public Function PlaceMarketOrder(nameEn As String, barcode As String, qty As Decimal, distributorId As Integer) As Integer
+        Dim settings = MarketSettings()
+        Return Task.Run(Async Function()
+                            Dim token = Await AumetOnlineOrderService.LoginAsync(settings)
+                            Dim line As New AumetBulkOrderProductInfo With {.ProductNameEn = nameEn, .ProductNameAr = nameEn, .Barcode = barcode, .RequiredQty = qty}
+                            Dim sent = Await AumetOnlineOrderService.SubmitBulkOrderAsync(settings, New List(Of AumetBulkOrderProductInfo) From {line}, 501, New List(Of Integer) From {distributorId}, token)
+                            Dim bulkId = CInt(AumetOnlineOrderService.BuildOrderTrackingEntry(sent, 501, 1, 1).BulkOrderId)
+                            Dim item = (Await AumetOnlineOrderService.GetBulkOrderItemsAsync(settings, 501, bulkId, token)).Single()
+                            Dim placed = Await AumetOnlineOrderService.PlaceBulkOrderAsync(settings, item.ItemId, token)
+                            Return CInt(JObject.Parse(placed.RawJson)("data")("id"))
+                        End Function).Result
+    End Function
+
+    Public Function AddSupplier(name As String) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(ID),0)+1 FROM dbo.Supplier"))
+        Exec("INSERT INTO dbo.Supplier (ID, SupplierID, Name, Address, ContactNo) VALUES (@p0, @p1, @p2, N'', N'01000000000')", id, "SUP" & id, name)
+        Return id
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         StockFixture.CloseAll()
         If _market IsNot Nothing Then _market.Kill()
@@ -131,6 +159,33 @@ Public Class OnlineTests
         Catch ex As InvalidOperationException
         End Try
     End Sub
+
+    Private Shared Function ButtonOf(root As Control, caption As String) As Button
+        For Each c As Control In root.Controls
+            If TypeOf c Is Button AndAlso c.Text = caption Then Return CType(c, Button)
+            Dim inner = ButtonOf(c, caption)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The marketplace order received from the purchase orders history: its lines with
+    ''' the given expiry, converted to a purchase invoice, which is returned.</summary>
+    Private Shared Function ReceiveMarketOrder(orderId As Integer, expiry As String) As frmPurchaseEntry
+        Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
+        ButtonOf(history, "استلام طلبات أوميت").PerformClick()
+        Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
+        Dim orders = StockFixture.Field(Of DataGridView)(receive, "gridOrders")
+        Dim lines = StockFixture.Field(Of DataGridView)(receive, "gridLines")
+        MessageBoxAnswers.Pump(Function() orders.Rows.Cast(Of DataGridViewRow)().Any(Function(r) CInt(r.Cells("colId").Value) = orderId))
+        orders.CurrentCell = orders.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("colId").Value) = orderId).Cells("colSeller")
+        MessageBoxAnswers.Pump(Function() lines.Rows.Count > 0 AndAlso Not StockFixture.Field(Of Boolean)(receive, "loadingDetails"))
+        For Each row As DataGridViewRow In lines.Rows
+            row.Cells("colExpiry").Value = expiry
+        Next
+        ButtonOf(receive, "تحويل لفاتورة شراء").PerformClick()
+        Return PurchaseEntryManager.GetActivePurchaseEntry()
+    End Function
 
     Private Shared Function TickRow(screen As frmSalesBasedReorder, code As String) As DataGridViewRow
         Dim row = screen.dgvReorder.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colProductCode").Value) = code)
@@ -208,6 +263,29 @@ Public Class OnlineTests
             settings, 501, CInt(sent.BulkOrderId), Await AumetOnlineOrderService.LoginAsync(settings))).Result)
         Assert.Equal("Nile Drug Store", line.SellerName)
         Assert.Equal(5D, line.Quantity)
+    End Sub
+
+    ' J-D07: a placed marketplace order received from the purchase orders history: the product
+    ' found by its barcode, the distributor's supplier suggested by name and linked, the receipt
+    ' recorded and a purchase invoice opened with the lines at the order's price.
+    <Fact>
+    Public Sub ReceivedMarketOrderOpensAPurchaseInvoiceForTheLinkedSupplier()
+        Dim pid = _fx.AddProduct("AUG1", "Augmentin 1g", "6221000000014", 100D, 130D, 0D)
+        Dim supplier = _fx.AddSupplier("Delta Pharma")
+        Dim orderId = _fx.PlaceMarketOrder("Augmentin 1g 14 tab", "6221000000014", 6D, 9)
+        Dim invoice As frmPurchaseEntry
+        Using answers As New MessageBoxAnswers()
+            invoice = ReceiveMarketOrder(orderId, "3/2028")
+            Assert.Contains(answers.Texts, Function(t) t.StartsWith("هتتفتح فاتورة شراء على ""Delta Pharma"" فيها 1 صنف."))
+        End Using
+        Dim line = invoice.ReadLine(Assert.Single(invoice.DataGridView1.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow)))
+        Assert.Equal(pid, line.ProductId)
+        Assert.Equal(6D, line.Qty)
+        Assert.Equal(110D, line.Price)
+        Assert.Equal("03/2028", line.ExpiryText)
+        Assert.Equal(supplier, CInt(_fx.Scalar("SELECT SupplierID FROM dbo.FenvizoSupplierPlatformLink WHERE Platform='aumet' AND ExternalKey='id:9'")))
+        Dim lines = JArray.Parse(CStr(_fx.Scalar("SELECT LinesJson FROM dbo.FenvizoPlatformReceipt WHERE Platform='aumet' AND OrderKey=@p0", orderId.ToString())))
+        Assert.Equal(6D, CDec(lines(0)("ReceivedQty")))
     End Sub
 #End Region
 

@@ -137,7 +137,7 @@ Public Class Marketplace
             Dim itemId = CInt(bulk("id")) * 1000 + items.Count + 1
             Dim placed = data("orders").Any(Function(o) CInt(o("bulk_item_id")) = itemId)
             items.Add(New JObject From {{"id", itemId}, {"product_name_ar", line("product_name_ar")}, {"product_name_en", line("product_name_en")}, {"quantity", line("quantity")},
-                {"seller", New JObject From {{"name", If(distributor Is Nothing, "", CStr(distributor("name")))}}},
+                {"seller", New JObject From {{"id", If(distributor Is Nothing, 0, CInt(distributor("id")))}, {"name", If(distributor Is Nothing, "", CStr(distributor("name")))}}},
                 {"status", If(offer Is Nothing, "unavailable", If(placed, "placed", "linked"))}, {"offer", offer}, {"item_code", line("item_code")}})
         Next
         Return items
@@ -153,10 +153,11 @@ Public Class Marketplace
         If item Is Nothing OrElse item("offer").Type = JTokenType.Null Then Return Fail(status, 422, "Item can't be ordered")
         If CStr(item("status")) = "placed" Then Return Fail(status, 422, "Already placed")
         Dim qty = CDec(item("quantity")), price = CDec(item("offer")("best_price"))
+        Dim product = data("products").FirstOrDefault(Function(p) p("offers").Any(Function(o) CStr(o("id")) = CStr(item("offer")("id"))))
         Dim order As New JObject From {{"id", data("orders").Count() + 7001}, {"bulk_item_id", itemId}, {"status", "pending"}, {"created_at", Now.ToString("yyyy-MM-dd HH:mm:ss")},
             {"seller", item("seller")}, {"total", qty * price},
             {"items", New JArray(New JObject From {{"id", itemId}, {"item_code", item("item_code")}, {"product_name_ar", item("product_name_ar")}, {"product_name_en", item("product_name_en")},
-                {"quantity", qty}, {"unit_price", price}, {"barcode", FindProduct(New JObject From {{"product_name_en", item("product_name_en")}})?("barcode")}})}}
+                {"product_id", product("id")}, {"quantity", qty}, {"unit_price", price}, {"barcode", product("barcode")}})}}
         data("orders").Value(Of JArray).Add(order)
         Save()
         Return New JObject From {{"data", order}}
