@@ -171,7 +171,7 @@ Public Class OnlineTests
 
     ''' <summary>The marketplace order received from the purchase orders history: its lines with
     ''' the given expiry, converted to a purchase invoice, which is returned.</summary>
-    Private Shared Function ReceiveMarketOrder(orderId As Integer, expiry As String) As frmPurchaseEntry
+    Private Shared Function ReceiveMarketOrder(orderId As Integer, expiry As String, Optional edit As Action(Of DataGridViewRow) = Nothing) As frmPurchaseEntry
         Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
         ButtonOf(history, "استلام طلبات أوميت").PerformClick()
         Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
@@ -182,8 +182,11 @@ Public Class OnlineTests
         MessageBoxAnswers.Pump(Function() lines.Rows.Count > 0 AndAlso Not StockFixture.Field(Of Boolean)(receive, "loadingDetails"))
         For Each row As DataGridViewRow In lines.Rows
             row.Cells("colExpiry").Value = expiry
+            edit?.Invoke(row)
         Next
         ButtonOf(receive, "تحويل لفاتورة شراء").PerformClick()
+        receive.Close()
+        history.Close()
         Return PurchaseEntryManager.GetActivePurchaseEntry()
     End Function
 
@@ -286,6 +289,37 @@ Public Class OnlineTests
         Assert.Equal(supplier, CInt(_fx.Scalar("SELECT SupplierID FROM dbo.FenvizoSupplierPlatformLink WHERE Platform='aumet' AND ExternalKey='id:9'")))
         Dim lines = JArray.Parse(CStr(_fx.Scalar("SELECT LinesJson FROM dbo.FenvizoPlatformReceipt WHERE Platform='aumet' AND OrderKey=@p0", orderId.ToString())))
         Assert.Equal(6D, CDec(lines(0)("ReceivedQty")))
+    End Sub
+
+    ' J-D15: 3 of 4 ordered boxes arrived with a bonus box; the purchase invoice the receipt opens
+    ' is saved on the linked supplier at the platform price, stocking 4 boxes, and the receipt
+    ' keeps the shortfall and its reason.
+    <Fact>
+    Public Sub PlatformReceiptBecomesASavedPurchaseWithTheShortfallRecorded()
+        Dim pid = _fx.AddProduct("PAN1", "Panadol 500mg", "6221234567890", 30D, 40D, 0D)
+        Dim supplier = _fx.AddSupplier("Nile Drug Store")
+        Dim orderId = _fx.PlaceMarketOrder("Panadol 500mg 24 tab", "6221234567890", 4D, 12)
+        Dim stockId As Integer
+        Using answers As New MessageBoxAnswers()
+            Dim invoice = ReceiveMarketOrder(orderId, "12/2027",
+                Sub(row)
+                    row.Cells("colReceived").Value = "3"
+                    row.Cells("colBonus").Value = "1"
+                    row.Cells("colReason").Value = "ناقص من المورد"
+                End Sub)
+            Assert.Contains(answers.Texts, Function(t) t.Contains("1 صنف وصل أقل من المطلوب"))
+            Assert.Equal(supplier.ToString(), invoice.txtSup_ID.Text)
+            invoice.cmbPurchaseType.SelectedItem = frmPurchaseEntry.PurchaseTypeCredit
+            invoice.txtInvoiceNo.Text = "AUMET-" & orderId
+            stockId = invoice.SaveInvoice()
+            Assert.True(stockId > 0, String.Join(" | ", answers.Texts))
+        End Using
+        Assert.Equal(supplier, CInt(_fx.Scalar("SELECT SupplierID FROM dbo.Stock WHERE ST_ID=@p0", stockId)))
+        Assert.Equal(103.5D, CDec(_fx.Scalar("SELECT TotalAmount FROM dbo.Stock_Product WHERE StockID=@p0 AND ProductID=@p1", stockId, pid)))
+        Assert.Equal(4D, CDec(_fx.Scalar("SELECT SUM(SignedQty) FROM dbo.StockMovement WHERE ProductID=@p0", pid)))
+        Dim line = JArray.Parse(CStr(_fx.Scalar("SELECT LinesJson FROM dbo.FenvizoPlatformReceipt WHERE Platform='aumet' AND OrderKey=@p0", orderId.ToString())))(0)
+        Assert.Equal({4D, 3D, 1D}, {CDec(line("OrderedQty")), CDec(line("ReceivedQty")), CDec(line("BonusQty"))})
+        Assert.Equal("ناقص من المورد", CStr(line("Reason")))
     End Sub
 #End Region
 
