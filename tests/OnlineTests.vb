@@ -23,6 +23,7 @@ Public Class OnlineFixture
         ProductUnitHelper.EnsureProductUnitSchema()
         ' A fresh install has sent no online order yet.
         File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "aumet_order_tracking_history.json"))
+        If Directory.Exists(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath())) Then Directory.Delete(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath()), True)
         Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
@@ -84,6 +85,12 @@ Public Class OnlineFixture
         _marketUrl = "http://127.0.0.1:" & port
         Return _marketUrl
     End Function
+
+    ''' <summary>The login on the live marketplace address, which the in-program catalogue and
+    ''' pricing client insists on; its calls reach the test's interceptor.</summary>
+    Public Sub LiveMarketSettings()
+        AumetOnlineOrderService.SaveSettings(New AumetOnlineOrderSettings With {.Mobile = "01000000001", .Password = "pharmacy-pass"})
+    End Sub
 
     ''' <summary>The pharmacy's marketplace login, as the online order screen saves it.</summary>
     Public Function MarketSettings() As AumetOnlineOrderSettings
@@ -321,6 +328,80 @@ Public Class OnlineTests
         Assert.Equal({4D, 3D, 1D}, {CDec(line("OrderedQty")), CDec(line("ReceivedQty")), CDec(line("BonusQty"))})
         Assert.Equal("ناقص من المورد", CStr(line("Reason")))
     End Sub
+
+    ' J-D08: the marketplace catalogue downloaded into the local store, the auto link by barcode,
+    ' and a product without one, close to two strengths, linked by picking its catalogue match.
+    <Fact>
+    Public Sub ProductLinksDownloadTheCatalogueLinkByBarcodeAndByPick()
+        Dim congestal = _fx.AddProduct("CONG1", "Congestal", "6221111111111", 20D, 30D, 0D)
+        Dim brufen = _fx.AddProduct("BRU1", "Brufen 30 tab", "", 30D, 0D, 0D)
+        _fx.LiveMarketSettings()
+        Using service As New HttpsInterceptor(AddressOf Marketplace), answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+            screen.ShowAumetTab("link")
+            Application.DoEvents()
+            Dim panel = FindControl(Of AumetProductLinkPanel)(screen)
+            Dim grid = StockFixture.Field(Of DataGridView)(panel, "grid")
+            Dim progress = StockFixture.Field(Of Label)(panel, "lblProgress")
+            StockFixture.Field(Of ComboBox)(panel, "cboScope").SelectedIndex = 2
+            ButtonOf(panel, "تحميل").PerformClick()
+            WaitFor(Function() RowOf(grid, "BRU1") IsNot Nothing, progress)
+            ButtonOf(panel, "تحميل كتالوج أوميت").PerformClick()
+            WaitFor(Function() progress.Text.StartsWith("خلص تحميل الكتالوج"), progress)
+            ButtonOf(panel, "ربط تلقائي للمش مربوط").PerformClick()
+            WaitFor(Function() progress.Text.StartsWith("خلص:"), progress)
+            Assert.Equal("مربوط تلقائي", RowOf(grid, "CONG1").Cells("colState").Value)
+            Assert.Equal("301", RowOf(grid, "CONG1").Cells("colAumetId").Value)
+            Dim brufenRow = RowOf(grid, "BRU1")
+            Assert.Equal("محتاج مراجعة", brufenRow.Cells("colState").Value)
+            WithDialog(Of AumetMatchPicker)(
+                Sub(picker)
+                    Dim candidates = StockFixture.Field(Of DataGridView)(picker, "grid")
+                    candidates.CurrentCell = candidates.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colId").Value) = "302").Cells(0)
+                    ButtonOf(picker, "اعتمد المحدد").PerformClick()
+                End Sub, Sub() StockFixture.Invoke(panel, "OnRowDoubleClick", grid, New DataGridViewCellEventArgs(0, brufenRow.Index)))
+            screen.Close()
+        End Using
+        Assert.Equal("auto|301", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", congestal)))
+        Assert.Equal("confirmed|302", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen)))
+    End Sub
+#End Region
+
+#Region "Marketplace at its fixed address"
+    Private Const CataloguePage As String = "{""data"":[" &
+        "{""id"":""9101"",""product_id"":""301"",""entity_id"":""9"",""unit_price"":30,""best_price"":27,""stock"":5,""product"":{""id"":301,""label"":{""name"":""Congestal 20 tab""},""bar_code"":""6221111111111""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
+        "{""id"":""9102"",""product_id"":""302"",""entity_id"":""9"",""unit_price"":46,""best_price"":41,""stock"":8,""product"":{""id"":302,""label"":{""name"":""Brufen 400 mg 30 tablets""},""bar_code"":""6222222222222""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
+        "{""id"":""9103"",""product_id"":""303"",""entity_id"":""9"",""unit_price"":61,""best_price"":55,""stock"":3,""product"":{""id"":303,""label"":{""name"":""Brufen 600 mg 30 tablets""},""bar_code"":""6223333333333""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}]," &
+        """additional"":{""numPages"":1}}"
+
+    ''' <summary>What the marketplace answers: the login, one catalogue page, and nothing else.</summary>
+    Private Shared Function Marketplace(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
+        If r.PathAndQuery.StartsWith("/api/users/login-by-mobile-number") Then Return Tuple.Create(200, "{""data"":{""access_token"":""live-token""}}")
+        If r.PathAndQuery.StartsWith("/api/products?") AndAlso r.PathAndQuery.Contains("result_per_page=1000&page=1") Then Return Tuple.Create(200, CataloguePage)
+        Return Tuple.Create(200, "{""data"":[]}")
+    End Function
+
+    ''' <summary>Pumps the UI until done; a screen that never gets there says why in its status.</summary>
+    Private Shared Sub WaitFor(done As Func(Of Boolean), status As Control)
+        Try
+            MessageBoxAnswers.Pump(done)
+        Catch ex As TimeoutException
+            Throw New TimeoutException(status.Text, ex)
+        End Try
+    End Sub
+
+    Private Shared Function FindControl(Of T As Control)(root As Control) As T
+        For Each c As Control In root.Controls
+            If TypeOf c Is T Then Return CType(c, T)
+            Dim inner = FindControl(Of T)(c)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function RowOf(grid As DataGridView, code As String) As DataGridViewRow
+        Return grid.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(r) CStr(r.Cells("colCode").Value) = code)
+    End Function
 #End Region
 
     Private Shared Function TempFile(name As String) As String
