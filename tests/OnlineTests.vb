@@ -365,6 +365,34 @@ Public Class OnlineTests
         Assert.Equal("auto|301", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", congestal)))
         Assert.Equal("confirmed|302", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen)))
     End Sub
+
+    ' J-D09: a distributor's link moved to another of our suppliers in the supplier links screen
+    ' of the receiving window.
+    <Fact>
+    Public Sub SupplierPlatformLinksMoveADistributorToAnotherSupplier()
+        Dim first = _fx.AddSupplier("مخزن النيل القديم"), second = _fx.AddSupplier("مخزن النيل")
+        CodnaPlatformReceiving.SaveLink("aumet", "id:12", "Nile Drug Store", first)
+        _fx.MarketSettings()
+        Using answers As New MessageBoxAnswers()
+            Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
+            ButtonOf(history, "استلام طلبات أوميت").PerformClick()
+            Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
+            WithDialog(Of frmSupplierPlatformLinks)(
+                Sub(dlg)
+                    Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                    MessageBoxAnswers.Pump(Function() grid.Rows.Count > 0)
+                    Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colKey").Value) = "id:12")
+                    Assert.Equal(first, CInt(row.Cells("colSupplier").Value))
+                    row.Cells("colSupplier").Value = second
+                    ButtonOf(dlg, "حفظ").PerformClick()
+                    dlg.Close()
+                End Sub, Sub() ButtonOf(receive, "ربط الموردين").PerformClick())
+            Assert.Contains("اتحفظ.", answers.Texts)
+            receive.Close()
+            history.Close()
+        End Using
+        Assert.Equal(second, CodnaPlatformReceiving.FindLinkedSupplier("aumet", "id:12"))
+    End Sub
 #End Region
 
 #Region "Marketplace at its fixed address"
