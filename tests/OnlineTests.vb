@@ -1,9 +1,436 @@
+Imports System.Data.SqlClient
 Imports System.IO
 Imports Newtonsoft.Json.Linq
 Imports Sales_and_Inventory_System
 
-''' <summary>Issue 14: online ordering and drug catalogues.</summary>
+''' <summary>
+''' The online tests' database, made by the program's own first-run setup, and the goods they
+''' order: products, sales and stock put in as the program keeps them.
+''' </summary>
+Public Class OnlineFixture
+    Implements IDisposable
+
+    Public ReadOnly Cs As String
+
+    Public Sub New()
+        Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
+        Dim created As Boolean, err = "", dbCs = ""
+        Using answers As New MessageBoxAnswers()
+            If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "OnlineTests") Then Throw New InvalidOperationException(err)
+        End Using
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
+        Cs = ModCS.cs
+        ProductUnitHelper.EnsureProductUnitSchema()
+        ' A fresh install has sent no online order yet.
+        File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "aumet_order_tracking_history.json"))
+        If Directory.Exists(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath())) Then Directory.Delete(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath()), True)
+        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+    End Sub
+
+    Public Function Scalar(sql As String, ParamArray args As Object()) As Object
+        Using cn As New SqlConnection(Cs)
+            cn.Open()
+            Using cmd As New SqlCommand(sql, cn)
+                For i = 0 To args.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
+                Next
+                Return cmd.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+
+    Public Sub Exec(sql As String, ParamArray args As Object())
+        Scalar(sql, args)
+    End Sub
+
+    ''' <summary>A product sold by the box (one unit), with its stock put in as an opening balance.</summary>
+    Public Function AddProduct(code As String, name As String, barcode As String, cost As Decimal, price As Decimal, stock As Decimal) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode) VALUES (@p0, @p1, @p2, 1, @p3, @p4, @p5)",
+             id, code, name, cost, price, barcode)
+        ProductUnitHelper.InvalidateProductUnitCaches(id)
+        If stock > 0 Then StockMovementHelper.SaveOrReplaceOpeningBalance(Cs, id, stock, Date.Now, "", warehouseId:=1, referenceId:=1)
+        Return id
+    End Function
+
+    ''' <summary>A sales invoice of the given quantity, dated daysAgo days back.</summary>
+    Public Sub AddSale(productId As Integer, qty As Integer, daysAgo As Integer)
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(Inv_ID),0)+1 FROM dbo.InvoiceInfo"))
+        Exec("INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance) VALUES (@p0, @p1, @p2, 1, 0, 0, 0)",
+             id, "T" & id, Date.Today.AddDays(-daysAgo).AddHours(10))
+        Exec("INSERT INTO dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margin, Qty, Amount, DiscountPer, Discount, VATPer, VAT, TotalAmount, UnitQty, BaseQty) " &
+             "VALUES (@p0, @p1, 0, 0, 0, @p2, 0, 0, 0, 0, 0, 0, 1, @p2)", id, productId, qty)
+    End Sub
+
+    Private _market As Process
+    Private _marketUrl As String
+
+    ''' <summary>The marketplace stand-in (stubs/AumetMarketplace) on a free port, on a copy of its sample data.</summary>
+    Public Function MarketplaceUrl() As String
+        If _market IsNot Nothing Then Return _marketUrl
+        Dim root = AppDomain.CurrentDomain.BaseDirectory
+        While Not Directory.Exists(Path.Combine(root, "stubs"))
+            root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
+        End While
+        Dim data = Path.Combine(Path.GetTempPath(), "marketplace-" & Guid.NewGuid().ToString("N") & ".json")
+        File.Copy(Path.Combine(root, "stubs", "AumetMarketplace", "marketplace.json"), data)
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Dim exe = Path.Combine(root, "stubs", "AumetMarketplace", "bin", "Release", "net48", "AumetMarketplaceStandIn.exe")
+        _market = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --data """ & data & """ --port " & port) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        _market.StandardOutput.ReadLine()
+        _marketUrl = "http://127.0.0.1:" & port
+        Return _marketUrl
+    End Function
+
+    ''' <summary>The login on the live marketplace address, which the in-program catalogue and
+    ''' pricing client insists on; its calls reach the test's interceptor.</summary>
+    Public Sub LiveMarketSettings()
+        AumetOnlineOrderService.SaveSettings(New AumetOnlineOrderSettings With {.Mobile = "01000000001", .Password = "pharmacy-pass"})
+    End Sub
+
+    ''' <summary>The pharmacy's marketplace login, as the online order screen saves it.</summary>
+    Public Function MarketSettings() As AumetOnlineOrderSettings
+        Dim settings As New AumetOnlineOrderSettings With {.BaseUrl = MarketplaceUrl(), .Mobile = "01000000001", .Password = "pharmacy-pass", .PharmacyId = 501}
+        AumetOnlineOrderService.SaveSettings(settings)
+        Return settings
+    End Function
+
+    ''' <summary>A bulk order of one catalogue product sent to one distributor and placed there;
+    ''' returns the pharmacy order it became.</summary>
+    Public Function PlaceMarketOrder(nameEn As String, barcode As String, qty As Decimal, distributorId As Integer) As Integer
+        Dim settings = MarketSettings()
+        Return Task.Run(Async Function()
+                            Dim token = Await AumetOnlineOrderService.LoginAsync(settings)
+                            Dim line As New AumetBulkOrderProductInfo With {.ProductNameEn = nameEn, .ProductNameAr = nameEn, .Barcode = barcode, .RequiredQty = qty}
+                            Dim sent = Await AumetOnlineOrderService.SubmitBulkOrderAsync(settings, New List(Of AumetBulkOrderProductInfo) From {line}, 501, New List(Of Integer) From {distributorId}, token)
+                            Dim bulkId = CInt(AumetOnlineOrderService.BuildOrderTrackingEntry(sent, 501, 1, 1).BulkOrderId)
+                            Dim item = (Await AumetOnlineOrderService.GetBulkOrderItemsAsync(settings, 501, bulkId, token)).Single()
+                            Dim placed = Await AumetOnlineOrderService.PlaceBulkOrderAsync(settings, item.ItemId, token)
+                            Return CInt(JObject.Parse(placed.RawJson)("data")("id"))
+                        End Function).Result
+    End Function
+
+    Public Function AddSupplier(name As String) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(ID),0)+1 FROM dbo.Supplier"))
+        Exec("INSERT INTO dbo.Supplier (ID, SupplierID, Name, Address, ContactNo) VALUES (@p0, @p1, @p2, N'', N'01000000000')", id, "SUP" & id, name)
+        Return id
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StockFixture.CloseAll()
+        If _market IsNot Nothing Then _market.Kill()
+    End Sub
+End Class
+
+''' <summary>Issue 14: online ordering and drug catalogues, from the main menu.</summary>
 Public Class OnlineTests
+    Implements IClassFixture(Of OnlineFixture)
+
+    Private ReadOnly _fx As OnlineFixture
+
+    Public Sub New(fx As OnlineFixture)
+        _fx = fx
+    End Sub
+
+    ''' <summary>The main menu as the login leaves it: the admin signed in.</summary>
+    Private Shared Function OpenMainMenu() As frmMainMenu
+        Dim menu = Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault()
+        If menu IsNot Nothing Then Return menu
+        menu = New frmMainMenu()
+        menu.lblUser.Text = "admin"
+        menu.lblUserType.Text = "Admin"
+        menu.Show()
+        Application.DoEvents()
+        Return menu
+    End Function
+
+    ''' <summary>The reorder list of the main menu, searched for one code.</summary>
+    Private Shared Function SearchReorder(code As String) As frmSalesBasedReorder
+        Dim screen = StockFixture.Click(Of frmSalesBasedReorder)(OpenMainMenu(), "SalesBasedReorderMenuItem")
+        screen.txtSearch.Text = code
+        screen.btnSearch.PerformClick()
+        Return screen
+    End Function
+
+    ''' <summary>Acts on the dialog T that open shows, as a user would. Mono may fail to dispose a
+    ''' grid whose selected rows were cleared; the dialog is gone all the same.</summary>
+    Private Shared Sub WithDialog(Of T As Form)(act As Action(Of T), open As Action)
+        Dim driver As New ModalDriver(Of T)(act)
+        open()
+        Try
+            driver.Dispose()
+        Catch ex As InvalidOperationException
+        End Try
+    End Sub
+
+    Private Shared Function ButtonOf(root As Control, caption As String) As Button
+        For Each c As Control In root.Controls
+            If TypeOf c Is Button AndAlso c.Text = caption Then Return CType(c, Button)
+            Dim inner = ButtonOf(c, caption)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    ''' <summary>The marketplace order received from the purchase orders history: its lines with
+    ''' the given expiry, converted to a purchase invoice, which is returned.</summary>
+    Private Shared Function ReceiveMarketOrder(orderId As Integer, expiry As String, Optional edit As Action(Of DataGridViewRow) = Nothing) As frmPurchaseEntry
+        Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
+        ButtonOf(history, "استلام طلبات أوميت").PerformClick()
+        Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
+        Dim orders = StockFixture.Field(Of DataGridView)(receive, "gridOrders")
+        Dim lines = StockFixture.Field(Of DataGridView)(receive, "gridLines")
+        MessageBoxAnswers.Pump(Function() orders.Rows.Cast(Of DataGridViewRow)().Any(Function(r) CInt(r.Cells("colId").Value) = orderId))
+        orders.CurrentCell = orders.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("colId").Value) = orderId).Cells("colSeller")
+        MessageBoxAnswers.Pump(Function() lines.Rows.Count > 0 AndAlso Not StockFixture.Field(Of Boolean)(receive, "loadingDetails"))
+        For Each row As DataGridViewRow In lines.Rows
+            row.Cells("colExpiry").Value = expiry
+            edit?.Invoke(row)
+        Next
+        ButtonOf(receive, "تحويل لفاتورة شراء").PerformClick()
+        receive.Close()
+        history.Close()
+        Return PurchaseEntryManager.GetActivePurchaseEntry()
+    End Function
+
+    Private Shared Function TickRow(screen As frmSalesBasedReorder, code As String) As DataGridViewRow
+        Dim row = screen.dgvReorder.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colProductCode").Value) = code)
+        row.Cells("colSelect").Value = True
+        Return row
+    End Function
+
+#Region "Jobs"
+    ' J-D04: 60 boxes sold in the last 30 days (2 a day) against 8 in stock: 15 days' cover needs
+    ' 22 more; the ticked item goes to the shortage notebook.
+    <Fact>
+    Public Sub ReorderBySalesListsTheShortageAndSendsItToTheNotebook()
+        Dim pid = _fx.AddProduct("RO1", "Reorder item", "6220000000101", 10D, 15D, 8D)
+        _fx.AddSale(pid, 40, 3)
+        _fx.AddSale(pid, 20, 20)
+        _fx.AddSale(pid, 50, 45)
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("RO1")
+            Dim row = TickRow(screen, "RO1")
+            Assert.Equal("60.00", row.Cells("colSalesQty").Value)
+            Assert.Equal("2.00", row.Cells("colAvgSalesRate").Value)
+            Assert.Equal("22.00", row.Cells("colRequiredQty").Value)
+            Assert.Equal("8.00", row.Cells("colCurrentQty").Value)
+            screen.btnAddToShortage.PerformClick()
+            Assert.Contains("تمت إضافة 1 صنف إلى كشكول النواقص.", answers.Texts)
+        End Using
+        Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
+    End Sub
+
+    ' J-D05: the ticked reorder item sent as a bulk order: login and profile, the pharmacy's
+    ' distributors, the order to the chosen one, and its tracking row with the redirect URL.
+    <Fact>
+    Public Sub OnlineOrderLogsInLoadsDistributorsAndTracksTheSentOrder()
+        Dim pid = _fx.AddProduct("OO1", "Panadol 500mg 24 tab", "6221234567890", 30D, 40D, 0D)
+        _fx.AddSale(pid, 9, 2)
+        Dim url = _fx.MarketplaceUrl()
+        Dim profile = "", tracking = "", distributors As New List(Of String)
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("OO1")
+            TickRow(screen, "OO1")
+            WithDialog(Of frmAumetOnlineOrder)(
+                Sub(dlg)
+                    dlg.txtBaseUrl.Text = url
+                    dlg.txtMobile.Text = "01000000001"
+                    dlg.txtPassword.Text = "pharmacy-pass"
+                    dlg.btnConnectApi.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    profile = dlg.txtPharmacyName.Text & "|" & dlg.lblPharmacyIdValue.Text
+                    dlg.tabMain.SelectedTab = dlg.tabDistributors
+                    dlg.btnLoadDistributors.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    For Each r As DataGridViewRow In dlg.dgvDistributors.Rows
+                        distributors.Add(CStr(r.Cells("colDistributorName").Value))
+                        r.Cells("colSelectDistributor").Value = CStr(r.Cells("colDistributorId").Value) = "12"
+                    Next
+                    dlg.tabMain.SelectedTab = dlg.tabOrderStatus
+                    dlg.btnSendOrder.PerformClick()
+                    MessageBoxAnswers.Pump(Function() dlg.btnClose.Enabled)
+                    tracking = dlg.txtTrackingUrl.Text
+
+                    dlg.Close()
+                End Sub, Sub() StockFixture.Invoke(screen, "OpenAumetBulkOrder", Nothing, EventArgs.Empty))
+            Assert.Contains("تم إرسال الطلب أون لاين بنجاح.", answers.Texts)
+        End Using
+        Assert.Equal("Sample Pharmacy|501", profile)
+        Assert.Equal({"Delta Pharma", "Nile Drug Store"}, distributors.ToArray())
+        Assert.Matches("^" & url & "/pharmacy/bulk-order\?bulk_order_id=\d+$", tracking)
+        Dim sent = AumetOnlineOrderService.LoadOrderTrackingHistory().First()
+        Assert.Equal(tracking, sent.RedirectUrl)
+        Assert.Equal("Nile Drug Store", sent.SupplierNames)
+        ' 9 sold in 30 days cover 15 days with 4.5, ordered as 5 boxes at the card's cost of 30.
+        Assert.Equal(150D, sent.EstimatedTotal.Value)
+        Dim settings = AumetOnlineOrderService.LoadSettings()
+        Dim line = Assert.Single(Task.Run(Async Function() Await AumetOnlineOrderService.GetBulkOrderItemsAsync(
+            settings, 501, CInt(sent.BulkOrderId), Await AumetOnlineOrderService.LoginAsync(settings))).Result)
+        Assert.Equal("Nile Drug Store", line.SellerName)
+        Assert.Equal(5D, line.Quantity)
+    End Sub
+
+    ' J-D07: a placed marketplace order received from the purchase orders history: the product
+    ' found by its barcode, the distributor's supplier suggested by name and linked, the receipt
+    ' recorded and a purchase invoice opened with the lines at the order's price.
+    <Fact>
+    Public Sub ReceivedMarketOrderOpensAPurchaseInvoiceForTheLinkedSupplier()
+        Dim pid = _fx.AddProduct("AUG1", "Augmentin 1g", "6221000000014", 100D, 130D, 0D)
+        Dim supplier = _fx.AddSupplier("Delta Pharma")
+        Dim orderId = _fx.PlaceMarketOrder("Augmentin 1g 14 tab", "6221000000014", 6D, 9)
+        Dim invoice As frmPurchaseEntry
+        Using answers As New MessageBoxAnswers()
+            invoice = ReceiveMarketOrder(orderId, "3/2028")
+            Assert.Contains(answers.Texts, Function(t) t.StartsWith("هتتفتح فاتورة شراء على ""Delta Pharma"" فيها 1 صنف."))
+        End Using
+        Dim line = invoice.ReadLine(Assert.Single(invoice.DataGridView1.Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow)))
+        Assert.Equal(pid, line.ProductId)
+        Assert.Equal(6D, line.Qty)
+        Assert.Equal(110D, line.Price)
+        Assert.Equal("03/2028", line.ExpiryText)
+        Assert.Equal(supplier, CInt(_fx.Scalar("SELECT SupplierID FROM dbo.FenvizoSupplierPlatformLink WHERE Platform='aumet' AND ExternalKey='id:9'")))
+        Dim lines = JArray.Parse(CStr(_fx.Scalar("SELECT LinesJson FROM dbo.FenvizoPlatformReceipt WHERE Platform='aumet' AND OrderKey=@p0", orderId.ToString())))
+        Assert.Equal(6D, CDec(lines(0)("ReceivedQty")))
+    End Sub
+
+    ' J-D15: 3 of 4 ordered boxes arrived with a bonus box; the purchase invoice the receipt opens
+    ' is saved on the linked supplier at the platform price, stocking 4 boxes, and the receipt
+    ' keeps the shortfall and its reason.
+    <Fact>
+    Public Sub PlatformReceiptBecomesASavedPurchaseWithTheShortfallRecorded()
+        Dim pid = _fx.AddProduct("PAN1", "Panadol 500mg", "6221234567890", 30D, 40D, 0D)
+        Dim supplier = _fx.AddSupplier("Nile Drug Store")
+        Dim orderId = _fx.PlaceMarketOrder("Panadol 500mg 24 tab", "6221234567890", 4D, 12)
+        Dim stockId As Integer
+        Using answers As New MessageBoxAnswers()
+            Dim invoice = ReceiveMarketOrder(orderId, "12/2027",
+                Sub(row)
+                    row.Cells("colReceived").Value = "3"
+                    row.Cells("colBonus").Value = "1"
+                    row.Cells("colReason").Value = "ناقص من المورد"
+                End Sub)
+            Assert.Contains(answers.Texts, Function(t) t.Contains("1 صنف وصل أقل من المطلوب"))
+            Assert.Equal(supplier.ToString(), invoice.txtSup_ID.Text)
+            invoice.cmbPurchaseType.SelectedItem = frmPurchaseEntry.PurchaseTypeCredit
+            invoice.txtInvoiceNo.Text = "AUMET-" & orderId
+            stockId = invoice.SaveInvoice()
+            Assert.True(stockId > 0, String.Join(" | ", answers.Texts))
+        End Using
+        Assert.Equal(supplier, CInt(_fx.Scalar("SELECT SupplierID FROM dbo.Stock WHERE ST_ID=@p0", stockId)))
+        Assert.Equal(103.5D, CDec(_fx.Scalar("SELECT TotalAmount FROM dbo.Stock_Product WHERE StockID=@p0 AND ProductID=@p1", stockId, pid)))
+        Assert.Equal(4D, CDec(_fx.Scalar("SELECT SUM(SignedQty) FROM dbo.StockMovement WHERE ProductID=@p0", pid)))
+        Dim line = JArray.Parse(CStr(_fx.Scalar("SELECT LinesJson FROM dbo.FenvizoPlatformReceipt WHERE Platform='aumet' AND OrderKey=@p0", orderId.ToString())))(0)
+        Assert.Equal({4D, 3D, 1D}, {CDec(line("OrderedQty")), CDec(line("ReceivedQty")), CDec(line("BonusQty"))})
+        Assert.Equal("ناقص من المورد", CStr(line("Reason")))
+    End Sub
+
+    ' J-D08: the marketplace catalogue downloaded into the local store, the auto link by barcode,
+    ' and a product without one, close to two strengths, linked by picking its catalogue match.
+    <Fact>
+    Public Sub ProductLinksDownloadTheCatalogueLinkByBarcodeAndByPick()
+        Dim congestal = _fx.AddProduct("CONG1", "Congestal", "6221111111111", 20D, 30D, 0D)
+        Dim brufen = _fx.AddProduct("BRU1", "Brufen 30 tab", "", 30D, 0D, 0D)
+        _fx.LiveMarketSettings()
+        Using service As New HttpsInterceptor(AddressOf Marketplace), answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+            screen.ShowAumetTab("link")
+            Application.DoEvents()
+            Dim panel = FindControl(Of AumetProductLinkPanel)(screen)
+            Dim grid = StockFixture.Field(Of DataGridView)(panel, "grid")
+            Dim progress = StockFixture.Field(Of Label)(panel, "lblProgress")
+            StockFixture.Field(Of ComboBox)(panel, "cboScope").SelectedIndex = 2
+            ButtonOf(panel, "تحميل").PerformClick()
+            WaitFor(Function() RowOf(grid, "BRU1") IsNot Nothing, progress)
+            ButtonOf(panel, "تحميل كتالوج أوميت").PerformClick()
+            WaitFor(Function() progress.Text.StartsWith("خلص تحميل الكتالوج"), progress)
+            ButtonOf(panel, "ربط تلقائي للمش مربوط").PerformClick()
+            WaitFor(Function() progress.Text.StartsWith("خلص:"), progress)
+            Assert.Equal("مربوط تلقائي", RowOf(grid, "CONG1").Cells("colState").Value)
+            Assert.Equal("301", RowOf(grid, "CONG1").Cells("colAumetId").Value)
+            Dim brufenRow = RowOf(grid, "BRU1")
+            Assert.Equal("محتاج مراجعة", brufenRow.Cells("colState").Value)
+            WithDialog(Of AumetMatchPicker)(
+                Sub(picker)
+                    Dim candidates = StockFixture.Field(Of DataGridView)(picker, "grid")
+                    candidates.CurrentCell = candidates.Rows.Cast(Of DataGridViewRow)().First(Function(r) CStr(r.Cells("colId").Value) = "302").Cells(0)
+                    ButtonOf(picker, "اعتمد المحدد").PerformClick()
+                End Sub, Sub() StockFixture.Invoke(panel, "OnRowDoubleClick", grid, New DataGridViewCellEventArgs(0, brufenRow.Index)))
+            screen.Close()
+        End Using
+        Assert.Equal("auto|301", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", congestal)))
+        Assert.Equal("confirmed|302", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen)))
+    End Sub
+
+    ' J-D09: a distributor's link moved to another of our suppliers in the supplier links screen
+    ' of the receiving window.
+    <Fact>
+    Public Sub SupplierPlatformLinksMoveADistributorToAnotherSupplier()
+        Dim first = _fx.AddSupplier("مخزن النيل القديم"), second = _fx.AddSupplier("مخزن النيل")
+        CodnaPlatformReceiving.SaveLink("aumet", "id:12", "Nile Drug Store", first)
+        _fx.MarketSettings()
+        Using answers As New MessageBoxAnswers()
+            Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
+            ButtonOf(history, "استلام طلبات أوميت").PerformClick()
+            Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
+            WithDialog(Of frmSupplierPlatformLinks)(
+                Sub(dlg)
+                    Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                    MessageBoxAnswers.Pump(Function() grid.Rows.Count > 0)
+                    Dim row = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colKey").Value) = "id:12")
+                    Assert.Equal(first, CInt(row.Cells("colSupplier").Value))
+                    row.Cells("colSupplier").Value = second
+                    ButtonOf(dlg, "حفظ").PerformClick()
+                    dlg.Close()
+                End Sub, Sub() ButtonOf(receive, "ربط الموردين").PerformClick())
+            Assert.Contains("اتحفظ.", answers.Texts)
+            receive.Close()
+            history.Close()
+        End Using
+        Assert.Equal(second, CodnaPlatformReceiving.FindLinkedSupplier("aumet", "id:12"))
+    End Sub
+#End Region
+
+#Region "Marketplace at its fixed address"
+    Private Const CataloguePage As String = "{""data"":[" &
+        "{""id"":""9101"",""product_id"":""301"",""entity_id"":""9"",""unit_price"":30,""best_price"":27,""stock"":5,""product"":{""id"":301,""label"":{""name"":""Congestal 20 tab""},""bar_code"":""6221111111111""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
+        "{""id"":""9102"",""product_id"":""302"",""entity_id"":""9"",""unit_price"":46,""best_price"":41,""stock"":8,""product"":{""id"":302,""label"":{""name"":""Brufen 400 mg 30 tablets""},""bar_code"":""6222222222222""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
+        "{""id"":""9103"",""product_id"":""303"",""entity_id"":""9"",""unit_price"":61,""best_price"":55,""stock"":3,""product"":{""id"":303,""label"":{""name"":""Brufen 600 mg 30 tablets""},""bar_code"":""6223333333333""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}]," &
+        """additional"":{""numPages"":1}}"
+
+    ''' <summary>What the marketplace answers: the login, one catalogue page, and nothing else.</summary>
+    Private Shared Function Marketplace(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
+        If r.PathAndQuery.StartsWith("/api/users/login-by-mobile-number") Then Return Tuple.Create(200, "{""data"":{""access_token"":""live-token""}}")
+        If r.PathAndQuery.StartsWith("/api/products?") AndAlso r.PathAndQuery.Contains("result_per_page=1000&page=1") Then Return Tuple.Create(200, CataloguePage)
+        Return Tuple.Create(200, "{""data"":[]}")
+    End Function
+
+    ''' <summary>Pumps the UI until done; a screen that never gets there says why in its status.</summary>
+    Private Shared Sub WaitFor(done As Func(Of Boolean), status As Control)
+        Try
+            MessageBoxAnswers.Pump(done)
+        Catch ex As TimeoutException
+            Throw New TimeoutException(status.Text, ex)
+        End Try
+    End Sub
+
+    Private Shared Function FindControl(Of T As Control)(root As Control) As T
+        For Each c As Control In root.Controls
+            If TypeOf c Is T Then Return CType(c, T)
+            Dim inner = FindControl(Of T)(c)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    Private Shared Function RowOf(grid As DataGridView, code As String) As DataGridViewRow
+        Return grid.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(r) CStr(r.Cells("colCode").Value) = code)
+    End Function
+#End Region
 
     Private Shared Function TempFile(name As String) As String
         Dim folder = Path.Combine(Path.GetTempPath(), "online-tests-" & Guid.NewGuid().ToString("N"))
