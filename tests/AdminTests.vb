@@ -1,0 +1,310 @@
+Imports System.Data.SqlClient
+Imports System.IO
+Imports System.Net
+Imports Sales_and_Inventory_System
+
+' Settings, company, SQL tools, SQL Server network setup, backup, data migration, the ERP cloud
+' link, the Talabat stock file and the database upgrade (issue 18), on the SQL Server stand-in,
+' from the main menu.
+Public Class AdminFixture
+    Public ReadOnly Cs As String
+    Public ReadOnly Server As String
+
+    Public Sub New()
+        Server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
+        Dim created As Boolean, err = "", dbCs = ""
+        Using New MessageBoxAnswers()
+            If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(Server, dbCs, created, err, "AdminTests") Then Throw New InvalidOperationException(err)
+        End Using
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
+        Cs = ModCS.cs
+    End Sub
+
+    Public Function Scalar(sql As String, ParamArray args As Object()) As Object
+        Using cn As New SqlConnection(Cs), cmd As New SqlCommand(sql, cn)
+            For i = 0 To args.Length - 1
+                cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
+            Next
+            cn.Open()
+            Return cmd.ExecuteScalar()
+        End Using
+    End Function
+End Class
+
+Public Class AdminTests
+    Implements IClassFixture(Of AdminFixture), IDisposable
+
+    Private ReadOnly _fx As AdminFixture
+    Private ReadOnly _answers As New MessageBoxAnswers()
+
+    Public Sub New(fx As AdminFixture)
+        _fx = fx
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _answers.Dispose()
+        StockFixture.CloseAll()
+    End Sub
+
+#Region "Helpers"
+    Private Shared Function F(Of T)(screen As Object, name As String) As T
+        Return StockFixture.Field(Of T)(screen, name)
+    End Function
+
+    ''' <summary>Acts on the first window that shows and matches, as a user would on a modal dialog.</summary>
+    Private Shared Function WhenShown(match As Func(Of Form, Boolean), act As Action(Of Form)) As IDisposable
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso match(x))
+                                   If dialog Is Nothing Then Return
+                                   timer.Stop()
+                                   act(dialog)
+                               End Sub
+        timer.Start()
+        Return timer
+    End Function
+
+    ''' <summary>Brings the button's tab to the front, as a user does before pressing it.</summary>
+    Private Shared Sub Press(button As Button)
+        Dim c As Control = button
+        While c IsNot Nothing
+            Dim page = TryCast(c, TabPage)
+            If page IsNot Nothing Then CType(page.Parent, TabControl).SelectedTab = page
+            c = c.Parent
+        End While
+        Application.DoEvents()
+        button.PerformClick()
+    End Sub
+
+    ''' <summary>Types the password into the SQL tools' gate and presses OK.</summary>
+    Private Shared Function PasswordAnswer(password As String) As IDisposable
+        Return WhenShown(Function(x) x.Text = "كلمة المرور",
+                         Sub(dialog)
+                             dialog.Controls.OfType(Of TextBox)().Single().Text = password
+                             dialog.Controls.OfType(Of Button)().First(Function(b) b.DialogResult = DialogResult.OK).PerformClick()
+                         End Sub)
+    End Function
+
+    ''' <summary>A one-file HTTP server on loopback: answers every GET with the body.</summary>
+    Private Shared Function ServeOnce(body As String, ByRef url As String) As HttpListener
+        Dim probe As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        probe.Start()
+        Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        probe.Stop()
+        url = "http://127.0.0.1:" & port & "/"
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add(url)
+        listener.Start()
+        Dim serve As Action = Nothing
+        serve = Sub()
+                    listener.BeginGetContext(Sub(ar)
+                                                 Try
+                                                     Dim ctx = listener.EndGetContext(ar)
+                                                     Dim bytes = Text.Encoding.UTF8.GetBytes(body)
+                                                     ctx.Response.ContentType = "application/json"
+                                                     ctx.Response.OutputStream.Write(bytes, 0, bytes.Length)
+                                                     ctx.Response.Close()
+                                                     serve()
+                                                 Catch
+                                                 End Try
+                                             End Sub, Nothing)
+                End Sub
+        serve()
+        Return listener
+    End Function
+#End Region
+
+#Region "Jobs"
+    ' J-L01: the settings screen from the menu saves an option to AppSettings.ini, the pharmacy
+    ' reserves to the database, and checks the update server named in the settings.
+    <Fact>
+    Public Sub SettingsScreenSavesOptionsAndChecksForUpdate()
+        Dim build = AppUpdateHelper.GetBuildUtc(Application.ExecutablePath)
+        Dim url = ""
+        Using server = ServeOnce("{""BuildUtc"":""" & build.ToString("yyyy-MM-ddTHH:mm:ssZ") & """,""SchemaVersion"":1,""InstallerUrl"":""setup.exe""}", url)
+            AppRuntimeSettings.SetSettingValue("AppUpdate", "ManifestUrl", url & "manifest.json")
+            Dim status = ""
+            Using New ModalDriver(Of frmSetting)(Sub(frm)
+                                                     F(Of NumericUpDown)(frm, "numPeriodicInventoryAlertDays").Value = 12
+                                                     F(Of TextBox)(frm, "txtLocalReserve").Text = "3"
+                                                     F(Of TextBox)(frm, "txtImportedReserve").Text = "4.5"
+                                                     F(Of TextBox)(frm, "txtOtherReserve").Text = "6"
+                                                     Press(F(Of Button)(frm, "btnSavePharmacyPolicy"))
+                                                     Dim label = F(Of Label)(frm, "_appUpdateStatus")
+                                                     Press(F(Of Button)(frm, "_appUpdateButton"))
+                                                     MessageBoxAnswers.Pump(Function() F(Of Button)(frm, "_appUpdateButton").Enabled)
+                                                     status = label.Text
+                                                     frm.Close()
+                                                 End Sub)
+                StockFixture.Click(Of Form)(MenuOf(), "ToolStripMenuItemSetting")
+            End Using
+            Assert.StartsWith("عندك آخر نسخة", status)
+        End Using
+        Assert.Equal(12, AppRuntimeSettings.GetPeriodicInventoryRecentAuditAlertDays())
+        Assert.Contains("RecentAuditAlertDays=12", File.ReadAllText(Path.Combine(Application.StartupPath, "AppSettings.ini")))
+        Assert.Contains("تم حفظ نسب الصيدلية.", _answers.Texts)
+        Assert.Equal({3D, 4.5D, 6D}, SalesPricingPolicy.LoadPharmacyReserves(_fx.Cs))
+    End Sub
+
+    ' J-L02: the company screen from the menu saves the company's name, phone and tax numbers.
+    <Fact>
+    Public Sub CompanyScreenSavesTheCompany()
+        Using New ModalDriver(Of frmCompany)(Sub(frm)
+                                                 F(Of TextBox)(frm, "txtCompanyName").Text = "صيدلية الشفاء"
+                                                 F(Of TextBox)(frm, "txtContactNo").Text = "0223456789"
+                                                 F(Of TextBox)(frm, "txtTIN").Text = "123-456-789"
+                                                 F(Of Button)(frm, "btnSave").PerformClick()
+                                                 frm.Close()
+                                             End Sub)
+            StockFixture.Click(Of Form)(MenuOf(), "CompanyInfoToolStripMenuItem")
+        End Using
+        Assert.Contains("تم حفظ بيانات الشركة.", _answers.Texts)
+        Assert.Equal("صيدلية الشفاء|0223456789|123-456-789", CStr(_fx.Scalar("SELECT TOP 1 RTRIM(CompanyName)+'|'+RTRIM(ContactNo)+'|'+RTRIM(TIN) FROM dbo.Company ORDER BY ID")))
+        Assert.Equal("123-456-789", CompanySettingsHelper.GetCompanySettings(_fx.Cs).TIN)
+    End Sub
+
+    ' J-L04: the SQL tools open behind their password and run free SQL on the working database.
+    <Fact>
+    Public Sub SqlToolsOpenBehindThePasswordAndRunFreeSql()
+        Dim tool As frmSqlQueryRunner
+        Using PasswordAnswer("CHANGE_ME_ACCESS_PASSWORD")
+            tool = StockFixture.Click(Of frmSqlQueryRunner)(MenuOf(), "تنفيذاستعلامSQLToolStripMenuItem")
+        End Using
+        Assert.False(tool.IsDisposed)
+        F(Of TextBox)(tool, "txtQuery").Text = "UPDATE dbo.Registration SET ContactNo=N'0100' WHERE UserID=N'admin'" & vbCrLf & "GO" & vbCrLf & "SELECT UserID, ContactNo FROM dbo.Registration WHERE UserID=N'admin'"
+        F(Of Button)(tool, "btnExecute").PerformClick()
+        Dim grid = F(Of DataGridView)(tool, "dgwResult")
+        Assert.Equal("0100", CStr(CType(grid.DataSource, DataTable).Rows(0)("ContactNo")).Trim())
+        Assert.StartsWith("تم تنفيذ الاستعلام بنجاح", F(Of Label)(tool, "lblResult").Text)
+    End Sub
+
+    ' J-L05: the network setup finds no SQL Server in this machine's registry: it says so and
+    ' leaves nothing to apply.
+    <Fact>
+    Public Sub NetworkSetupWithoutSqlServerHasNothingToApply()
+        Using New ModalDriver(Of frmSqlNetworkSetup)(Sub(frm)
+                                                         Assert.StartsWith("مفيش SQL Server متثبت", frm.lblInstances.Text)
+                                                         Assert.False(frm.btnApply.Enabled)
+                                                         Assert.Contains("," & frm.numPort.Value.ToString(), frm.lblClientHint.Text)
+                                                         frm.Close()
+                                                     End Sub)
+            StockFixture.Click(Of Form)(MenuOf(), "SQLServerSettingToolStripMenuItem")
+        End Using
+    End Sub
+
+    ' J-L07: the backup screen from the menu saves the schedule and backs the database up into
+    ' its folder; the restore of that file brings back the data of its time, and the backup age
+    ' counts from it.
+    <Fact>
+    Public Sub BackupScreenBacksUpAndTheFileRestores()
+        Dim folder = Path.Combine(Path.GetTempPath(), "admin-backup-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Using New ModalDriver(Of frmBackup)(Sub(frm)
+                                               F(Of TextBox)(frm, "txtFolder").Text = folder
+                                               F(Of CheckBox)(frm, "chkEnabled").Checked = True
+                                               F(Of ComboBox)(frm, "cmbMode").SelectedIndex = 0
+                                               F(Of NumericUpDown)(frm, "numIntervalHours").Value = 5
+                                               F(Of Button)(frm, "btnSave").PerformClick()
+                                               Dim count = _answers.Texts.Count
+                                               F(Of Button)(frm, "btnBackupNow").PerformClick()
+                                               MessageBoxAnswers.Pump(Function() _answers.Texts.Count > count, 120)
+                                               frm.Close()
+                                           End Sub)
+            StockFixture.Click(Of Form)(MenuOf(), "نسخاحتياطيToolStripMenuItem")
+        End Using
+        Assert.Contains("تم حفظ إعدادات النسخ الاحتياطي.", _answers.Texts)
+        Assert.True(AppRuntimeSettings.GetAutoBackupEnabled())
+        Dim nextRun = AppRuntimeSettings.GetAutoBackupNextRunAt().Value
+        Assert.InRange(nextRun, Date.Now.AddHours(4.9), Date.Now.AddHours(5))
+        Dim backup = Directory.GetFiles(folder).Single()
+        Assert.Contains("تم النسخ الاحتياطي:" & vbCrLf & backup, _answers.Texts)
+        Dim age = BackupAgeHelper.CheckBackupAge(_fx.Cs)
+        Assert.True(age.LastBackup.HasValue)
+        Assert.False(age.IsOverdue)
+
+        Using cn As New SqlConnection(_fx.Cs), cmd As New SqlCommand("INSERT INTO dbo.Logs (UserID, Date, Operation) VALUES (N'admin', GETDATE(), N'after the backup')", cn)
+            cn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        frmBackup.RestoreDatabaseFromFile(_fx.Cs, backup)
+        Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.Logs WHERE Operation=N'after the backup'")))
+    End Sub
+
+    ' J-L11: the upgrade run at the start leaves the database at the program's schema version;
+    ' running it again changes nothing.
+    <Fact>
+    Public Sub DatabaseUpgradeLeavesTheLatestVersion()
+        Dim version = DatabaseUpgradeHelper.GetDatabaseSchemaVersion(_fx.Cs)
+        Assert.True(version > 0)
+        Assert.True(DatabaseUpgradeHelper.EnsureClientDatabaseUpToDate(_fx.Cs))
+        Assert.Equal(version, DatabaseUpgradeHelper.GetDatabaseSchemaVersion(_fx.Cs))
+    End Sub
+#End Region
+
+#Region "Rules and error paths"
+    ' The update check without a server address, and the tool's gate with a wrong password.
+    <Fact>
+    Public Sub UpdateCheckWithoutAddressAndWrongToolPasswordAreRefused()
+        AppRuntimeSettings.SetSettingValue("AppUpdate", "ManifestUrl", "")
+        Dim ex = Assert.Throws(Of InvalidOperationException)(Function() AppUpdateHelper.CheckForUpdate(_fx.Cs))
+        Assert.Contains("ManifestUrl", ex.Message)
+
+        Dim tool As frmSqlQueryRunner
+        Using PasswordAnswer("wrong")
+            tool = StockFixture.Click(Of frmSqlQueryRunner)(MenuOf(), "تنفيذاستعلامSQLToolStripMenuItem")
+        End Using
+        Assert.Contains("الباسورد غير صحيح.", _answers.Texts)
+        Assert.True(tool.IsDisposed OrElse Not tool.Visible)
+    End Sub
+
+    ' The daily schedule runs today at its hour or tomorrow once it passed; the backup-age
+    ' warning speaks in hours under two days and in days from then on.
+    <Fact>
+    Public Sub BackupScheduleAndAgeWarningRules()
+        AppRuntimeSettings.SetAutoBackupScheduleMode(AutoBackupScheduleMode.DailyTime)
+        AppRuntimeSettings.SetAutoBackupDailyTime(Date.Today.AddHours(2))
+        Assert.Equal(New Date?(New Date(2026, 3, 1, 2, 0, 0)), AppRuntimeSettings.CalculateAutoBackupNextRun(New Date(2026, 3, 1, 1, 59, 0)))
+        Assert.Equal(New Date?(New Date(2026, 3, 2, 2, 0, 0)), AppRuntimeSettings.CalculateAutoBackupNextRun(New Date(2026, 3, 1, 2, 0, 0)))
+        Assert.StartsWith("مفيش ولا نسخة احتياطية من 47 ساعة.", BackupAgeHelper.BuildWarningText(New BackupAgeHelper.BackupAgeResult With {.HoursSince = 47}))
+        Assert.StartsWith("النسخ الاحتياطي واقف من 3 أيام.", BackupAgeHelper.BuildWarningText(New BackupAgeHelper.BackupAgeResult With {.HoursSince = 75, .LastBackup = New Date(2026, 3, 1, 14, 5, 0)}))
+    End Sub
+
+    ' Two SQL Servers on one port cannot both listen: the other instance's port is a conflict,
+    ' the instance's own is not.
+    <Fact>
+    Public Sub NetworkSetupFindsThePortOfAnotherInstance()
+        Dim a As New SqlNetworkSetupHelper.SqlInstanceInfo With {.InstanceName = "A", .InstanceId = "MSSQL.A", .TcpPort = "1433"}
+        Dim b As New SqlNetworkSetupHelper.SqlInstanceInfo With {.InstanceName = "B", .InstanceId = "MSSQL.B", .TcpPort = "", .DynamicPorts = "1433, 1435"}
+        Assert.Same(b, SqlNetworkSetupHelper.FindPortConflict({a, b}, a, 1435))
+        Assert.Null(SqlNetworkSetupHelper.FindPortConflict({a, b}, b, 1435))
+        Dim script = SqlNetworkSetupHelper.BuildCommands(a, New SqlNetworkSetupHelper.SqlNetworkOptions With {.Port = 1500, .EnableBrowser = False})
+        Assert.Contains(script, Function(line) line.Contains("localport=1500"))
+        Assert.DoesNotContain(script, Function(line) line.Contains("1434"))
+    End Sub
+
+    ' The next numeric code is one more than the highest all-digit code of any given column.
+    <Fact>
+    Public Sub NextNumericCodeSkipsCodesWithLetters()
+        Using cn As New SqlConnection(_fx.Cs)
+            cn.Open()
+            Using cmd As New SqlCommand("CREATE TABLE dbo.CodeProbe (Code NVARCHAR(20) NULL, SearchCode NVARCHAR(20) NULL); INSERT INTO dbo.CodeProbe VALUES (N'CASH', NULL), (N'7', N'40'), (N'0012', NULL)", cn)
+                cmd.ExecuteNonQuery()
+            End Using
+            Assert.Equal("41", CodeNumberingHelper.NextNumericCode(cn, Nothing, "CodeProbe", "Code", "SearchCode"))
+            Assert.Equal("13", CodeNumberingHelper.NextNumericCode(cn, Nothing, "CodeProbe", "Code"))
+        End Using
+    End Sub
+#End Region
+
+    Private _menu As frmMainMenu
+    Private Function MenuOf() As frmMainMenu
+        If _menu Is Nothing OrElse _menu.IsDisposed Then
+            _menu = New frmMainMenu()
+            _menu.lblUser.Text = "admin"
+            _menu.lblUserType.Text = "Admin"
+            _menu.Show()
+            Application.DoEvents()
+        End If
+        Return _menu
+    End Function
+End Class
