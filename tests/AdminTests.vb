@@ -230,6 +230,42 @@ Public Class AdminTests
         Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.Logs WHERE Operation=N'after the backup'")))
     End Sub
 
+    ' J-L03: the data migration center from the menu reaches another program's database (its
+    ' second program, on this SQL Server), loads its tables and moves its customers with their
+    ' balances: a negative balance there is a credit here.
+    <Fact>
+    Public Sub DataMigrationMovesTheOtherProgramsCustomers()
+        Dim source = "MigrationSource" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using cn As New SqlConnection(_fx.Server)
+            cn.Open()
+            For Each stmt In {"CREATE DATABASE [" & source & "]",
+                             "CREATE TABLE [" & source & "].dbo.Customer (customer_id INT, customer_name_ar NVARCHAR(100), mobile NVARCHAR(30), address NVARCHAR(200), customer_current_money DECIMAL(18,2))",
+                             "INSERT INTO [" & source & "].dbo.Customer VALUES (501, N'هالة سمير', N'01055554444', N'المعادي', 320.5), (502, N'كريم عادل', N'', N'', -75), (503, N'', N'', N'', 0)"}
+                Using cmd As New SqlCommand(stmt, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram2.Checked = True
+        center.txtSourceServer.Text = "127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT")
+        center.txtSourceDatabase.Text = source
+        center.txtSourcePassword.Text = "x"
+        Press(center.btnTestConnection)
+        Assert.Contains("تم الاتصال بقاعدة المصدر بنجاح.", _answers.Texts)
+        Press(center.btnLoadSchema)
+        ' Without the item tables the products cannot move; the rest can.
+        Assert.Contains("فحص الجداول اكتمل، لكن ما زالت هناك حقول أو جداول ناقصة لازمة لتحويل الأصناف.", _answers.Texts)
+        For i = 0 To center.clbTargetEntities.Items.Count - 1
+            center.clbTargetEntities.SetItemChecked(i, CStr(center.clbTargetEntities.Items(i)) = "العملاء")
+        Next
+        Press(center.btnStartMigration)
+        MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text.StartsWith("اكتمل") OrElse center.lblStatusValue.Text.StartsWith("فشل"), 120)
+        Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
+        Dim moved = _fx.Scalar("SELECT STRING_AGG(RTRIM(CustomerID)+':'+RTRIM([Name])+':'+CONVERT(NVARCHAR(20),CAST(OpeningBalance AS DECIMAL(18,2)))+':'+RTRIM(OpeningBalanceType), ',') WITHIN GROUP (ORDER BY CustomerID) FROM dbo.Customer WHERE CustomerID IN (N'501', N'502', N'503')")
+        Assert.Equal("501:هالة سمير:320.50:مدين,502:كريم عادل:75.00:دائن", CStr(moved))
+    End Sub
+
     ' J-L11: the upgrade run at the start leaves the database at the program's schema version;
     ' running it again changes nothing.
     <Fact>
