@@ -18,6 +18,7 @@ Public Class AdminFixture
         End Using
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
+        ProductUnitHelper.EnsureProductUnitSchema()
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
@@ -264,6 +265,59 @@ Public Class AdminTests
         Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
         Dim moved = _fx.Scalar("SELECT STRING_AGG(RTRIM(CustomerID)+':'+RTRIM([Name])+':'+CONVERT(NVARCHAR(20),CAST(OpeningBalance AS DECIMAL(18,2)))+':'+RTRIM(OpeningBalanceType), ',') WITHIN GROUP (ORDER BY CustomerID) FROM dbo.Customer WHERE CustomerID IN (N'501', N'502', N'503')")
         Assert.Equal("501:هالة سمير:320.50:مدين,502:كريم عادل:75.00:دائن", CStr(moved))
+    End Sub
+
+    ' J-L06: the ERP cloud link from the menu tests the platform, previews the source, saves the
+    ' binding, sends the branch's changes and stops the automatic cycles. The platform is played
+    ' by the test, on the address typed into the screen.
+    <Fact>
+    Public Sub ErpCloudLinkBindsTheBranchAndSendsItsChanges()
+        Dim received As New List(Of Newtonsoft.Json.Linq.JObject)
+        Dim platform = Function(r As HttpsInterceptor.Captured)
+                           If r.PathAndQuery = "/api/v1/sync/status" Then
+                               Return Tuple.Create(200, "{""ok"":true,""protocol_version"":2,""source_identity"":""branch-7"",""pharmacy_name"":""صيدلية الشفاء"",""branch_name"":""المعادي"",""purchase_orders_version"":2}")
+                           ElseIf r.PathAndQuery = "/api/v1/sync/batches" Then
+                               Dim batch = Newtonsoft.Json.Linq.JObject.Parse(r.Body)
+                               SyncLock received
+                                   received.Add(batch)
+                               End SyncLock
+                               Return Tuple.Create(200, "{""ok"":true,""batch_id"":""" & CStr(batch("batch_id")) & """,""applied"":" & batch("records").Count() & "}")
+                           End If
+                           Return Tuple.Create(200, "{""ok"":true}")
+                       End Function
+        ' The attendance table is made when the attendance screen first opens; the link reads it.
+        Using attendance As New frmEmployeeAttendance()
+            StockFixture.Invoke(attendance, "EnsureAttendanceSchema", _fx.Cs)
+        End Using
+        Using New HttpsInterceptor(platform)
+            Dim link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
+            Dim actions = F(Of FlowLayoutPanel)(link, "actions")
+            Dim status = F(Of TextBox)(link, "statusText")
+            Dim run = Sub(caption As String)
+                          actions.Controls.OfType(Of Button)().First(Function(b) b.Text = caption).PerformClick()
+                          MessageBoxAnswers.Pump(Function() actions.Enabled, 120)
+                      End Sub
+            MessageBoxAnswers.Pump(Function() F(Of TextBox)(link, "address").Enabled AndAlso status.Text <> "")
+            F(Of TextBox)(link, "address").Text = "https://erp.cloud.example"
+            F(Of TextBox)(link, "token").Text = New String("a"c, 64)
+            F(Of CheckBox)(link, "branchOnly").Checked = True
+            run("اختبار الاتصال")
+            Assert.StartsWith("الاتصال ناجح", status.Text)
+            Assert.Equal("الصيدلية: صيدلية الشفاء | الفرع: المعادي", F(Of Label)(link, "target").Text)
+            run("فحص بيانات المصدر")
+            Assert.StartsWith("بيانات المصدر المتاحة:", status.Text)
+            run("حفظ الربط")
+            Assert.StartsWith("تم حفظ الربط.", status.Text)
+            run("مزامنة الآن")
+            Assert.Contains("تم تجهيز ", status.Text)
+            Dim sent = received.Sum(Function(b) b("records").Count())
+            Assert.True(sent > 0, status.Text)
+            Assert.Contains("وإرسال " & sent & ". المتبقي: 0", status.Text)
+            run("إيقاف التلقائي")
+            Assert.False(OfflineWebLink.ErpCloudSettings.Load(_fx.Cs).Enabled)
+            Assert.Equal("branch-7", CStr(_fx.Scalar("SELECT SourceIdentity FROM dbo.ErpCloudBinding WHERE Id=1")))
+            Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ErpCloudOutbox")))
+        End Using
     End Sub
 
     ' J-L11: the upgrade run at the start leaves the database at the program's schema version;

@@ -45,7 +45,7 @@ Friend NotInheritable Class HttpsInterceptor
                           p.WaitForExit()
                       End Using
                   End Sub
-        run("req -x509 -newkey rsa:2048 -nodes -keyout k.pem -out c.pem -days 1 -subj /CN=interceptor -addext subjectAltName=DNS:drugs.catalog.example,DNS:marketplace.aumet.com")
+        run("req -x509 -newkey rsa:2048 -nodes -keyout k.pem -out c.pem -days 1 -subj /CN=interceptor -addext subjectAltName=DNS:drugs.catalog.example,DNS:marketplace.aumet.com,DNS:erp.cloud.example")
         ' The test run has its own HOME, so trusting the certificate there touches nothing else.
         Dim trust = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), ".mono", "new-certs", "Trust")
         Directory.CreateDirectory(trust)
