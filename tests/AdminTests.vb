@@ -223,7 +223,7 @@ Public Class AdminTests
         Assert.True(age.LastBackup.HasValue)
         Assert.False(age.IsOverdue)
 
-        Using cn As New SqlConnection(_fx.Cs), cmd As New SqlCommand("INSERT INTO dbo.Logs (UserID, Date, Operation) VALUES (N'admin', GETDATE(), N'after the backup')", cn)
+        Using cn As New SqlConnection(_fx.Cs & ";Pooling=False"), cmd As New SqlCommand("INSERT INTO dbo.Logs (UserID, Date, Operation) VALUES (N'admin', GETDATE(), N'after the backup')", cn)
             cn.Open()
             cmd.ExecuteNonQuery()
         End Using
@@ -320,6 +320,46 @@ Public Class AdminTests
         End Using
     End Sub
 
+    ' J-L10: the Talabat tab of the company screen saves the upload settings and sends the stock
+    ' file now: the items in stock go to the "active" file on the platform's server (played by
+    ' the test on loopback, over FTP, the code's other transfer).
+    <Fact>
+    Public Sub TalabatStockFileIsBuiltAndUploaded()
+        Dim code = "TAL" & Guid.NewGuid().ToString("N").Substring(0, 5)
+        Dim pid = CInt(_fx.Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        _fx.Scalar("IF NOT EXISTS (SELECT 1 FROM dbo.SubCategory WHERE ID=1) INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+        _fx.Scalar("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire) VALUES (@p0, @p1, N'بانادول اكسترا', 1, 30, 45, @p1, 0)", pid, code)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 12D, Date.Now, CStr(_fx.Scalar("SELECT WarehouseName FROM dbo.Warehouses WHERE WarehouseID=1")), warehouseId:=1, referenceId:=1)
+        Using server As New FtpServer()
+            Using New ModalDriver(Of frmCompany)(Sub(frm)
+                                                     If F(Of TextBox)(frm, "txtCompanyName").Text = "" Then
+                                                         F(Of TextBox)(frm, "txtCompanyName").Text = "صيدلية الشفاء"
+                                                         Press(F(Of Button)(frm, "btnSave"))
+                                                     End If
+                                                     F(Of TextBox)(frm, "txtTalbatUrl").Text = "ftp://127.0.0.1/assortment"
+                                                     F(Of NumericUpDown)(frm, "numTalbatPort").Value = server.Port
+                                                     F(Of TextBox)(frm, "txtTalbatUser").Text = "pharmacy"
+                                                     F(Of TextBox)(frm, "txtTalbatPassword").Text = "secret"
+                                                     F(Of NumericUpDown)(frm, "numTalbatDelay").Value = 0
+                                                     F(Of CheckBox)(frm, "chkTalbatAutoSync").Checked = False
+                                                     Press(F(Of Button)(frm, "btnTalbatSave"))
+                                                     Dim count = _answers.Texts.Count
+                                                     Press(F(Of Button)(frm, "btnTalbatSend"))
+                                                     MessageBoxAnswers.Pump(Function() _answers.Texts.Count > count, 120)
+                                                     frm.Close()
+                                                 End Sub)
+                StockFixture.Click(Of Form)(MenuOf(), "CompanyInfoToolStripMenuItem")
+            End Using
+            Assert.Contains("تم حفظ إعدادات طلبات.", _answers.Texts)
+            Dim active = server.Files.Single(Function(x) x.Key.EndsWith("/active.csv")).Value
+            Assert.Contains(code, active)
+            Assert.Equal("pharmacy:secret", server.Login)
+        End Using
+        Dim talabat = TalbatStockSyncHelper.GetTalbatStockSyncSettings(_fx.Cs)
+        Assert.True(talabat.LastSentAt.HasValue, talabat.LastStatus)
+        Assert.Contains(talabat.LastStatus, _answers.Texts)
+    End Sub
+
     ' J-L11: the upgrade run at the start leaves the database at the program's schema version;
     ' running it again changes nothing.
     <Fact>
@@ -397,4 +437,75 @@ Public Class AdminTests
         End If
         Return _menu
     End Function
+End Class
+
+''' <summary>
+''' Test-only FTP server on loopback (passive mode, uploads kept in memory): the platform's server
+''' for the Talabat stock file.
+''' </summary>
+Friend NotInheritable Class FtpServer
+    Implements IDisposable
+
+    Public ReadOnly Files As New Dictionary(Of String, String)
+    Public Login As String = ""
+    Private ReadOnly listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
+
+    Public Sub New()
+        listener.Start()
+        Dim t As New Threading.Thread(AddressOf Serve) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Public ReadOnly Property Port As Integer
+        Get
+            Return CType(listener.LocalEndpoint, IPEndPoint).Port
+        End Get
+    End Property
+
+    Private Sub Serve()
+        Try
+            While True
+                Using client = listener.AcceptTcpClient(), stream = client.GetStream()
+                    Dim reader As New StreamReader(stream, Text.Encoding.ASCII)
+                    Dim writer As New StreamWriter(stream, Text.Encoding.ASCII) With {.AutoFlush = True, .NewLine = vbCrLf}
+                    Dim data As Sockets.TcpListener = Nothing, folder = "/", user = ""
+                    writer.WriteLine("220 ready")
+                    Do
+                        Dim line = reader.ReadLine()
+                        If line Is Nothing Then Exit Do
+                        Dim verb = line.Split(" "c)(0).ToUpperInvariant(), arg = If(line.Contains(" "), line.Substring(line.IndexOf(" "c) + 1), "")
+                        Select Case verb
+                            Case "USER" : user = arg : writer.WriteLine("331 password")
+                            Case "PASS" : Login = user & ":" & arg : writer.WriteLine("230 in")
+                            Case "PWD" : writer.WriteLine("257 """ & folder & """")
+                            Case "CWD" : folder = If(arg.StartsWith("/"), arg, folder.TrimEnd("/"c) & "/" & arg) : writer.WriteLine("250 ok")
+                            Case "PASV"
+                                data = New Sockets.TcpListener(IPAddress.Loopback, 0)
+                                data.Start()
+                                Dim p = CType(data.LocalEndpoint, IPEndPoint).Port
+                                writer.WriteLine("227 Entering Passive Mode (127,0,0,1," & (p \ 256) & "," & (p Mod 256) & ")")
+                            Case "STOR"
+                                writer.WriteLine("150 go")
+                                Using conn = data.AcceptTcpClient(), content As New MemoryStream()
+                                    conn.GetStream().CopyTo(content)
+                                    Dim name = If(arg.StartsWith("/"), arg, folder.TrimEnd("/"c) & "/" & arg)
+                                    SyncLock Files
+                                        Files(name) = Text.Encoding.UTF8.GetString(content.ToArray())
+                                    End SyncLock
+                                End Using
+                                data.Stop()
+                                writer.WriteLine("226 stored")
+                            Case "QUIT" : writer.WriteLine("221 bye") : Exit Do
+                            Case Else : writer.WriteLine("200 ok")
+                        End Select
+                    Loop
+                End Using
+            End While
+        Catch
+        End Try
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        listener.Stop()
+    End Sub
 End Class

@@ -92,14 +92,16 @@ Public Class Session
     End Sub
 
     Public Sub Close()
-        SyncLock SystemViews.LiveSessions
-            SystemViews.LiveSessions.Remove(Me)
-        End SyncLock
+        ' The session counts as live until its SQLite connection is closed: a RESTORE waiting for
+        ' the database must not copy the file while this connection can still checkpoint into it.
         Try
             If TranCount > 0 Then RollbackAll(False)
             If Cn IsNot Nothing Then Cn.Dispose()
         Catch
         End Try
+        SyncLock SystemViews.LiveSessions
+            SystemViews.LiveSessions.Remove(Me)
+        End SyncLock
     End Sub
 
     ''' <summary>Pooled reuse (RESETCONNECTION): roll back, forget temp objects, options and database.</summary>
