@@ -360,6 +360,49 @@ Public Class AdminTests
         Assert.Contains(talabat.LastStatus, _answers.Texts)
     End Sub
 
+    ' J-L03, the first program's item names: the English and Arabic name files exported from its
+    ' item report fill its cat_n table, a code in one file only taking that file's name for both.
+    <Fact>
+    Public Sub GeniusNameFilesFillTheSourceCatalogue()
+        Dim source = "GeniusSource" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using cn As New SqlConnection(_fx.Server), cmd As New SqlCommand("CREATE DATABASE [" & source & "]", cn)
+            cn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim folder = Path.Combine(Path.GetTempPath(), source)
+        Directory.CreateDirectory(folder)
+        Dim english = Path.Combine(folder, "en.xml"), arabic = Path.Combine(folder, "ar.xml")
+        File.WriteAllText(english, "<Items><Item><itm_code>A1</itm_code><itm_name>Panadol</itm_name></Item><Item><itm_code>A2</itm_code><itm_name>Brufen</itm_name></Item></Items>")
+        File.WriteAllText(arabic, "<Items><Item><itm_code>A1</itm_code><itm_name>بانادول</itm_name></Item><Item><itm_code>A3</itm_code><itm_name>كونجستال</itm_name></Item></Items>")
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram1.Checked = True
+        center.txtSourceServer.Text = "127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT")
+        center.txtSourceDatabase.Text = source
+        center.txtSourceUser.Text = "sa"
+        Dim files As New Queue(Of String)({english, arabic})
+        Dim answer As EventHandler = Sub(sender, e)
+                                         Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(x) x.Visible AndAlso x.GetType().Name = "DialogForm")
+                                         If dialog Is Nothing OrElse files.Count = 0 Then Return
+                                         dialog.Controls.OfType(Of ComboBox)().Last(Function(c) c.GetType() Is GetType(ComboBox)).Text = files.Dequeue()
+                                         dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open").PerformClick()
+                                     End Sub
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, answer
+        timer.Start()
+        Try
+            Press(center.btnImportGeniusNames)
+            MessageBoxAnswers.Pump(Function() center.btnImportGeniusNames.Enabled AndAlso (center.lblStatusValue.Text.StartsWith("تم استيراد") OrElse center.lblStatusValue.Text.StartsWith("فشل")), 60)
+        Finally
+            timer.Dispose()
+        End Try
+        Assert.True(center.lblStatusValue.Text = "تم استيراد أسماء الأصناف", String.Join(" | ", _answers.Texts))
+        Using cn As New SqlConnection(_fx.Server.Replace(";User ID", ";Initial Catalog=" & source & ";User ID")), da As New SqlDataAdapter("SELECT code + ':' + name_ar + ':' + name_en FROM dbo.cat_n ORDER BY code", cn)
+            Dim rows As New DataTable()
+            da.Fill(rows)
+            Assert.Equal({"A1:بانادول:Panadol", "A2:Brufen:Brufen", "A3:كونجستال:كونجستال"}, rows.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        End Using
+    End Sub
+
     ' J-L11: the upgrade run at the start leaves the database at the program's schema version;
     ' running it again changes nothing.
     <Fact>
