@@ -360,6 +360,45 @@ Public Class AdminTests
         Assert.Contains(talabat.LastStatus, _answers.Texts)
     End Sub
 
+    ' J-L03, items: the second program's items move with their names, prices and units; a
+    ' barcode two of its items share stays with one of them only.
+    <Fact>
+    Public Sub DataMigrationMovesTheOtherProgramsItems()
+        Dim source = "MigrationItems" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Using cn As New SqlConnection(_fx.Server)
+            cn.Open()
+            For Each stmt In {"CREATE DATABASE [" & source & "]",
+                              "CREATE TABLE [" & source & "].dbo.Product_units (unit_id INT, unit_name_ar NVARCHAR(50))",
+                              "INSERT INTO [" & source & "].dbo.Product_units VALUES (1, N'علبة'), (2, N'شريط')",
+                              "CREATE TABLE [" & source & "].dbo.Products (product_id INT, product_code NVARCHAR(30), product_name_ar NVARCHAR(100), product_name_en NVARCHAR(100), sell_price DECIMAL(18,2), buy_price DECIMAL(18,2), product_has_expire BIT, product_unit1 INT, product_unit2 INT, product_unit1_2 DECIMAL(18,2), product_int_code NVARCHAR(50))",
+                              "INSERT INTO [" & source & "].dbo.Products VALUES (1, N'MX1', N'بروفين 400', N'Brufen 400', 60, 45, 1, 1, 2, 3, N'6221000000011'), (2, N'MX2', N'كونجستال', N'Congestal', 36, 30, 1, 1, 2, 2, N'6221000000011')"}
+                Using cmd As New SqlCommand(stmt, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram2.Checked = True
+        center.txtSourceServer.Text = "127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT")
+        center.txtSourceDatabase.Text = source
+        center.txtSourcePassword.Text = "x"
+        Press(center.btnLoadSchema)
+        Assert.Contains("تم فحص الجداول المطلوبة وأصبحت شاشة التحويل جاهزة لمعاينة الأصناف.", _answers.Texts)
+        For i = 0 To center.clbTargetEntities.Items.Count - 1
+            center.clbTargetEntities.SetItemChecked(i, CStr(center.clbTargetEntities.Items(i)) = "الأصناف")
+        Next
+        Press(center.btnStartMigration)
+        MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text.StartsWith("اكتمل") OrElse center.lblStatusValue.Text.StartsWith("فشل"), 180)
+        Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
+        Dim items As New DataTable()
+        Using cn As New SqlConnection(_fx.Cs), da As New SqlDataAdapter("SELECT RTRIM(ProductCode) code, RTRIM(ProductName) name, SellingPrice, ISNULL(Barcode,'') barcode FROM dbo.Product WHERE ProductCode IN (N'MX1', N'MX2') ORDER BY ProductCode", cn)
+            da.Fill(items)
+        End Using
+        Assert.Equal({"MX1", "MX2"}, items.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("code"))))
+        Assert.Equal(60D, CDec(items.Rows(0)("SellingPrice")))
+        Assert.Equal(1, items.Rows.Cast(Of DataRow)().Count(Function(r) CStr(r("barcode")) = "6221000000011"))
+    End Sub
+
     ' J-L03, the first program's item names: the English and Arabic name files exported from its
     ' item report fill its cat_n table, a code in one file only taking that file's name for both.
     <Fact>
