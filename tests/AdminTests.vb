@@ -179,6 +179,28 @@ Public Class AdminTests
         Assert.StartsWith("تم تنفيذ الاستعلام بنجاح", F(Of Label)(tool, "lblResult").Text)
     End Sub
 
+    ' J-L04, stock problems: an item sold below zero is listed with its negative balance, and the
+    ' safe repair adds the settlement that brings it back to zero.
+    <Fact>
+    Public Sub SqlToolsListANegativeBalanceAndRepairIt()
+        Dim pid = CInt(_fx.Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        _fx.Scalar("IF NOT EXISTS (SELECT 1 FROM dbo.SubCategory WHERE ID=1) INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+        _fx.Scalar("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire) VALUES (@p0, @p1, N'فيتامين سي', 1, 10, 15, @p1, 0)", pid, "NEG" & pid)
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.Sale, pid, 4D, Date.Now, warehouseId:=1, allowSaleWithoutStock:=True)
+        Dim tool As frmSqlQueryRunner
+        Using PasswordAnswer("CHANGE_ME_ACCESS_PASSWORD")
+            tool = StockFixture.Click(Of frmSqlQueryRunner)(MenuOf(), "تنفيذاستعلامSQLToolStripMenuItem")
+        End Using
+        Assert.True(tool.dgwStockIssues.DataSource IsNot Nothing, String.Join(" | ", _answers.Texts))
+        Dim issues = CType(tool.dgwStockIssues.DataSource, DataTable).Select("ProductID = " & pid)
+        Assert.Contains(issues, Function(r) CStr(r("IssueType")) = "رصيد حالي سالب")
+        Press(tool.btnSafeRepairStockIssues)
+        Assert.Contains(_answers.Texts, Function(t) t.StartsWith("تمت إضافة تسويات آمنة لعدد "))
+        Assert.Equal(0D, CDec(_fx.Scalar("SELECT SUM(SignedQty) FROM dbo.StockMovement WHERE ProductID=@p0", pid)))
+        ' The history still dipped below zero; the current balance no longer does.
+        Assert.DoesNotContain(CType(tool.dgwStockIssues.DataSource, DataTable).Select("ProductID = " & pid), Function(r) CStr(r("IssueType")) = "رصيد حالي سالب")
+    End Sub
+
     ' J-L05: the network setup finds no SQL Server in this machine's registry: it says so and
     ' leaves nothing to apply.
     <Fact>

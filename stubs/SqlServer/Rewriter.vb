@@ -822,7 +822,7 @@ Public Class Rewriter
 
     Private Function EmitFunc(n As Node) As String
         Dim a = Function(i As Integer) Emit(n.Args(i))
-        Dim over = If(n.Over Is Nothing, "", " OVER (" & SubRewriter().Statement(n.Over) & ")")
+        Dim over = If(n.Over Is Nothing, "", " OVER (" & SubRewriter().Statement(WindowFrame.RawRow(n.Over)) & ")")
         Select Case n.Text
             Case "ISNULL" : Return $"ifnull({Args(n)})"
             Case "GETDATE", "SYSDATETIME", "SYSDATETIMEOFFSET" : Return "strftime('%Y-%m-%d %H:%M:%f','now','localtime')"
