@@ -136,6 +136,30 @@ Public Class CustomersTests
                          End Sub)
     End Function
 
+    '''<summary>A held home-delivery invoice of the customer, as the sales screen leaves it.</summary>
+    Private Function NewDeliveryInvoice(customerCode As String, salesmanId As Integer) As Integer
+        Dim id = CInt(_fx.Scalar("SELECT ISNULL(MAX(Inv_ID),0)+1 FROM dbo.InvoiceInfo"))
+        _fx.Exec("INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance, SalesmanID, InvoiceStatus, IsDeliverySuspended) SELECT @p0, N'D-' + CAST(@p0 AS nvarchar(10)), GETDATE(), ID, 75, 0, 75, @p2, 0, 1 FROM dbo.Customer WHERE RTRIM(CustomerID)=@p1", id, customerCode, salesmanId)
+        Return id
+    End Function
+
+    '''<summary>The fleet screen as the suspended invoices' fleet button opens it, with the invoice's order selected.</summary>
+    Private Function OpenFleet(menu As frmMainMenu, invoiceId As Integer) As frmFleetManagement
+        menu.OpenFleetManagementScreen()
+        Application.DoEvents()
+        Dim fleet = Application.OpenForms.OfType(Of frmFleetManagement)().Last()
+        SelectOrder(fleet, invoiceId)
+        Return fleet
+    End Function
+
+    Private Shared Function SelectOrder(fleet As frmFleetManagement, invoiceId As Integer) As Integer
+        Dim index = Rows(fleet.dgwOrders, "colInvoiceId").IndexOf(invoiceId.ToString())
+        Assert.True(index >= 0)
+        fleet.dgwOrders.ClearSelection()
+        fleet.dgwOrders.Rows(index).Selected = True
+        Return index
+    End Function
+
     Private Function Said() As String
         Return String.Join(" | ", _answers.Texts)
     End Function
@@ -504,9 +528,46 @@ Public Class CustomersTests
         Assert.IsType(Of Date)(sent("SentAt"))
         Assert.NotNull(_fx.Scalar("SELECT LastSeenAt FROM dbo.MobileLinkDevices WHERE DeviceId=@p0", device))
     End Sub
+
+    ' J-B08: a home-delivery invoice shows in the fleet screen the suspended invoices open from the
+    ' main menu; "out for delivery" with a note changes its status and adds a log row.
+    <Fact>
+    Public Sub FleetScreenSendsADeliveryOrderOutAndLogsIt()
+        Dim name = Unique("منى ")
+        Dim invoiceId = NewDeliveryInvoice(NewCustomer(name, "01011112222"), 0)
+        Dim fleet = OpenFleet(OpenMenu(), invoiceId)
+        Assert.Equal(name, fleet.txtCustomer.Text)
+        fleet.txtTrackingNote.Text = "مع المندوب أحمد"
+        fleet.btnMarkOut.PerformClick()
+        Dim tracking = _fx.Row("SELECT DeliveryStatus, LastNote, ClosedAt FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)
+        Assert.Equal("out_for_delivery|مع المندوب أحمد", CStr(tracking(0)) & "|" & CStr(tracking(1)))
+        Assert.True(IsDBNull(tracking(2)), Said())
+        Assert.Equal({"new>out_for_delivery|admin"}, _fx.Rows("SELECT OldStatus + N'>' + NewStatus + N'|' + ISNULL(ActorName,N'') FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0", invoiceId).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Assert.Equal("خرج للتوصيل", Rows(fleet.dgwOrders, "colStatus")(SelectOrder(fleet, invoiceId)))
+    End Sub
 #End Region
 
 #Region "Rules and error paths"
+
+    ' The fleet screen: an order whose invoice has a courier comes in ready, logged by the system;
+    ' "failed" needs a reason, and with one closes the order.
+    <Fact>
+    Public Sub FleetOrderWithACourierIsReadyAndFailureNeedsAReason()
+        Dim invoiceId = NewDeliveryInvoice(NewCustomer(Unique("هدى ")), 1)
+        Dim fleet = OpenFleet(OpenMenu(), invoiceId)
+        Assert.Equal("ready", CStr(_fx.Scalar("SELECT DeliveryStatus FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)))
+        Assert.Equal("new>ready|النظام", CStr(_fx.Scalar("SELECT OldStatus + N'>' + NewStatus + N'|' + ActorName FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0", invoiceId)))
+        fleet.txtTrackingNote.Text = ""
+        fleet.btnMarkFailed.PerformClick()
+        Assert.Contains("يرجى كتابة سبب أو ملاحظة عند تعذر التسليم.", _answers.Texts)
+        Assert.Equal("ready", CStr(_fx.Scalar("SELECT DeliveryStatus FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)))
+        SelectOrder(fleet, invoiceId)
+        fleet.txtTrackingNote.Text = "العنوان غلط"
+        fleet.btnMarkFailed.PerformClick()
+        Dim tracking = _fx.Row("SELECT DeliveryStatus, ClosedAt FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)
+        Assert.Equal("failed", CStr(tracking(0)))
+        Assert.IsType(Of Date)(tracking(1))
+    End Sub
     ' The card refuses a code another customer has; a new name is carried to the opening row, so
     ' the statement shows the opening once.
     <Fact>
