@@ -549,6 +549,35 @@ Public Class CustomersTests
 
 #Region "Rules and error paths"
 
+    ' A delivery area deleted while a customer has it: the customer is left without an area and
+    ' keeps the area's name as its state.
+    <Fact>
+    Public Sub DeletingAUsedDeliveryAreaUnlinksItsCustomerKeepingTheName()
+        Dim area = Unique("المعادي ")
+        Dim areaId = DeliveryAreaHelper.SaveDeliveryArea(_fx.Cs, New DeliveryAreaInfo With {.AreaName = area, .GovernorateName = "القاهرة", .DeliveryCharge = 15D})
+        Dim menu = OpenMenu()
+        Dim card = StockFixture.Click(Of frmCustomer)(menu, "اضافةعملاءToolStripMenuItem")
+        Dim code = card.txtCustomerID.Text
+        card.txtCustomerName.Text = Unique("سلمى ")
+        card.cmbDeliveryArea.SelectedItem = area & " - القاهرة"
+        card.btnSave.PerformClick()
+        Assert.Equal(areaId, CInt(_fx.Scalar("SELECT DeliveryAreaID FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", code)))
+        Using New ModalDriver(Of frmDeliveryAreas)(Sub(areas)
+                                                       Dim row = areas.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colAreaId").Value) = areaId)
+                                                       areas.dgw.ClearSelection()
+                                                       row.Selected = True
+                                                       areas.btnDelete.PerformClick()
+                                                       areas.Close()
+                                                   End Sub)
+            StockFixture.Click(Of Form)(menu, "DeliveryAreasToolStripMenuItem")
+        End Using
+        Assert.Contains("تم حذف المنطقة بنجاح.", _answers.Texts)
+        Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.DeliveryArea WHERE AreaID=@p0", areaId)))
+        Dim customer = _fx.Row("SELECT DeliveryAreaID, RTRIM(State) FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", code)
+        Assert.True(IsDBNull(customer(0)))
+        Assert.Equal(area, CStr(customer(1)))
+    End Sub
+
     ' The fleet screen: an order whose invoice has a courier comes in ready, logged by the system;
     ' "failed" needs a reason, and with one closes the order.
     <Fact>
