@@ -45,7 +45,6 @@ Public Class frmCustomer
     Friend ReadOnly btnDelete As New Button With {.Text = "حذف"}
     Friend ReadOnly btnAddresses As New Button With {.Text = "عناوين التوصيل"}
     Friend ReadOnly btnAreas As New Button With {.Text = "المناطق"}
-    Private _areas As New List(Of DeliveryAreaInfo)
     ''' <summary>The addresses edited in the addresses window; Nothing while they are not touched.</summary>
     Private _addresses As List(Of CustomerAddressItem)
     Private _savedName As String = ""
@@ -140,18 +139,16 @@ Public Class frmCustomer
     End Sub
 
     Private Sub LoadAreas(selectedAreaId As Integer)
-        _areas = DeliveryAreaHelper.GetDeliveryAreas(cs)
-        cmbDeliveryArea.Items.Clear()
-        cmbDeliveryArea.Items.Add("")
-        For Each area In _areas
-            cmbDeliveryArea.Items.Add(area.AreaName & " - " & area.GovernorateName)
-        Next
-        cmbDeliveryArea.SelectedIndex = _areas.FindIndex(Function(a) a.AreaID = selectedAreaId) + 1
+        cmbDeliveryArea.DisplayMember = "DisplayText"
+        cmbDeliveryArea.ValueMember = "AreaID"
+        cmbDeliveryArea.DataSource = DeliveryAreaHelper.BuildDeliveryAreaLookupTable(cs)
+        cmbDeliveryArea.SelectedValue = selectedAreaId
     End Sub
 
     Private Function SelectedAreaId() As Object
-        If cmbDeliveryArea.SelectedIndex <= 0 Then Return DBNull.Value
-        Return _areas(cmbDeliveryArea.SelectedIndex - 1).AreaID
+        Dim area = TryCast(cmbDeliveryArea.SelectedItem, DataRowView)
+        If area Is Nothing OrElse CInt(area("AreaID")) <= 0 Then Return DBNull.Value
+        Return area("AreaID")
     End Function
 
     ''' <summary>Fills the card with a customer for editing. The code and the opening balance stay as they are.</summary>
@@ -234,7 +231,7 @@ Public Class frmCustomer
         cmd.Parameters.AddWithValue("@Address", txtAddress.Text.Trim())
         cmd.Parameters.AddWithValue("@City", txtCity.Text.Trim())
         cmd.Parameters.AddWithValue("@Area", SelectedAreaId())
-        cmd.Parameters.AddWithValue("@State", If(cmbDeliveryArea.SelectedIndex > 0, _areas(cmbDeliveryArea.SelectedIndex - 1).AreaName, ""))
+        cmd.Parameters.AddWithValue("@State", If(SelectedAreaId() Is DBNull.Value, "", CStr(CType(cmbDeliveryArea.SelectedItem, DataRowView)("AreaName"))))
         cmd.Parameters.AddWithValue("@SubType", cmbSubType.Text)
         cmd.Parameters.AddWithValue("@Class", cmbClassification.Text)
         cmd.Parameters.AddWithValue("@Pay", cmbPaymentMethod.SelectedIndex + 1)

@@ -311,7 +311,7 @@ Public Class CustomersTests
         Dim card = StockFixture.Click(Of frmCustomer)(menu, "اضافةعملاءToolStripMenuItem")
         Dim code = card.txtCustomerID.Text
         card.txtCustomerName.Text = Unique("كريم ")
-        card.cmbDeliveryArea.SelectedItem = area & " - القاهرة"
+        card.cmbDeliveryArea.SelectedValue = CInt(_fx.Scalar("SELECT AreaID FROM dbo.DeliveryArea WHERE AreaName=@p0", area))
         card.btnSave.PerformClick()
         Assert.Equal(area, CStr(_fx.Scalar("SELECT RTRIM(c.State) FROM dbo.Customer c JOIN dbo.DeliveryArea a ON a.AreaID=c.DeliveryAreaID WHERE RTRIM(c.CustomerID)=@p0 AND a.AreaName=@p1", code, area)))
     End Sub
@@ -559,9 +559,13 @@ Public Class CustomersTests
         Dim card = StockFixture.Click(Of frmCustomer)(menu, "اضافةعملاءToolStripMenuItem")
         Dim code = card.txtCustomerID.Text
         card.txtCustomerName.Text = Unique("سلمى ")
-        card.cmbDeliveryArea.SelectedItem = area & " - القاهرة"
+        card.cmbDeliveryArea.SelectedValue = areaId
         card.btnSave.PerformClick()
         Assert.Equal(areaId, CInt(_fx.Scalar("SELECT DeliveryAreaID FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", code)))
+        Using edit As New frmCustomer()
+            edit.LoadCustomerForEdit(code)
+            Assert.Equal(areaId, CInt(edit.cmbDeliveryArea.SelectedValue))
+        End Using
         Using New ModalDriver(Of frmDeliveryAreas)(Sub(areas)
                                                        Dim row = areas.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colAreaId").Value) = areaId)
                                                        areas.dgw.ClearSelection()
