@@ -1,0 +1,3 @@
+Partial Class frmAccountingClientStart
+    Inherits System.Windows.Forms.Form
+End Class
