@@ -9,6 +9,8 @@ Public Class AccountingFixture
 
     Public ReadOnly Cs As String
     Private ReadOnly _savedConnection As String = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
+    Private ReadOnly _connection As String
+    Private ReadOnly _unstarted As String = IO.Path.Combine(IO.Path.GetTempPath(), "AccountingTests.bak")
 
     ''' <summary>
     ''' A database holding 50 tablets of Panadol (cost 6, price 10) counted before today, whose
@@ -16,13 +18,15 @@ Public Class AccountingFixture
     ''' </summary>
     Public Sub New()
         Cs = CreateDatabase("AccountingTests")
+        _connection = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
+        Exec(Cs, "BACKUP DATABASE [AccountingTests] TO DISK=N'" & _unstarted & "' WITH INIT")
         AccountingStartWizardHelper.ReadAccountingStartState(Cs)
         AccountingCutoverHelper.SaveAccountingCutoverPlan(Cs, Date.Today, "الفرع الرئيسي", "admin")
         AccountingStartWizardHelper.StartAccountingFromDraft(Cs, AccountingStartWizardHelper.PrepareAccountingStartDraft(Cs), "admin")
     End Sub
 
     ''' <summary>A new client database, made the working one, with the stocked product.</summary>
-    Public Shared Function CreateDatabase(name As String) As String
+    Private Shared Function CreateDatabase(name As String) As String
         Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
         Dim created As Boolean, err = "", dbCs = ""
         Using New MessageBoxAnswers()
@@ -47,13 +51,29 @@ Public Class AccountingFixture
         End Using
     End Sub
 
+    ''' <summary>A copy of the database as it was before accounting started, made the working one.</summary>
+    Public Function Unstarted(name As String) As String
+        Exec(Cs, "RESTORE DATABASE [" & name & "] FROM DISK=N'" & _unstarted & "' WITH REPLACE")
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", New SqlConnectionStringBuilder(_connection) With {.InitialCatalog = name}.ConnectionString)
+        Return ModCS.cs
+    End Function
+
+    ''' <summary>Makes the fixture's database the working one again.</summary>
+    Public Sub Use()
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", _connection)
+    End Sub
+
     Public Function Scalar(sql As String) As Object
         Return AccountingJournalHelper.ReadAccountingTable(Cs, sql).Rows(0)(0)
     End Function
 
     ''' <summary>Each journal's totals as "debit/credit", by journal id.</summary>
     Public Function JournalTotals(where As String) As List(Of String)
-        Return AccountingJournalHelper.ReadAccountingTable(Cs, "SELECT CAST(SUM(l.Debit) AS decimal(18,2)) D,CAST(SUM(l.Credit) AS decimal(18,2)) C FROM dbo.AccountingJournal j JOIN dbo.AccountingJournalLine l ON l.JournalID=j.JournalID WHERE " & where & " GROUP BY j.JournalID ORDER BY j.JournalID").
+        Return JournalTotals(Cs, where)
+    End Function
+
+    Public Shared Function JournalTotals(cs As String, where As String) As List(Of String)
+        Return AccountingJournalHelper.ReadAccountingTable(cs, "SELECT CAST(SUM(l.Debit) AS decimal(18,2)) D,CAST(SUM(l.Credit) AS decimal(18,2)) C FROM dbo.AccountingJournal j JOIN dbo.AccountingJournalLine l ON l.JournalID=j.JournalID WHERE " & where & " GROUP BY j.JournalID ORDER BY j.JournalID").
             Rows.Cast(Of DataRow)().Select(Function(r) CDec(r(0)).ToString("0.00") & "/" & CDec(r(1)).ToString("0.00")).ToList()
     End Function
 
@@ -151,6 +171,12 @@ Friend NotInheritable Class AccountingUi
         Return All(root).OfType(Of T)().First(Function(c) c.Text = text)
     End Function
 
+    ''' <summary>Types the file name into Mono's save dialog and presses Save.</summary>
+    Public Shared Sub SaveAs(dialog As Form, file As String)
+        All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
+        All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+    End Sub
+
     ''' <summary>Clicks a button by its text, bringing forward the tab page it sits on.</summary>
     Public Shared Sub Click(root As Control, text As String)
         Dim button = Find(Of Button)(root, text)
@@ -217,6 +243,158 @@ Public Class AccountingTests
         Assert.Equal({"48.00/48.00"}, _fx.JournalTotals("j.JournalID=(SELECT JournalID FROM dbo.AccountingSalesPosting WHERE InvoiceID=" & saleId & ")"))
         Assert.Equal({"16.00/16.00"}, _fx.JournalTotals("j.JournalID=(SELECT JournalID FROM " & AccountingJournalHelper.CurrentReturnJournalSql & " r WHERE ReturnID=" & returnId & ")"))
         Assert.Equal({"40.00/40.00"}, _fx.JournalTotals("j.JournalID=(SELECT JournalID FROM dbo.AccountingAutoPosting WHERE SourceKind='MOVEMENT' AND SourceID=" & movement.MovementId & ")"))
+    End Sub
+
+    ' J-I01: a journal typed into the new-journal tab is posted as one balanced entry.
+    <Fact>
+    Public Sub Journal_ManualEntryIsPostedBalanced()
+        Dim cash = CInt(_fx.Scalar("SELECT AccountID FROM dbo.AccountingAccount WHERE Code='101'"))
+        Dim capital = CInt(_fx.Scalar("SELECT AccountID FROM dbo.AccountingAccount WHERE Code='301'"))
+        Using ui As New AccountingUi()
+            Dim journal = ui.OpenJournal()
+            Dim lines = AccountingUi.Field(Of DataGridView)(journal, "linesGrid")
+            lines.Rows.Add(cash, "250", "0", "إيداع نقدي")
+            lines.Rows.Add(capital, "0", "250", "زيادة رأس المال")
+            AccountingUi.Field(Of TextBox)(journal, "descriptionBox").Text = "زيادة رأس المال نقدًا"
+            AccountingUi.Click(journal, "حفظ وترحيل")
+            Assert.Contains(ui.Messages, Function(m) m.StartsWith("تم ترحيل القيد رقم"))
+        End Using
+        Assert.Equal({"250.00/250.00"}, _fx.JournalTotals("j.Description=N'زيادة رأس المال نقدًا'"))
+    End Sub
+
+    ' J-I03: the start wizard, opened from the journal screen, starts accounting today with the
+    ' stock counted before it (50 x 6) against the opening differences under review.
+    <Fact>
+    Public Sub StartWizard_StartsAccountingWithTheStockOnHand()
+        Try
+            Dim cs = _fx.Unstarted("AccountingWizard")
+            Using ui As New AccountingUi()
+                ui.OnDialog = Sub(dialog)
+                                  If TypeOf dialog IsNot frmAccountingStartWizard Then Return
+                                  Dim step4 = AccountingUi.Field(Of Label)(dialog, "step4Status")
+                                  AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
+                                  AccountingUi.Click(dialog, "حفظ يوم البداية")
+                                  AccountingUi.WaitFor(Function() step4.Text.StartsWith("جاهز") AndAlso Not dialog.UseWaitCursor)
+                                  AccountingUi.Click(dialog, "ابدأ الحسابات")
+                                  AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
+                                  dialog.Close()
+                              End Sub
+                AccountingUi.Click(ui.OpenJournal(), "بدء الحسابات خطوة بخطوة (الأسهل)")
+            End Using
+            Dim opening = AccountingJournalHelper.ReadAccountingTable(cs, "SELECT o.StartDate,a.Code,l.Debit,l.Credit FROM dbo.AccountingOpening o JOIN dbo.AccountingJournalLine l ON l.JournalID=o.JournalID JOIN dbo.AccountingAccount a ON a.AccountID=l.AccountID ORDER BY l.LineID")
+            Assert.Equal(Date.Today, CDate(opening.Rows(0)("StartDate")))
+            Assert.Equal({"104 300.00/0.00", "OPEN-PENDING 0.00/300.00"}, opening.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Code")) & " " & CDec(r("Debit")).ToString("0.00") & "/" & CDec(r("Credit")).ToString("0.00")))
+        Finally
+            _fx.Use()
+        End Try
+    End Sub
+
+    ' J-I04: the new-client start prepares the balances carried in, values the stock, keeps them as a
+    ' draft, exports the review to Excel and starts on a provisional opening.
+    <Fact>
+    Public Sub ClientStart_DraftIsExportedAndApprovedAsProvisionalOpening()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Try
+            Dim cs = _fx.Unstarted("AccountingClientStart")
+            Dim status As String = ""
+            AccountingStartWizardHelper.ReadAccountingStartState(cs)
+            AccountingCutoverHelper.SaveAccountingCutoverPlan(cs, Date.Today, "الفرع الرئيسي", "admin")
+            Using ui As New AccountingUi()
+                ui.OnDialog = Sub(dialog)
+                                  If TypeOf dialog IsNot frmAccountingClientStart Then
+                                      AccountingUi.SaveAs(dialog, file)
+                                      Return
+                                  End If
+                                  Dim grid = AccountingUi.Field(Of DataGridView)(dialog, "grid")
+                                  AccountingUi.Click(dialog, "تجهيز من بيانات النقل")
+                                  AccountingUi.WaitFor(Function() grid.Rows.Count > 0 AndAlso grid.Enabled)
+                                  ' One tablet is the cost unit of the stock rows left without one.
+                                  AccountingUi.Click(dialog, "تطبيقه على المخزون المعروض الفارغ")
+                                  AccountingUi.Click(dialog, "حساب قيمة المخزون والإجماليات")
+                                  AccountingUi.Click(dialog, "حفظ مسودة")
+                                  AccountingUi.Click(dialog, "تصدير المعروض Excel")
+                                  AccountingUi.Click(dialog, "اعتماد افتتاحي مؤقت")
+                                  AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "status").Text.StartsWith("تم تسجيل القيد"))
+                                  status = AccountingUi.Field(Of Label)(dialog, "status").Text & " | " & String.Join(" | ", ui.Messages)
+                                  dialog.Close()
+                              End Sub
+                AccountingUi.Click(ui.OpenJournal(), "تجهيز بداية عميل جديد")
+            End Using
+            Assert.StartsWith("تم تسجيل القيد", status)
+            Assert.Equal(1, CInt(AccountingJournalHelper.ReadAccountingTable(cs, "SELECT COUNT(*) FROM dbo.AccountingClientStartDraft").Rows(0)(0)))
+            Assert.Equal({"300.00/300.00"}, AccountingFixture.JournalTotals(cs, "j.JournalID=(SELECT JournalID FROM dbo.AccountingOpening WHERE ID=1)"))
+            Using book As New ClosedXML.Excel.XLWorkbook(file)
+                Dim sheet = book.Worksheet("المراجعة")
+                Assert.StartsWith("تجهيز بداية عميل جديد", sheet.Cell(1, 1).GetString())
+                Assert.Equal("مخزون", sheet.Cell(4, 1).GetString())
+                Assert.Equal(300D, sheet.Cell(4, 6).GetValue(Of Decimal)())
+            End Using
+        Finally
+            _fx.Use()
+        End Try
+    End Sub
+
+    ' J-I05: the trial balance from the main menu balances and goes to Excel.
+    <Fact>
+    Public Sub Reports_TrialBalanceBalancesAndIsExported()
+        Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Using ui As New AccountingUi()
+            ui.OnDialog = Sub(dialog) AccountingUi.SaveAs(dialog, file)
+            Dim reports = ui.Open(Of frmAccountingReports)(ui.Menu.TrialBalanceToolStripMenuItem)
+            Dim search = AccountingUi.Field(Of Button)(reports, "search"), export = AccountingUi.Field(Of Button)(reports, "export")
+            AccountingUi.WaitFor(Function() search.Enabled)
+            search.PerformClick()
+            AccountingUi.WaitFor(Function() export.Enabled)
+            Dim grid = AccountingUi.Field(Of DataGridView)(reports, "grid")
+            Dim total = grid.Rows(grid.Rows.Count - 1)
+            Assert.Equal("الإجمالي", total.Cells("الحساب").Value)
+            Assert.Equal(total.Cells("ختامي مدين").Value, total.Cells("ختامي دائن").Value)
+            Assert.True(CDec(total.Cells("ختامي مدين").Value) >= 300D)
+            export.PerformClick()
+            Assert.Contains("تم تصدير التقرير.", ui.Messages)
+        End Using
+        Using book As New ClosedXML.Excel.XLWorkbook(file)
+            Assert.Equal("ميزان مراجعة شجرة الحسابات", book.Worksheet("التقرير").Cell(1, 1).GetString())
+        End Using
+    End Sub
+    ' Returns of one invoice are reversed newest first, only through their own current journal, and
+    ' a repeated reversal hands back the first one.
+    <Fact>
+    Public Sub ReturnReversal_NewestFirstThroughItsOwnJournalAndOnce()
+        Dim invoiceNo As String = ""
+        _fx.Sell(3D, invoiceNo)
+        Dim older = _fx.ReturnOne(invoiceNo), newer = _fx.ReturnOne(invoiceNo)
+        AccountingOperationalPostingHelper.RunAutomaticAccounting(_fx.Cs)
+        Dim journalOf = Function(id As Integer) CInt(_fx.Scalar("SELECT JournalID FROM " & AccountingJournalHelper.CurrentReturnJournalSql & " p WHERE ReturnID=" & id))
+        Dim olderJournal = journalOf(older), newerJournal = journalOf(newer)
+        Dim reverse = Function(id As Integer, journal As Integer, reason As String) AccountingReturnReversalHelper.ReverseReviewedReturn(_fx.Cs, id, journal, Date.Today, reason, "admin")
+
+        Assert.Contains("اعكس المرتجعات من الأحدث", Assert.Throws(Of ApplicationException)(Function() reverse(older, olderJournal, "خطأ إدخال")).Message)
+        Assert.Contains("لا يطابق المرتجع", Assert.Throws(Of ApplicationException)(Function() reverse(newer, olderJournal, "خطأ إدخال")).Message)
+        Assert.Contains("سبب العكس", Assert.Throws(Of ApplicationException)(Function() reverse(newer, newerJournal, " ")).Message)
+        Dim reversal = reverse(newer, newerJournal, "خطأ إدخال")
+        Assert.Equal(reversal, reverse(newer, newerJournal, "خطأ إدخال"))
+        Assert.Equal(_fx.JournalTotals("j.JournalID=" & newerJournal), _fx.JournalTotals("j.JournalID=" & reversal))
+        Assert.Equal(0D, CDec(_fx.Scalar("SELECT SUM(Debit-Credit) FROM dbo.AccountingJournalLine l WHERE l.JournalID IN(" & newerJournal & "," & reversal & ") GROUP BY l.AccountID ORDER BY ABS(SUM(Debit-Credit)) DESC")))
+        Assert.True(reverse(older, olderJournal, "خطأ إدخال") > 0)
+    End Sub
+
+    ' A journal needs two different accounts, one positive side per line and equal sides; the
+    ' opening is posted once, on the start day.
+    <Fact>
+    Public Sub Journal_RefusesBrokenEntriesAndASecondOpening()
+        Dim cash = CInt(_fx.Scalar("SELECT AccountID FROM dbo.AccountingAccount WHERE Code='101'"))
+        Dim capital = CInt(_fx.Scalar("SELECT AccountID FROM dbo.AccountingAccount WHERE Code='301'"))
+        Dim line = Function(account As Integer, debit As Decimal, credit As Decimal) New AccountingJournalLine With {.AccountID = account, .Debit = debit, .Credit = credit}
+        For Each bad In {({line(cash, 100D, 0D), line(capital, 0D, 90D)}, "غير متوازن"),
+                         ({line(cash, 100D, 0D), line(cash, 0D, 100D)}, "حسابين مختلفين"),
+                         ({line(cash, 100D, 100D), line(capital, 0D, 0D)}, "موجبًا في المدين أو الدائن فقط"),
+                         ({line(cash, 100D, 0D)}, "طرفين")}
+            Assert.Contains(bad.Item2, Assert.Throws(Of ApplicationException)(Function() AccountingJournalHelper.PostJournal(_fx.Cs, Date.Today, "قيد", "admin", bad.Item1)).Message)
+        Next
+        Dim balanced = {line(cash, 50D, 0D), line(capital, 0D, 50D)}
+        Assert.Contains("تم اعتماد افتتاحي بالفعل", Assert.Throws(Of ApplicationException)(Function() AccountingJournalHelper.PostJournal(_fx.Cs, Date.Today, "افتتاحي ثان", "admin", balanced, True)).Message)
+        Assert.Contains("يساوي تاريخ بداية المحاسبة", Assert.Throws(Of ApplicationException)(Function() AccountingJournalHelper.PostJournal(_fx.Cs, Date.Today.AddDays(1), "افتتاحي", "admin", balanced, True)).Message)
     End Sub
 
 End Class
