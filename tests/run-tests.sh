@@ -14,25 +14,41 @@ export SQL_STANDIN_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind((
 sqldata=$(mktemp -d)
 dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data "$sqldata" --port "$SQL_STANDIN_PORT" --ssrp-port 0 >"$sqldata/standin.log" 2>&1 &
 sqlpid=$!
-trap 'kill $sqlpid 2>/dev/null; rm -rf "$sqldata"' EXIT
-for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$SQL_STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
+# A second stand-in on another loopback address, with its own data, is a branch's SQL Server: the
+# branch tests reach it through the address the head office stores for the branch.
+export SQL_STANDIN_BRANCH_ADDRESS=127.0.0.2
+dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data "$sqldata/branch" --address "$SQL_STANDIN_BRANCH_ADDRESS" --port "$SQL_STANDIN_PORT" --ssrp-port 0 >"$sqldata/standin-branch.log" 2>&1 &
+branchpid=$!
+trap 'kill $sqlpid $branchpid 2>/dev/null; rm -rf "$sqldata"' EXIT
+for i in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/$SQL_STANDIN_PORT) 2>/dev/null && (exec 3<>/dev/tcp/$SQL_STANDIN_BRANCH_ADDRESS/$SQL_STANDIN_PORT) 2>/dev/null && break; sleep 0.2; done
 # A PDF printer (CUPS with cups-pdf) for the screens that print or preview; its PDFs land in ~/PDF.
 if command -v cupsd >/dev/null && ! lpstat -p PDF >/dev/null 2>&1; then
   pgrep -x cupsd >/dev/null || { cupsd -f >/dev/null 2>&1 & cupspid=$!; sleep 1; }
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null && lpadmin -d PDF
 fi
-trap 'kill $sqlpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
+trap 'kill $sqlpid $branchpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48
 cp -u "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/xunit.runner.console/2.9.3/tools/net48/* "$bin"/
-out="tests/bin/results"; mkdir -p "$out"; rm -f "$out/xunit.xml"
-export HOME_FOR_TESTS="$(mktemp -d)"
-HOME="$HOME_FOR_TESTS" xvfb-run -a -s "-screen 0 1280x1024x24" \
-  mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/xunit.xml" "$@"
-rc=$?
-[ -f "$out/xunit.xml" ] || { echo "0 passed, 1 failed (no test results)"; exit 1; }
-attrs=$(grep -o '<assembly [^>]*>' "$out/xunit.xml")
+out="tests/bin/results"; rm -rf "$out"; mkdir -p "$out"
+# Each test class runs in its own process, as the program runs one process per database: the
+# program keeps per-process caches (schema already prepared, the working connection).
+if [ $# -gt 0 ]; then
+  runs=("all")
+else
+  runs=($(grep -ho '^Public Class [A-Za-z0-9_]*Tests\b' tests/*.vb | awk '{print $3}' | sort -u))
+fi
+rc=0
+for c in "${runs[@]}"; do
+  if [ "$c" = all ]; then filter=("$@"); else filter=(-class "Sales_and_Inventory_System.Tests.$c"); fi
+  # Each process starts as a fresh install: no settings files beside the program, a new profile.
+  rm -rf "$bin"/*.ini "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
+  HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
+    mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
+  [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; }
+done
+attrs=$(cat "$out"/*.xml 2>/dev/null | grep -o '<assembly [^>]*>')
 num() { echo "$attrs" | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | awk '{s+=$1} END {print s+0}'; }
 echo "$(num passed) passed, $(( $(num failed) + $(num errors) )) failed"
 exit $rc
