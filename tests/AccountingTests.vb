@@ -171,8 +171,11 @@ Friend NotInheritable Class AccountingUi
         Return All(root).OfType(Of T)().First(Function(c) c.Text = text)
     End Function
 
-    ''' <summary>Types the file name into Mono's save dialog and presses Save.</summary>
+    ''' <summary>Types the file name into Mono's save dialog and presses Save, once its folder listing
+    ''' (a worker thread that fails when the dialog closes under it) has had a second to finish.</summary>
     Public Shared Sub SaveAs(dialog As Form, file As String)
+        Dim settled = Date.Now.AddSeconds(1)
+        WaitFor(Function() Date.Now > settled)
         All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
         All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
     End Sub
