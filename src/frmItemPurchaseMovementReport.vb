@@ -113,6 +113,7 @@ Partial Public Class frmItemPurchaseMovementReport
         dt.Columns.Add("Name", GetType(String))
         ' The "All" row carries an empty code, and an empty code means no supplier filter.
         dt.Rows.Add("", "الكل")
+        SupplierStatusHelper.EnsureSupplierStatusSchema(cs)
         Using con As New SqlConnection(cs), cmd As New SqlCommand(
             "SELECT RTRIM(ISNULL(SupplierID,N'')), RTRIM(ISNULL(Name,N'')) FROM dbo.Supplier WHERE ISNULL(IsDeleted,0)=0 ORDER BY Name", con)
             con.Open()

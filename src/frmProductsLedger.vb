@@ -526,6 +526,8 @@ Public Class frmProductsLedger
             ' An invoice matches the warehouse by StoreID or by trimmed StoreName, and a null
             ' warehouse id disables the filter.
             sql &= "AND (@WarehouseID IS NULL OR ISNULL(InvoiceInfo.StoreID,0)=@WarehouseID OR RTRIM(ISNULL(InvoiceInfo.StoreName,''))=@WarehouseName) "
+            ' Completed sales count, and pending ones while «فواتير معلقة» is ticked.
+            sql &= "AND (ISNULL(InvoiceInfo.InvoiceStatus,1)=1 OR (@pending=1 AND InvoiceInfo.InvoiceStatus=3)) "
             sql &= BuildProductTypeFilterSql("Product")
             sql &= "AND (@categoryName = '' OR " & GetResolvedCategorySqlExpression("c", "sc") & " = @categoryName) "
 
@@ -546,6 +548,7 @@ Public Class frmProductsLedger
             cmd.Parameters.Add("@topCount", SqlDbType.Int).Value = Convert.ToInt32(nudTopCount.Value)
             cmd.Parameters.Add("@WarehouseID", SqlDbType.Int).Value = If(selectedWarehouseId.HasValue, CType(selectedWarehouseId.Value, Object), DBNull.Value)
             cmd.Parameters.Add("@WarehouseName", SqlDbType.NVarChar).Value = selectedWarehouseName
+            cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(chkPendingInvoices.Checked, 1, 0)
 
 
             cmd.Parameters.Add("@productType", SqlDbType.NVarChar).Value = productTypeFilter
@@ -653,6 +656,7 @@ Public Class frmProductsLedger
             End If
 
             sql &= "AND (@WarehouseID IS NULL OR ISNULL(ii.StoreID,0)=@WarehouseID OR RTRIM(ISNULL(ii.StoreName,''))=@WarehouseName) "
+            sql &= "AND (ISNULL(ii.InvoiceStatus,1)=1 OR (@pending=1 AND ii.InvoiceStatus=3)) "
             ' The date and warehouse filters above sit inside the sales aggregate. They limit
             ' which sales are counted, not which products are listed.
             sql &= "  GROUP BY ip.ProductID " & _
@@ -679,6 +683,7 @@ Public Class frmProductsLedger
             cmd.Parameters.Add("@maxSalesValue", SqlDbType.Int).Value = maxSalesValue
             cmd.Parameters.Add("@WarehouseID", SqlDbType.Int).Value = If(selectedWarehouseId.HasValue, CType(selectedWarehouseId.Value, Object), DBNull.Value)
             cmd.Parameters.Add("@WarehouseName", SqlDbType.NVarChar).Value = selectedWarehouseName
+            cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(chkPendingInvoices.Checked, 1, 0)
             cmd.Parameters.Add("@productType", SqlDbType.NVarChar).Value = productTypeFilter
             cmd.Parameters.Add("@categoryName", SqlDbType.NVarChar).Value = categoryNameFilter
             cmd.Parameters.Add("@currentStockOnly", SqlDbType.Int).Value = If(currentStockOnly, 1, 0)

@@ -649,17 +649,19 @@ Public Class frmSalesReturnRecord
             If lblSet.Text <> "SR" Then Exit Sub
 
             Dim row As DataGridViewRow = dgw.SelectedRows(0)
+            ' The grid's columns are the designer's (colX) or, when it generates them, the data's (X).
+            Dim cell = Function(name As String) row.Cells(FindFirstColumn(dgw, "col" & name, name).Index)
             frmSalesReturn.Reset()
             frmSalesReturn.OpenExistingReturnForView(
-                CInt(Val(row.Cells("colSalesReturnId").Value)),
-                If(row.Cells("colReturnNo").Value, "").ToString(),
-                If(row.Cells("colReturnDate").Value, "").ToString(),
-                CInt(Val(row.Cells("colSalesId").Value)),
-                If(row.Cells("colInvoiceNo").Value, "").ToString(),
-                If(row.Cells("colInvoiceDate").Value, "").ToString(),
-                If(row.Cells("colCustomerCode").Value, "").ToString(),
-                If(row.Cells("colCustomerName").Value, "").ToString(),
-                If(row.Cells("colGrandTotal").Value, "0").ToString()
+                CInt(Val(cell("SalesReturnId").Value)),
+                If(cell("ReturnNo").Value, "").ToString(),
+                If(cell("ReturnDate").Value, "").ToString(),
+                CInt(Val(cell("SalesId").Value)),
+                If(cell("InvoiceNo").Value, "").ToString(),
+                If(cell("InvoiceDate").Value, "").ToString(),
+                If(cell("CustomerCode").Value, "").ToString(),
+                If(cell("CustomerName").Value, "").ToString(),
+                If(cell("GrandTotal").Value, "0").ToString()
             )
             ' The form is hidden rather than closed, so its filters and results remain when it is
             ' shown again.

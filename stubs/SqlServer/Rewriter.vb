@@ -16,6 +16,7 @@ Public Class Rewriter
     Private topHints As List(Of SqlType)
     Private topNames As List(Of String)
     Private recordTop As Boolean
+    Private firstPartHints As List(Of SqlType), coerceTo As List(Of SqlType), lastSelectHints As List(Of SqlType)
 
     Private Shared ReadOnly HintWords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
         "NOLOCK", "UPDLOCK", "HOLDLOCK", "ROWLOCK", "READPAST", "TABLOCK", "TABLOCKX", "XLOCK", "PAGLOCK", "READUNCOMMITTED",
@@ -148,8 +149,10 @@ Public Class Rewriter
             If k.IsWord("SELECT") Then
                 sb.Append(" SELECT")
                 i += 1
+                Dim laterPart = UnionTypes.IsLaterPart(t, i - 1) : coerceTo = If(laterPart, firstPartHints, Nothing)
                 If i < t.Count AndAlso t(i).IsWord("DISTINCT", "ALL") Then sb.Append(" " & t(i).Text) : i += 1
                 i = SelectList(t, i, sb, recordTop AndAlso firstSelect)
+                If Not laterPart Then firstPartHints = lastSelectHints
                 firstSelect = False
                 Continue While
             End If
@@ -284,11 +287,12 @@ Public Class Rewriter
                 Dim ty = TypeOf_(n)
                 hints.Add(ty)
                 names.Add(If(aliasName, If(n.Kind = NK.Name, n.Parts.Last().Text, "")))
-                sb.Append(" " & Emit(n))
+                sb.Append(" " & UnionTypes.Coerce(Emit(n), coerceTo, hints.Count - 1))
                 If aliasName IsNot Nothing Then sb.Append(" AS " & Quote(aliasName))
             End If
             If i < t.Count AndAlso t(i).IsOp(",") Then i += 1 Else Exit While
         End While
+        lastSelectHints = If(hasStar, Nothing, hints)
         If record Then
             If hasStar Then
                 topHints = Nothing : topNames = Nothing
