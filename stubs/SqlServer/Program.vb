@@ -9,10 +9,11 @@
 '   dotnet stubs/SqlServer/bin/Release/net10.0/SqlServerStandIn.dll --data <dir> [--port 1433] [--ssrp-port 1434]
 '
 ' Layout: Program (start, SSRP), TdsConnection (packets, PRELOGIN/LOGIN7, SMP), Session (requests,
-' transactions, results), Interpreter (batches, control flow, variables), Rewriter (T-SQL -> SQLite,
-' expression typing), Ddl (CREATE/ALTER/DROP), Catalog (per-database metadata, sys views),
-' SqlFunctions (T-SQL functions registered in SQLite), ServerCommands (databases, backup, logins),
-' Tds (wire encoding), SqlType, Values, Lexer.
+' transactions, results), RowChanges (undo log, trigger rows), Triggers (AFTER triggers),
+' Interpreter (batches, control flow, variables), Rewriter (T-SQL -> SQLite, expression typing),
+' Ddl (CREATE/ALTER/DROP), Catalog (per-database metadata, sys views), SqlFunctions (T-SQL
+' functions registered in SQLite), ServerCommands (databases, backup, logins), Tds (wire
+' encoding), SqlType, Values, Lexer.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Text
@@ -33,10 +34,11 @@ Module Program
             Select Case a
                 Case "--data" : DataDir = nextArg : i += 1
                 Case "--port" : Port = CInt(nextArg) : i += 1
+                Case "--address" : ListenAddress = IPAddress.Parse(nextArg) : i += 1
                 Case "--ssrp-port" : SsrpPort = CInt(nextArg) : i += 1
                 Case "--verbose", "-v" : Verbose = True
                 Case "--help", "-h"
-                    Console.WriteLine("SqlServerStandIn --data <dir> [--port 1433] [--ssrp-port 1434|0] [--verbose]")
+                    Console.WriteLine("SqlServerStandIn --data <dir> [--address 127.0.0.1] [--port 1433] [--ssrp-port 1434|0] [--verbose]")
                     Return 0
             End Select
         Next
@@ -44,9 +46,9 @@ Module Program
         IO.Directory.CreateDirectory(DataDir)
         Databases.EnsureMaster()
 
-        Dim listener As New TcpListener(IPAddress.Loopback, Port)
+        Dim listener As New TcpListener(ListenAddress, Port)
         listener.Start()
-        Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1:{Port}, data in {DataDir}")
+        Console.WriteLine($"SQL Server stand-in listening on {ListenAddress}:{Port}, data in {DataDir}")
         If SsrpPort > 0 Then
             Dim t As New Thread(AddressOf RunSsrp) With {.IsBackground = True}
             t.Start()
