@@ -477,6 +477,19 @@ Public Class ReportsTests
         End Using
     End Sub
 
+    ' J-F14: the deleted suspended sale, one Panadol worth 10, deleted whole by the admin.
+    <Fact>
+    Public Sub SuspendedDeletionsListTheDeletedSaleAndItsItem()
+        Dim report = Open(Of frmSuspendedSaleDeletionsReport)(_fx.Menu.SuspendedDeletionsReportMenuItem)
+        report.AcceptButton.PerformClick()
+        Dim deleted = Inside(Of DataGridView)(report, "headerGrid").Rows.Cast(Of DataGridViewRow)().Single()
+        Assert.Equal({"كلي", "admin", "10"}, {"طبيعة الحذف", "حذف", "القيمة المحذوفة"}.Select(Function(c) Convert.ToString(deleted.Cells(c).FormattedValue)).ToArray())
+        Assert.Equal("PAN", CStr(Inside(Of DataGridView)(report, "itemsGrid").Rows.Cast(Of DataGridViewRow)().Single().Cells("الكود").Value))
+        Using book = Export(Inside(Of Button)(report, "exportButton"))
+            Assert.Equal(10D, SheetCell(book, "طبيعة الحذف", "كلي", "القيمة المحذوفة").GetValue(Of Decimal)())
+        End Using
+    End Sub
+
     ' J-F15: the admin's sales lines of the day, one audit row for each line added to the three
     ' invoices.
     <Fact>

@@ -92,6 +92,7 @@ Public Class Rewriter
         Applies.Rewrite(t)
         ValuesRows.Rewrite(t)
         ValuesAlias.Rewrite(t)
+        XmlMethods.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
         While i < t.Count

@@ -81,6 +81,7 @@ Public Class Session
         Catalog.EnsureMetaTable(Cn)
         SqlFunctions.Register(Cn, Me)
         RowChanges.Register(Cn, Me)
+        XmlMethods.Register(Cn)
         CaptureVersion = -1
         Database = Databases.CanonicalName(name) : DbPath = p
         Attached.Clear()
