@@ -16,6 +16,7 @@ Public Class Rewriter
     Private topHints As List(Of SqlType)
     Private topNames As List(Of String)
     Private recordTop As Boolean
+    Private firstPartHints As List(Of SqlType), coerceTo As List(Of SqlType), lastSelectHints As List(Of SqlType)
     ' INSERT: the target column types, for the VALUES or SELECT that starts at insertAt
     Private insertTypes As List(Of SqlType)
     Private insertAt As Integer = -1
@@ -91,6 +92,7 @@ Public Class Rewriter
         Applies.Rewrite(t)
         ValuesRows.Rewrite(t)
         ValuesAlias.Rewrite(t)
+        XmlMethods.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0
         While i < t.Count
@@ -164,8 +166,10 @@ Public Class Rewriter
                 sb.Append(" SELECT")
                 Dim forInsert = i = insertAt
                 i += 1
+                Dim laterPart = UnionTypes.IsLaterPart(t, i - 1) : coerceTo = If(laterPart, firstPartHints, Nothing)
                 If i < t.Count AndAlso t(i).IsWord("DISTINCT", "ALL") Then sb.Append(" " & t(i).Text) : i += 1
                 i = SelectList(t, i, sb, recordTop AndAlso firstSelect, If(forInsert, insertTypes, Nothing))
+                If Not laterPart Then firstPartHints = lastSelectHints
                 firstSelect = False
                 Continue While
             End If
@@ -306,13 +310,14 @@ Public Class Rewriter
                 sb.Append(" " & Emit(n))
             Else
                 Dim ty = TypeOf_(n)
-                sb.Append(" " & EmitAs(n, If(targetTypes IsNot Nothing AndAlso hints.Count < targetTypes.Count, targetTypes(hints.Count), Nothing)))
+                sb.Append(" " & UnionTypes.Coerce(EmitAs(n, If(targetTypes IsNot Nothing AndAlso hints.Count < targetTypes.Count, targetTypes(hints.Count), Nothing)), coerceTo, hints.Count))
                 hints.Add(ty)
                 names.Add(If(aliasName, If(n.Kind = NK.Name, n.Parts.Last().Text, "")))
                 If aliasName IsNot Nothing Then sb.Append(" AS " & Quote(aliasName))
             End If
             If i < t.Count AndAlso t(i).IsOp(",") Then i += 1 Else Exit While
         End While
+        lastSelectHints = If(hasStar, Nothing, hints)
         If record Then
             If hasStar Then
                 topHints = Nothing : topNames = Nothing
