@@ -412,6 +412,9 @@ Public Class AdminTests
         Press(center.btnStartMigration)
         MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text.StartsWith("اكتمل") OrElse center.lblStatusValue.Text.StartsWith("فشل"), 180)
         Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
+        ' The items bring their units along, which move first.
+        Dim plan = _answers.Texts.First(Function(t) t.Contains("- الأصناف"))
+        Assert.InRange(plan.IndexOf("- الوحدات"), 0, plan.IndexOf("- الأصناف"))
         Dim items As New DataTable()
         Using cn As New SqlConnection(_fx.Cs), da As New SqlDataAdapter("SELECT RTRIM(ProductCode) code, RTRIM(ProductName) name, SellingPrice, ISNULL(Barcode,'') barcode FROM dbo.Product WHERE ProductCode IN (N'MX1', N'MX2') ORDER BY ProductCode", cn)
             da.Fill(items)
@@ -489,6 +492,47 @@ Public Class AdminTests
         End Using
         Assert.Contains("الباسورد غير صحيح.", _answers.Texts)
         Assert.True(tool.IsDisposed OrElse Not tool.Visible)
+    End Sub
+
+    ' The cloud link saves only a key the platform has just accepted, refuses a stopped key, and
+    ' takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
+    <Fact>
+    Public Sub ErpCloudLinkRefusesUntestedOrStoppedKeysAndBadAddresses()
+        Using New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
+            Dim link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
+            Dim actions = F(Of FlowLayoutPanel)(link, "actions")
+            Dim status = F(Of TextBox)(link, "statusText")
+            Dim run = Sub(caption As String)
+                          actions.Controls.OfType(Of Button)().First(Function(b) b.Text = caption).PerformClick()
+                          MessageBoxAnswers.Pump(Function() actions.Enabled, 120)
+                      End Sub
+            MessageBoxAnswers.Pump(Function() F(Of TextBox)(link, "address").Enabled AndAlso status.Text <> "")
+            F(Of TextBox)(link, "address").Text = "https://erp.cloud.example"
+            F(Of TextBox)(link, "token").Text = New String("b"c, 64)
+            F(Of CheckBox)(link, "branchOnly").Checked = True
+            run("حفظ الربط")
+            Assert.Equal("اختبر الاتصال بالمفتاح الحالي أولًا.", status.Text)
+            run("اختبار الاتصال")
+            Assert.StartsWith("مفتاح الربط موقوف أو غير صحيح", status.Text)
+        End Using
+        Dim key = New String("c"c, 64)
+        Dim build = Function(url As String, token As String, local As Boolean) New OfflineWebLink.ErpCloudTransport(New OfflineWebLink.ErpCloudSettings With {.BaseUrl = url, .Token = token}, local)
+        Assert.Throws(Of InvalidOperationException)(Function() build("http://erp.cloud.example", key, True))
+        Assert.Throws(Of InvalidOperationException)(Function() build("https://erp.cloud.example/api", key, False))
+        Assert.Throws(Of InvalidOperationException)(Function() build("http://127.0.0.1:9", key, False))
+        Assert.Throws(Of InvalidOperationException)(Function() build("https://erp.cloud.example", key.ToUpperInvariant(), False))
+        build("http://127.0.0.1:9", key, True).Dispose()
+    End Sub
+
+    ' The migration runs only for the programs it supports: the fourth is refused before any
+    ' connection.
+    <Fact>
+    Public Sub DataMigrationRefusesTheUnsupportedProgram()
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram4.Checked = True
+        Press(center.btnStartMigration)
+        Assert.Equal("المصدر غير مدعوم", center.lblStatusValue.Text)
+        Assert.Contains("الترحيل الحالي يدعم البرنامج 1 والبرنامج 2 والبرنامج 3 (RX). البرنامج 4 لسه غير مفعّل.", _answers.Texts)
     End Sub
 
     ' The daily schedule runs today at its hour or tomorrow once it passed; the backup-age
