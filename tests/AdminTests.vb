@@ -121,7 +121,7 @@ Public Class AdminTests
     <Fact>
     Public Sub SettingsScreenSavesOptionsAndChecksForUpdate()
         Dim build = AppUpdateHelper.GetBuildUtc(Application.ExecutablePath)
-        Dim url = ""
+        Dim url = "", zkStatus = ""
         Using server = ServeOnce("{""BuildUtc"":""" & build.ToString("yyyy-MM-ddTHH:mm:ssZ") & """,""SchemaVersion"":1,""InstallerUrl"":""setup.exe""}", url)
             AppRuntimeSettings.SetSettingValue("AppUpdate", "ManifestUrl", url & "manifest.json")
             Dim status = ""
@@ -131,6 +131,15 @@ Public Class AdminTests
                                                      F(Of TextBox)(frm, "txtImportedReserve").Text = "4.5"
                                                      F(Of TextBox)(frm, "txtOtherReserve").Text = "6"
                                                      Press(F(Of Button)(frm, "btnSavePharmacyPolicy"))
+                                                     Using New ModalDriver(Of frmZkDeviceSettings)(Sub(zk)
+                                                                                                       zk.txtAddress.Text = "127.0.0.1"
+                                                                                                       zk.numPort.Value = 4371
+                                                                                                       zk.btnSave.PerformClick()
+                                                                                                       zkStatus = zk.lblStatus.Text
+                                                                                                       zk.Close()
+                                                                                                   End Sub)
+                                                         Press(F(Of Button)(frm, "btnZkSettings"))
+                                                     End Using
                                                      Dim label = F(Of Label)(frm, "_appUpdateStatus")
                                                      Press(F(Of Button)(frm, "_appUpdateButton"))
                                                      MessageBoxAnswers.Pump(Function() F(Of Button)(frm, "_appUpdateButton").Enabled)
@@ -145,6 +154,8 @@ Public Class AdminTests
         Assert.Contains("RecentAuditAlertDays=12", File.ReadAllText(Path.Combine(Application.StartupPath, "AppSettings.ini")))
         Assert.Contains("تم حفظ نسب الصيدلية.", _answers.Texts)
         Assert.Equal({3D, 4.5D, 6D}, SalesPricingPolicy.LoadPharmacyReserves(_fx.Cs))
+        Assert.StartsWith("تم حفظ الإعدادات.", zkStatus)
+        Assert.Equal("127.0.0.1:4371", ZkAttendanceHelper.LoadZkSettings(_fx.Cs).Address & ":" & ZkAttendanceHelper.LoadZkSettings(_fx.Cs).Port)
     End Sub
 
     ' J-L02: the company screen from the menu saves the company's name, phone and tax numbers.
