@@ -558,6 +558,26 @@ Public Class AdminTests
         Assert.StartsWith("النسخ الاحتياطي واقف من 3 أيام.", BackupAgeHelper.BuildWarningText(New BackupAgeHelper.BackupAgeResult With {.HoursSince = 75, .LastBackup = New Date(2026, 3, 1, 14, 5, 0)}))
     End Sub
 
+    ' A backup keeps the set number of this database's backups in its folder: older ones go,
+    ' another database's and other files stay.
+    <Fact>
+    Public Sub BackupKeepsOnlyTheSetNumberOfThisDatabasesBackups()
+        Dim folder = Path.Combine(Path.GetTempPath(), "admin-keep-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        Dim db = New SqlConnectionStringBuilder(_fx.Cs).InitialCatalog
+        Dim older = Path.Combine(folder, db & "_MASTER_20200101_000000.bak")
+        Dim other = Path.Combine(folder, "OtherDb_MASTER_20200101_000000.bak")
+        Dim notes = Path.Combine(folder, db & "_MASTER_notes.bak")
+        For Each name In {older, other, notes}
+            File.WriteAllText(name, "x")
+        Next
+        AppRuntimeSettings.SetAutoBackupFolder(folder)
+        AppRuntimeSettings.SetAutoBackupKeepCount(1)
+        Dim made = "", err = ""
+        Assert.True(AutoBackupSchedulerHelper.RunAutoBackupNow(made, err), err)
+        Assert.Equal({made, notes, other}.OrderBy(Function(x) x), Directory.GetFiles(folder).OrderBy(Function(x) x))
+    End Sub
+
     ' Two SQL Servers on one port cannot both listen: the other instance's port is a conflict,
     ' the instance's own is not.
     <Fact>
