@@ -435,6 +435,30 @@ Public Class AdminTests
         Assert.Equal(1, items.Rows.Cast(Of DataRow)().Count(Function(r) CStr(r("barcode")) = "6221000000011"))
     End Sub
 
+    ' J-L03, sheets: the third program's CSV sheets from a folder; its customer balances carry
+    ' the opposite sign: a positive balance there is a credit here.
+    <Fact>
+    Public Sub DataMigrationMovesCustomersFromTheSheetFolder()
+        Dim folder = Path.Combine(Path.GetTempPath(), "rx-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, "RX_MASTER.csv"), "Code,Name" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "RX_UNITS.csv"), "Code,Unit" & vbCrLf)
+        File.WriteAllText(Path.Combine(folder, "RX_CUSTOMERS.csv"), "CustomerCode,CustomerName,PhoneNumber,Balance" & vbCrLf & "701,""سعاد, حسن"",01011110000,150" & vbCrLf & "702,مصطفى كمال,,-40" & vbCrLf)
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram3.Checked = True
+        center.txtSourceServer.Text = folder
+        Press(center.btnLoadSchema)
+        Assert.Equal("شيتات RX جاهزة", center.lblStatusValue.Text)
+        For i = 0 To center.clbTargetEntities.Items.Count - 1
+            center.clbTargetEntities.SetItemChecked(i, CStr(center.clbTargetEntities.Items(i)) = "العملاء")
+        Next
+        Press(center.btnStartMigration)
+        MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text.StartsWith("اكتمل") OrElse center.lblStatusValue.Text.StartsWith("فشل"), 120)
+        Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
+        Dim moved = _fx.Scalar("SELECT STRING_AGG(RTRIM(CustomerID)+':'+RTRIM([Name])+':'+CONVERT(NVARCHAR(20),CAST(OpeningBalance AS DECIMAL(18,2)))+':'+RTRIM(OpeningBalanceType), ',') WITHIN GROUP (ORDER BY CustomerID) FROM dbo.Customer WHERE CustomerID IN (N'701', N'702')")
+        Assert.Equal("701:سعاد, حسن:150.00:دائن,702:مصطفى كمال:40.00:مدين", CStr(moved))
+    End Sub
+
     ' J-L03, the first program's item names: the English and Arabic name files exported from its
     ' item report fill its cat_n table, a code in one file only taking that file's name for both.
     <Fact>
