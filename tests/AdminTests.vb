@@ -502,6 +502,39 @@ Public Class AdminTests
         End Using
     End Sub
 
+    ' J-L03, the first program's barcodes: an item with the same code gets the source's barcodes,
+    ' the newest on its empty card; lettered ones are ignored.
+    <Fact>
+    Public Sub GeniusBarcodesUpdateTheItemsOfTheSameCode()
+        Dim source = "GeniusCodes" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim code = "GB" & Guid.NewGuid().ToString("N").Substring(0, 5)
+        Using cn As New SqlConnection(_fx.Server)
+            cn.Open()
+            For Each stmt In {"CREATE DATABASE [" & source & "]",
+                              "CREATE TABLE [" & source & "].dbo.Item_Catalog (itm_id INT, itm_code NVARCHAR(30))",
+                              "INSERT INTO [" & source & "].dbo.Item_Catalog VALUES (1, N'" & code & "')",
+                              "CREATE TABLE [" & source & "].dbo.Item_Objects (io_id INT, io_itm_id INT, io_itm_int NVARCHAR(50), sec_insert_date DATETIME)",
+                              "INSERT INTO [" & source & "].dbo.Item_Objects VALUES (1, 1, N'6221111111111', '2024-01-01'), (2, 1, N'6221111111112', '2025-01-01'), (3, 1, N'12AB', '2025-02-01')"}
+                Using cmd As New SqlCommand(stmt, cn)
+                    cmd.ExecuteNonQuery()
+                End Using
+            Next
+        End Using
+        Dim pid = CInt(_fx.Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        _fx.Scalar("IF NOT EXISTS (SELECT 1 FROM dbo.SubCategory WHERE ID=1) INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+        _fx.Scalar("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire) VALUES (@p0, @p1, N'أموكسيل', 1, 10, 15, N'', 0)", pid, code)
+        Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+        center.rdoProgram1.Checked = True
+        center.txtSourceServer.Text = "127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT")
+        center.txtSourceDatabase.Text = source
+        center.txtSourceUser.Text = "sa"
+        Press(center.btnUpdateGeniusBarcodes)
+        MessageBoxAnswers.Pump(Function() center.btnUpdateGeniusBarcodes.Enabled AndAlso (center.lblStatusValue.Text.StartsWith("تم") OrElse center.lblStatusValue.Text.StartsWith("فشل")), 120)
+        Assert.True(center.lblStatusValue.Text = "تم تحديث الباركودات", String.Join(" | ", _answers.Texts))
+        Assert.Equal("6221111111112", CStr(_fx.Scalar("SELECT RTRIM(Barcode) FROM dbo.Product WHERE PID=@p0", pid)))
+        Assert.Equal({"6221111111111", "6221111111112"}, CStr(_fx.Scalar("SELECT STRING_AGG(RTRIM(Barcode), ',') WITHIN GROUP (ORDER BY Barcode) FROM dbo.ProductBarcode WHERE ProductID=@p0", pid)).Split(","c))
+    End Sub
+
     ' J-L11: the upgrade run at the start leaves the database at the program's schema version;
     ' running it again changes nothing.
     <Fact>
