@@ -393,8 +393,8 @@ Public Class AdminTests
         Assert.Contains(talabat.LastStatus, _answers.Texts)
     End Sub
 
-    ' J-L03, items: the second program's items move with their names, prices and units; a
-    ' barcode two of its items share stays with one of them only.
+    ' J-L03, items: the preview lists the second program's items, which then move with their
+    ' names, prices and units; a barcode two of its items share stays with one of them only.
     <Fact>
     Public Sub DataMigrationMovesTheOtherProgramsItems()
         Dim source = "MigrationItems" & Guid.NewGuid().ToString("N").Substring(0, 6)
@@ -420,6 +420,9 @@ Public Class AdminTests
         For i = 0 To center.clbTargetEntities.Items.Count - 1
             center.clbTargetEntities.SetItemChecked(i, CStr(center.clbTargetEntities.Items(i)) = "الأصناف")
         Next
+        Press(center.btnPreviewMigration)
+        Assert.Equal("المعاينة جاهزة", center.lblStatusValue.Text)
+        Assert.Contains("1. MX1 | عربي: بروفين 400 | English: Brufen 400", center.txtExecutionLog.Text)
         Press(center.btnStartMigration)
         MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text.StartsWith("اكتمل") OrElse center.lblStatusValue.Text.StartsWith("فشل"), 180)
         Assert.True(center.lblStatusValue.Text = "اكتمل التحويل", String.Join(" | ", _answers.Texts))
