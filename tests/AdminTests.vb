@@ -190,8 +190,9 @@ Public Class AdminTests
         Assert.StartsWith("تم تنفيذ الاستعلام بنجاح", F(Of Label)(tool, "lblResult").Text)
     End Sub
 
-    ' J-L04, stock problems: an item sold below zero is listed with its negative balance, and the
-    ' safe repair adds the settlement that brings it back to zero.
+    ' J-L04, stock problems: an item sold below zero is listed with its negative balance, the
+    ' stock doctor shows its movements, and the safe repair adds the settlement that brings it
+    ' back to zero.
     <Fact>
     Public Sub SqlToolsListANegativeBalanceAndRepairIt()
         Dim pid = CInt(_fx.Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
@@ -205,7 +206,11 @@ Public Class AdminTests
         Assert.True(tool.dgwStockIssues.DataSource IsNot Nothing, String.Join(" | ", _answers.Texts))
         Dim issues = CType(tool.dgwStockIssues.DataSource, DataTable).Select("ProductID = " & pid)
         Assert.Contains(issues, Function(r) CStr(r("IssueType")) = "رصيد حالي سالب")
+        tool.txtStockDoctorLookup.Text = "NEG" & pid
+        Press(tool.btnAnalyzeStockDoctor)
+        Assert.Equal(1, tool.dgwStockDoctorMovements.Rows.Count)
         Press(tool.btnSafeRepairStockIssues)
+        Assert.Equal(2, tool.dgwStockDoctorMovements.Rows.Count)
         Assert.Contains(_answers.Texts, Function(t) t.StartsWith("تمت إضافة تسويات آمنة لعدد "))
         Assert.Equal(0D, CDec(_fx.Scalar("SELECT SUM(SignedQty) FROM dbo.StockMovement WHERE ProductID=@p0", pid)))
         ' The history still dipped below zero; the current balance no longer does.
