@@ -205,7 +205,7 @@ SELECT ISNULL(TotalPaid,0), ISNULL(Balance,0) FROM dbo.InvoiceInfo WHERE Inv_ID=
         If Not SelectedStore().Item1.HasValue Then Return "اختر المخزن."
         If _loadedStatus = 1 AndAlso _currencyPlan Is Nothing AndAlso _paymentParts IsNot Nothing AndAlso _paymentParts.Any(Function(p) p.PaymentMethodCode = 9) Then Return "فاتورة العملة الأجنبية لا تُعدّل."
         If CashCustomerHelper.IsPaymentMethodNotAllowedForCashCustomer(code) AndAlso CashCustomerHelper.IsCashCustomerCode(txtCustomerID.Text) Then Return CashCustomerHelper.CashCustomerPaymentBlockedMessage()
-        Return ""
+        Return WhatsAppOrderClaimHelper.CheckClaimBeforeSave(cs, PendingWhatsAppOrderId)
     End Function
 
     ''' <summary>

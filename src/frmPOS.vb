@@ -96,6 +96,7 @@ Partial Public Class frmPOS
     Private Sub frmPOS_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         _openSalesForms.Remove(Me)
         If _lastActiveSalesForm Is Me Then _lastActiveSalesForm = Nothing
+        WhatsAppOrderClaimHelper.ReleaseClaim(cs, PendingWhatsAppOrderId)
     End Sub
 
     Private Sub frmPOS_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
@@ -131,6 +132,7 @@ Partial Public Class frmPOS
         txtContactNo.ReadOnly = False
         _paymentParts = Nothing
         _currencyPlan = Nothing
+        WhatsAppOrderClaimHelper.ReleaseClaim(cs, PendingWhatsAppOrderId)
         PendingWhatsAppOrderId = 0
         cmbPaymentMethod.SelectedIndex = 0
         _loading = False

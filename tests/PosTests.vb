@@ -229,6 +229,28 @@ Public Class PosTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub WhatsAppOrder_SaveIsRefusedOnceAnotherPcHoldsIt_ClosingReleasesIt()
+        WhatsAppOrderInbox.EnsureWhatsAppOrderSchema(_fx.Cs)
+        WhatsAppOrderClaimHelper.EnsureClaimSchema(_fx.Cs)
+        _fx.Exec("INSERT dbo.WhatsAppOrder(LammaOrderId,Phone,ContactName,Fulfillment,Status) VALUES(N'L-POS1',N'01001234567',N'Mona',N'pickup',0)")
+        Dim id = Convert.ToInt32(_fx.Scalar("SELECT ID FROM dbo.WhatsAppOrder WHERE LammaOrderId=N'L-POS1'"))
+        _fx.Exec("INSERT dbo.WhatsAppOrderLine(OrderID,ProductID,ProductName,Qty,BaseQty,AvailableAtReceive) VALUES(" & id & ",102,N'Panadol',2,2,1)")
+        Using answers As New MessageBoxAnswers(), sale = _fx.OpenSale()
+            Assert.True(sale.LoadWhatsAppOrderDraft(id))
+            ' The claim ran out and another PC took the order: this invoice may not be saved.
+            _fx.Exec("UPDATE dbo.WhatsAppOrder SET OpenedOnPC=N'OTHER-PC' WHERE ID=" & id)
+            Dim before = Convert.ToInt32(_fx.Scalar("SELECT COUNT(*) FROM dbo.InvoiceInfo"))
+            sale.btnSave.PerformClick()
+            Assert.Equal(before, Convert.ToInt32(_fx.Scalar("SELECT COUNT(*) FROM dbo.InvoiceInfo")))
+            Assert.Contains(answers.Texts, Function(t) t.Contains("جهاز تاني"))
+            ' Held by this PC again, closing the unsaved invoice hands the order back at once.
+            _fx.Exec("UPDATE dbo.WhatsAppOrder SET OpenedOnPC=N'" & Environment.MachineName & "' WHERE ID=" & id)
+            sale.Close()
+        End Using
+        Assert.Equal("0|", Convert.ToString(_fx.Scalar("SELECT CAST(Status AS nvarchar(5))+N'|'+ISNULL(OpenedOnPC,N'') FROM dbo.WhatsAppOrder WHERE ID=" & id)))
+    End Sub
+
     Private Shared Sub AddLine(sale As frmPOS, productId As Integer, price As Decimal, qty As Decimal, discountPer As Decimal, vatPer As Decimal)
         Dim amount = Math.Round(price * qty, 2)
         Dim discount = Math.Round(amount * discountPer / 100D, 2)
