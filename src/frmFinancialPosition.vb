@@ -403,14 +403,14 @@ Public Class frmFinancialPosition
 
             ' Wrappers are released roughly in reverse order of acquisition, from ranges
             ' through sheet and workbook to the application. Null checks cover a failure
-            ' before a wrapper was assigned.
-            If dataRange IsNot Nothing Then Marshal.ReleaseComObject(dataRange)
-            If tableHeaderRange IsNot Nothing Then Marshal.ReleaseComObject(tableHeaderRange)
-            If headerRange IsNot Nothing Then Marshal.ReleaseComObject(headerRange)
-            If rangeToFormat IsNot Nothing Then Marshal.ReleaseComObject(rangeToFormat)
-            If worksheet IsNot Nothing Then Marshal.ReleaseComObject(worksheet)
-            If workbook IsNot Nothing Then Marshal.ReleaseComObject(workbook)
-            If excelApp IsNot Nothing Then Marshal.ReleaseComObject(excelApp)
+            ' before a wrapper was assigned. Objects that are not COM wrappers are left to the GC.
+            If dataRange IsNot Nothing AndAlso Marshal.IsComObject(dataRange) Then Marshal.ReleaseComObject(dataRange)
+            If tableHeaderRange IsNot Nothing AndAlso Marshal.IsComObject(tableHeaderRange) Then Marshal.ReleaseComObject(tableHeaderRange)
+            If headerRange IsNot Nothing AndAlso Marshal.IsComObject(headerRange) Then Marshal.ReleaseComObject(headerRange)
+            If rangeToFormat IsNot Nothing AndAlso Marshal.IsComObject(rangeToFormat) Then Marshal.ReleaseComObject(rangeToFormat)
+            If worksheet IsNot Nothing AndAlso Marshal.IsComObject(worksheet) Then Marshal.ReleaseComObject(worksheet)
+            If workbook IsNot Nothing AndAlso Marshal.IsComObject(workbook) Then Marshal.ReleaseComObject(workbook)
+            If excelApp IsNot Nothing AndAlso Marshal.IsComObject(excelApp) Then Marshal.ReleaseComObject(excelApp)
 
             btnExportExcel.Enabled = True
             Cursor = Cursors.Default

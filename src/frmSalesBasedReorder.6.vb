@@ -259,12 +259,13 @@ Partial Public Class frmSalesBasedReorder
             ' the file or the export failed.
             If workbook IsNot Nothing Then workbook.Close(False)
             If excelApp IsNot Nothing Then excelApp.Quit()
-            ' Each held COM reference is released so the hidden Excel process can exit.
-            If dataRange IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(dataRange)
-            If headerRange IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(headerRange)
-            If sheet IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(sheet)
-            If workbook IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(workbook)
-            If excelApp IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
+            ' Each held COM reference is released so the hidden Excel process can exit; objects
+            ' that are not COM wrappers are left to the GC.
+            If dataRange IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(dataRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(dataRange)
+            If headerRange IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(headerRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(headerRange)
+            If sheet IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(sheet) Then Runtime.InteropServices.Marshal.ReleaseComObject(sheet)
+            If workbook IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(workbook) Then Runtime.InteropServices.Marshal.ReleaseComObject(workbook)
+            If excelApp IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(excelApp) Then Runtime.InteropServices.Marshal.ReleaseComObject(excelApp)
             btnExsl.Enabled = True
             Me.Cursor = Cursors.Default
             ' Two collect-and-wait passes let finalizers release any remaining runtime callable

@@ -299,12 +299,12 @@ Partial Public Class frmSqlQueryRunner
             End If
 
             ' Release children before their parents (ranges, sheet, workbook, application), after
-            ' Close and Quit have already run.
-            If dataRange IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(dataRange)
-            If headerRange IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(headerRange)
-            If ws IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(ws)
-            If wb IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(wb)
-            If xls IsNot Nothing Then Runtime.InteropServices.Marshal.ReleaseComObject(xls)
+            ' Close and Quit have already run. Objects that are not COM wrappers are left to the GC.
+            If dataRange IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(dataRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(dataRange)
+            If headerRange IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(headerRange) Then Runtime.InteropServices.Marshal.ReleaseComObject(headerRange)
+            If ws IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(ws) Then Runtime.InteropServices.Marshal.ReleaseComObject(ws)
+            If wb IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(wb) Then Runtime.InteropServices.Marshal.ReleaseComObject(wb)
+            If xls IsNot Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(xls) Then Runtime.InteropServices.Marshal.ReleaseComObject(xls)
 
             exportButton.Enabled = True
             Cursor = Cursors.Default

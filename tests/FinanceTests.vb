@@ -405,9 +405,9 @@ Public Class FinanceTests
 
             Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
             ui.OnDialog = Sub(dialog) SaveAs(dialog, file)
-            ' The stand-in's objects are not COM objects, so the screen's closing
-            ' Marshal.ReleaseComObject calls refuse them once the workbook is written.
-            Record.Exception(Sub() FinanceUi.Field(Of Button)(frm, "btnExportExcel").PerformClick())
+            Dim export = FinanceUi.Field(Of Button)(frm, "btnExportExcel")
+            export.PerformClick()
+            Assert.True(export.Enabled)
             Assert.Contains("تم تصدير " & grid.Rows.Count & " صف إلى:" & vbCrLf & file, ui.Messages)
             Using book As New ClosedXML.Excel.XLWorkbook(file)
                 Dim sheet = book.Worksheet("المركز المالي")
