@@ -94,8 +94,8 @@ Partial Public Class frmSuspendedSalesInvoices
                         ' The invoice number is taken from the grid for the message. If no row
                         ' matches, the numeric id is listed instead.
                         Dim invoiceRow As DataGridViewRow = (From row As DataGridViewRow In dgwInvoices.Rows
-                                                              Where Not row.IsNewRow AndAlso row.Cells("colInvoiceId").Value IsNot Nothing _
-                                                                                              AndAlso Convert.ToInt32(row.Cells("colInvoiceId").Value) = invoiceId).FirstOrDefault()
+                                                              Where Not row.IsNewRow AndAlso row.Cells("colInvID").Value IsNot Nothing _
+                                                                                              AndAlso Convert.ToInt32(row.Cells("colInvID").Value) = invoiceId).FirstOrDefault()
                         skippedMissingDeliverySalesmanInvoiceNos.Add(If(invoiceRow Is Nothing, invoiceId.ToString(), Convert.ToString(invoiceRow.Cells("colInvoiceNo").Value)))
                         Continue For
                     End If
@@ -131,7 +131,7 @@ Partial Public Class frmSuspendedSalesInvoices
                         CType(If(skippedCount > 0, MessageBoxIcon.Warning, MessageBoxIcon.Information), MessageBoxIcon))
     End Sub
     Private Sub dgwInvoices_CellDoubleClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgwInvoices.CellDoubleClick
-
+        If e.RowIndex >= 0 Then OpenSelectedDraftInvoice()
     End Sub
 
     ''' <summary>

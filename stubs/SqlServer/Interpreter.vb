@@ -43,7 +43,7 @@ Public Class Interpreter
         depth += 1
         If depth > 32 Then Throw New TsqlError(217, "Maximum stored procedure, function, trigger, or view nesting level exceeded (limit 32).")
         Try
-            Dim stmts = New BatchParser(Tokenize(text)).ParseAll()
+            Dim stmts = New BatchParser(XmlMethods.Rewrite(Tokenize(text))).ParseAll()
             RunList(stmts)
         Catch ex As ReturnSignal
         Finally
@@ -374,7 +374,7 @@ Public Class Interpreter
                 names.Add(nm)
             Next
         End If
-        Dim res = s.Run(rw.Sql, hints, names)
+        Dim res = Triggers.Fire(s, verb, If(targetParts, TargetOf(toks, verbIdx, verb)), toks, Function() s.Run(rw.Sql, hints, names))
         Dim count = If(returning IsNot Nothing, res.Rows.Count, res.Changes)
         s.RowCount = count
         If verb = "INSERT" AndAlso target IsNot Nothing AndAlso count > 0 AndAlso target.Identity IsNot Nothing Then

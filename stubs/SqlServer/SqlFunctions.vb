@@ -89,6 +89,7 @@ Public Module SqlFunctions
         f("tsql_checksum", Function(a) CLng(String.Join("|", a.Select(Function(x) If(N(x), "", Str(x).ToUpperInvariant()))).GetHashCode()))
         f("tsql_hashbytes", Function(a) HashBytes(a))
         cn.CreateAggregate(Of Long, Object)("tsql_checksum_agg", 0L, Function(acc As Long, a As Object()) acc Xor If(N(a(0)), 0L, Values.ToLong(a(0))), Function(acc) CObj(acc))
+        XmlMethods.Register(cn)
         ' catalogue and session
         f("tsql_object_id", Function(a) ObjectIdOf(s, a))
         f("tsql_object_name", Function(a) ObjectNameOf(s, a))
@@ -479,6 +480,7 @@ Public Module SqlFunctions
         If t.IsInteger Then
             If TypeOf v Is Long Then Return v
             If TypeOf v Is Double Then Return CLng(Math.Truncate(CDbl(v)))
+            If TypeOf v Is Byte() Then Return Triggers.BinaryToInteger(CType(v, Byte()))
             Dim s = Str(v).Trim()
             Dim l As Long
             If Long.TryParse(s, NumberStyles.AllowLeadingSign Or NumberStyles.AllowLeadingWhite Or NumberStyles.AllowTrailingWhite, Values.Inv, l) Then Return l
