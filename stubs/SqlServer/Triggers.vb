@@ -1,170 +1,136 @@
-' AFTER triggers. SQL Server runs a table's AFTER INSERT/UPDATE/DELETE triggers once per statement,
-' with the statement's rows in the pseudo-tables inserted and deleted; Ddl only stores their text.
-' Around an INSERT, UPDATE or DELETE on a table that has such triggers, a temporary SQLite trigger
-' records the rows the statement touches; each stored body then runs with inserted and deleted
-' read from those records, UPDATE(col) and COLUMNS_UPDATED() answered from the statement's SET
-' list, and TRIGGER_NESTLEVEL / @@PROCID from the triggers now running. As with
-' RECURSIVE_TRIGGERS OFF, a running trigger does not fire itself again. A statement that touches
-' no row fires nothing here. An error in a body undoes the statement and the triggers' work.
-Imports System.Runtime.CompilerServices
+' The program's triggers (CREATE TRIGGER ... ON t AFTER INSERT, UPDATE, DELETE AS ...), kept in the
+' catalogue by Ddl, run as SQL Server runs AFTER triggers: once per INSERT, UPDATE or DELETE
+' statement, right after it and inside its transaction, with the statement's rows in the inserted
+' and deleted tables (TEMP tables of the session, filled from RowChanges), UPDATE(col) and
+' COLUMNS_UPDATED() from its SET list, @@PROCID and TRIGGER_NESTLEVEL. A trigger does not fire
+' itself again (RECURSIVE_TRIGGERS OFF); an error in a trigger rolls the transaction back and ends
+' the batch. DISABLE/ENABLE TRIGGER switch one off and on.
+Public Class TriggerFrame
+    Public Name As String
+    Public Table As String
+    Public Updated As HashSet(Of String)   ' the SET list of an UPDATE; Nothing: every column
+End Class
 
 Public Module Triggers
-    Private ReadOnly running As New ConditionalWeakTable(Of Session, List(Of String))
-    Private counter As Integer
-
-    ''' <summary>Runs the statement (run) on the table, then the table's AFTER triggers for verb.</summary>
-    Public Function Fire(s As Session, verb As String, tableParts As List(Of Token), statement As List(Of Token), run As Func(Of QueryResult)) As QueryResult
-        If tableParts Is Nothing OrElse tableParts.Count = 0 OrElse tableParts.Last().Kind = TokKind.Var OrElse tableParts.Last().Text.StartsWith("#") OrElse tableParts.Count > 2 Then Return run()
-        Dim stack = running.GetValue(s, Function(x) New List(Of String))
-        Dim table = tableParts.Last().Text
-        Dim bodies = Catalog.Rows(s.Cn, $"SELECT name, info FROM {Catalog.MetaTable} WHERE kind = 'module' AND col = 'TR' AND tbl = $1 ORDER BY rowid", table) _
-            .Where(Function(r) FiresOn(CStr(r(1)), verb) AndAlso Not stack.Contains(CStr(r(0)), StringComparer.OrdinalIgnoreCase)).ToList()
-        Dim ti = Catalog.GetTable(s.Cn, s.DbPath, table)
-        If bodies.Count = 0 OrElse ti Is Nothing OrElse ti.IsView Then Return run()
-
-        counter += 1
-        Dim k = counter
-        Dim ins = "#inserted_" & k, del = "#deleted_" & k, rids = "__trg_rows_" & k, cap = "__trg_capture_" & k, save = "__trg_" & k
-        Dim cols = Catalog.Rows(s.Cn, $"PRAGMA main.table_xinfo({Lexer.Quote(ti.Name)})").Select(Function(r) Tuple.Create(CStr(r(1)), If(r(2), "").ToString())).ToList()
-        Dim decl = String.Join(", ", cols.Select(Function(c) Lexer.Quote(c.Item1) & " " & c.Item2))
-        Dim names = String.Join(", ", cols.Select(Function(c) Lexer.Quote(c.Item1)))
-        Dim olds = String.Join(", ", cols.Select(Function(c) "OLD." & Lexer.Quote(c.Item1)))
-        s.Exec($"SAVEPOINT {Lexer.Quote(save)}")
-        Try
-            s.Exec($"CREATE TEMP TABLE {Lexer.Quote(ins)} ({decl})")
-            s.Exec($"CREATE TEMP TABLE {Lexer.Quote(del)} ({decl})")
-            s.Exec($"CREATE TEMP TABLE {Lexer.Quote(rids)} (r INTEGER)")
-            Dim record = If(verb = "DELETE", "", $"INSERT INTO {Lexer.Quote(rids)} VALUES (NEW.rowid); ") &
-                         If(verb = "INSERT", "", $"INSERT INTO {Lexer.Quote(del)} ({names}) VALUES ({olds}); ")
-            s.Exec($"CREATE TEMP TRIGGER {Lexer.Quote(cap)} AFTER {verb} ON main.{Lexer.Quote(ti.Name)} FOR EACH ROW BEGIN {record}END")
-            Dim result As QueryResult
-            Try
-                result = run()
-            Finally
-                s.Exec($"DROP TRIGGER temp.{Lexer.Quote(cap)}")
-            End Try
-            Dim lastRowid = s.Run("SELECT last_insert_rowid()", Nothing, Nothing).Rows(0)(0)
-            s.Exec($"INSERT INTO temp.{Lexer.Quote(ins)} ({names}) SELECT {names} FROM main.{Lexer.Quote(ti.Name)} WHERE rowid IN (SELECT r FROM temp.{Lexer.Quote(rids)})")
-            Dim touched = CLng(s.Run($"SELECT (SELECT count(*) FROM temp.{Lexer.Quote(ins)}) + (SELECT count(*) FROM temp.{Lexer.Quote(del)})", Nothing, Nothing).Rows(0)(0))
-            If touched > 0 Then
-                Dim updated = UpdatedColumns(verb, statement, ti)
-                Dim savedOut = s.Out, savedNoCount = s.NoCount, savedRowCount = s.RowCount, savedIdentity = s.LastIdentity
-                s.Out = New TdsWriter()
-                Try
-                    For Each b In bodies
-                        stack.Add(CStr(b(0)))
-                        Try
-                            s.Interp.RunNested(Body(s, CStr(b(1)), ins, del, updated, ti, stack), New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase))
-                        Finally
-                            stack.RemoveAt(stack.Count - 1)
-                        End Try
-                    Next
-                Finally
-                    s.Out = savedOut : s.NoCount = savedNoCount : s.RowCount = savedRowCount : s.LastIdentity = savedIdentity
-                End Try
-            End If
-            ' The statement's own last inserted rowid, for SCOPE_IDENTITY, once more the latest.
-            s.Exec($"DELETE FROM temp.{Lexer.Quote(rids)}")
-            s.Exec($"INSERT INTO temp.{Lexer.Quote(rids)} (rowid, r) VALUES ({Convert.ToString(lastRowid)}, 0)")
-            s.Exec($"RELEASE {Lexer.Quote(save)}")
-            Return result
-        Catch
-            s.Exec($"ROLLBACK TO {Lexer.Quote(save)}")
-            s.Exec($"RELEASE {Lexer.Quote(save)}")
-            Throw
-        Finally
-            For Each t In {ins, del, rids}
-                s.Exec($"DROP TABLE IF EXISTS temp.{Lexer.Quote(t)}")
-            Next
-        End Try
-    End Function
-
-    ''' <summary>True for an AFTER (or FOR) trigger whose event list names the verb.</summary>
-    Private Function FiresOn(definition As String, verb As String) As Boolean
-        Dim t = Tokenize(definition)
-        Dim i = t.FindIndex(Function(x) x.IsWord("AFTER", "FOR"))
-        If i < 0 Then Return False
-        While i + 1 < t.Count AndAlso Not t(i + 1).IsWord("AS")
-            i += 1
-            If t(i).IsWord(verb) Then Return True
-        End While
-        Return False
-    End Function
-
-    ''' <summary>The columns an UPDATE's SET list names (all columns for an INSERT).</summary>
-    Private Function UpdatedColumns(verb As String, statement As List(Of Token), ti As TableInfo) As HashSet(Of String)
-        Dim result As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        If verb = "INSERT" Then
-            For Each c In ti.Columns : result.Add(c.Name) : Next
-        ElseIf verb = "UPDATE" Then
-            Dim setIdx = Interpreter.FindTop(statement, 0, Function(x) x.IsWord("SET"))
-            If setIdx < 0 Then Return result
-            Dim setEnd = Interpreter.FindTop(statement, setIdx, Function(x) x.IsWord("FROM", "WHERE", "OUTPUT", "RETURNING") OrElse x.IsOp(";"))
-            If setEnd < 0 Then setEnd = statement.Count
-            For Each item In SplitCommas(statement, setIdx + 1, setEnd)
-                Dim eq = item.FindIndex(Function(x) x.IsOp("="))
-                If eq > 0 AndAlso item(eq - 1).IsName Then result.Add(item(eq - 1).Text)
-            Next
-        End If
-        Return result
-    End Function
-
-    ''' <summary>The trigger's statements, with the pseudo-tables and the trigger functions resolved.</summary>
-    Private Function Body(s As Session, definition As String, ins As String, del As String, updated As HashSet(Of String), ti As TableInfo, stack As List(Of String)) As String
-        Dim t = Tokenize(definition)
-        Dim onIdx = t.FindIndex(Function(x) x.IsWord("ON"))
-        Dim asIdx = t.FindIndex(onIdx, Function(x) x.IsWord("AS"))
-        t = t.Skip(asIdx + 1).ToList()
-        Dim current = stack.Last()
-        Dim res As New List(Of Token)
-        Dim i = 0
-        While i < t.Count
-            Dim tk = t(i)
-            Dim isCall = i + 1 < t.Count AndAlso t(i + 1).IsOp("(")
-            Dim afterDot = res.Count > 0 AndAlso res.Last().IsOp(".")
-            If tk.IsWord("inserted", "deleted") AndAlso Not afterDot AndAlso Not isCall Then
-                res.Add(New Token(TokKind.Ident, If(tk.IsWord("inserted"), ins, del)))
-            ElseIf tk.IsWord("UPDATE") AndAlso isCall Then
-                Dim close = MatchParen(t, i + 1)
-                Dim hit = updated.Contains(t(close - 1).Text)
-                res.AddRange(Tokenize(If(hit, "(1=1)", "(1=0)")))
-                i = close
-            ElseIf tk.IsWord("COLUMNS_UPDATED") AndAlso isCall Then
-                Dim bits = New Byte((ti.Columns.Count + 7) \ 8 - 1) {}
-                For Each c In ti.Columns.Where(Function(x) updated.Contains(x.Name))
-                    bits((c.Ordinal - 1) \ 8) = CByte(bits((c.Ordinal - 1) \ 8) Or (1 << ((c.Ordinal - 1) Mod 8)))
-                Next
-                res.Add(New Token(TokKind.Bin, String.Concat(bits.Select(Function(b) b.ToString("X2")))))
-                i = MatchParen(t, i + 1)
-            ElseIf tk.IsWord("TRIGGER_NESTLEVEL") AndAlso isCall Then
-                Dim close = MatchParen(t, i + 1)
-                Dim arg = t.GetRange(i + 2, close - i - 2)
-                Dim level As Long = stack.Count
-                If arg.Count = 1 AndAlso arg(0).Kind = TokKind.SysVar Then
-                    level = stack.LongCount(Function(n) n.Equals(current, StringComparison.OrdinalIgnoreCase))
-                ElseIf arg.Count > 0 Then
-                    Dim type As SqlType = Nothing
-                    Dim id = s.Interp.EvalScalar(arg, type)
-                    level = stack.LongCount(Function(n) id IsNot Nothing AndAlso Catalog.ObjectId(n) = Convert.ToInt64(id))
-                End If
-                res.Add(New Token(TokKind.Num, level.ToString()))
-                i = close
-            ElseIf tk.Kind = TokKind.SysVar AndAlso tk.Text.Equals("@@PROCID", StringComparison.OrdinalIgnoreCase) Then
-                res.Add(New Token(TokKind.Num, Catalog.ObjectId(current).ToString()))
-            Else
-                res.Add(tk)
-            End If
-            i += 1
-        End While
-        Return TsqlText(res)
-    End Function
-
-    ''' <summary>CONVERT(int, binary): the bytes read as a big-endian number (0x0102 is 258).</summary>
-    Public Function BinaryToInteger(bytes As Byte()) As Long
-        Dim value As Long = 0
-        For Each b In bytes.Skip(Math.Max(0, bytes.Length - 8))
-            value = (value << 8) Or b
+    ''' <summary>The enabled triggers of a table for INSERT, UPDATE or DELETE, in creation order: (name, body).</summary>
+    Public Function Pending(s As Session, verb As String, table As String) As List(Of Tuple(Of String, String))
+        Dim list As New List(Of Tuple(Of String, String))
+        If table Is Nothing Then Return list
+        Dim self = If(s.TriggerStack.Count > 0, s.TriggerStack.Last().Name, "")
+        For Each r In Catalog.Rows(s.Cn, $"SELECT name, info FROM {Catalog.MetaTable} m WHERE kind = 'module' AND col = 'TR' AND tbl = $1 AND NOT EXISTS (SELECT 1 FROM {Catalog.MetaTable} d WHERE d.kind = 'disabled' AND d.name = m.name) ORDER BY rowid", table)
+            Dim toks = Tokenize(CStr(r(1)))
+            Dim onIdx = toks.FindIndex(Function(x) x.IsWord("ON"))
+            Dim asIdx = toks.FindIndex(onIdx, Function(x) x.IsWord("AS"))
+            Dim events = toks.GetRange(onIdx, asIdx - onIdx)
+            If CStr(r(0)).Equals(self, StringComparison.OrdinalIgnoreCase) OrElse events.Any(Function(x) x.IsWord("INSTEAD")) OrElse Not events.Any(Function(x) x.IsWord(verb)) Then Continue For
+            list.Add(Tuple.Create(CStr(r(0)), TsqlText(toks.Skip(asIdx + 1))))
         Next
-        Return value
+        Return list
+    End Function
+
+    ''' <summary>Runs the triggers after their statement (the rows it changed are in the capture's window).</summary>
+    Public Sub Fire(s As Session, interp As Interpreter, list As List(Of Tuple(Of String, String)), cap As StatementCapture, verb As String, table As String, updated As HashSet(Of String), count As Long)
+        If list.Count = 0 Then Return
+        Dim depth = s.TriggerStack.Count, identity = s.LastIdentity
+        If depth > 0 Then
+            ' the outer trigger's inserted/deleted step aside while this statement's triggers run
+            s.Exec($"ALTER TABLE temp.inserted RENAME TO ""inserted~{depth}""")
+            s.Exec($"ALTER TABLE temp.deleted RENAME TO ""deleted~{depth}""")
+        End If
+        Try
+            Dim cols = Catalog.Rows(s.Cn, $"PRAGMA main.table_xinfo({Quote(table)})").Select(Function(r) Tuple.Create(Quote(CStr(r(1))), CStr(If(r(2), "")))).ToList()
+            For Each t In {"inserted", "deleted"}
+                s.Exec($"CREATE TEMP TABLE {t} ({String.Join(", ", cols.Select(Function(c) c.Item1 & " " & c.Item2))})")
+            Next
+            Dim newRows = cap.Rows(s, table, If(verb = "DELETE", "-"c, verb(0))).Select(Function(c) Convert.ToString(c.NewRowid)).Distinct().ToList()
+            Dim names = String.Join(", ", cols.Select(Function(c) c.Item1))
+            If newRows.Count > 0 Then s.Exec($"INSERT INTO temp.inserted ({names}) SELECT {names} FROM main.{Quote(table)} WHERE rowid IN ({String.Join(",", newRows)})")
+            Dim seen As New HashSet(Of String)
+            Dim old = cap.Rows(s, table, If(verb = "INSERT", "-"c, verb(0))).Where(Function(x) x.Names IsNot Nothing AndAlso seen.Add(Convert.ToString(x.OldRowid))).ToList()
+            If old.Count > 0 Then interp.InsertRows("deleted", "temp", old(0).Names.ToList(), old.Select(Function(c) c.Values).ToList())
+            For Each trg In list
+                s.TriggerStack.Add(New TriggerFrame With {.Name = trg.Item1, .Table = table, .Updated = updated})
+                Dim noCount = s.NoCount
+                s.RowCount = count
+                Try
+                    interp.RunNested(trg.Item2, New Dictionary(Of String, Variable)(StringComparer.OrdinalIgnoreCase))
+                Finally
+                    s.NoCount = noCount
+                    s.TriggerStack.RemoveAt(s.TriggerStack.Count - 1)
+                End Try
+                If s.TranCount = 0 Then Throw New TsqlError(3609, "The transaction ended in the trigger. The batch has been aborted.")
+            Next
+        Finally
+            s.Exec("DROP TABLE IF EXISTS temp.inserted")
+            s.Exec("DROP TABLE IF EXISTS temp.deleted")
+            If depth > 0 Then
+                s.Exec($"ALTER TABLE temp.""inserted~{depth}"" RENAME TO inserted")
+                s.Exec($"ALTER TABLE temp.""deleted~{depth}"" RENAME TO deleted")
+            End If
+            s.RowCount = count : s.LastIdentity = identity
+        End Try
+    End Sub
+
+    ''' <summary>The columns an UPDATE's SET list names (UPDATE(col) inside its triggers).</summary>
+    Public Function SetColumns(t As List(Of Token), verbIdx As Integer) As HashSet(Of String)
+        Dim cols As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim setIdx = Interpreter.FindTop(t, verbIdx, Function(x) x.IsWord("SET"))
+        Dim endIdx = Interpreter.FindTop(t, setIdx + 1, Function(x) x.IsWord("FROM", "WHERE", "OUTPUT") OrElse x.IsOp(";"))
+        For Each item In SplitCommas(t, setIdx + 1, If(endIdx < 0, t.Count, endIdx))
+            Dim eq = item.FindIndex(Function(x) x.Kind = TokKind.Op AndAlso x.Text.EndsWith("="))
+            If eq > 0 AndAlso item(eq - 1).Kind <> TokKind.Var Then cols.Add(item(eq - 1).Text)
+        Next
+        Return cols
+    End Function
+
+    ''' <summary>UPDATE(col) inside a trigger: 1 when its statement set the column (every column for an INSERT).</summary>
+    Public Function ColumnUpdated(s As Session, col As String) As String
+        Dim f = s.TriggerStack.LastOrDefault()
+        Return If(f IsNot Nothing AndAlso (f.Updated Is Nothing OrElse f.Updated.Contains(col)), "1", "0")
+    End Function
+
+    ''' <summary>COLUMNS_UPDATED(): a bit per column_id, set for the columns ColumnUpdated names.</summary>
+    Public Function ColumnsUpdated(s As Session) As String
+        Dim f = s.TriggerStack.LastOrDefault()
+        If f Is Nothing Then Return "NULL"
+        Dim ti = Catalog.GetTable(s.Cn, s.DbPath, f.Table)
+        Dim bits = New Byte((ti.Columns.Count - 1) \ 8) {}
+        For Each c In ti.Columns.Where(Function(x) f.Updated Is Nothing OrElse f.Updated.Contains(x.Name))
+            bits((c.Ordinal - 1) \ 8) = bits((c.Ordinal - 1) \ 8) Or CByte(1 << ((c.Ordinal - 1) Mod 8))
+        Next
+        Return "X'" & Convert.ToHexString(bits) & "'"
+    End Function
+
+    ''' <summary>TRIGGER_NESTLEVEL([object_id]): how many triggers (of that one) are running.</summary>
+    Public Function NestLevel(s As Session, a As Object()) As Object
+        If a.Length = 0 OrElse Values.IsNull(a(0)) Then Return CLng(s.TriggerStack.Count)
+        Return CLng(s.TriggerStack.LongCount(Function(f) Catalog.ObjectId(f.Name) = Values.ToLong(a(0))))
+    End Function
+
+    Public Function ProcId(s As Session) As String
+        Return If(s.TriggerStack.Count = 0, "0", Catalog.ObjectId(s.TriggerStack.Last().Name).ToString())
+    End Function
+
+    ''' <summary>DISABLE / ENABLE TRIGGER name[, ...] | ALL ON table; inside a transaction a rollback switches back.</summary>
+    Public Sub SetEnabled(s As Session, toks As List(Of Token))
+        Dim onIdx = Interpreter.FindTop(toks, 2, Function(x) x.IsWord("ON"))
+        Dim names = SplitCommas(toks, 2, If(onIdx < 0, toks.Count, onIdx)).Select(Function(item) item.Last().Text).ToList()
+        If names.Count = 1 AndAlso names(0).Equals("ALL", StringComparison.OrdinalIgnoreCase) AndAlso onIdx > 0 Then
+            names = Catalog.Rows(s.Cn, $"SELECT name FROM {Catalog.MetaTable} WHERE kind = 'module' AND col = 'TR' AND tbl = $1", Ddl.NameParts(toks, onIdx + 1).Last().Text).Select(Function(r) CStr(r(0))).ToList()
+        End If
+        For Each name In names
+            Dim was = RowChanges.ReadRows(s.Cn, $"SELECT rowid, * FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = {StrLit(name)}")
+            Catalog.Exec(s.Cn, $"DELETE FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = $1", name)
+            If toks(0).IsWord("DISABLE") Then Catalog.Exec(s.Cn, $"INSERT INTO {Catalog.MetaTable}(kind, name) VALUES ('disabled', $1)", name)
+            If s.TranCount = 0 Then Continue For
+            For Each r In was.Item2
+                s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "D"c, .OldRowid = r(0), .Names = was.Item1.Skip(1).ToArray(), .Values = r.Skip(1).ToArray()})
+            Next
+            If toks(0).IsWord("DISABLE") Then s.Changes.Add(New RowChange With {.Table = Catalog.MetaTable, .Op = "I"c, .NewRowid = Catalog.Scalar(s.Cn, "SELECT last_insert_rowid()")})
+        Next
+    End Sub
+
+    Public Function IsDisabled(s As Session, name As String) As Boolean
+        Return Catalog.Scalar(s.Cn, $"SELECT 1 FROM {Catalog.MetaTable} WHERE kind = 'disabled' AND name = $1", name) IsNot Nothing
     End Function
 End Module
