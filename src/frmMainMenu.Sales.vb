@@ -1,6 +1,7 @@
 ' The sales menu's suspended invoices and sale-without-stock settlement, each behind its catalogue
-' key. The delivery fleet and the offers screen, which the catalogue does not name, sit in the same
-' menu and take the key of the screen they belong to: the suspended invoices and the product cards.
+' key. The delivery fleet (whose button on the suspended invoices stays hidden) and the offers
+' screen, which nothing else opens and the catalogue does not name, sit in the same menu and take
+' the key of the screen they belong to: the suspended invoices and the product cards.
 Partial Public Class frmMainMenu
     Friend WithEvents FleetManagementToolStripMenuItem As New ToolStripMenuItem("شاشة الفليت") With {.Name = "FleetManagementToolStripMenuItem"}
     Friend WithEvents PromotionsToolStripMenuItem As New ToolStripMenuItem("إدارة العروض والربحية") With {.Name = "PromotionsToolStripMenuItem"}

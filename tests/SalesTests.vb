@@ -357,4 +357,102 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(2D, CDec(line.Cells("colQty").Value))
         Assert.Equal("40.00", sale.txtNetTotal.Text)
     End Sub
+
+    ' J-A14: two strips sold with no balance wait in red; once ten arrive the line turns settleable,
+    ' and settling it closes the shortage.
+    <Fact>
+    Public Sub SaleWithoutStock_WaitsThenSettlesFromNewStock()
+        AddProduct(303, "NOSTK", 20D, 12D, 0D)
+        Dim sale = NewSale(0D, 0D)
+        sale.AddSelectedSaleProductToGrid(303, "NOSTK", "Item NOSTK", "622303", 12D, 20D, 0D, "", 2D, 1, "شريط")
+        sale.PersistInvoice(True, False, sale.BuildPaymentParts(1, False), 1, "admin")
+        Dim screen = Open(Of frmSaleWithoutStockSettlement)(_fx.Menu.SaleWithoutStockSettlementToolStripMenuItem)
+        screen.txtProductCode.Text = "NOSTK"
+        screen.btnSearch.PerformClick()
+        Assert.Equal("بانتظار رصيد", CStr(screen.dgvItems.Rows(0).Cells(screen.colStatus.Index).Value))
+        ' A line with no balance cannot be chosen: select-all skips it and settling asks for a blue line.
+        screen.chkSelectAll.Checked = True
+        screen.btnSettle.PerformClick()
+        Assert.Contains(_answers.Texts, Function(t) t.Contains("حدد سطرًا واحدًا على الأقل"))
+
+        StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.OpeningBalance, 303, 10D, Date.Now, "", "", Nothing, "", "", "OB2", Nothing, _fx.WarehouseId)
+        screen.btnSearch.PerformClick()
+        Assert.Equal("له رصيد", CStr(screen.dgvItems.Rows(0).Cells(screen.colStatus.Index).Value))
+        screen.chkSelectAll.Checked = False
+        screen.chkSelectAll.Checked = True
+        screen.btnSettle.PerformClick()
+        Assert.Contains(_answers.Texts, Function(t) t.Contains("الكمية المسوّاة بالصغرى: 2"))
+        Assert.Equal("2:0", CStr(_fx.Scalar("SELECT CAST(Status AS nvarchar(5))+N':'+CAST(CAST(RemainingBaseQty AS int) AS nvarchar(10)) FROM dbo.SaleWithoutStock WHERE ProductID=303")))
+        Assert.Equal(0, screen.dgvItems.Rows.Count)
+    End Sub
+
+    ' J-B08: a suspended delivery order goes out with the representative;
+    ' a failure needs a reason, and with one the order closes. Each change leaves a log row.
+    <Fact>
+    Public Sub Fleet_TracksTheOrderFromOutToFailed()
+        Dim id = SuspendDelivery(0D, 1D)
+        Dim fleet = Open(Of frmFleetManagement)(_fx.Menu.FleetManagementToolStripMenuItem)
+        Dim status = Function() CStr(_fx.Scalar("SELECT DeliveryStatus + N'|' + CASE WHEN ClosedAt IS NULL THEN N'open' ELSE N'closed' END FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", id))
+        Dim pick = Sub(note As String)
+                       fleet.dgwOrders.ClearSelection()
+                       fleet.dgwOrders.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colInvoiceId").Value) = id).Selected = True
+                       fleet.txtTrackingNote.Text = note
+                   End Sub
+        pick("")
+        fleet.btnMarkOut.PerformClick()
+        Assert.Equal("out_for_delivery|open", status())
+
+        pick("")
+        fleet.btnMarkFailed.PerformClick()
+        Assert.Contains(_answers.Texts, Function(t) t.Contains("يرجى كتابة سبب"))
+        Assert.Equal("out_for_delivery|open", status())
+        pick("العميل لا يرد")
+        fleet.btnMarkFailed.PerformClick()
+        Assert.Equal("failed|closed", status())
+        Assert.Equal("out_for_delivery>failed", CStr(_fx.Scalar("SELECT TOP 1 OldStatus + N'>' + NewStatus FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0 ORDER BY FleetLogID DESC", id)))
+        Assert.Equal(1L, CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0 AND NewStatus=N'out_for_delivery'", id)))
+    End Sub
+
+    ''' <summary>Runs the UI until the promotions screen's message changes from what it was.</summary>
+    Private Shared Function AwaitMessage(screen As frmPromotions, before As String) As String
+        MessageBoxAnswers.Pump(Function() screen.message.Text <> before)
+        Return screen.message.Text
+    End Function
+
+    ' J-D14: a "buy 2 get 1" offer on a chosen product is saved with its product and switched off;
+    ' an offer that ends before it starts is refused.
+    <Fact>
+    Public Sub Promotions_SaveAndToggleAnOffer()
+        AddProduct(304, "PROMO1", 30D, 15D, 0D)
+        Dim screen = Open(Of frmPromotions)(_fx.Menu.PromotionsToolStripMenuItem)
+        MessageBoxAnswers.Pump(Function() screen.offers.DataSource IsNot Nothing)
+        screen.query.Text = "PROMO1"
+        screen.search.PerformClick()
+        MessageBoxAnswers.Pump(Function() screen.search.Enabled AndAlso screen.products.Rows.Count = 1)
+        screen.offerTitle.Text = "اشتري 2 واحصل على 1"
+        screen.kind.SelectedIndex = 2
+        screen.buy.Value = 2
+        screen.gift.Value = 1
+        Dim row = CType(screen.products.DataSource, DataTable).Rows(0)
+        Assert.Equal(20D, CDec(row("بعد العرض")))
+        row("اختيار") = True
+        Dim shown = screen.message.Text
+        screen.save.PerformClick()
+        Assert.StartsWith("تم حفظ العرض", AwaitMessage(screen, shown))
+        Dim offer = Function() CStr(_fx.Scalar("SELECT o.Kind+N'|'+CAST(o.BuyQty AS nvarchar(5))+N'|'+CAST(o.GiftQty AS nvarchar(5))+N'|'+CAST(CAST(o.IsActive AS int) AS nvarchar(1))+N'|'+CAST(pp.ProductID AS nvarchar(10)) FROM dbo.FenvizoPromotion o JOIN dbo.FenvizoPromotionProduct pp ON pp.PromotionID=o.PromotionID WHERE o.Title=@p0", "اشتري 2 واحصل على 1"))
+        Assert.Equal("Gift|2|1|1|304", offer())
+
+        screen.offers.CurrentCell = screen.offers.Rows(0).Cells(0)
+        screen.toggle.PerformClick()
+        MessageBoxAnswers.Pump(Function() offer() = "Gift|2|1|0|304")
+
+        Dim offers = CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.FenvizoPromotion"))
+        screen.offerTitle.Text = "عرض خاطئ"
+        screen.starts.Value = Date.Today
+        screen.ends.Value = Date.Today.AddDays(-1)
+        shown = screen.message.Text
+        screen.save.PerformClick()
+        Assert.Equal("تعذر الحفظ: أدخل عنوان العرض وفترة صحيحة.", AwaitMessage(screen, shown))
+        Assert.Equal(offers, CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.FenvizoPromotion")))
+    End Sub
 End Class
