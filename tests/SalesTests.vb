@@ -207,6 +207,32 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(1L, CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.SuspendedSaleDeletion WHERE InvoiceID=@p0", second)))
     End Sub
 
+    ' J-A02 lines: a line deleted from a suspended invoice leaves it and goes back to stock; an
+    ' invoice changed at another station since it was shown refuses the edit.
+    <Fact>
+    Public Sub SuspendedInvoice_DeletesALineUnlessChangedElsewhere()
+        Dim id = SuspendDelivery(1D, 2D)
+        Dim screen = OpenSuspended()
+        Dim deleteTablets = Sub()
+                                screen.dgwItems.CurrentCell = screen.dgwItems.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colItemName").Value) = "Panadol").Cells("colItemName")
+                                screen.dgwItems.ContextMenuStrip.Items.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "حذف صنف").PerformClick()
+                            End Sub
+        Dim lines = Function() CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.Invoice_Product WHERE InvoiceID=@p0", id))
+        Dim tablets = _fx.Stock(102)
+        screen.dgwInvoices.CurrentCell = screen.dgwInvoices.Rows(ListedIds(screen).IndexOf(id)).Cells("colInvoiceNo")
+        Application.DoEvents()
+        _fx.Exec("UPDATE dbo.InvoiceInfo SET EditRevision=EditRevision+1 WHERE Inv_ID=@p0", id)
+        deleteTablets()
+        Assert.Contains(_answers.Texts, Function(t) t.Contains("الفاتورة تغيرت"))
+        Assert.Equal(2L, lines())
+
+        ' The screen reloads the invoice after the refusal; the edit then goes through.
+        deleteTablets()
+        Assert.Equal(1L, lines())
+        Assert.Equal(tablets + 2D, _fx.Stock(102))
+        Assert.Equal(50D, CDec(_fx.Scalar("SELECT GrandTotal FROM dbo.InvoiceInfo WHERE Inv_ID=@p0", id)))
+    End Sub
+
     ' J-A03: saving one suspended delivery invoice asks how it is paid; the payment changed to
     ' mixed, cash 50 and visa 30, goes to the save, which the licence refuses.
     <Fact>
