@@ -42,7 +42,7 @@ Public Class Interpreter
         depth += 1
         If depth > 32 Then Throw New TsqlError(217, "Maximum stored procedure, function, trigger, or view nesting level exceeded (limit 32).")
         Try
-            Dim stmts = New BatchParser(XmlMethods.Rewrite(Tokenize(text))).ParseAll()
+            Dim stmts = New BatchParser(Tokenize(text)).ParseAll()
             RunList(stmts)
         Catch ex As ReturnSignal
         Finally

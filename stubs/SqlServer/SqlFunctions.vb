@@ -89,7 +89,6 @@ Public Module SqlFunctions
         f("tsql_checksum", Function(a) CLng(String.Join("|", a.Select(Function(x) If(N(x), "", Str(x).ToUpperInvariant()))).GetHashCode()))
         f("tsql_hashbytes", Function(a) HashBytes(a))
         cn.CreateAggregate(Of Long, Object)("tsql_checksum_agg", 0L, Function(acc As Long, a As Object()) acc Xor If(N(a(0)), 0L, Values.ToLong(a(0))), Function(acc) CObj(acc))
-        XmlMethods.Register(cn)
         ' catalogue and session
         f("tsql_object_id", Function(a) ObjectIdOf(s, a))
         f("tsql_trigger_nestlevel", Function(a) Triggers.NestLevel(s, a))
