@@ -239,6 +239,11 @@ Public Class frmSuspendedPaymentSaveDialog
         LoadPartsIntoGrid(_originalParts)
     End Sub
 
+    Private Sub chkChangePayment_CheckedChanged(sender As Object, e As EventArgs)
+        CheckBox1.Checked = chkChangePayment.Checked
+        UpdateChangeModeVisibility()
+    End Sub
+
     Private Sub cmbPaymentMethod_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbPaymentMethod.SelectedIndexChanged
         CheckBox1.Checked = chkChangePayment.Checked
         UpdateChangeModeVisibility()

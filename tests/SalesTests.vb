@@ -80,11 +80,19 @@ INSERT dbo.Employee(EmployeeCode,FullName,IsDeliveryRepresentative) VALUES(N'D1'
         For Each f In Application.OpenForms.Cast(Of Form)().Where(which).OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
             f.Owner = Nothing
             Try
+                ' Emptied while the screen is whole, its grids raise nothing during the teardown.
+                For Each grid In Descendants(f).OfType(Of DataGridView)().Where(Function(g) g.DataSource Is Nothing)
+                    grid.Rows.Clear()
+                Next
                 f.Dispose()
             Catch ex As Exception When TypeOf ex Is NullReferenceException OrElse TypeOf ex Is InvalidOperationException
             End Try
         Next
     End Sub
+
+    Private Shared Function Descendants(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CloseScreens(Function(f) True)
@@ -231,6 +239,21 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(1L, lines())
         Assert.Equal(tablets + 2D, _fx.Stock(102))
         Assert.Equal(50D, CDec(_fx.Scalar("SELECT GrandTotal FROM dbo.InvoiceInfo WHERE Inv_ID=@p0", id)))
+    End Sub
+
+    ' J-A02 open: a double-clicked suspended invoice opens in a new sales invoice with its lines.
+    <Fact>
+    Public Sub SuspendedInvoice_OpensInTheSaleOnDoubleClick()
+        Dim id = SuspendDelivery(1D, 2D)
+        Dim screen = OpenSuspended()
+        Dim row = ListedIds(screen).IndexOf(id)
+        screen.dgwInvoices.CurrentCell = screen.dgwInvoices.Rows(row).Cells("colInvoiceNo")
+        Dim before = Application.OpenForms.OfType(Of frmPOS)().ToList()
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
+            Invoke(screen.dgwInvoices, {New DataGridViewCellEventArgs(screen.dgwInvoices.Columns("colInvoiceNo").Index, row)})
+        Dim sale = Application.OpenForms.OfType(Of frmPOS)().Except(before).Single()
+        Assert.Equal(id.ToString(), sale.txtID.Text)
+        Assert.Equal({101, 102}, sale.DataGridView1.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CInt(r.Cells("colPID").Value)).OrderBy(Function(p) p))
     End Sub
 
     ' J-A03: saving one suspended delivery invoice asks how it is paid; the payment changed to
