@@ -256,6 +256,21 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal({101, 102}, sale.DataGridView1.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CInt(r.Cells("colPID").Value)).OrderBy(Function(p) p))
     End Sub
 
+    ' J-A02 auto-search: with the box ticked the shown list takes in a new suspended invoice by
+    ' itself, and an invoice ticked before keeps its tick.
+    <Fact>
+    Public Sub SuspendedInvoices_AutoSearchRefreshesTheList()
+        Dim first = SuspendDelivery(0D, 1D)
+        Dim screen = OpenSuspended()
+        Tick(screen, {first})
+        screen.chkAutoSearch.Checked = True
+        Dim added = SuspendDelivery(0D, 1D)
+        screen.Activate()
+        MessageBoxAnswers.Pump(Function() ListedIds(screen).Contains(added), 15)
+        Assert.True(CBool(screen.dgwInvoices.Rows(ListedIds(screen).IndexOf(first)).Cells("colInvoiceSelected").Value))
+        screen.chkAutoSearch.Checked = False
+    End Sub
+
     ' J-A03: saving one suspended delivery invoice asks how it is paid; the payment changed to
     ' mixed, cash 50 and visa 30, goes to the save, which the licence refuses.
     <Fact>
