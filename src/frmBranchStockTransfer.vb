@@ -552,6 +552,10 @@ Partial Public Class frmBranchStockTransfer
         Dim connStr As String = ModCS.cs
         Try
             Dim balances As DataTable = Await Task.Run(Function() BranchStockTransferHelper.GetWarehouseExpiryBalances(connStr, pid, fromWarehouseId))
+            ' Another product or warehouse may have been chosen while these balances loaded; only
+            ' the latest choice is kept.
+            If gridProducts.CurrentRow Is Nothing OrElse Convert.ToInt32(gridProducts.CurrentRow.Cells("colPid").Value) <> pid OrElse
+               Not Equals(cmbFrom.SelectedValue, fromWarehouseId) Then Return
             _productId = pid
             _expiry = balances
         Catch ex As Exception

@@ -81,6 +81,11 @@ Partial Public Class frmRequestItemsWizard
         dtpSalesTo.Value = Today.AddDays(1).AddMinutes(-1)
         dtpRateTo.Value = Today
 
+        ' Most choices sit in rows of their own, and a radio button only clears the others of its
+        ' own container, so each group is made exclusive here.
+        MakeExclusive(rbReorder, rbLessThan, rbShortage, rbSales)
+        MakeExclusive(rbFixed, rbReorderPlus, rbCover)
+
         ShowPage(1)
 
         AddHandler btnBack.Click, Sub() ShowPage(1)
@@ -103,6 +108,17 @@ Partial Public Class frmRequestItemsWizard
                              Catch
                              End Try
                          End Sub
+    End Sub
+
+    Private Shared Sub MakeExclusive(ParamArray group As RadioButton())
+        For Each choice In group
+            AddHandler choice.CheckedChanged, Sub(sender, e)
+                                                  If Not DirectCast(sender, RadioButton).Checked Then Return
+                                                  For Each other In group
+                                                      If other IsNot sender Then other.Checked = False
+                                                  Next
+                                              End Sub
+        Next
     End Sub
 
     ''' <summary>لف عناصر في صف بنمط موحد.</summary>

@@ -22,7 +22,15 @@ Public Class BranchFixture
             If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "BranchesTests") Then Throw New InvalidOperationException(err)
         End Using
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
-        HqCs = ModCS.cs
+        HqCs = ModCS.cs        ' Items are made before the branch's package, so the branch has them too (1 box = 2 strips
+        ' = 20 tablets).
+        ProductUnitHelper.EnsureProductUnitSchema()
+        Scalar(HqCs, "INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+        For i = 1 To 6
+            Scalar(HqCs, "INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, 40, 60, @p1, 0, 2, 20)",
+                   i, "BT" & i.ToString(), "صنف فروع " & i.ToString())
+        Next
+
         Dim pkg = "", bid = 0
         Dim ok = BranchDatabaseProvisionHelper.CreateBranchPackage(HqCs, "فرع المعادي", BranchAddress, HqAddress, Path.GetTempPath(), pkg, bid, err)
         If Not ok Then Throw New InvalidOperationException(err)
@@ -44,6 +52,26 @@ Public Class BranchFixture
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", b.ConnectionString)
     End Sub
 
+    Public Function WarehouseName(warehouseId As Integer) As String
+        Return CStr(Scalar(HqCs, "SELECT WarehouseName FROM dbo.Warehouses WHERE WarehouseID=@p0", warehouseId))
+    End Function
+
+    Public Function ProductId(code As String) As Integer
+        Return CInt(Scalar(HqCs, "SELECT PID FROM dbo.Product WHERE ProductCode=@p0", code))
+    End Function
+
+    ''' <summary>The stock of an item in a warehouse, in tablets, at the head office or the branch.</summary>
+    Public Function Balance(cs As String, productId As Integer, warehouseId As Integer) As Decimal
+        Return CDec(Scalar(cs, "SELECT ISNULL(SUM(SignedQty),0) FROM dbo.StockMovement WHERE ProductID=@p0 AND WarehouseID=@p1", productId, warehouseId))
+    End Function
+
+    ''' <summary>One pass of the main menu's branch sync at each database, in this order.</summary>
+    Public Sub Sync(ParamArray databases As String())
+        For Each database In databases
+            frmMainMenu.RunBranchSyncCycle(database)
+        Next
+    End Sub
+
     Public Function Scalar(cs As String, sql As String, ParamArray args As Object()) As Object
         Using cn As New SqlConnection(cs)
             cn.Open()
@@ -61,6 +89,33 @@ Public Class BranchFixture
     End Sub
 End Class
 
+' Answers each VB InputBox (a plain Form with a text box and OK) with the given text.
+Friend Class InputBoxAnswers
+    Implements IDisposable
+
+    Private ReadOnly _answer As String
+    Private WithEvents _timer As New Timer With {.Interval = 50}
+    Public ReadOnly Prompts As New List(Of String)
+
+    Public Sub New(answer As String)
+        _answer = answer
+        _timer.Start()
+    End Sub
+
+    Private Sub Answer(sender As Object, e As EventArgs) Handles _timer.Tick
+        For Each box In Application.OpenForms.Cast(Of Form)().Where(Function(f) f.GetType() Is GetType(Form) AndAlso f.Visible).ToList()
+            Prompts.Add(box.Controls.OfType(Of Label)().First().Text)
+            box.Controls.OfType(Of TextBox)().First().Text = _answer
+            box.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        _timer.Stop()
+        _timer.Dispose()
+    End Sub
+End Class
+
 Public Class BranchesTests
     Implements IClassFixture(Of BranchFixture)
 
@@ -68,6 +123,42 @@ Public Class BranchesTests
 
     Public Sub New(fx As BranchFixture)
         _fx = fx
+    End Sub
+
+    ''' <summary>Opens a screen from the main menu at the head office or the branch, loaded.</summary>
+    Private Function OpenScreen(Of T As Form)(hq As Boolean, itemName As String) As T
+        Dim screen = StockFixture.Click(Of T)(OpenMenu(hq), itemName)
+        Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+        DPump(Function() status.Text <> "" AndAlso Not status.Text.StartsWith("جاري"))
+        Return screen
+    End Function
+
+    ''' <summary>
+    ''' The user picks a row. Mono raises SelectionChanged for a grid's first row before its cells
+    ''' are filled, so the row is picked afresh.
+    ''' </summary>
+    Private Shared Sub Pick(grid As DataGridView, row As DataGridViewRow)
+        grid.CurrentCell = Nothing
+        grid.CurrentCell = row.Cells.Cast(Of DataGridViewCell)().First(Function(cell) cell.Visible)
+    End Sub
+
+    Private Shared Sub DPump(done As Func(Of Boolean), Optional seconds As Integer = 30)
+        Try
+            MessageBoxAnswers.Pump(done, seconds)
+        Catch ex As TimeoutException
+            For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                Console.WriteLine("FORM " & f.GetType().Name & ": " & f.Text)
+                Dump(f, "  ")
+            Next
+            Throw
+        End Try
+    End Sub
+    Private Shared Sub Dump(c As Control, ind As String)
+        For Each ch As Control In c.Controls
+            If TypeOf ch Is Label AndAlso ch.Text <> "" Then Console.WriteLine(ind & ch.Name & " L: " & ch.Text)
+            If TypeOf ch Is DataGridView Then Console.WriteLine(ind & "grid rows " & CType(ch, DataGridView).Rows.Count & If(CType(ch, DataGridView).Rows.Count > 0, " first: " & String.Join(" | ", CType(ch, DataGridView).Rows(0).Cells.Cast(Of DataGridViewCell)().Select(Function(cell) CStr(cell.FormattedValue))), ""))
+            Dump(ch, ind & " ")
+        Next
     End Sub
 
     Private Function OpenMenu(hq As Boolean) As frmMainMenu
@@ -80,6 +171,275 @@ Public Class BranchesTests
         Return menu
     End Function
 
+    ' J-J01: from the warehouses screen, the branch setup; adding a branch asks the licence server
+    ' for a support confirmation, which refuses here, so nothing is added. The branch already set
+    ' up gets a new data file (its package, a branch database of the same number) and a new server
+    ' address.
+    <Fact>
+    Public Sub BranchSetupRenewsThePackageAndAddressButAddingNeedsSupport()
+        LicenseService.SetLicenseServerUrlValue("https://127.0.0.1:9")
+        Dim folder = Path.Combine(Path.GetTempPath(), "branch-pkg-" & Guid.NewGuid().ToString("N"))
+        Dim supportError = ""
+        Dim packageText = ""
+        Try
+            Dim menu = OpenMenu(True)
+            Dim warehouses = StockFixture.Click(Of frmWarehouseMaster)(menu, "ترميزمراكزالبيعToolStripMenuItem1")
+            Using answers As New MessageBoxAnswers(), address As New InputBoxAnswers("127.0.0.9,1433"),
+                  support As New ModalDriver(Of frmSupportAuth)(
+                      Sub(dlg)
+                          StockFixture.Field(Of TextBox)(dlg, "txtUser").Text = "support"
+                          StockFixture.Field(Of TextBox)(dlg, "txtPassword").Text = "secret"
+                          StockFixture.Field(Of Button)(dlg, "btnOk").PerformClick()
+                          Dim status = StockFixture.Field(Of Label)(dlg, "lblStatus")
+                          DPump(Function() status.Text <> "" AndAlso Not status.Text.StartsWith("جاري"))
+                          supportError = status.Text
+                          StockFixture.Field(Of Button)(dlg, "btnCancel").PerformClick()
+                      End Sub),
+                  setup As New ModalDriver(Of frmBranchSetup)(
+                      Sub(dlg)
+                          Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                          DPump(Function() grid.Rows.Count = 1)
+                          StockFixture.Field(Of TextBox)(dlg, "txtName").Text = "فرع الهرم"
+                          StockFixture.Field(Of Button)(dlg, "btnCreate").PerformClick()
+                          grid.CurrentCell = grid.Rows(0).Cells("colName")
+                          StockFixture.Field(Of TextBox)(dlg, "txtFolder").Text = folder
+                          StockFixture.Field(Of Button)(dlg, "btnRenew").PerformClick()
+                          Dim progress = StockFixture.Field(Of Label)(dlg, "lblProgress")
+                          DPump(Function() progress.Text.StartsWith("تم.") OrElse progress.Text.StartsWith("تعذر"), 120)
+                          packageText = progress.Text
+                          StockFixture.Field(Of Button)(dlg, "btnEditServer").PerformClick()
+                          DPump(Function() CStr(grid.Rows(0).Cells("colServer").Value) = "127.0.0.9,1433")
+                          dlg.Close()
+                      End Sub)
+                CType(warehouses.Controls.Find("btnBranches", True).Single(), Button).PerformClick()
+                Assert.True(setup.Done)
+                Assert.True(support.Done)
+            End Using
+        Finally
+            BranchDatabaseProvisionHelper.SetBranchServerAddress(_fx.HqCs, _fx.BranchId, _fx.BranchAddress)
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal("رابط سيرفر الترخيص غير صالح.", supportError)
+        Assert.Equal(0, CInt(_fx.Scalar(_fx.HqCs, "SELECT COUNT(*) FROM dbo.Warehouses WHERE WarehouseName=N'فرع الهرم'")))
+        Assert.StartsWith("تم.", packageText)
+        Dim package = Directory.GetFiles(folder).Single()
+        Assert.Contains("Branch_" & _fx.BranchId.ToString() & "_", package)
+        ' Restored as the operator would on the branch's server, the file is the branch's database.
+        Using cn As New SqlConnection("Data Source=" & _fx.BranchAddress & ";Initial Catalog=master;User ID=sa;Password=x;")
+            cn.Open()
+            Using cmd As New SqlCommand("RESTORE DATABASE [RenewedBranch] FROM DISK = @p WITH REPLACE", cn)
+                cmd.Parameters.AddWithValue("@p", package)
+                cmd.ExecuteNonQuery()
+            End Using
+        End Using
+        Dim renewed = "Data Source=" & _fx.BranchAddress & ";Initial Catalog=RenewedBranch;User ID=sa;Password=x;"
+        Assert.Equal(_fx.BranchId, CInt(_fx.Scalar(renewed, "SELECT BranchWarehouseID FROM dbo.SyncClientProfile WHERE ProfileID=1 AND IsSyncEnabled=1")))
+        Assert.Equal(0, CInt(_fx.Scalar(renewed, "SELECT COUNT(*) FROM dbo.StockMovement")))
+    End Sub
+
+    ' J-J03: the head office sends 2 boxes (40 tablets) of an item to the branch; the branch
+    ' receives them into its warehouse and the head office's transfer closes as received.
+    <Fact>
+    Public Sub StockTransferLeavesTheHeadOfficeAndArrivesAtTheBranch()
+        Dim pid = _fx.ProductId("BT1")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmBranchStockTransfer)(True, "BranchStockTransferMenuItem")
+                StockFixture.Field(Of ComboBox)(screen, "cmbFrom").SelectedValue = 1
+                Dim dest = StockFixture.Field(Of ComboBox)(screen, "cmbTo")
+                dest.SelectedItem = dest.Items.Cast(Of BranchNodeInfo)().Single(Function(n) n.NodeID = _fx.BranchId)
+                Dim search = StockFixture.Field(Of TextBox)(screen, "txtSearch")
+                search.Text = "BT1"
+                StockFixture.Invoke(screen, "OnSearch", search, New KeyEventArgs(Keys.Enter))
+                Dim products = StockFixture.Field(Of DataGridView)(screen, "gridProducts")
+                DPump(Function() products.Rows.Count = 1)
+                Pick(products, products.Rows(0))
+                Dim expiry = StockFixture.Field(Of DataGridView)(screen, "gridExpiry")
+                DPump(Function() expiry.Rows.Count > 0 AndAlso CStr(expiry.Rows(0).Cells(1).Value) = "100")
+                StockFixture.Field(Of TextBox)(screen, "txtQty").Text = "2"
+                StockFixture.Field(Of Button)(screen, "btnAdd").PerformClick()
+                Assert.Equal("40", CStr(StockFixture.Field(Of DataGridView)(screen, "gridDraft").Rows(0).Cells("colQty").Value))
+                StockFixture.Field(Of Button)(screen, "btnSend").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتبعت"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(60D, _fx.Balance(_fx.HqCs, pid, 1))
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmBranchStockTransfer)(False, "BranchStockTransferMenuItem")
+                Dim transfers = StockFixture.Field(Of DataGridView)(screen, "gridTransfers")
+                Pick(transfers, transfers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CBool(r.Cells("colIncoming").Value)))
+                Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
+                DPump(Function() lines.Rows.Count = 1)
+                StockFixture.Field(Of ComboBox)(screen, "cmbInto").SelectedValue = _fx.BranchId
+                StockFixture.Field(Of Button)(screen, "btnReceiveAll").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتستلم"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(40D, _fx.Balance(_fx.BranchCs, pid, _fx.BranchId))
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Assert.Equal("RECEIVED", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchStockTransfer t WHERE EXISTS (SELECT 1 FROM dbo.BranchStockTransferLine l WHERE l.TransferGuid=t.TransferGuid AND l.ProductID=@p0)", pid)))
+        Assert.Equal(60D, _fx.Balance(_fx.HqCs, pid, 1))
+    End Sub
+
+    ' J-J05: at the branch, the issue voucher the head office sent (2 boxes) is received in part
+    ' (1 box) with a reason; the box not received goes back into the head office's warehouse.
+    <Fact>
+    Public Sub IssueVoucherReceivedInPartReturnsTheRestToTheSender()
+        Dim pid = _fx.ProductId("BT2")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
+        BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, New List(Of BranchStockTransferDraftLine) From {
+            New BranchStockTransferDraftLine With {.ProductID = pid, .ProductCode = "BT2", .ProductName = "صنف فروع 2", .BaseQty = 40D}}, "", "admin")
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmStockIssueReceive)(False, "StockIssueReceiveMenuItem")
+                Dim vouchers = StockFixture.Field(Of DataGridView)(screen, "gridVouchers")
+                Assert.Equal(1, vouchers.Rows.Count)
+                Pick(vouchers, vouchers.Rows(0))
+                Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
+                DPump(Function() lines.Rows.Count = 1)
+                Assert.Equal("2", CStr(lines.Rows(0).Cells("colSent").Value))
+                lines.Rows(0).Cells("colReceive").Value = "1"
+                StockFixture.Field(Of ComboBox)(screen, "cmbInto").SelectedValue = _fx.BranchId
+                StockFixture.Field(Of TextBox)(screen, "txtNote").Text = "علبة مكسورة"
+                StockFixture.Field(Of Button)(screen, "btnReceiveTyped").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتسجل"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(20D, _fx.Balance(_fx.BranchCs, pid, _fx.BranchId))
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Assert.Equal("PARTIAL", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchStockTransfer t WHERE EXISTS (SELECT 1 FROM dbo.BranchStockTransferLine l WHERE l.TransferGuid=t.TransferGuid AND l.ProductID=@p0)", pid)))
+        Assert.Equal(80D, _fx.Balance(_fx.HqCs, pid, 1))
+    End Sub
+
+    ' J-J02: the branch asks the head office for 1 box of an item; the head office approves it from
+    ' its main warehouse, which sends the box to the branch as a transfer.
+    <Fact>
+    Public Sub BranchStockRequestIsApprovedIntoATransfer()
+        Dim pid = _fx.ProductId("BT3")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmBranchStockRequest)(False, "BranchStockRequestMenuItem")
+                Dim search = StockFixture.Field(Of TextBox)(screen, "txtSearch")
+                search.Text = "BT3"
+                StockFixture.Invoke(screen, "SearchAsync")
+                Dim products = StockFixture.Field(Of DataGridView)(screen, "gridProducts")
+                DPump(Function() products.Rows.Count = 1)
+                Pick(products, products.Rows(0))
+                DPump(Function() StockFixture.Field(Of Label)(screen, "lblHave").Text <> "")
+                StockFixture.Field(Of TextBox)(screen, "txtQty").Text = "1"
+                StockFixture.Field(Of Button)(screen, "btnAdd").PerformClick()
+                Dim destination = StockFixture.Field(Of ComboBox)(screen, "cmbTo")
+                destination.SelectedItem = destination.Items.Cast(Of BranchNodeInfo)().Single(Function(n) n.NodeID = 0)
+                StockFixture.Field(Of Button)(screen, "btnSend").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتبعت الطلب"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmBranchStockRequest)(True, "BranchStockRequestMenuItem")
+                StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse").SelectedValue = 1
+                Dim requests = StockFixture.Field(Of DataGridView)(screen, "gridRequests")
+                Pick(requests, requests.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CBool(r.Cells("colIncoming").Value)))
+                Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
+                DPump(Function() lines.Rows.Count = 1 AndAlso CStr(lines.Rows(0).Cells("colApproved").Value) = "20")
+                StockFixture.Field(Of Button)(screen, "btnApprove").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتوافق"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(80D, _fx.Balance(_fx.HqCs, pid, 1))
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Assert.Equal("APPROVED", CStr(_fx.Scalar(_fx.BranchCs, "SELECT r.Status FROM dbo.BranchStockRequest r JOIN dbo.BranchStockRequestLine l ON l.RequestGuid=r.RequestGuid WHERE l.ProductID=@p0", pid)))
+        Assert.Equal(20D, CDec(_fx.Scalar(_fx.BranchCs, "SELECT l.BaseQty FROM dbo.BranchStockTransfer t JOIN dbo.BranchStockTransferLine l ON l.TransferGuid=t.TransferGuid WHERE t.Status='SENT' AND t.ToNodeID=@p1 AND l.ProductID=@p0", pid, _fx.BranchId)))
+    End Sub
+
+    ' J-J04: the side warehouse asks the main warehouse for the items the wizard finds under 2
+    ' boxes, 3 boxes each; approving makes an issue voucher that takes the boxes out of the main
+    ' warehouse.
+    <Fact>
+    Public Sub TransferRequestFromTheWizardIsApprovedIntoAnIssueVoucher()
+        Dim pid = _fx.ProductId("BT4")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 10D, Date.Now, "مخزن فرعي", warehouseId:=2, referenceId:=2)
+        Try
+            Using answers As New MessageBoxAnswers(),
+                  wizard As New ModalDriver(Of frmRequestItemsWizard)(
+                      Sub(dlg)
+                          StockFixture.Field(Of RadioButton)(dlg, "rbLessThan").Checked = True
+                          StockFixture.Field(Of NumericUpDown)(dlg, "nudLessThan").Value = 2
+                          StockFixture.Field(Of Button)(dlg, "btnNext").PerformClick()
+                          StockFixture.Field(Of NumericUpDown)(dlg, "nudFixed").Value = 3
+                          StockFixture.Field(Of Button)(dlg, "btnNext").PerformClick()
+                          DPump(Function() dlg.DialogResult = DialogResult.OK)
+                      End Sub)
+                Dim screen = OpenScreen(Of frmStockTransferRequest)(True, "StockTransferRequestMenuItem")
+                StockFixture.Field(Of ComboBox)(screen, "cmbRequester").SelectedValue = 2
+                Dim supplier = StockFixture.Field(Of ComboBox)(screen, "cmbSupplier")
+                supplier.SelectedItem = supplier.Items.Cast(Of Object)().Single(Function(p) p.ToString() = _fx.WarehouseName(1))
+                StockFixture.Field(Of Button)(screen, "btnRetrieve").PerformClick()
+                Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
+                Assert.Equal(1, lines.Rows.Count)
+                Assert.Equal("BT4", CStr(lines.Rows(0).Cells("colCode").Value))
+                StockFixture.Field(Of Button)(screen, "btnSave").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("اتحفظ الطلب"))
+                StockFixture.Field(Of TabControl)(screen, "tabs").SelectedIndex = 1
+                ' The list shows the new request selected, with its line.
+                Dim requestLines = StockFixture.Field(Of DataGridView)(screen, "gridRequestLines")
+                DPump(Function() requestLines.Rows.Count = 1)
+                StockFixture.Field(Of Button)(screen, "btnApprove").PerformClick()
+                DPump(Function() status.Text.StartsWith("اتوافق"))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(40D, _fx.Balance(_fx.HqCs, pid, 1))
+        Assert.Equal(60D, CDec(_fx.Scalar(_fx.HqCs, "SELECT l.BaseQty FROM dbo.BranchStockTransfer t JOIN dbo.BranchStockTransferLine l ON l.TransferGuid=t.TransferGuid WHERE t.IsInternal=1 AND t.Status='SENT' AND t.ToWarehouseID=2 AND l.ProductID=@p0", pid)))
+    End Sub
+
+    <Fact>
+    Public Sub Probe()
+        Dim pid = _fx.ProductId("BT5")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 10D, Date.Now, "مخزن فرعي", warehouseId:=2, referenceId:=2)
+        Console.WriteLine("b1 " & _fx.Balance(_fx.HqCs, pid, 1) & " b2 " & _fx.Balance(_fx.HqCs, pid, 2))
+        _fx.WorkOn(True)
+        Using w As New frmRequestItemsWizard(2, "x", 1)
+            Dim m = GetType(frmRequestItemsWizard).GetMethod("QueryCandidates", BindingFlags.NonPublic Or BindingFlags.Instance)
+            For Each mode In {1, 2, 3, 4}
+                For Each handled In {True, False}
+                    Try
+                        Dim dt = CType(m.Invoke(w, New Object() {_fx.HqCs, mode, 2D, handled, True, True, False, "", "", Date.Today.AddDays(-30), Date.Today.AddDays(1), Date.Today.AddDays(1), 30}), DataTable)
+                        Console.WriteLine("mode " & mode & " handled " & handled & ": " & dt.Rows.Count & " " & String.Join(",", dt.AsEnumerable().Select(Function(r) r("Code").ToString() & "/" & r("Balance").ToString())))
+                    Catch ex As Exception
+                        Console.WriteLine("mode " & mode & " ERR " & ex.InnerException.Message)
+                    End Try
+                Next
+            Next
+        End Using
+    End Sub
+
     ' J-J06 and the dispatcher: cash sent at the head office reaches the branch, is received into
     ' the branch's safe there, and the receipt comes back and closes the transfer at the head office.
     <Fact>
@@ -90,7 +450,7 @@ Public Class BranchesTests
                 Dim menu = OpenMenu(True)
                 Dim screen = StockFixture.Click(Of frmBranchCashTransfer)(menu, "BranchCashTransferMenuItem")
                 Dim who = StockFixture.Field(Of Label)(screen, "lblWho")
-                MessageBoxAnswers.Pump(Function() who.Text <> "")
+                DPump(Function() who.Text <> "")
                 Dim source = StockFixture.Field(Of ComboBox)(screen, "cmbSource")
                 source.SelectedValue = CInt(_fx.Scalar(_fx.HqCs, "SELECT AccountID FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'"))
                 Dim dest = StockFixture.Field(Of ComboBox)(screen, "cmbDestination")
@@ -98,7 +458,7 @@ Public Class BranchesTests
                 StockFixture.Field(Of TextBox)(screen, "txtAmount").Text = "250"
                 StockFixture.Field(Of Button)(screen, "btnSend").PerformClick()
                 Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
-                MessageBoxAnswers.Pump(Function() status.Text.StartsWith("اتبعت"))
+                DPump(Function() status.Text.StartsWith("اتبعت"))
             End Using
         Finally
             StockFixture.CloseAll()
@@ -111,7 +471,7 @@ Public Class BranchesTests
                 Dim menu = OpenMenu(False)
                 Dim screen = StockFixture.Click(Of frmBranchCashTransfer)(menu, "BranchCashTransferMenuItem")
                 Dim who = StockFixture.Field(Of Label)(screen, "lblWho")
-                MessageBoxAnswers.Pump(Function() who.Text <> "")
+                DPump(Function() who.Text <> "")
                 Dim grid = StockFixture.Field(Of DataGridView)(screen, "grid")
                 grid.CurrentCell = grid.Rows(0).Cells("colNo")
                 Dim into = StockFixture.Field(Of ComboBox)(screen, "cmbReceiveInto")
@@ -120,7 +480,7 @@ Public Class BranchesTests
                 Assert.True(receive.Enabled)
                 receive.PerformClick()
                 Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
-                MessageBoxAnswers.Pump(Function() status.Text.StartsWith("مفيش"))
+                DPump(Function() status.Text.StartsWith("مفيش"))
             End Using
         Finally
             StockFixture.CloseAll()
