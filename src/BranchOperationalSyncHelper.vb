@@ -1621,6 +1621,8 @@ IF COL_LENGTH('dbo.RepPurchaseHeader', 'SourceChangedAt') IS NULL
 
 IF COL_LENGTH('dbo.RepSalesDetail', 'UnitLevel') IS NULL
     ALTER TABLE dbo.RepSalesDetail ADD UnitLevel INT NULL;
+IF COL_LENGTH('dbo.InvoiceInfo', 'ItemsCount') IS NULL
+    ALTER TABLE dbo.InvoiceInfo ADD ItemsCount INT NULL;
 
 IF COL_LENGTH('dbo.RepPurchaseHeader', 'IsDeleted') IS NULL
     ALTER TABLE dbo.RepPurchaseHeader ADD IsDeleted BIT NOT NULL CONSTRAINT DF_RepPurchaseHeader_IsDeleted DEFAULT(0);

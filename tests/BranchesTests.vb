@@ -242,10 +242,13 @@ Public Class BranchesTests
     <Fact>
     Public Sub StockTransferLeavesTheHeadOfficeAndArrivesAtTheBranch()
         Dim pid = _fx.ProductId("BT1")
+        Dim transferNo = ""
         StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
         Try
             Using answers As New MessageBoxAnswers()
                 Dim screen = OpenScreen(Of frmBranchStockTransfer)(True, "BranchStockTransferMenuItem")
+                ' With incoming transfers waiting the screen opens on their list.
+                StockFixture.Field(Of TabControl)(screen, "tabs").SelectedIndex = 0
                 StockFixture.Field(Of ComboBox)(screen, "cmbFrom").SelectedValue = 1
                 Dim dest = StockFixture.Field(Of ComboBox)(screen, "cmbTo")
                 dest.SelectedItem = dest.Items.Cast(Of BranchNodeInfo)().Single(Function(n) n.NodeID = _fx.BranchId)
@@ -256,13 +259,15 @@ Public Class BranchesTests
                 DPump(Function() products.Rows.Count = 1)
                 Pick(products, products.Rows(0))
                 Dim expiry = StockFixture.Field(Of DataGridView)(screen, "gridExpiry")
-                DPump(Function() expiry.Rows.Count > 0 AndAlso CStr(expiry.Rows(0).Cells(1).Value) = "100")
+                DPump(Function() StockFixture.Field(Of Integer)(screen, "_productId") = pid AndAlso CStr(expiry.Rows(0).Cells(1).Value) = "100")
                 StockFixture.Field(Of TextBox)(screen, "txtQty").Text = "2"
                 StockFixture.Field(Of Button)(screen, "btnAdd").PerformClick()
+                Assert.Empty(answers.Texts)
                 Assert.Equal("40", CStr(StockFixture.Field(Of DataGridView)(screen, "gridDraft").Rows(0).Cells("colQty").Value))
                 StockFixture.Field(Of Button)(screen, "btnSend").PerformClick()
                 Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
                 DPump(Function() status.Text.StartsWith("اتبعت"))
+                transferNo = status.Text.Split(" "c)(2).TrimEnd("."c)
             End Using
         Finally
             StockFixture.CloseAll()
@@ -273,7 +278,7 @@ Public Class BranchesTests
             Using answers As New MessageBoxAnswers()
                 Dim screen = OpenScreen(Of frmBranchStockTransfer)(False, "BranchStockTransferMenuItem")
                 Dim transfers = StockFixture.Field(Of DataGridView)(screen, "gridTransfers")
-                Pick(transfers, transfers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CBool(r.Cells("colIncoming").Value)))
+                Pick(transfers, transfers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colNo").Value) = transferNo))
                 Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
                 DPump(Function() lines.Rows.Count = 1)
                 StockFixture.Field(Of ComboBox)(screen, "cmbInto").SelectedValue = _fx.BranchId
@@ -297,15 +302,14 @@ Public Class BranchesTests
         Dim pid = _fx.ProductId("BT2")
         StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
         Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
-        BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, New List(Of BranchStockTransferDraftLine) From {
+        Dim transferNo = BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, New List(Of BranchStockTransferDraftLine) From {
             New BranchStockTransferDraftLine With {.ProductID = pid, .ProductCode = "BT2", .ProductName = "صنف فروع 2", .BaseQty = 40D}}, "", "admin")
         _fx.Sync(_fx.HqCs, _fx.BranchCs)
         Try
             Using answers As New MessageBoxAnswers()
                 Dim screen = OpenScreen(Of frmStockIssueReceive)(False, "StockIssueReceiveMenuItem")
                 Dim vouchers = StockFixture.Field(Of DataGridView)(screen, "gridVouchers")
-                Assert.Equal(1, vouchers.Rows.Count)
-                Pick(vouchers, vouchers.Rows(0))
+                Pick(vouchers, vouchers.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colNo").Value) = transferNo))
                 Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
                 DPump(Function() lines.Rows.Count = 1)
                 Assert.Equal("2", CStr(lines.Rows(0).Cells("colSent").Value))
@@ -418,33 +422,12 @@ Public Class BranchesTests
         Assert.Equal(60D, CDec(_fx.Scalar(_fx.HqCs, "SELECT l.BaseQty FROM dbo.BranchStockTransfer t JOIN dbo.BranchStockTransferLine l ON l.TransferGuid=t.TransferGuid WHERE t.IsInternal=1 AND t.Status='SENT' AND t.ToWarehouseID=2 AND l.ProductID=@p0", pid)))
     End Sub
 
-    <Fact>
-    Public Sub Probe()
-        Dim pid = _fx.ProductId("BT5")
-        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
-        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 10D, Date.Now, "مخزن فرعي", warehouseId:=2, referenceId:=2)
-        Console.WriteLine("b1 " & _fx.Balance(_fx.HqCs, pid, 1) & " b2 " & _fx.Balance(_fx.HqCs, pid, 2))
-        _fx.WorkOn(True)
-        Using w As New frmRequestItemsWizard(2, "x", 1)
-            Dim m = GetType(frmRequestItemsWizard).GetMethod("QueryCandidates", BindingFlags.NonPublic Or BindingFlags.Instance)
-            For Each mode In {1, 2, 3, 4}
-                For Each handled In {True, False}
-                    Try
-                        Dim dt = CType(m.Invoke(w, New Object() {_fx.HqCs, mode, 2D, handled, True, True, False, "", "", Date.Today.AddDays(-30), Date.Today.AddDays(1), Date.Today.AddDays(1), 30}), DataTable)
-                        Console.WriteLine("mode " & mode & " handled " & handled & ": " & dt.Rows.Count & " " & String.Join(",", dt.AsEnumerable().Select(Function(r) r("Code").ToString() & "/" & r("Balance").ToString())))
-                    Catch ex As Exception
-                        Console.WriteLine("mode " & mode & " ERR " & ex.InnerException.Message)
-                    End Try
-                Next
-            Next
-        End Using
-    End Sub
-
     ' J-J06 and the dispatcher: cash sent at the head office reaches the branch, is received into
     ' the branch's safe there, and the receipt comes back and closes the transfer at the head office.
     <Fact>
     Public Sub CashTransferGoesToTheBranchAndComesBackReceived()
         _fx.Scalar(_fx.HqCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=1000 WHERE AccountCode=N'SAFE-001'")
+        _fx.Scalar(_fx.BranchCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=0 WHERE AccountCode=N'SAFE-001'")
         Try
             Using answers As New MessageBoxAnswers()
                 Dim menu = OpenMenu(True)
@@ -488,7 +471,194 @@ Public Class BranchesTests
         Assert.Equal(250D, CDec(_fx.Scalar(_fx.BranchCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'")))
         frmMainMenu.RunBranchSyncCycle(_fx.BranchCs)
         frmMainMenu.RunBranchSyncCycle(_fx.HqCs)
-        Assert.Equal("RECEIVED", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchCashTransfer")))
+        Assert.Equal("RECEIVED", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchCashTransfer WHERE Amount=250")))
         Assert.Equal(0D, CDec(_fx.Scalar(_fx.HqCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountCode=N'SYS-BRANCH-TRANSIT'")))
+    End Sub
+
+    ''' <summary>A sale of 2 boxes of an item for 120, saved at the branch today.</summary>
+    Private Function BranchSale(invoiceId As Integer, code As String) As Integer
+        _fx.Scalar(_fx.BranchCs, "INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance, InvoiceStatus) VALUES (@p0, @p1, GETDATE(), 0, 120, 120, 0, 1)", invoiceId, "BR-" & invoiceId.ToString())
+        _fx.Scalar(_fx.BranchCs, "INSERT INTO dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margin, Qty, Amount, DiscountPer, Discount, VATPer, VAT, TotalAmount) VALUES (@p0, @p1, 40, 60, 20, 2, 120, 0, 0, 0, 0, 120)", invoiceId, _fx.ProductId(code))
+        Return invoiceId
+    End Function
+
+    ' J-J07: a sale made at the branch reaches the head office, which lists it among the branches'
+    ' documents with its item line.
+    <Fact>
+    Public Sub BranchSaleIsListedAmongTheBranchDocumentsAtTheHeadOffice()
+        BranchOperationalSyncHelper.QueueSalesRepSync(_fx.BranchCs, BranchSale(7001, "BT6"))
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Try
+            Dim screen = StockFixture.Click(Of frmBranchDocuments)(OpenMenu(True), "BranchDocumentsMenuItem")
+            Dim totals = StockFixture.Field(Of Label)(screen, "lblTotals")
+            DPump(Function() totals.Text <> "" AndAlso Not totals.Text.StartsWith("جاري"))
+            Dim docs = StockFixture.Field(Of DataGridView)(screen, "gridDocs")
+            Dim sale = docs.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colNo").Value) = "BR-7001")
+            Assert.Equal("فرع المعادي", CStr(sale.Cells("colBranch").Value))
+            Assert.Equal("بيع", CStr(sale.Cells("colKind").Value))
+            Assert.Equal(120D.ToString("N2"), CStr(sale.Cells("colAmount").Value))
+            Pick(docs, sale)
+            Dim lines = StockFixture.Field(Of DataGridView)(screen, "gridLines")
+            DPump(Function() lines.Rows.Count = 1)
+            Assert.Equal("BT6", CStr(lines.Rows(0).Cells("colCode").Value))
+            Assert.Equal("2", CStr(lines.Rows(0).Cells("colQty").Value))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-J10: at the branch, today's sale is missing at the head office; resending the period's
+    ' sales and one sync make the day match.
+    <Fact>
+    Public Sub ReconcileFindsTheMissingDayAndResendingMatchesIt()
+        BranchSale(7002, "BT6")
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmBranchReconcile)(False, "BranchReconcileMenuItem")
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                Assert.StartsWith("1 يوم فيه فرق", status.Text)
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "grid")
+                Dim today = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colDay").Value) = Date.Today.ToString("yyyy/MM/dd"))
+                Assert.Equal("فرق", CStr(today.Cells("colState").Value))
+                StockFixture.Field(Of Button)(screen, "btnResendSales").PerformClick()
+                DPump(Function() status.Text.Contains("فاتورة اتجهزت"))
+                _fx.Sync(_fx.BranchCs, _fx.HqCs)
+                StockFixture.Field(Of Button)(screen, "btnCompare").PerformClick()
+                DPump(Function() status.Text = "كل الأيام مطابقة.")
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        Assert.Equal(1, CInt(_fx.Scalar(_fx.HqCs, "SELECT COUNT(*) FROM dbo.RepSalesHeader WHERE InvoiceNo=N'BR-7002' AND SourceWarehouseID=@p0", _fx.BranchId)))
+    End Sub
+
+    ' The reconcile screen works only on a branch's database: at the head office it says so and
+    ' offers nothing but the queue status.
+    <Fact>
+    Public Sub ReconcileAtTheHeadOfficeOffersNothing()
+        Try
+            Dim screen = StockFixture.Click(Of frmBranchReconcile)(OpenMenu(True), "BranchReconcileMenuItem")
+            Dim queue = StockFixture.Field(Of Label)(screen, "lblQueue")
+            DPump(Function() queue.Text <> "")
+            Assert.StartsWith("القاعدة دي مش فرع", StockFixture.Field(Of Label)(screen, "lblBranch").Text)
+            Assert.False(StockFixture.Field(Of Button)(screen, "btnResendSales").Enabled)
+            Assert.False(StockFixture.Field(Of Button)(screen, "btnCompare").Enabled)
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-J08: the branch's safe balance reaches the head office's list of branch safes.
+    <Fact>
+    Public Sub BranchSafeBalanceIsListedAtTheHeadOffice()
+        _fx.Scalar(_fx.BranchCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=321.5 WHERE AccountCode=N'SAFE-001'")
+        Dim safe = CStr(_fx.Scalar(_fx.BranchCs, "SELECT AccountName FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'"))
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Try
+            Dim screen = OpenScreen(Of frmBranchFinanceBalances)(True, "BranchFinanceBalancesMenuItem")
+            Dim row = StockFixture.Field(Of DataGridView)(screen, "grid").Rows.Cast(Of DataGridViewRow)().Single(
+                Function(r) CStr(r.Cells("colBranch").Value) = "فرع المعادي" AndAlso CStr(r.Cells("colName").Value) = safe)
+            Assert.Equal("خزنة", CStr(row.Cells("colType").Value))
+            Assert.Equal(321.5D.ToString("N2"), CStr(row.Cells("colBalance").Value))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-J09: what the branch owes a supplier shows at the head office in the branch's column and
+    ' in the total.
+    <Fact>
+    Public Sub SupplierBalanceAtTheBranchShowsInAllPlaces()
+        _fx.Scalar(_fx.BranchCs, "INSERT INTO dbo.Supplier (ID, SupplierID, Name) VALUES (901, N'SUP-901', N'مورد الفرع')")
+        _fx.Scalar(_fx.BranchCs, "INSERT INTO dbo.SupplierLedgerBook (Date, Name, LedgerNo, Label, Debit, Credit, PartyID) VALUES (GETDATE(), N'مورد الفرع', N'P-1', N'فاتورة شراء', 0, 300, N'SUP-901')")
+        ' Balances are staged at most once a minute per database connection; this test's pass at
+        ' the branch uses a connection of its own.
+        _fx.Sync(_fx.BranchCs & ";Application Name=PartyBalances", _fx.HqCs)
+        Try
+            Dim screen = StockFixture.Click(Of frmPartyBranchBalances)(OpenMenu(True), "PartyBranchBalancesMenuItem")
+            Dim totals = StockFixture.Field(Of Label)(screen, "lblTotals")
+            DPump(Function() totals.Text.Contains(" عميل"))
+            StockFixture.Field(Of ComboBox)(screen, "cmbType").SelectedIndex = 1
+            DPump(Function() totals.Text.Contains(" مورد"))
+            Dim row = StockFixture.Field(Of DataGridView)(screen, "grid").Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colCode").Value) = "SUP-901")
+            Assert.Equal("مورد الفرع", CStr(row.Cells("colName").Value))
+            Assert.Equal(300D.ToString("N2"), CStr(row.Cells("colB" & _fx.BranchId.ToString()).Value))
+            Assert.Equal(300D.ToString("N2"), CStr(row.Cells("colTotal").Value))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-J11: a message that could not leave (its target had no address) shows as failed in the
+    ' sync history with its attempt; once the address is known, retry sends it on the next pass.
+    <Fact>
+    Public Sub SyncHistoryShowsTheFailedMessageAndRetrySendsIt()
+        Dim pid = _fx.ProductId("BT5")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 100D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
+        Dim transferNo = BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, New List(Of BranchStockTransferDraftLine) From {
+            New BranchStockTransferDraftLine With {.ProductID = pid, .ProductCode = "BT5", .ProductName = "صنف فروع 5", .BaseQty = 20D}}, "", "admin")
+        _fx.Scalar(_fx.HqCs, "UPDATE dbo.SyncOutbox SET TargetServerAddress=N'' WHERE EntityType=N'BranchStockTransfer' AND Status=0")
+        frmMainMenu.RunBranchSyncCycle(_fx.HqCs)
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = OpenScreen(Of frmSyncHistory)(True, "SyncHistoryMenuItem")
+                Dim grid = StockFixture.Field(Of DataGridView)(screen, "grid")
+                Dim failed = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colError").Value) = "Target server address is missing.")
+                Assert.Equal(SyncHistoryHelper.GetSyncStatusName(3, True), CStr(failed.Cells("colStatus").Value))
+                Pick(grid, failed)
+                Dim attempts = StockFixture.Field(Of DataGridView)(screen, "gridAttempts")
+                DPump(Function() attempts.Rows.Count = 1)
+                Assert.Equal("فشلت", CStr(attempts.Rows(0).Cells("colOk").Value))
+                _fx.Scalar(_fx.HqCs, "UPDATE dbo.SyncOutbox SET TargetServerAddress=@p0 WHERE Status=3", _fx.BranchAddress)
+                StockFixture.Field(Of Button)(screen, "btnRetry").PerformClick()
+                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+                DPump(Function() status.Text.StartsWith("هتتعاد"))
+                Assert.Contains("صادر 1،", status.Text)
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Assert.Equal("SENT", CStr(_fx.Scalar(_fx.BranchCs, "SELECT Status FROM dbo.BranchStockTransfer WHERE TransferNo=@p0", transferNo)))
+    End Sub
+
+    ' Cash leaves a safe only in whole piasters and within its balance; a transfer the branch
+    ' rejects (with a reason, never without) goes back into the sending safe.
+    <Fact>
+    Public Sub CashTransferRulesAndARejectedTransferComesBack()
+        _fx.Scalar(_fx.HqCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=500 WHERE AccountCode=N'SAFE-001'")
+        Dim safe = CInt(_fx.Scalar(_fx.HqCs, "SELECT AccountID FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'"))
+        Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
+        Assert.Equal("رصيد الحساب مش كفاية.", Assert.Throws(Of ApplicationException)(Function() BranchCashTransferHelper.SendCashTransfer(_fx.HqCs, safe, branchNode, 600D, "", "admin")).Message)
+        Assert.StartsWith("المبلغ لازم", Assert.Throws(Of ApplicationException)(Function() BranchCashTransferHelper.SendCashTransfer(_fx.HqCs, safe, branchNode, 10.005D, "", "admin")).Message)
+        Dim transferNo = BranchCashTransferHelper.SendCashTransfer(_fx.HqCs, safe, branchNode, 120D, "", "admin")
+        Assert.Equal(380D, CDec(_fx.Scalar(_fx.HqCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID=@p0", safe)))
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Dim transfer = CType(_fx.Scalar(_fx.BranchCs, "SELECT TransferGuid FROM dbo.BranchCashTransfer WHERE TransferNo=@p0", transferNo), Guid)
+        Assert.Equal("اكتب سبب الرفض.", Assert.Throws(Of ApplicationException)(Sub() BranchCashTransferHelper.RejectCashTransfer(_fx.BranchCs, transfer, " ", "admin")).Message)
+        BranchCashTransferHelper.RejectCashTransfer(_fx.BranchCs, transfer, "المبلغ مش مطابق", "admin")
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Assert.Equal("REJECTED", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchCashTransfer WHERE TransferNo=@p0", transferNo)))
+        Assert.Equal(500D, CDec(_fx.Scalar(_fx.HqCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID=@p0", safe)))
+    End Sub
+
+    ' Stock leaves a warehouse only within its balance, and an incoming transfer received short
+    ' needs the reason the rest goes back.
+    <Fact>
+    Public Sub StockTransferRules()
+        Dim pid = _fx.ProductId("BT6")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.HqCs, pid, 30D, Date.Now, "المخزن الرئيسي", warehouseId:=1, referenceId:=1)
+        Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
+        Dim line = Function(qty As Decimal) New List(Of BranchStockTransferDraftLine) From {
+            New BranchStockTransferDraftLine With {.ProductID = pid, .ProductCode = "BT6", .ProductName = "صنف فروع 6", .BaseQty = qty}}
+        Assert.StartsWith("رصيد «صنف فروع 6»", Assert.Throws(Of ApplicationException)(Function() BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, line(40D), "", "admin")).Message)
+        Assert.Equal(30D, _fx.Balance(_fx.HqCs, pid, 1))
+        Dim transferNo = BranchStockTransferHelper.SendStockTransfer(_fx.HqCs, 1, branchNode, line(20D), "", "admin")
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Dim transfer = CType(_fx.Scalar(_fx.BranchCs, "SELECT TransferGuid FROM dbo.BranchStockTransfer WHERE TransferNo=@p0", transferNo), Guid)
+        Dim received = BranchStockTransferHelper.LoadBranchStockTransferLines(_fx.BranchCs, transfer).AsEnumerable().ToDictionary(Function(r) CInt(r("LineNumber")), Function(r) 10D)
+        Assert.StartsWith("اكتب سبب", Assert.Throws(Of ApplicationException)(Sub() BranchStockTransferHelper.ReceiveStockTransfer(_fx.BranchCs, transfer, _fx.BranchId, received, "", "admin")).Message)
+        Assert.Equal("SENT", CStr(_fx.Scalar(_fx.BranchCs, "SELECT Status FROM dbo.BranchStockTransfer WHERE TransferGuid=@p0", transfer)))
     End Sub
 End Class
