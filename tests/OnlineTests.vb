@@ -393,9 +393,78 @@ Public Class OnlineTests
         End Using
         Assert.Equal(second, CodnaPlatformReceiving.FindLinkedSupplier("aumet", "id:12"))
     End Sub
+
+    ' J-D10: a product that came into the catalogue after its first download and is linked to
+    ' nothing here is listed with its cheapest live offer, and goes to Excel.
+    <Fact>
+    Public Sub NewCatalogueProductsListTheUnlinkedWithTheirOffersAndExport()
+        Using store = AumetCatalogStore.OpenShared(AumetCatalogStore.DefaultDatabasePath(), 10)
+            store.SaveComparedPage(32, CatalogueOf(Date.UtcNow.AddDays(-3), {"311", "Congestal 10 tab", "6221111111101"}), True)
+            store.SaveComparedPage(32, CatalogueOf(Date.UtcNow, {"312", "Zyrtec 10mg 20 tab", "6221111111102"}, {"313", "Otrivin 0.1% spray", "6221111111103"}), True)
+        End Using
+        Dim otrivin = _fx.AddProduct("OTR1", "Otrivin spray", "", 20D, 35D, 0D)
+        AumetProductMapStore.Save(otrivin, New AumetMatchResult With {.State = "confirmed", .ProductId = "313", .ProductName = "Otrivin 0.1% spray", .Score = 1})
+        _fx.LiveMarketSettings()
+        AumetWebSession.Remember(501, "cairo", 0)
+        Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
+        Dim listed As New List(Of String), distributor = "", net = ""
+        Using service As New HttpsInterceptor(AddressOf Marketplace), answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+            screen.ShowAumetTab("link")
+            Application.DoEvents()
+            Dim panel = FindControl(Of AumetProductLinkPanel)(screen)
+            StockFixture.Field(Of ComboBox)(panel, "cboScope").SelectedIndex = 2
+            ButtonOf(panel, "تحميل").PerformClick()
+            WaitFor(Function() RowOf(StockFixture.Field(Of DataGridView)(panel, "grid"), "OTR1") IsNot Nothing, StockFixture.Field(Of Label)(panel, "lblProgress"))
+            WithDialog(Of frmAumetNewProducts)(
+                Sub(dlg)
+                    Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                    StockFixture.Field(Of ComboBox)(dlg, "cboPeriod").SelectedIndex = 2
+                    WaitFor(Function() grid.Rows.Count > 0 AndAlso CStr(grid.Rows(0).Cells("colDistributor").Value) <> "", StockFixture.Field(Of Label)(dlg, "lblStatus"))
+                    listed.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colId").Value)))
+                    distributor = CStr(grid.Rows(0).Cells("colDistributor").Value)
+                    net = Convert.ToString(grid.Rows(0).Cells("colNet").Value)
+                    SaveNextFileAs(file)
+                    ButtonOf(dlg, "تصدير إكسل").PerformClick()
+                    dlg.Close()
+                End Sub, Sub() ButtonOf(panel, "أصناف أوميت الجديدة").PerformClick())
+            screen.Close()
+        End Using
+        Assert.Equal({"312"}, listed.ToArray())
+        Assert.Equal("Nile Drug Store", distributor)
+        Assert.Equal("17.5", net)
+        Using book As New ClosedXML.Excel.XLWorkbook(file)
+            Dim sheet = book.Worksheet(1)
+            Assert.Equal("Zyrtec 10mg 20 tab", sheet.Cell(2, 2).GetString())
+            Assert.Equal("Nile Drug Store", sheet.Cell(2, 10).GetString())
+        End Using
+    End Sub
 #End Region
 
 #Region "Marketplace at its fixed address"
+    ''' <summary>One catalogue page as the download saves it: each product (id, name, barcode) on one offer.</summary>
+    Private Shared Function CatalogueOf(collected As Date, ParamArray products As String()()) As JObject
+        Dim data As New JArray
+        For Each p In products
+            data.Add(New JObject From {{"id", "9" & p(0)}, {"product_id", p(0)}, {"entity_id", "9"}, {"unit_price", 20},
+                {"product", New JObject From {{"id", CInt(p(0))}, {"label", New JObject From {{"name", p(1)}}}, {"bar_code", p(2)}}},
+                {"entity", New JObject From {{"id", 9}, {"name", "Delta Pharma"}, {"country", New JObject From {{"id", 32}}}}}})
+        Next
+        Return New JObject From {{"data", data}, {"fenvizo_collected_at", collected.ToString("o")}}
+    End Function
+
+    ''' <summary>Saves the next file dialog that opens under the given name, as a user would.</summary>
+    Private Shared Sub SaveNextFileAs(file As String)
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name.Contains("FileDialog"))
+                                   If dialog Is Nothing Then Return
+                                   timer.Dispose()
+                                   FinanceUi.All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
+                                   FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+                               End Sub
+        timer.Start()
+    End Sub
     Private Const CataloguePage As String = "{""data"":[" &
         "{""id"":""9101"",""product_id"":""301"",""entity_id"":""9"",""unit_price"":30,""best_price"":27,""stock"":5,""product"":{""id"":301,""label"":{""name"":""Congestal 20 tab""},""bar_code"":""6221111111111""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
         "{""id"":""9102"",""product_id"":""302"",""entity_id"":""9"",""unit_price"":46,""best_price"":41,""stock"":8,""product"":{""id"":302,""label"":{""name"":""Brufen 400 mg 30 tablets""},""bar_code"":""6222222222222""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
@@ -406,6 +475,10 @@ Public Class OnlineTests
     Private Shared Function Marketplace(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
         If r.PathAndQuery.StartsWith("/api/users/login-by-mobile-number") Then Return Tuple.Create(200, "{""data"":{""access_token"":""live-token""}}")
         If r.PathAndQuery.StartsWith("/api/products?") AndAlso r.PathAndQuery.Contains("result_per_page=1000&page=1") Then Return Tuple.Create(200, CataloguePage)
+        If r.PathAndQuery.Contains("&product_id=312&page=1") Then Return Tuple.Create(200, "{""data"":[" &
+            "{""id"":8001,""product_id"":312,""entity_id"":9,""status"":1,""stock"":4,""unit_price"":20,""best_price"":18.2,""entity"":{""id"":9,""name"":""Delta Pharma""}}," &
+            "{""id"":8002,""product_id"":312,""entity_id"":12,""status"":1,""stock"":9,""unit_price"":20,""best_price"":17.5,""discounts"":[{""discount"":12.5}],""entity"":{""id"":12,""name"":""Nile Drug Store""}}]," &
+            """additional"":{""numPages"":1}}")
         Return Tuple.Create(200, "{""data"":[]}")
     End Function
 
