@@ -129,6 +129,10 @@ Public Class PosTests
             editor.SetSuspendedInvoiceLineQtyDirectly(id, revision, Nothing, "admin", "Admin", "", 1, 102, 4D)
         End Using
         Assert.Equal(tabStock - 3D, _fx.Stock(102))
+        ' That edit gave the invoice a new revision: an edit from the older copy is refused.
+        Using editor As New frmPOS()
+            Assert.Throws(Of InvoiceRevisionConflictException)(Sub() editor.SetSuspendedInvoiceLineQtyDirectly(id, revision, Nothing, "admin", "Admin", "", 1, 102, 5D))
+        End Using
         ' The second line is panadol; a call naming another product there is refused unchanged.
         Using editor As New frmPOS()
             Assert.ThrowsAny(Of InvalidOperationException)(Sub() editor.RemoveSuspendedInvoiceLineDirectly(id, Nothing, Nothing, "admin", "Admin", "", 1, 101))
