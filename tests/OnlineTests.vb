@@ -23,8 +23,13 @@ Public Class OnlineFixture
         ProductUnitHelper.EnsureProductUnitSchema()
         ' A fresh install has sent no online order yet.
         File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "aumet_order_tracking_history.json"))
-        If Directory.Exists(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath())) Then Directory.Delete(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath()), True)
+        FreshCatalogue()
         Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
+    End Sub
+
+    ''' <summary>No marketplace catalogue downloaded on this machine yet.</summary>
+    Public Sub FreshCatalogue()
+        If Directory.Exists(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath())) Then Directory.Delete(Path.GetDirectoryName(AumetCatalogStore.DefaultDatabasePath()), True)
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
@@ -333,6 +338,7 @@ Public Class OnlineTests
     ' and a product without one, close to two strengths, linked by picking its catalogue match.
     <Fact>
     Public Sub ProductLinksDownloadTheCatalogueLinkByBarcodeAndByPick()
+        _fx.FreshCatalogue()
         Dim congestal = _fx.AddProduct("CONG1", "Congestal", "6221111111111", 20D, 30D, 0D)
         Dim brufen = _fx.AddProduct("BRU1", "Brufen 30 tab", "", 30D, 0D, 0D)
         _fx.LiveMarketSettings()
@@ -398,6 +404,7 @@ Public Class OnlineTests
     ' nothing here is listed with its cheapest live offer, and goes to Excel.
     <Fact>
     Public Sub NewCatalogueProductsListTheUnlinkedWithTheirOffersAndExport()
+        _fx.FreshCatalogue()
         Using store = AumetCatalogStore.OpenShared(AumetCatalogStore.DefaultDatabasePath(), 10)
             store.SaveComparedPage(32, CatalogueOf(Date.UtcNow.AddDays(-3), {"311", "Congestal 10 tab", "6221111111101"}), True)
             store.SaveComparedPage(32, CatalogueOf(Date.UtcNow, {"312", "Zyrtec 10mg 20 tab", "6221111111102"}, {"313", "Otrivin 0.1% spray", "6221111111103"}), True)
@@ -439,9 +446,138 @@ Public Class OnlineTests
             Assert.Equal("Nile Drug Store", sheet.Cell(2, 10).GetString())
         End Using
     End Sub
+
+    ' J-D11: the catalogue key entered on the Codna Items tab; a search lists the catalogue's
+    ' items, and a double-click lists one item's offers with the pharmacy's discount.
+    <Fact>
+    Public Sub NewItemsAndPricesSearchesTheCatalogueAndListsAnItemsOffers()
+        ClearCatalogueLink()
+        Dim items As New List(Of String), offer = ""
+        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+            Dim grid = StockFixture.Field(Of DataGridView)(screen, "codnaGrid")
+            Dim status = StockFixture.Field(Of Label)(screen, "codnaStatus")
+            screen.tabMain.SelectedTab = screen.tabOnline
+            WaitFor(Function() status.Text.StartsWith("الصيدلية مش مربوطة", StringComparison.Ordinal), status)
+            OnNextForm(Function(f) f.Text = "ربط البرنامج بمفتاح API - Codna Drug",
+                       Sub(dlg)
+                           FinanceUi.All(dlg).OfType(Of TextBox)().Single().Text = "key-11"
+                           ButtonOf(dlg, "حفظ وربط").PerformClick()
+                       End Sub)
+            ButtonOf(screen, "عندي مفتاح API").PerformClick()
+            ButtonOf(screen, "بحث / تحديث").PerformClick()
+            WaitFor(Function() grid.Columns.Contains("المادة الفعالة") AndAlso grid.Rows.Count > 0, status)
+            items.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("كود").Value) & "|" & CStr(r.Cells("التصنيف").Value) & "|" & CStr(r.Cells("سعر الجمهور").Value)))
+            StockFixture.Invoke(grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(1, 0))
+            WaitFor(Function() grid.Columns.Contains("الخصم %") AndAlso grid.Rows.Count > 0, status)
+            Dim row = grid.Rows(0)
+            offer = CStr(row.Cells("المخزن").Value) & "|" & CStr(row.Cells("سعر الصيدلية").Value) & "|" & CStr(row.Cells("الخصم %").Value)
+            screen.Close()
+            Assert.All(service.Requests, Sub(r) Assert.Equal("key-11", r.Headers("X-API-Key")))
+            Assert.Contains(service.Requests, Function(r) r.PathAndQuery.StartsWith("/api/v1/fenvizo/offers?") AndAlso r.PathAndQuery.Contains("&product_id=P7&"))
+        End Using
+        Assert.Equal({"P7|مسكنات / أقراص|45", "P8|مسكنات|60.5"}, items.ToArray())
+        Assert.Equal("Delta Pharma|35|12.5", offer)
+    End Sub
+
+    ' J-D12: the last 7 days of catalogue price changes, asked for day by day, each change with
+    ' its percentage; a row whose price can't be read is left out.
+    <Fact>
+    Public Sub CodnaPriceChangesListTheWeeksChangesWithTheirPercentage()
+        ClearCatalogueLink()
+        FenvizoCatalogAccess.Save(_fx.Cs, "key-12")
+        Dim payload As JObject
+        Using service As New HttpsInterceptor(AddressOf Catalogue)
+            Dim screen = StockFixture.Click(Of frmCodnaPriceChanges)(OpenMainMenu(), "CodnaPriceChangesMenuItem")
+            Dim cache = StockFixture.Field(Of Dictionary(Of String, JObject))(screen, "cache")
+            ' What the page's "آخر 7 أيام" tab asks for.
+            StockFixture.Invoke(screen, "LoadPeriod", "week", False)
+            MessageBoxAnswers.Pump(Function() cache.ContainsKey("week"))
+            payload = cache("week")
+            screen.Close()
+            Assert.Equal(7, service.Requests.Count)
+            Assert.Contains("&date=" & Date.Today.ToString("yyyy-MM-dd") & "&", service.Requests(0).PathAndQuery)
+        End Using
+        Dim today = Date.Today.ToString("yyyy-MM-dd")
+        Assert.Equal({"P7|40|50|25|" & today, "P8|66|60.5|-8.3|" & today},
+                     payload("items").Select(Function(x) CStr(x("id")) & "|" & CStr(x("old")) & "|" & CStr(x("new")) & "|" & CStr(x("pct")) & "|" & CStr(x("day"))).ToArray())
+    End Sub
+
+    ' J-D13: a pharmacy with no catalogue key sends the join request from the Codna Items tab;
+    ' once the catalogue activates it, the key it hands back is stored for this database.
+    <Fact>
+    Public Sub CatalogueJoinRequestIsSentAndItsKeyStoredOnActivation()
+        ClearCatalogueLink()
+        Dim status = ""
+        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+            Dim banner = StockFixture.Field(Of Label)(screen, "codnaStatus")
+            screen.tabMain.SelectedTab = screen.tabOnline
+            WaitFor(Function() banner.Text.StartsWith("الصيدلية مش مربوطة", StringComparison.Ordinal), banner)
+            OnNextForm(Function(f) f.Text = "طلب الانضمام لكودنا درج",
+                       Sub(dlg)
+                           Dim boxes = FinanceUi.All(dlg).OfType(Of TextBox)().ToList()
+                           boxes(0).Text = "صيدلية النور"
+                           boxes(1).Text = "Mona Adel"
+                           boxes(2).Text = "01012345678"
+                           boxes(6).Text = "long-enough-pass"
+                           boxes(7).Text = "long-enough-pass"
+                           ButtonOf(dlg, "إرسال طلب الانضمام").PerformClick()
+                       End Sub)
+            StockFixture.Field(Of Button)(screen, "codnaJoin").PerformClick()
+            WaitFor(Function() banner.Text.StartsWith("✓", StringComparison.Ordinal), banner)
+            status = banner.Text
+            screen.Close()
+            Assert.Contains("وصلنا طلبك رقم 41.", answers.Texts)
+            Dim join = JObject.Parse(service.Requests.Single(Function(r) r.Method = "POST").Body)
+            Assert.Equal("صيدلية النور|Mona Adel|01012345678|long-enough-pass", CStr(join("pharmacy_name")) & "|" & CStr(join("owner_name")) & "|" & CStr(join("mobile")) & "|" & CStr(join("password")))
+            Assert.Equal("t-41", service.Requests.Single(Function(r) r.PathAndQuery = "/api/v1/join/status").Headers("X-Join-Token"))
+            Dim stored = FenvizoCatalogAccess.Read(_fx.Cs)
+            Assert.Equal("new-key", stored.ApiKey)
+            Assert.Equal(CStr(join("database_id")), stored.DatabaseId)
+        End Using
+        Assert.StartsWith("✓ اشتراك كودنا درج شغال لحد 2027-01-31.", status, StringComparison.Ordinal)
+        Assert.Equal("active", FenvizoCatalogAccess.ReadJoin(_fx.Cs).Status)
+    End Sub
 #End Region
 
-#Region "Marketplace at its fixed address"
+#Region "Catalogue and marketplace at their fixed addresses"
+    ''' <summary>No catalogue key and no join request: the pharmacy as first installed.</summary>
+    Private Sub ClearCatalogueLink()
+        _fx.Exec("IF OBJECT_ID('dbo.FenvizoCatalogAccess','U') IS NOT NULL DELETE FROM dbo.FenvizoCatalogAccess")
+        _fx.Exec("IF OBJECT_ID('dbo.FenvizoJoinRequest','U') IS NOT NULL DELETE FROM dbo.FenvizoJoinRequest")
+    End Sub
+
+    ''' <summary>What the drug catalogue answers: its categories, two items, one item's offers,
+    ''' today's price changes, and a join request accepted, then activated.</summary>
+    Private Shared Function Catalogue(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
+        Dim q = r.PathAndQuery
+        If q = "/api/v1/catalog/categories" Then Return Tuple.Create(200, "{""data"":[{""name"":""مسكنات"",""value"":""analgesics"",""count"":2,""subs"":[{""name"":""أقراص"",""value"":""analgesics/tabs"",""count"":1}]}]}")
+        If q.StartsWith("/api/v1/catalog?") Then Return Tuple.Create(200, "{""data"":[" &
+            "{""product_id"":""P7"",""name_ar"":""بنادول"",""name_en"":""Panadol 500mg"",""main_category"":""مسكنات"",""sub_category"":""أقراص"",""selling_price"":""45.00""}," &
+            "{""product_id"":""P8"",""name_en"":""Brufen 400mg"",""main_category"":""مسكنات"",""selling_price"":60.5}],""total"":2}")
+        If q.StartsWith("/api/v1/fenvizo/offers?") Then Return Tuple.Create(200, "{""data"":[{""id"":""O1"",""name_en"":""Panadol 500mg"",""distributor_name"":""Delta Pharma"",""product_id"":""P7"",""distributor_id"":""D9"",""attributes"":{""unit_price"":""40"",""best_price"":""35"",""stock"":12}}],""total"":1}")
+        If q.StartsWith("/api/v1/price-history?") Then
+            If Not q.Contains("&date=" & Date.Today.ToString("yyyy-MM-dd") & "&") Then Return Tuple.Create(200, "{""data"":[],""total"":0}")
+            Return Tuple.Create(200, "{""data"":[{""product_id"":""P7"",""old_price"":""40"",""new_price"":""50""},{""product_id"":""P8"",""old_price"":66,""new_price"":60.5},{""product_id"":""P9"",""old_price"":""-"",""new_price"":12}],""total"":3}")
+        End If
+        If q = "/api/v1/join" Then Return Tuple.Create(200, "{""token"":""t-41"",""request_id"":41,""message"":""وصلنا طلبك رقم 41.""}")
+        If q = "/api/v1/join/status" Then Return Tuple.Create(200, "{""status"":""active"",""api_key"":""new-key"",""until"":""2027-01-31""}")
+        Return Tuple.Create(404, "{}")
+    End Function
+
+    ''' <summary>Acts once on the next window that fits, as a user would.</summary>
+    Private Shared Sub OnNextForm(fits As Func(Of Form, Boolean), act As Action(Of Form))
+        Dim timer As New Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   Dim found = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso fits(f))
+                                   If found Is Nothing Then Return
+                                   timer.Dispose()
+                                   act(found)
+                               End Sub
+        timer.Start()
+    End Sub
+
     ''' <summary>One catalogue page as the download saves it: each product (id, name, barcode) on one offer.</summary>
     Private Shared Function CatalogueOf(collected As Date, ParamArray products As String()()) As JObject
         Dim data As New JArray
@@ -455,15 +591,11 @@ Public Class OnlineTests
 
     ''' <summary>Saves the next file dialog that opens under the given name, as a user would.</summary>
     Private Shared Sub SaveNextFileAs(file As String)
-        Dim timer As New Timer With {.Interval = 50}
-        AddHandler timer.Tick, Sub()
-                                   Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name.Contains("FileDialog"))
-                                   If dialog Is Nothing Then Return
-                                   timer.Dispose()
-                                   FinanceUi.All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
-                                   FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
-                               End Sub
-        timer.Start()
+        OnNextForm(Function(f) f.GetType().Name = "DialogForm",
+                   Sub(dialog)
+                       FinanceUi.All(dialog).OfType(Of ComboBox)().First(Function(c) c.GetType() Is GetType(ComboBox) AndAlso Not c.Text.Contains("(*.")).Text = file
+                       FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
+                   End Sub)
     End Sub
     Private Const CataloguePage As String = "{""data"":[" &
         "{""id"":""9101"",""product_id"":""301"",""entity_id"":""9"",""unit_price"":30,""best_price"":27,""stock"":5,""product"":{""id"":301,""label"":{""name"":""Congestal 20 tab""},""bar_code"":""6221111111111""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
@@ -568,6 +700,38 @@ Public Class OnlineTests
                                                  CStr(x.Value("product_id")).Split({"&page="}, StringSplitOptions.None)(1).Split("&"c)(0)).ToArray())
             Assert.Equal(#2024-05-02#, rows(0).Key)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnlineOrder_WrongPasswordIsRefusedWithTheMarketplacesReason()
+        Dim settings As New AumetOnlineOrderSettings With {.BaseUrl = _fx.MarketplaceUrl(), .Mobile = "01000000001", .Password = "wrong"}
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() AumetOnlineOrderService.LoginAsync(settings).GetAwaiter().GetResult())
+        Assert.Equal("فشل تسجيل الدخول: Invalid mobile or password", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub CatalogJoin_ShortPasswordIsRefusedBeforeAnythingIsSent()
+        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers(), dialog As New Form()
+            FenvizoCatalogAccess.SubmitRequest(_fx.Cs, dialog, "صيدلية النور", "Mona Adel", "01012345678", "", "", "", "short", "short")
+            MessageBoxAnswers.Pump(Function() answers.Texts.Count > 0)
+            Assert.Equal({"كلمة المرور لازم تكون 10 حروف أو أكتر."}, answers.Texts.ToArray())
+            Assert.Empty(service.Requests)
+            Assert.Equal(DialogResult.None, dialog.DialogResult)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CatalogJoin_PendingRequestStoresNoKey()
+        ClearCatalogueLink()
+        Using service As New HttpsInterceptor(Function(r) If(r.Method = "POST", Tuple.Create(200, "{""token"":""t-9"",""request_id"":9}"), Tuple.Create(200, "{""status"":""pending"",""api_key"":""early-key"",""message"":""قيد المراجعة""}")))
+            Dim profile As New FenvizoCatalogAccess.PharmacyProfile With {.PharmacyName = "صيدلية النور"}
+            Assert.Equal("وصلنا طلبك.", FenvizoCatalogAccess.SubmitJoin(_fx.Cs, "Mona Adel", profile, "01012345678", "", "long-enough-pass").GetAwaiter().GetResult())
+            Dim check = FenvizoCatalogAccess.CheckJoin(_fx.Cs).GetAwaiter().GetResult()
+            Assert.Equal(Tuple.Create("pending", "قيد المراجعة"), check)
+        End Using
+        Assert.Null(FenvizoCatalogAccess.TryCreate(_fx.Cs))
+        Dim state = FenvizoCatalogAccess.ReadJoin(_fx.Cs)
+        Assert.Equal("pending|t-9|9", state.Status & "|" & state.Token & "|" & state.RequestId)
     End Sub
 
 End Class
