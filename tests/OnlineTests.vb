@@ -734,4 +734,31 @@ Public Class OnlineTests
         Assert.Equal("pending|t-9|9", state.Status & "|" & state.Token & "|" & state.RequestId)
     End Sub
 
+    <Fact>
+    Public Sub CatalogJoin_ABranchIsSentToItsMainBranch()
+        ClearCatalogueLink()
+        ' This database's own server is a replicated branch warehouse's address: it is that branch.
+        _fx.Exec("INSERT INTO dbo.Warehouses (WarehouseName, WarehouseScope, IsActive, IsReplicationEnabled, ServerAddress) VALUES (N'فرع الدقي', N'External', 1, 1, N'127.0.0.1')")
+        Try
+            Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
+                Dim banner = StockFixture.Field(Of Label)(screen, "codnaStatus")
+                screen.tabMain.SelectedTab = screen.tabOnline
+                WaitFor(Function() banner.Text.StartsWith("الفرع بياخد اشتراك كودنا درج من الفرع الرئيسي", StringComparison.Ordinal), banner)
+                screen.Close()
+                Assert.Empty(service.Requests)
+            End Using
+        Finally
+            _fx.Exec("DELETE FROM dbo.Warehouses WHERE WarehouseName=N'فرع الدقي'")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CatalogAccess_SyncPayloadBringsTheMainBranchsKeyAndId()
+        ClearCatalogueLink()
+        FenvizoCatalogAccess.Save(_fx.Cs, "branch-old-key")
+        Assert.True(FenvizoCatalogAccess.ApplySyncPayload(_fx.Cs, "{""DatabaseId"":""ABCDEF00-0000-0000-0000-000000000001"",""ApiKey"":"" main-key ""}"))
+        Assert.Equal("{""DatabaseId"":""abcdef00-0000-0000-0000-000000000001"",""ApiKey"":""main-key""}", FenvizoCatalogAccess.CreateSyncPayload(_fx.Cs))
+    End Sub
+
 End Class
