@@ -570,8 +570,8 @@ Public Class AdminTests
         Assert.True(tool.IsDisposed OrElse Not tool.Visible)
     End Sub
 
-    ' The cloud link saves only a key the platform has just accepted, refuses a stopped key, and
-    ' takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
+    ' The cloud link saves only a key the platform has just accepted, refuses a stopped key, has
+    ' no Windows service to start here, and takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
     <Fact>
     Public Sub ErpCloudLinkRefusesUntestedOrStoppedKeysAndBadAddresses()
         Using New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
@@ -590,6 +590,9 @@ Public Class AdminTests
             Assert.Equal("اختبر الاتصال بالمفتاح الحالي أولًا.", status.Text)
             run("اختبار الاتصال")
             Assert.StartsWith("مفتاح الربط موقوف أو غير صحيح", status.Text)
+            ' The Windows service is not there to start: the screen reports the failure.
+            run("تشغيل الخدمة")
+            Assert.DoesNotContain("الخدمة شغالة.", status.Text)
         End Using
         Dim key = New String("c"c, 64)
         Dim build = Function(url As String, token As String, local As Boolean) New OfflineWebLink.ErpCloudTransport(New OfflineWebLink.ErpCloudSettings With {.BaseUrl = url, .Token = token}, local)
