@@ -221,14 +221,19 @@ Public Class AdminTests
     ' leaves nothing to apply.
     <Fact>
     Public Sub NetworkSetupWithoutSqlServerHasNothingToApply()
+        Dim instances = "", hint = "", port = "", canApply = True
         Using New ModalDriver(Of frmSqlNetworkSetup)(Sub(frm)
-                                                         Assert.StartsWith("مفيش SQL Server متثبت", frm.lblInstances.Text)
-                                                         Assert.False(frm.btnApply.Enabled)
-                                                         Assert.Contains("," & frm.numPort.Value.ToString(), frm.lblClientHint.Text)
+                                                         instances = frm.lblInstances.Text
+                                                         canApply = frm.btnApply.Enabled
+                                                         hint = frm.lblClientHint.Text
+                                                         port = frm.numPort.Value.ToString()
                                                          frm.Close()
                                                      End Sub)
             StockFixture.Click(Of Form)(MenuOf(), "SQLServerSettingToolStripMenuItem")
         End Using
+        Assert.StartsWith("مفيش SQL Server متثبت", instances)
+        Assert.False(canApply)
+        Assert.Contains("," & port, hint)
     End Sub
 
     ' J-L07: the backup screen from the menu saves the schedule and backs the database up into
