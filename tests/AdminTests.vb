@@ -472,6 +472,33 @@ Public Class AdminTests
         Assert.Equal("701:سعاد, حسن:150.00:دائن,702:مصطفى كمال:40.00:مدين", CStr(moved))
     End Sub
 
+    ' J-L03, preparing the receiving database: after a backup, its items, customers and movements
+    ' are emptied (constraints off, then back on) and one admin user is left.
+    <Fact>
+    Public Sub DataMigrationPreparesTheReceivingDatabase()
+        Dim created As Boolean, err = "", target = ""
+        Assert.True(InitialDatabaseSetupHelper.EnsureInvDatabaseReady(_fx.Server, target, created, err, "AdminPrepTarget"), err)
+        Using cn As New SqlConnection(target), cmd As New SqlCommand("INSERT INTO dbo.Customer (ID, CustomerID, [Name], ContactNo) SELECT ISNULL(MAX(ID),0)+1, N'P1', N'عميل قديم', N'0100' FROM dbo.Customer", cn)
+            cn.Open()
+            cmd.ExecuteNonQuery()
+        End Using
+        Dim working = AppRuntimeSettings.GetConnectionStringSetting(), started = Date.Now.AddSeconds(-1)
+        AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", target)
+        Try
+            Dim center = StockFixture.Click(Of frmDataMigrationCenter)(MenuOf(), "DataMigrationToolStripMenuItem")
+            Press(center.btnSaveTemplate)
+            MessageBoxAnswers.Pump(Function() center.lblStatusValue.Text = "القاعدة مهيأة" OrElse center.lblStatusValue.Text = "فشل التهيئة", 180)
+            Assert.True(center.lblStatusValue.Text = "القاعدة مهيأة", center.txtExecutionLog.Text)
+        Finally
+            AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", working)
+        End Try
+        Using cn As New SqlConnection(target), cmd As New SqlCommand("SELECT (SELECT COUNT(*) FROM dbo.Customer WHERE CustomerID=N'P1') * 1000 + (SELECT COUNT(*) FROM dbo.Registration)", cn)
+            cn.Open()
+            Assert.Equal(1, CInt(cmd.ExecuteScalar()))
+        End Using
+        Assert.Contains(Directory.GetFiles(Path.Combine(Application.StartupPath, "DatabaseBackups", "MigrationPrep"), "AdminPrepTarget_MASTER_*.bak"), Function(x) File.GetLastWriteTime(x) >= started)
+    End Sub
+
     ' J-L03, the first program's item names: the English and Arabic name files exported from its
     ' item report fill its cat_n table, a code in one file only taking that file's name for both.
     <Fact>

@@ -169,7 +169,7 @@ Public Module Ddl
                     i = close + 1
                 End If
                 c.RefSql = $"REFERENCES {Quote(parts.Last().Text)}{refCols}" & RefActions(el, i)
-                If constraintName IsNot Nothing Then Meta(s, "constraint", table, constraintName, "F", "") : constraintName = Nothing
+                If constraintName IsNot Nothing Then Meta(s, "constraint", table, constraintName, "F", parts.Last().Text) : constraintName = Nothing
             ElseIf k.IsOp("(") Then
                 i = MatchParen(el, i) + 1
             Else
@@ -270,7 +270,7 @@ Public Module Ddl
                         p = c3 + 1
                     End If
                     tableConstraints.Add($"FOREIGN KEY ({colSql}) REFERENCES {Quote(rparts.Last().Text)}{refCols}{RefActions(el, p)}")
-                    If cname IsNot Nothing Then metaRows.Add({"constraint", cname, "F"})
+                    If cname IsNot Nothing Then metaRows.Add({"constraint", cname, "F", rparts.Last().Text})
                 End If
                 Continue For
             End If
@@ -290,7 +290,7 @@ Public Module Ddl
         For Each ix In indexes : s.Exec(ix) : Next
         If Not temp Then
             If pkName IsNot Nothing Then Meta(s, "constraint", name, pkName, "PK", "")
-            For Each m In metaRows : Meta(s, m(0), name, m(1), m(2), "") : Next
+            For Each m In metaRows : Meta(s, m(0), name, m(1), m(2), If(m.Length > 3, m(3), "")) : Next
             For Each c In cols
                 If c.DefaultName IsNot Nothing Then Meta(s, "default", name, c.DefaultName, c.Name, c.DefaultTsql)
                 If c.Identity AndAlso (Not identityPk OrElse c.Type.Name <> "int") Then Meta(s, "identity", name, If(identityPk, "rowid", "trigger"), c.Name, c.Type.ToString())
@@ -462,7 +462,7 @@ Public Module Ddl
             If cname IsNot Nothing Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("PRIMARY"), "PK", "UQ"), nm)
             Return
         End If
-        If cname IsNot Nothing Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("CHECK"), "C", "F"), "")
+        If cname IsNot Nothing Then Meta(s, "constraint", ti.Name, cname, If(k.IsWord("CHECK"), "C", "F"), If(k.IsWord("CHECK") OrElse el.FindIndex(Function(x) x.IsWord("REFERENCES")) < 0, "", NameParts(el, el.FindIndex(Function(x) x.IsWord("REFERENCES")) + 1).Last().Text))
     End Sub
 
     Private Function SetDefault(old As List(Of Token), sql As String) As String

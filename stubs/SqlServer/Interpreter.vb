@@ -306,6 +306,7 @@ Public Class Interpreter
 
     Private Sub DoDml(input As List(Of Token), verb As String)
         If verb = "UPDATE" Then input = RewriteCteUpdate(input)
+        If verb = "DELETE" Then input = CteDelete.Rewrite(input)
         Dim rwr As New Rewriter(s)
         Dim toks = CteUpdate.Inline(rwr.Clean(input))
         Dim verbIdx = FindTop(toks, 0, Function(x) x.IsWord(verb))

@@ -80,7 +80,7 @@ Public Module SystemViews
         Def("key_constraints", "name nvarchar(128), object_id int, parent_object_id int, type char(2), type_desc nvarchar(60), unique_index_id int, schema_id int",
             Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "PK" OrElse o.Type = "UQ").Select(Function(o) New Object() {o.Name, oid(o.Name), oid(o.Parent), o.Type, TypeDesc(o.Type), 1L, 1L}))
         Def("foreign_keys", "name nvarchar(128), object_id int, parent_object_id int, referenced_object_id int, type char(2), is_disabled bit",
-            Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "F").Select(Function(o) New Object() {o.Name, oid(o.Name), oid(o.Parent), 0L, "F", 0L}))
+            Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "F").Select(Function(o) New Object() {o.Name, oid(o.Name), oid(o.Parent), If(String.IsNullOrEmpty(o.Definition), 0L, oid(o.Definition)), "F", 0L}))
         Def("check_constraints", "name nvarchar(128), object_id int, parent_object_id int, type char(2), definition nvarchar(-1), is_disabled bit",
             Function(s) Catalog.Objects(s.Cn).Where(Function(o) o.Type = "C").Select(Function(o) New Object() {o.Name, oid(o.Name), oid(o.Parent), "C", o.Definition, 0L}))
         Def("schemas", "name nvarchar(128), schema_id int, principal_id int",
