@@ -428,6 +428,7 @@ Public Class BranchesTests
     Public Sub CashTransferGoesToTheBranchAndComesBackReceived()
         _fx.Scalar(_fx.HqCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=1000 WHERE AccountCode=N'SAFE-001'")
         _fx.Scalar(_fx.BranchCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=0 WHERE AccountCode=N'SAFE-001'")
+        Dim transit = CDec(_fx.Scalar(_fx.HqCs, "SELECT ISNULL(SUM(CurrentBalance),0) FROM dbo.FinanceAccount WHERE AccountCode=N'SYS-BRANCH-TRANSIT'"))
         Try
             Using answers As New MessageBoxAnswers()
                 Dim menu = OpenMenu(True)
@@ -456,14 +457,13 @@ Public Class BranchesTests
                 Dim who = StockFixture.Field(Of Label)(screen, "lblWho")
                 DPump(Function() who.Text <> "")
                 Dim grid = StockFixture.Field(Of DataGridView)(screen, "grid")
-                grid.CurrentCell = grid.Rows(0).Cells("colNo")
+                grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colAmount").Value) = 250D.ToString("N2") AndAlso CBool(r.Cells("colIncoming").Value)).Cells("colNo")
                 Dim into = StockFixture.Field(Of ComboBox)(screen, "cmbReceiveInto")
                 into.SelectedValue = CInt(_fx.Scalar(_fx.BranchCs, "SELECT AccountID FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'"))
                 Dim receive = StockFixture.Field(Of Button)(screen, "btnReceive")
                 Assert.True(receive.Enabled)
                 receive.PerformClick()
-                Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
-                DPump(Function() status.Text.StartsWith("مفيش"))
+                DPump(Function() CDec(_fx.Scalar(_fx.BranchCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'")) = 250D)
             End Using
         Finally
             StockFixture.CloseAll()
@@ -472,7 +472,7 @@ Public Class BranchesTests
         frmMainMenu.RunBranchSyncCycle(_fx.BranchCs)
         frmMainMenu.RunBranchSyncCycle(_fx.HqCs)
         Assert.Equal("RECEIVED", CStr(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.BranchCashTransfer WHERE Amount=250")))
-        Assert.Equal(0D, CDec(_fx.Scalar(_fx.HqCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountCode=N'SYS-BRANCH-TRANSIT'")))
+        Assert.Equal(transit, CDec(_fx.Scalar(_fx.HqCs, "SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountCode=N'SYS-BRANCH-TRANSIT'")))
     End Sub
 
     ''' <summary>A sale of 2 boxes of an item for 120, saved at the branch today.</summary>
@@ -660,5 +660,26 @@ Public Class BranchesTests
         Dim received = BranchStockTransferHelper.LoadBranchStockTransferLines(_fx.BranchCs, transfer).AsEnumerable().ToDictionary(Function(r) CInt(r("LineNumber")), Function(r) 10D)
         Assert.StartsWith("اكتب سبب", Assert.Throws(Of ApplicationException)(Sub() BranchStockTransferHelper.ReceiveStockTransfer(_fx.BranchCs, transfer, _fx.BranchId, received, "", "admin")).Message)
         Assert.Equal("SENT", CStr(_fx.Scalar(_fx.BranchCs, "SELECT Status FROM dbo.BranchStockTransfer WHERE TransferGuid=@p0", transfer)))
+        ' Received once, a transfer can't be received again.
+        Dim all = received.Keys.ToDictionary(Function(k) k, Function(k) 20D)
+        BranchStockTransferHelper.ReceiveStockTransfer(_fx.BranchCs, transfer, _fx.BranchId, all, "", "admin")
+        Assert.Equal("التحويل اتعامل معاه قبل كده؛ حدّث الشاشة.", Assert.Throws(Of ApplicationException)(Sub() BranchStockTransferHelper.ReceiveStockTransfer(_fx.BranchCs, transfer, _fx.BranchId, all, "", "admin")).Message)
+    End Sub
+
+    ' A message delivered twice (the sender lost its "sent" mark) is taken in once at the other
+    ' side.
+    <Fact>
+    Public Sub MessageDeliveredTwiceIsTakenInOnce()
+        _fx.Scalar(_fx.HqCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=100 WHERE AccountCode=N'SAFE-001'")
+        Dim safe = CInt(_fx.Scalar(_fx.HqCs, "SELECT AccountID FROM dbo.FinanceAccount WHERE AccountCode=N'SAFE-001'"))
+        Dim branchNode = BranchCashTransferHelper.GetTransferDestinations(_fx.HqCs).Single(Function(n) n.NodeID = _fx.BranchId)
+        Dim transferNo = BranchCashTransferHelper.SendCashTransfer(_fx.HqCs, safe, branchNode, 40D, "", "admin")
+        Dim message = CType(_fx.Scalar(_fx.HqCs, "SELECT TOP 1 MessageGuid FROM dbo.SyncOutbox WHERE EntityType=N'BranchCashTransfer' ORDER BY OutboxID DESC"), Guid)
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        _fx.Scalar(_fx.HqCs, "UPDATE dbo.SyncOutbox SET Status=0, NextAttemptAt=NULL WHERE MessageGuid=@p0", message)
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Assert.Equal(2, CInt(_fx.Scalar(_fx.HqCs, "SELECT Status FROM dbo.SyncOutbox WHERE MessageGuid=@p0", message)))
+        Assert.Equal(1, CInt(_fx.Scalar(_fx.BranchCs, "SELECT COUNT(*) FROM dbo.SyncInbox WHERE MessageGuid=@p0", message)))
+        Assert.Equal(1, CInt(_fx.Scalar(_fx.BranchCs, "SELECT COUNT(*) FROM dbo.BranchCashTransfer WHERE TransferNo=@p0", transferNo)))
     End Sub
 End Class
