@@ -136,6 +136,30 @@ Public Class CustomersTests
                          End Sub)
     End Function
 
+    '''<summary>A held home-delivery invoice of the customer, as the sales screen leaves it.</summary>
+    Private Function NewDeliveryInvoice(customerCode As String, salesmanId As Integer) As Integer
+        Dim id = CInt(_fx.Scalar("SELECT ISNULL(MAX(Inv_ID),0)+1 FROM dbo.InvoiceInfo"))
+        _fx.Exec("INSERT INTO dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance, SalesmanID, InvoiceStatus, IsDeliverySuspended) SELECT @p0, N'D-' + CAST(@p0 AS nvarchar(10)), GETDATE(), ID, 75, 0, 75, @p2, 0, 1 FROM dbo.Customer WHERE RTRIM(CustomerID)=@p1", id, customerCode, salesmanId)
+        Return id
+    End Function
+
+    '''<summary>The fleet screen as the suspended invoices' fleet button opens it, with the invoice's order selected.</summary>
+    Private Function OpenFleet(menu As frmMainMenu, invoiceId As Integer) As frmFleetManagement
+        menu.OpenFleetManagementScreen()
+        Application.DoEvents()
+        Dim fleet = Application.OpenForms.OfType(Of frmFleetManagement)().Last()
+        SelectOrder(fleet, invoiceId)
+        Return fleet
+    End Function
+
+    Private Shared Function SelectOrder(fleet As frmFleetManagement, invoiceId As Integer) As Integer
+        Dim index = Rows(fleet.dgwOrders, "colInvoiceId").IndexOf(invoiceId.ToString())
+        Assert.True(index >= 0)
+        fleet.dgwOrders.ClearSelection()
+        fleet.dgwOrders.Rows(index).Selected = True
+        Return index
+    End Function
+
     Private Function Said() As String
         Return String.Join(" | ", _answers.Texts)
     End Function
@@ -287,7 +311,7 @@ Public Class CustomersTests
         Dim card = StockFixture.Click(Of frmCustomer)(menu, "اضافةعملاءToolStripMenuItem")
         Dim code = card.txtCustomerID.Text
         card.txtCustomerName.Text = Unique("كريم ")
-        card.cmbDeliveryArea.SelectedItem = area & " - القاهرة"
+        card.cmbDeliveryArea.SelectedValue = CInt(_fx.Scalar("SELECT AreaID FROM dbo.DeliveryArea WHERE AreaName=@p0", area))
         card.btnSave.PerformClick()
         Assert.Equal(area, CStr(_fx.Scalar("SELECT RTRIM(c.State) FROM dbo.Customer c JOIN dbo.DeliveryArea a ON a.AreaID=c.DeliveryAreaID WHERE RTRIM(c.CustomerID)=@p0 AND a.AreaName=@p1", code, area)))
     End Sub
@@ -504,9 +528,79 @@ Public Class CustomersTests
         Assert.IsType(Of Date)(sent("SentAt"))
         Assert.NotNull(_fx.Scalar("SELECT LastSeenAt FROM dbo.MobileLinkDevices WHERE DeviceId=@p0", device))
     End Sub
+
+    ' J-B08: a home-delivery invoice shows in the fleet screen the suspended invoices open from the
+    ' main menu; "out for delivery" with a note changes its status and adds a log row.
+    <Fact>
+    Public Sub FleetScreenSendsADeliveryOrderOutAndLogsIt()
+        Dim name = Unique("منى ")
+        Dim invoiceId = NewDeliveryInvoice(NewCustomer(name, "01011112222"), 0)
+        Dim fleet = OpenFleet(OpenMenu(), invoiceId)
+        Assert.Equal(name, fleet.txtCustomer.Text)
+        fleet.txtTrackingNote.Text = "مع المندوب أحمد"
+        fleet.btnMarkOut.PerformClick()
+        Dim tracking = _fx.Row("SELECT DeliveryStatus, LastNote, ClosedAt FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)
+        Assert.Equal("out_for_delivery|مع المندوب أحمد", CStr(tracking(0)) & "|" & CStr(tracking(1)))
+        Assert.True(IsDBNull(tracking(2)), Said())
+        Assert.Equal({"new>out_for_delivery|admin"}, _fx.Rows("SELECT OldStatus + N'>' + NewStatus + N'|' + ISNULL(ActorName,N'') FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0", invoiceId).Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+        Assert.Equal("خرج للتوصيل", Rows(fleet.dgwOrders, "colStatus")(SelectOrder(fleet, invoiceId)))
+    End Sub
 #End Region
 
 #Region "Rules and error paths"
+
+    ' A delivery area deleted while a customer has it: the customer is left without an area and
+    ' keeps the area's name as its state.
+    <Fact>
+    Public Sub DeletingAUsedDeliveryAreaUnlinksItsCustomerKeepingTheName()
+        Dim area = Unique("المعادي ")
+        Dim areaId = DeliveryAreaHelper.SaveDeliveryArea(_fx.Cs, New DeliveryAreaInfo With {.AreaName = area, .GovernorateName = "القاهرة", .DeliveryCharge = 15D})
+        Dim menu = OpenMenu()
+        Dim card = StockFixture.Click(Of frmCustomer)(menu, "اضافةعملاءToolStripMenuItem")
+        Dim code = card.txtCustomerID.Text
+        card.txtCustomerName.Text = Unique("سلمى ")
+        card.cmbDeliveryArea.SelectedValue = areaId
+        card.btnSave.PerformClick()
+        Assert.Equal(areaId, CInt(_fx.Scalar("SELECT DeliveryAreaID FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", code)))
+        Using edit As New frmCustomer()
+            edit.LoadCustomerForEdit(code)
+            Assert.Equal(areaId, CInt(edit.cmbDeliveryArea.SelectedValue))
+        End Using
+        Using New ModalDriver(Of frmDeliveryAreas)(Sub(areas)
+                                                       Dim row = areas.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("colAreaId").Value) = areaId)
+                                                       areas.dgw.ClearSelection()
+                                                       row.Selected = True
+                                                       areas.btnDelete.PerformClick()
+                                                       areas.Close()
+                                                   End Sub)
+            StockFixture.Click(Of Form)(menu, "DeliveryAreasToolStripMenuItem")
+        End Using
+        Assert.Contains("تم حذف المنطقة بنجاح.", _answers.Texts)
+        Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.DeliveryArea WHERE AreaID=@p0", areaId)))
+        Dim customer = _fx.Row("SELECT DeliveryAreaID, RTRIM(State) FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", code)
+        Assert.True(IsDBNull(customer(0)))
+        Assert.Equal(area, CStr(customer(1)))
+    End Sub
+
+    ' The fleet screen: an order whose invoice has a courier comes in ready, logged by the system;
+    ' "failed" needs a reason, and with one closes the order.
+    <Fact>
+    Public Sub FleetOrderWithACourierIsReadyAndFailureNeedsAReason()
+        Dim invoiceId = NewDeliveryInvoice(NewCustomer(Unique("هدى ")), 1)
+        Dim fleet = OpenFleet(OpenMenu(), invoiceId)
+        Assert.Equal("ready", CStr(_fx.Scalar("SELECT DeliveryStatus FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)))
+        Assert.Equal("new>ready|النظام", CStr(_fx.Scalar("SELECT OldStatus + N'>' + NewStatus + N'|' + ActorName FROM dbo.DeliveryFleetLog WHERE InvoiceID=@p0", invoiceId)))
+        fleet.txtTrackingNote.Text = ""
+        fleet.btnMarkFailed.PerformClick()
+        Assert.Contains("يرجى كتابة سبب أو ملاحظة عند تعذر التسليم.", _answers.Texts)
+        Assert.Equal("ready", CStr(_fx.Scalar("SELECT DeliveryStatus FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)))
+        SelectOrder(fleet, invoiceId)
+        fleet.txtTrackingNote.Text = "العنوان غلط"
+        fleet.btnMarkFailed.PerformClick()
+        Dim tracking = _fx.Row("SELECT DeliveryStatus, ClosedAt FROM dbo.DeliveryFleetTracking WHERE InvoiceID=@p0", invoiceId)
+        Assert.Equal("failed", CStr(tracking(0)))
+        Assert.IsType(Of Date)(tracking(1))
+    End Sub
     ' The card refuses a code another customer has; a new name is carried to the opening row, so
     ' the statement shows the opening once.
     <Fact>
