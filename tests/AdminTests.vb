@@ -190,8 +190,9 @@ Public Class AdminTests
         Assert.StartsWith("تم تنفيذ الاستعلام بنجاح", F(Of Label)(tool, "lblResult").Text)
     End Sub
 
-    ' J-L04, stock problems: an item sold below zero is listed with its negative balance, and the
-    ' safe repair adds the settlement that brings it back to zero.
+    ' J-L04, stock problems: an item sold below zero is listed with its negative balance, the
+    ' stock doctor shows its movements, and the safe repair adds the settlement that brings it
+    ' back to zero.
     <Fact>
     Public Sub SqlToolsListANegativeBalanceAndRepairIt()
         Dim pid = CInt(_fx.Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
@@ -205,7 +206,11 @@ Public Class AdminTests
         Assert.True(tool.dgwStockIssues.DataSource IsNot Nothing, String.Join(" | ", _answers.Texts))
         Dim issues = CType(tool.dgwStockIssues.DataSource, DataTable).Select("ProductID = " & pid)
         Assert.Contains(issues, Function(r) CStr(r("IssueType")) = "رصيد حالي سالب")
+        tool.txtStockDoctorLookup.Text = "NEG" & pid
+        Press(tool.btnAnalyzeStockDoctor)
+        Assert.Equal(1, tool.dgwStockDoctorMovements.Rows.Count)
         Press(tool.btnSafeRepairStockIssues)
+        Assert.Equal(2, tool.dgwStockDoctorMovements.Rows.Count)
         Assert.Contains(_answers.Texts, Function(t) t.StartsWith("تمت إضافة تسويات آمنة لعدد "))
         Assert.Equal(0D, CDec(_fx.Scalar("SELECT SUM(SignedQty) FROM dbo.StockMovement WHERE ProductID=@p0", pid)))
         ' The history still dipped below zero; the current balance no longer does.
@@ -216,14 +221,19 @@ Public Class AdminTests
     ' leaves nothing to apply.
     <Fact>
     Public Sub NetworkSetupWithoutSqlServerHasNothingToApply()
+        Dim instances = "", hint = "", port = "", canApply = True
         Using New ModalDriver(Of frmSqlNetworkSetup)(Sub(frm)
-                                                         Assert.StartsWith("مفيش SQL Server متثبت", frm.lblInstances.Text)
-                                                         Assert.False(frm.btnApply.Enabled)
-                                                         Assert.Contains("," & frm.numPort.Value.ToString(), frm.lblClientHint.Text)
+                                                         instances = frm.lblInstances.Text
+                                                         canApply = frm.btnApply.Enabled
+                                                         hint = frm.lblClientHint.Text
+                                                         port = frm.numPort.Value.ToString()
                                                          frm.Close()
                                                      End Sub)
             StockFixture.Click(Of Form)(MenuOf(), "SQLServerSettingToolStripMenuItem")
         End Using
+        Assert.StartsWith("مفيش SQL Server متثبت", instances)
+        Assert.False(canApply)
+        Assert.Contains("," & port, hint)
     End Sub
 
     ' J-L07: the backup screen from the menu saves the schedule and backs the database up into
@@ -565,8 +575,8 @@ Public Class AdminTests
         Assert.True(tool.IsDisposed OrElse Not tool.Visible)
     End Sub
 
-    ' The cloud link saves only a key the platform has just accepted, refuses a stopped key, and
-    ' takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
+    ' The cloud link saves only a key the platform has just accepted, refuses a stopped key, has
+    ' no Windows service to start here, and takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
     <Fact>
     Public Sub ErpCloudLinkRefusesUntestedOrStoppedKeysAndBadAddresses()
         Using New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
@@ -585,6 +595,9 @@ Public Class AdminTests
             Assert.Equal("اختبر الاتصال بالمفتاح الحالي أولًا.", status.Text)
             run("اختبار الاتصال")
             Assert.StartsWith("مفتاح الربط موقوف أو غير صحيح", status.Text)
+            ' The Windows service is not there to start: the screen reports the failure.
+            run("تشغيل الخدمة")
+            Assert.DoesNotContain("الخدمة شغالة.", status.Text)
         End Using
         Dim key = New String("c"c, 64)
         Dim build = Function(url As String, token As String, local As Boolean) New OfflineWebLink.ErpCloudTransport(New OfflineWebLink.ErpCloudSettings With {.BaseUrl = url, .Token = token}, local)
