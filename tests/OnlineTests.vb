@@ -139,6 +139,10 @@ Public Class OnlineTests
 
     Public Sub New(fx As OnlineFixture)
         _fx = fx
+        ' A test that failed half-way leaves no window behind for the next one.
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x IsNot frmMainMenu).ToList()
+            f.Close()
+        Next
     End Sub
 
     ''' <summary>The main menu as the login leaves it: the admin signed in.</summary>
@@ -759,6 +763,24 @@ Public Class OnlineTests
         FenvizoCatalogAccess.Save(_fx.Cs, "branch-old-key")
         Assert.True(FenvizoCatalogAccess.ApplySyncPayload(_fx.Cs, "{""DatabaseId"":""ABCDEF00-0000-0000-0000-000000000001"",""ApiKey"":"" main-key ""}"))
         Assert.Equal("{""DatabaseId"":""abcdef00-0000-0000-0000-000000000001"",""ApiKey"":""main-key""}", FenvizoCatalogAccess.CreateSyncPayload(_fx.Cs))
+    End Sub
+
+    <Fact>
+    Public Sub Reorder_ListsOnlyTheShortItemsAndRoundsUpWhenAsked()
+        ' 9 sold in 30 days: 15 days' cover needs 4.5; 20 in stock already cover it.
+        Dim shortItem = _fx.AddProduct("RQ1", "Short item", "", 10D, 15D, 0D)
+        Dim covered = _fx.AddProduct("RQ2", "Covered item", "", 10D, 15D, 20D)
+        _fx.AddSale(shortItem, 9, 2)
+        _fx.AddSale(covered, 9, 2)
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("RQ")
+            Dim listed = Function() screen.dgvReorder.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colProductCode").Value) & "|" & CStr(r.Cells("colRequiredQty").Value)).ToArray()
+            Assert.Equal({"RQ1|5.00"}, listed())
+            screen.chkRoundRequiredQty.Checked = False
+            screen.btnSearch.PerformClick()
+            Assert.Equal({"RQ1|4.50"}, listed())
+            screen.Close()
+        End Using
     End Sub
 
 End Class
