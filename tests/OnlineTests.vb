@@ -140,14 +140,16 @@ Public Class OnlineTests
     Public Sub New(fx As OnlineFixture)
         _fx = fx
         ' A test that failed half-way leaves no window behind for the next one.
-        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x IsNot frmMainMenu).ToList()
+        For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x IsNot frmMainMenu AndAlso Not x.InvokeRequired).ToList()
             f.Close()
         Next
     End Sub
 
-    ''' <summary>The main menu as the login leaves it: the admin signed in.</summary>
+    ''' <summary>The main menu as the login leaves it: the admin signed in. The runner may move to
+    ''' another thread between tests, and the program reads its screen permissions from the menu
+    ''' of the calling thread, so each thread gets its own.</summary>
     Private Shared Function OpenMainMenu() As frmMainMenu
-        Dim menu = Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault()
+        Dim menu = Application.OpenForms.OfType(Of frmMainMenu)().FirstOrDefault(Function(m) Not m.InvokeRequired)
         If menu IsNot Nothing Then Return menu
         menu = New frmMainMenu()
         menu.lblUser.Text = "admin"
