@@ -91,7 +91,6 @@ Public Class Rewriter
         ApplyStar.Expand(t, s)
         Applies.Rewrite(t)
         ValuesRows.Rewrite(t)
-        ValuesAlias.Rewrite(t)
         XmlMethods.Rewrite(t)
         ' SELECT ... TOP n -> LIMIT n at the end of that query block
         i = 0

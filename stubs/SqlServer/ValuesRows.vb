@@ -1,6 +1,7 @@
-' (VALUES (a, b), (c, d)) AS v(x, y): when the rows read columns of the outer query, SQLite does not
-' name the columns of the VALUES list column1, column2, ..., so the list becomes the union of its
-' rows, (SELECT a AS x, b AS y UNION ALL SELECT c, d) AS v, which means the same.
+' (VALUES (a, b), (c, d)) AS v(x, y): SQLite takes no column list after the alias, and names the
+' columns of a VALUES list column1, column2, ... only while its rows read no columns of the outer
+' query, so the list becomes the union of its rows, (SELECT a AS x, b AS y UNION ALL SELECT c, d) AS v,
+' which means the same.
 Public Module ValuesRows
 
     Public Sub Rewrite(t As List(Of Token))
