@@ -43,12 +43,7 @@ Public Class AccountingFixture
     End Function
 
     Public Shared Sub Exec(cs As String, sql As String)
-        Using cn As New SqlConnection(cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(cs, sql)
     End Sub
 
     ''' <summary>A copy of the database as it was before accounting started, made the working one.</summary>

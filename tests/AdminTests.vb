@@ -22,13 +22,7 @@ Public Class AdminFixture
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
-        Using cn As New SqlConnection(Cs), cmd As New SqlCommand(sql, cn)
-            For i = 0 To args.Length - 1
-                cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-            Next
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return TestSql.Scalar(Cs, sql, args)
     End Function
 End Class
 

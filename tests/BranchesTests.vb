@@ -73,15 +73,7 @@ Public Class BranchFixture
     End Sub
 
     Public Function Scalar(cs As String, sql As String, ParamArray args As Object()) As Object
-        Using cn As New SqlConnection(cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(cs, sql, args)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -38,14 +38,7 @@ Public Class CustomersFixture
     End Function
 
     Public Function Rows(sql As String, ParamArray args As Object()) As DataTable
-        Dim table As New DataTable()
-        Using cn As New SqlConnection(Cs), da As New SqlDataAdapter(sql, cn)
-            For i = 0 To args.Length - 1
-                da.SelectCommand.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-            Next
-            da.Fill(table)
-        End Using
-        Return table
+        Return TestSql.Rows(Cs, sql, args)
     End Function
 
     Public Function Row(sql As String, ParamArray args As Object()) As DataRow

@@ -13,10 +13,7 @@ Public Class DataSetTests
     End Sub
 
     Private Shared Sub Exec(cs As String, sql As String)
-        Using cn As New SqlConnection(cs), cmd As New SqlCommand(sql, cn)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        TestSql.Exec(cs, sql)
     End Sub
 
     <Fact>

@@ -36,12 +36,7 @@ Public Class EmployeesFixture
     End Sub
 
     Public Function Scalar(sql As String) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql)
     End Function
 
     ''' <summary>The main menu as the login leaves it for the given user.</summary>

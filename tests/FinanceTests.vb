@@ -21,10 +21,7 @@ Public Class FinanceFixture
     End Sub
 
     Public Shared Function Scalar(sql As String) As Object
-        Using cn As New SqlConnection(Cs), cmd As New SqlCommand(sql, cn)
-            cn.Open()
-            Return cmd.ExecuteScalar()
-        End Using
+        Return TestSql.Scalar(Cs, sql)
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -33,15 +33,7 @@ Public Class OnlineFixture
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql, args)
     End Function
 
     Public Sub Exec(sql As String, ParamArray args As Object())

@@ -36,21 +36,11 @@ INSERT dbo.Customer(ID,CustomerID,Name,Gender,Address,City,State,ZipCode,Contact
     End Sub
 
     Public Sub Exec(sql As String)
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(Cs, sql)
     End Sub
 
     Public Function Scalar(sql As String) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql)
     End Function
 
     Public Function Stock(productId As Integer) As Decimal

@@ -34,29 +34,12 @@ Public Class PurchasingTests
     End Function
 
     Private Function Scalar(sql As String, ParamArray values As Object()) As Object
-        Using cn As New SqlConnection(_db.ConnectionString)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To values.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i, values(i))
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(_db.ConnectionString, sql, values)
     End Function
 
     Private Function Row(sql As String, ParamArray values As Object()) As DataRow
-        Using cn As New SqlConnection(_db.ConnectionString)
-            cn.Open()
-            Using da As New SqlDataAdapter(sql, cn)
-                For i = 0 To values.Length - 1
-                    da.SelectCommand.Parameters.AddWithValue("@p" & i, values(i))
-                Next
-                Dim dt As New DataTable()
-                da.Fill(dt)
-                Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
-            End Using
-        End Using
+        Dim dt = TestSql.Rows(_db.ConnectionString, sql, values)
+        Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
     End Function
 
     ''' <summary>A supplier saved through the supplier card; returns its code and ID.</summary>

@@ -24,10 +24,7 @@ Public Class ReportsOverallTests
     End Sub
 
     Private Shared Sub Exec(cs As String, sql As String)
-        Using cn As New SqlConnection(cs), cmd As New SqlCommand(sql, cn)
-            cn.Open()
-            cmd.ExecuteNonQuery()
-        End Using
+        TestSql.Exec(cs, sql)
     End Sub
 
     Private Shared Function NewTable(location As String, Optional serverName As String = "") As Table

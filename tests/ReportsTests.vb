@@ -137,26 +137,12 @@ INSERT dbo.Customer(ID,CustomerID,Name,Gender,Address,City,State,ZipCode,Contact
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(Cs, sql, args)
     End Sub
 
     Public Function Row(sql As String, ParamArray args As Object()) As DataRow
-        Using cn As New SqlConnection(Cs), da As New SqlDataAdapter(sql, cn)
-            For i = 0 To args.Length - 1
-                da.SelectCommand.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-            Next
-            Dim dt As New DataTable()
-            da.Fill(dt)
-            Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
-        End Using
+        Dim dt = TestSql.Rows(Cs, sql, args)
+        Return If(dt.Rows.Count = 0, Nothing, dt.Rows(0))
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

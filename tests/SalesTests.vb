@@ -45,27 +45,11 @@ INSERT dbo.Employee(EmployeeCode,FullName,IsDeliveryRepresentative) VALUES(N'D1'
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(Cs, sql, args)
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql, args)
     End Function
 
     Public Function Stock(productId As Integer) As Decimal

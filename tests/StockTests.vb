@@ -25,27 +25,11 @@ Public Class StockFixture
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(Cs, sql, args)
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                For i = 0 To args.Length - 1
-                    cmd.Parameters.AddWithValue("@p" & i.ToString(), args(i))
-                Next
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql, args)
     End Function
 
     ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock.</summary>

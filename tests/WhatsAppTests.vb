@@ -55,21 +55,11 @@ CREATE TABLE dbo.Invoice_Product (IP_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceID
     End Sub
 
     Public Shared Sub Exec(cs As String, sql As String)
-        Using cn As New SqlConnection(cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                cmd.ExecuteNonQuery()
-            End Using
-        End Using
+        TestSql.Exec(cs, sql)
     End Sub
 
     Public Function Scalar(sql As String) As Object
-        Using cn As New SqlConnection(Cs)
-            cn.Open()
-            Using cmd As New SqlCommand(sql, cn)
-                Return cmd.ExecuteScalar()
-            End Using
-        End Using
+        Return TestSql.Scalar(Cs, sql)
     End Function
 
     ''' <summary>A call to the Lamma stand-in, as the pharmacy's phone or a customer makes it (or with the pharmacy's key).</summary>
