@@ -445,6 +445,21 @@ Public Class OnlineTests
         End Using
     End Sub
 
+    ' The price radar opens with the new items screen; without the Edge runtime it shows its own
+    ' failure, and it stays on screen while a dialog from the main menu disables the screen.
+    <Fact>
+    Public Sub PriceRadarFailsOnItsOwnAndOutlastsAMenuDialog()
+        Dim menu = OpenMainMenu()
+        Using answers As New MessageBoxAnswers()
+            Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(menu, "NewItemsAndPricesMenuItem")
+            Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
+            WaitFor(Function() status.Text.StartsWith("تعذر فتح الموقع", StringComparison.Ordinal), status)
+            WithDialog(Of frmChangeWarehouse)(Sub(dlg) dlg.Close(), Sub() StockFixture.Field(Of ToolStripMenuItem)(menu, "ChangeWarehouseToolStripMenuItem").PerformClick())
+            Assert.True(Application.OpenForms.Cast(Of Form)().Contains(screen))
+            screen.Close()
+        End Using
+    End Sub
+
     ' J-D11: the catalogue key entered on the Codna Items tab; a search lists the catalogue's
     ' items, and a double-click lists one item's offers with the pharmacy's discount.
     <Fact>
