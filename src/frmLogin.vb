@@ -177,6 +177,9 @@ Public Class frmLogin
     End Function
 
     Private Sub StartSession(connectionString As String, user As LoginUser)
+        ' The working connection is saved as the active one: the WhatsApp jobs read it from
+        ' My.Settings.DBConnectionString.
+        AppRuntimeSettings.SaveActiveDatabaseConnection(ModCS.ReadCS())
         ModCS.SessionEmployeeId = UserTrackingHelper.ResolveEmployeeIdForUser(connectionString, user.UserID)
         My.Settings.user = user.UserID
         FinanceRuntimeContext.ResetFinanceRuntimeContext()

@@ -6,8 +6,11 @@ Imports Newtonsoft.Json.Linq
 Imports Sales_and_Inventory_System
 
 ' WhatsApp messaging and orders (issue 15), on the SQL Server stand-in and the Lamma service
-' stand-in (stubs/LammaService, started here on a free port).
+' stand-in (stubs/LammaService, started here on a free port). The database is the one the
+' program's first run makes, and the admin signs in as a user does: the WhatsApp jobs use the
+' working connection the start leaves in the settings.
 Public Class WhatsAppFixture
+    Inherits StartDatabase
     Implements IDisposable
 
     Public ReadOnly Cs As String
@@ -15,26 +18,15 @@ Public Class WhatsAppFixture
     Public Const DashboardKey As String = "lk_tests_dashboard"
     Public Const PharmacyPhone As String = "01000000009"
     Private ReadOnly _lamma As Process
-    Private ReadOnly _savedConnection As String = Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString
 
     Public Sub New()
-        Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
-        Exec(server & "Initial Catalog=master", "IF DB_ID('WhatsAppTests') IS NULL CREATE DATABASE WhatsAppTests")
-        Cs = server & "Initial Catalog=WhatsAppTests"
-        Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString = Cs
-        IO.File.WriteAllText(IO.Path.Combine(Application.StartupPath, "AppSettings.ini"), "[Database]" & vbCrLf & "ConnectionString=" & Cs & vbCrLf)
-        Exec(Cs, "
-CREATE TABLE dbo.Company (ID INT IDENTITY(1,1) PRIMARY KEY, CompanyName NCHAR(200) NOT NULL, Address NVARCHAR(250) NOT NULL, ContactNo NCHAR(150) NOT NULL, EmailID NCHAR(150) NOT NULL);
-INSERT dbo.Company (CompanyName, Address, ContactNo, EmailID) VALUES (N'صيدلية النور', N'شارع الجامعة', N'" & PharmacyPhone & "', N'');
-CREATE TABLE dbo.Product (PID INT IDENTITY(1,1) PRIMARY KEY, ProductCode NVARCHAR(50), Barcode NVARCHAR(50), ProductName NVARCHAR(250), ScientificName NVARCHAR(250), Category NVARCHAR(100), ProductOrigin NVARCHAR(50), SellingPrice DECIMAL(18,2), LargeUnitName NVARCHAR(50), MediumUnitName NVARCHAR(50), SmallUnitName NVARCHAR(50), LargeUnitQty DECIMAL(18,4), MediumUnitQty DECIMAL(18,4), SmallUnitQty DECIMAL(18,4), MediumUnitSaleExtra DECIMAL(18,2), SmallUnitSaleExtra DECIMAL(18,2), IsActive BIT, IsDeleted BIT, IsStopped BIT, IsServiceProduct BIT);
-CREATE TABLE dbo.StockMovement (ID INT IDENTITY(1,1) PRIMARY KEY, ProductID INT, SignedQty DECIMAL(18,4));
-CREATE TABLE dbo.Customer (ID INT IDENTITY(1,1) PRIMARY KEY, CustomerID NVARCHAR(50), [Name] NVARCHAR(150), ContactNo NVARCHAR(50), ContactNo2 NVARCHAR(50), Address NVARCHAR(250), State NVARCHAR(100), City NVARCHAR(100));
-CREATE TABLE dbo.LedgerBook (ID INT IDENTITY(1,1) PRIMARY KEY, PartyID NVARCHAR(50), Debit DECIMAL(18,2), Credit DECIMAL(18,2));
-CREATE TABLE dbo.InvoiceInfo (Inv_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceNo NVARCHAR(50), InvoiceDate DATETIME, GrandTotal DECIMAL(18,2), ExtraCharges DECIMAL(18,2), InvoiceDiscountAmount DECIMAL(18,2), EmployeeSerial NVARCHAR(50));
-CREATE TABLE dbo.Invoice_Product (IP_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceID INT, ProductID INT, Qty DECIMAL(18,4), UnitQty DECIMAL(18,4), UnitName NVARCHAR(50), TotalAmount DECIMAL(18,2));")
-        ' The program's own migrations for customer requests and the WhatsApp order inbox.
-        CustomerRequestHelper.EnsureCustomerRequestSchema(Cs)
-        WhatsAppOrderInbox.EnsureWhatsAppOrderSchema(Cs)
+        Cs = ConnectionString
+        ' The pharmacy's name and phone, as the company screen keeps them.
+        Exec(Cs, "UPDATE dbo.Company SET CompanyName = N'صيدلية النور', ContactNo = @p0", PharmacyPhone)
+        Using answers As New MessageBoxAnswers(), login As New frmLogin()
+            If Not login.Login("admin", "admin") Then Throw New InvalidOperationException("login")
+            Application.OpenForms.OfType(Of frmMainMenu)().Single().Close()
+        End Using
 
         Dim listener As New Sockets.TcpListener(IPAddress.Loopback, 0)
         listener.Start()
@@ -54,13 +46,25 @@ CREATE TABLE dbo.Invoice_Product (IP_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceID
         LammaClient.SaveConfig(cfg, "tests")
     End Sub
 
-    Public Shared Sub Exec(cs As String, sql As String)
-        TestSql.Exec(cs, sql)
+    Public Shared Sub Exec(cs As String, sql As String, ParamArray args As Object())
+        TestSql.Exec(cs, sql, args)
     End Sub
 
-    Public Function Scalar(sql As String) As Object
-        Return TestSql.Scalar(Cs, sql)
+    Public Function Scalar(sql As String, ParamArray args As Object()) As Object
+        Return TestSql.Scalar(Cs, sql, args)
     End Function
+
+    ''' <summary>A product with the given stock, put in as an opening balance of the main warehouse.</summary>
+    Public Function AddProduct(code As String, name As String, price As Decimal, Optional stock As Decimal = 0D) As Integer
+        Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
+        Exec(Cs, "INSERT dbo.Product (PID, ProductCode, ProductName, SellingPrice) VALUES (@p0, @p1, @p2, @p3)", id, code, name, price)
+        If stock > 0 Then StockMovementHelper.SaveOrReplaceOpeningBalance(Cs, id, stock, Date.Now, warehouseId:=1, referenceId:=1)
+        Return id
+    End Function
+
+    Public Sub AddCustomer(code As String, name As String, phone As String)
+        Exec(Cs, "INSERT dbo.Customer (ID, CustomerID, [Name], ContactNo) SELECT ISNULL(MAX(ID),0)+1, @p0, @p1, @p2 FROM dbo.Customer", code, name, phone)
+    End Sub
 
     ''' <summary>A call to the Lamma stand-in, as the pharmacy's phone or a customer makes it (or with the pharmacy's key).</summary>
     Public Function Lamma(method As String, path As String, Optional body As JObject = Nothing, Optional key As String = "") As JToken
@@ -89,7 +93,6 @@ CREATE TABLE dbo.Invoice_Product (IP_ID INT IDENTITY(1,1) PRIMARY KEY, InvoiceID
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        Sales_and_Inventory_System.My.MySettingsProperty.Settings.DBConnectionString = _savedConnection
         Try
             _lamma.Kill()
         Catch
@@ -194,12 +197,12 @@ Public Class WhatsAppTests
     Public Sub SaleAndWelcomeMessagesReachTheCustomer()
         SetGuard()
         Dim cfg = _fx.EnsureLinked()
+        _fx.AddCustomer("C-SALE", "سارة", "0101 111 2222")
         WhatsAppFixture.Exec(_fx.Cs, "
-INSERT dbo.Customer (CustomerID, [Name], ContactNo) VALUES (N'C-SALE', N'سارة', N'0101 111 2222');
-INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'SALE1', N'فيتامين سي', 80);
-INSERT dbo.InvoiceInfo (InvoiceNo, InvoiceDate, GrandTotal, ExtraCharges, InvoiceDiscountAmount, EmployeeSerial) VALUES (N'INV-77', '2026-03-10 12:30', 150, 0, 10, N'amr');
-INSERT dbo.Invoice_Product (InvoiceID, ProductID, Qty, UnitQty, UnitName, TotalAmount)
-    SELECT i.Inv_ID, p.PID, 2, 1, N'علبة', 160 FROM dbo.InvoiceInfo i, dbo.Product p WHERE i.InvoiceNo = N'INV-77' AND p.ProductCode = N'SALE1';")
+INSERT dbo.InvoiceInfo (Inv_ID, InvoiceNo, InvoiceDate, CustomerID, GrandTotal, TotalPaid, Balance, ExtraCharges, InvoiceDiscountAmount, EmployeeSerial)
+    SELECT ISNULL(MAX(Inv_ID), 0) + 1, N'INV-77', '2026-03-10 12:30', 0, 150, 150, 0, 0, 10, N'amr' FROM dbo.InvoiceInfo;
+INSERT dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margin, Qty, Amount, DiscountPer, Discount, VATPer, VAT, TotalAmount, UnitQty, UnitName)
+    SELECT Inv_ID, @p0, 50, 80, 30, 2, 160, 0, 0, 0, 0, 160, 1, N'علبة' FROM dbo.InvoiceInfo WHERE InvoiceNo = N'INV-77';", _fx.AddProduct("SALE1", "فيتامين سي", 80D))
         Assert.True(WhatsAppHelper.SendSaleWhatsAppAfterSave("C-SALE", "INV-77", 150D))
         Dim template = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "message.txt")
         IO.File.WriteAllText(template, "أهلا {customerName}، كود حضرتك عندنا: {customerId} في {shopName}")
@@ -228,7 +231,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, Qty, UnitQty, UnitName, TotalA
     Public Sub SaleMessageToOptedOutCustomerIsBlockedAndLogged()
         SetGuard()
         Dim cfg = _fx.EnsureLinked()
-        WhatsAppFixture.Exec(_fx.Cs, "INSERT dbo.Customer (CustomerID, [Name], ContactNo) VALUES (N'C-STOP', N'كريم', N'01033334444');")
+        _fx.AddCustomer("C-STOP", "كريم", "01033334444")
         WhatsAppGuard.AddOptOut("+20 103 333 4444", "كريم", "test", "إيقاف", "")
         Assert.True(WhatsAppHelper.SendSaleWhatsAppAfterSave("C-STOP", "INV-78", 90D))
         Dim conversations As JArray = _fx.Lamma("GET", "/conversations", key:=cfg.ApiKey)
@@ -270,10 +273,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, Qty, UnitQty, UnitName, TotalA
     <Fact>
     Public Sub MainMenuPollingPullsOrdersAndPushesStages()
         Dim cfg = _fx.EnsureLinked()
-        WhatsAppFixture.Exec(_fx.Cs, "
-INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'ORD1', N'كونجستال', 30);
-INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 5 FROM dbo.Product WHERE ProductCode = N'ORD1';")
-        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'ORD1'"))
+        Dim pid = CStr(_fx.AddProduct("ORD1", "كونجستال", 30D, 5D))
         Dim lammaId = CStr(_fx.Lamma("POST", "/device/order", JObject.Parse("{""channelId"":""" & cfg.ChannelId & """,""phone"":""201066667777"",""contactName"":""هاني"",""fulfillment"":""delivery"",""address"":""شارع 5"",""items"":[{""productId"":""" & pid & """,""name"":""كونجستال"",""quantity"":2},{""name"":""مرهم مش في الكارت"",""quantity"":1}]}"))("id"))
         Using menu As New frmMainMenu()
             menu.lblUser.Text = "admin"
@@ -304,10 +304,8 @@ INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 5 FROM dbo.Product W
     <Fact>
     Public Sub OrdersInboxLinksConvertsAndDraftsTheInvoice()
         Dim cfg = _fx.EnsureLinked()
-        WhatsAppFixture.Exec(_fx.Cs, "
-INSERT dbo.Product (ProductCode, ProductName, SellingPrice) VALUES (N'INBOX1', N'أوجمنتين', 90), (N'INBOX2', N'شراب توسيفان', 25);
-INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 10 FROM dbo.Product WHERE ProductCode = N'INBOX1';")
-        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'INBOX1'"))
+        Dim pid = CStr(_fx.AddProduct("INBOX1", "أوجمنتين", 90D, 10D))
+        _fx.AddProduct("INBOX2", "شراب توسيفان", 25D)
         Dim lammaId = CStr(_fx.Lamma("POST", "/device/order", JObject.Parse("{""channelId"":""" & cfg.ChannelId & """,""phone"":""201088889999"",""contactName"":""نادية"",""fulfillment"":""pickup"",""items"":[{""productId"":""" & pid & """,""name"":""أوجمنتين"",""quantity"":2},{""name"":""شراب كحة"",""quantity"":1}]}"))("id"))
         LammaOrderSync.PullAsync(_fx.Cs).Wait()
         Dim orderId = CInt(_fx.Scalar("SELECT ID FROM dbo.WhatsAppOrder WHERE LammaOrderId = N'" & lammaId & "'"))
@@ -401,12 +399,14 @@ INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 10 FROM dbo.Product 
     <Fact>
     Public Sub CatalogueSyncSendsChangesAndWithdrawsStoppedItems()
         Dim cfg = _fx.EnsureLinked()
+        Dim id = _fx.AddProduct("SYNC1", "بانادول", 60D)
+        _fx.AddCustomer("C-SYNC", "منى", "01009998887")
         WhatsAppFixture.Exec(_fx.Cs, "
-INSERT dbo.Product (ProductCode, ProductName, SellingPrice, LargeUnitName, SmallUnitName, LargeUnitQty, MediumUnitQty, SmallUnitQty) VALUES (N'SYNC1', N'بانادول', 60, N'علبة', N'شريط', 1, 1, 3);
-INSERT dbo.StockMovement (ProductID, SignedQty) SELECT PID, 7 FROM dbo.Product WHERE ProductCode = N'SYNC1';
-INSERT dbo.Customer (CustomerID, [Name], ContactNo, Address, City) VALUES (N'C-SYNC', N'منى', N'01009998887', N'شارع 9', N'الجيزة');
-INSERT dbo.LedgerBook (PartyID, Debit, Credit) VALUES (N'C-SYNC', 100, 30);")
-        Dim pid = CStr(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode = N'SYNC1'"))
+UPDATE dbo.Product SET LargeUnitName = N'علبة', SmallUnitName = N'شريط', SmallUnitQty = 3 WHERE PID = @p0;
+UPDATE dbo.Customer SET Address = N'شارع 9', City = N'الجيزة' WHERE CustomerID = N'C-SYNC';
+INSERT dbo.LedgerBook ([Date], [Name], LedgerNo, Label, PartyID, Debit, Credit) VALUES (GETDATE(), N'منى', N'1', N'فاتورة', N'C-SYNC', 100, 30);", id)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, id, 7D, Date.Now, warehouseId:=1, referenceId:=1)
+        Dim pid = CStr(id)
         LammaCatalogSync.SyncAsync(_fx.Cs).Wait()
         Dim catalog As JArray = _fx.Lamma("GET", "/catalog", key:=cfg.ApiKey)
         Dim item = catalog.Single(Function(x) CStr(x("id")) = pid)

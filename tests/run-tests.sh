@@ -44,7 +44,7 @@ rc=0
 for c in "${runs[@]}"; do
   if [ "$c" = all ]; then filter=("$@"); else filter=(-class "Sales_and_Inventory_System.Tests.$c"); fi
   # Each process starts as a fresh install: no settings files beside the program, a new profile.
-  rm -rf "$bin"/*.ini "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
+  rm -rf "$bin"/*.ini "$bin"/SQLSettings.dat "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
   HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
     mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
   [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; }
