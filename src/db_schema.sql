@@ -1,9 +1,11 @@
 -- Base schema for a new client database (INV_DB).
 -- InitialDatabaseSetupHelper.ExecuteBootstrapSchema runs this file (it must sit beside the exe),
 -- split on lines holding only GO, when a new database lacks Registration, Customer or Product.
--- It holds only the legacy tables that no code creates, in their plainest working form. Columns
--- that the program adds itself (migrations and Ensure*Schema helpers) are deliberately absent:
--- those helpers ADD them and would fail or duplicate work if they were already here.
+-- It holds the legacy tables that no code creates, in their plainest working form. Columns
+-- that the program adds itself (migrations and Ensure*Schema helpers) are left to them, except
+-- what a job reads before any screen has run its helper: the unit columns of
+-- ProductUnitHelper.EnsureProductUnitSchema (the main menu's expiry ticker) and the attendance
+-- screen's EmployeeAttendance (the ERP cloud link's source check). Those helpers skip what exists.
 
 CREATE TABLE dbo.Registration (
     ID INT IDENTITY(1,1) NOT NULL CONSTRAINT PK_Registration PRIMARY KEY,
@@ -84,7 +86,18 @@ CREATE TABLE dbo.Product (
     ManufacturingDate DATETIME NULL,
     SellingPrice2 DECIMAL(18,3) NULL,
     ScientificName NVARCHAR(250) NULL,
-    ProductNameAr NVARCHAR(200) NULL
+    ProductNameAr NVARCHAR(200) NULL,
+    LargeUnitID INT NULL,
+    MediumUnitID INT NULL,
+    SmallUnitID INT NULL,
+    LargeUnitName NVARCHAR(50) NOT NULL CONSTRAINT DF_Product_LargeUnitName DEFAULT N'علبة',
+    MediumUnitName NVARCHAR(50) NOT NULL CONSTRAINT DF_Product_MediumUnitName DEFAULT N'علبة',
+    SmallUnitName NVARCHAR(50) NOT NULL CONSTRAINT DF_Product_SmallUnitName DEFAULT N'علبة',
+    LargeUnitQty DECIMAL(18,4) NOT NULL CONSTRAINT DF_Product_LargeUnitQty DEFAULT 1,
+    MediumUnitQty DECIMAL(18,4) NOT NULL CONSTRAINT DF_Product_MediumUnitQty DEFAULT 1,
+    SmallUnitQty DECIMAL(18,4) NOT NULL CONSTRAINT DF_Product_SmallUnitQty DEFAULT 1,
+    DefaultSalesUnit NVARCHAR(10) NOT NULL CONSTRAINT DF_Product_DefaultSalesUnit DEFAULT N'Large',
+    DefaultPurchaseUnit NVARCHAR(10) NOT NULL CONSTRAINT DF_Product_DefaultPurchaseUnit DEFAULT N'Large'
 );
 GO
 
@@ -200,7 +213,12 @@ CREATE TABLE dbo.Invoice_Product (
     VAT DECIMAL(18,3) NOT NULL,
     TotalAmount DECIMAL(18,3) NOT NULL,
     Barcode NCHAR(30) NULL,
-    ExpiryDate DATETIME NULL
+    ExpiryDate DATETIME NULL,
+    UnitName NVARCHAR(50) NULL,
+    UnitQty DECIMAL(18,4) NULL,
+    UnitLevel INT NULL,
+    BaseQty DECIMAL(18,4) NULL,
+    UnitPricingVersion INT NULL
 );
 GO
 
@@ -338,7 +356,10 @@ CREATE TABLE dbo.Stock_Product (
     TotalAmount DECIMAL(18,2) NOT NULL,
     Barcode NCHAR(30) NULL,
     ExpiryDate DATETIME NULL,
-    SellingPrice DECIMAL(18,2) NULL
+    SellingPrice DECIMAL(18,2) NULL,
+    UnitName NVARCHAR(50) NULL,
+    UnitQty DECIMAL(18,4) NULL,
+    BaseQty DECIMAL(18,4) NULL
 );
 GO
 
@@ -409,7 +430,8 @@ CREATE TABLE dbo.SalesReturn_Join (
     BaseReturnQty DECIMAL(18,4) NULL,
     ExpiryDate DATETIME NULL,
     UnitQty DECIMAL(18,4) NULL,
-    UnitName NVARCHAR(50) NULL
+    UnitName NVARCHAR(50) NULL,
+    UnitPricingVersion INT NULL
 );
 GO
 
@@ -579,6 +601,23 @@ CREATE TABLE dbo.Employee (
     AllowedPosPointIds NVARCHAR(MAX) NULL,
     AllowedSafeIds NVARCHAR(MAX) NULL,
     CreatedAt DATETIME NOT NULL CONSTRAINT DF_Employee_CreatedAt DEFAULT(GETDATE()),
+    UpdatedAt DATETIME NULL
+);
+GO
+
+CREATE TABLE dbo.EmployeeAttendance (
+    AttendanceID INT IDENTITY(1,1) NOT NULL PRIMARY KEY,
+    EmployeeID INT NOT NULL,
+    EmployeeCode NVARCHAR(30) NOT NULL,
+    FullName NVARCHAR(150) NOT NULL,
+    JobTitle NVARCHAR(100) NULL,
+    WorkDate DATE NOT NULL,
+    CheckInTime DATETIME NOT NULL,
+    CheckOutTime DATETIME NULL,
+    CheckInByUserID NVARCHAR(50) NULL,
+    CheckOutByUserID NVARCHAR(50) NULL,
+    DeviceName NVARCHAR(100) NULL,
+    CreatedAt DATETIME NOT NULL CONSTRAINT DF_EmployeeAttendance_CreatedAt DEFAULT(GETDATE()),
     UpdatedAt DATETIME NULL
 );
 GO

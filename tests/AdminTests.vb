@@ -18,7 +18,6 @@ Public Class AdminFixture
         End Using
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
-        ProductUnitHelper.EnsureProductUnitSchema()
     End Sub
 
     Public Function Scalar(sql As String, ParamArray args As Object()) As Object
@@ -322,10 +321,6 @@ Public Class AdminTests
                            End If
                            Return Tuple.Create(200, "{""ok"":true}")
                        End Function
-        ' The attendance table is made when the attendance screen first opens; the link reads it.
-        Using attendance As New frmEmployeeAttendance()
-            StockFixture.Invoke(attendance, "EnsureAttendanceSchema", _fx.Cs)
-        End Using
         Using New HttpsInterceptor(platform)
             Dim link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
             Dim actions = F(Of FlowLayoutPanel)(link, "actions")
