@@ -12,6 +12,8 @@ Public Module InitialDatabaseSetupHelper
     Public Const DefaultMainWarehouseName As String = "المخزن الرئيسي"
     Public Const DefaultSubWarehouseName As String = "مخزن فرعي"
     Public Const DefaultExpiredWarehouseName As String = "مخزن منتهي الصلاحية"
+    ''' <summary>The sub-category under the category «عام» that the product card gives a new product.</summary>
+    Public Const DefaultSubCategoryName As String = "عام"
 
     ''' <summary>
     ''' Returns True only when the database exists, is at schema version 36 or later, and holds the
@@ -297,9 +299,9 @@ COMMIT;", cn)
     End Sub
 
     ''' <summary>
-    ''' Runs in one transaction. Company, warehouse, cash customer and supplier, unit and category
-    ''' are inserted only when missing by ID or name. The admin role, user and employee are
-    ''' refreshed on every run.
+    ''' Runs in one transaction. Company, warehouse, cash customer and supplier, unit, category and
+    ''' the default sub-category are inserted only when missing by ID or name. The admin role, user
+    ''' and employee are refreshed on every run.
     ''' </summary>
     Public Sub SeedRequiredData(connectionString As String)
         If Not DatabaseUpgradeHelper.EnsureCustomerSchema(connectionString) Then
@@ -351,6 +353,10 @@ IF NOT EXISTS (SELECT 1 FROM dbo.UnitMaster WHERE LTRIM(RTRIM(ArabicName))=N'و�
 IF NOT EXISTS (SELECT 1 FROM dbo.Category WHERE LTRIM(RTRIM(CategoryName))=N'عام')
     INSERT INTO dbo.Category (CategoryName) VALUES (N'عام');
 
+IF NOT EXISTS (SELECT 1 FROM dbo.SubCategory WHERE LTRIM(RTRIM(SubCategoryName))=@SubCategory)
+    INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category)
+    SELECT ISNULL((SELECT MAX(ID) FROM dbo.SubCategory), 0) + 1, @SubCategory, CategoryID, CategoryName FROM dbo.Category WHERE LTRIM(RTRIM(CategoryName))=N'عام';
+
 DECLARE @AdminRoleID INT;
 SELECT TOP 1 @AdminRoleID=RoleID FROM dbo.SecurityRole WHERE LTRIM(RTRIM(RoleName))=N'Admin' ORDER BY RoleID;
 IF @AdminRoleID IS NULL
@@ -400,6 +406,7 @@ END;"
                         cmd.Parameters.AddWithValue("@AdminPassword", ModFunc.Encrypt(DefaultAdminPassword))
                         cmd.Parameters.AddWithValue("@AllScreenKeys", allScreenKeys)
                         cmd.Parameters.AddWithValue("@AllPermissionKeys", allPermissionKeys)
+                        cmd.Parameters.AddWithValue("@SubCategory", DefaultSubCategoryName)
                         cmd.ExecuteNonQuery()
                     End Using
 

@@ -121,7 +121,10 @@ Public Class frmProduct
         Dim subCategories As New DataTable()
         Using cn As New SqlConnection(cs)
             cn.Open()
-            Using da As New SqlDataAdapter("SELECT 0 AS ID, N'' AS SubCategoryName UNION ALL SELECT ID, RTRIM(SubCategoryName) FROM dbo.SubCategory ORDER BY SubCategoryName", cn)
+            ' No empty entry, and the default sub-category first: the product lookups list only
+            ' products that have a sub-category.
+            Using da As New SqlDataAdapter("SELECT ID, RTRIM(SubCategoryName) AS SubCategoryName FROM dbo.SubCategory ORDER BY CASE WHEN LTRIM(RTRIM(SubCategoryName))=@default THEN 0 ELSE 1 END, SubCategoryName", cn)
+                da.SelectCommand.Parameters.AddWithValue("@default", InitialDatabaseSetupHelper.DefaultSubCategoryName)
                 da.Fill(subCategories)
             End Using
         End Using
@@ -157,7 +160,7 @@ Public Class frmProduct
                     txtProductName.Text = rd("ProductName").ToString()
                     txtProductNameAr.Text = rd("NameAr").ToString()
                     txtBarcode.Text = rd("Barcode").ToString()
-                    cmbSubCategory.SelectedValue = CInt(rd("SubCategoryID"))
+                    SelectSubCategory(CInt(rd("SubCategoryID")))
                     _loadedCostPrice = CDec(rd("CostPrice"))
                     _loadedSellingPrice = CDec(rd("SellingPrice"))
                     txtCostPrice.Text = _loadedCostPrice.ToString("0.00")
@@ -175,6 +178,12 @@ Public Class frmProduct
         _loadedUnits = ProductUnitHelper.LoadProductUnitInfo(_productId)
         ShowUnits(_loadedUnits)
         UpdateButtons()
+    End Sub
+
+    ''' <summary>The sub-category of the given ID, else the first listed, the default one.</summary>
+    Private Sub SelectSubCategory(subCategoryId As Integer)
+        Dim ids = DirectCast(cmbSubCategory.DataSource, DataTable).Rows.Cast(Of DataRow)().Select(Function(r) CInt(r("ID"))).ToList()
+        If ids.Count > 0 Then cmbSubCategory.SelectedIndex = Math.Max(0, ids.IndexOf(subCategoryId))
     End Sub
 
     Private Sub ShowUnits(info As ProductUnitHelper.ProductUnitInfo)
@@ -207,7 +216,7 @@ Public Class frmProduct
         For Each box In {txtCostPrice, txtSellingPrice, txtDiscount, txtVAT, txtReorderPoint}
             box.Text = "0"
         Next
-        If cmbSubCategory.Items.Count > 0 Then cmbSubCategory.SelectedIndex = 0
+        SelectSubCategory(0)
         ShowUnits(New ProductUnitHelper.ProductUnitInfo())
         chkHasExpiry.Checked = True
         chkStopped.Checked = False

@@ -25,7 +25,6 @@ Public Class BranchFixture
         HqCs = ModCS.cs        ' Items are made before the branch's package, so the branch has them too (1 box = 2 strips
         ' = 20 tablets).
         ProductUnitHelper.EnsureProductUnitSchema()
-        Scalar(HqCs, "INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
         For i = 1 To 6
             Scalar(HqCs, "INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, 40, 60, @p1, 0, 2, 20)",
                    i, "BT" & i.ToString(), "صنف فروع " & i.ToString())

@@ -25,7 +25,6 @@ Public Class CustomersFixture
         probe.Start()
         AppRuntimeSettings.SetIntegerSetting("CallerID", "Port", CType(probe.LocalEndpoint, Net.IPEndPoint).Port)
         probe.Stop()
-        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())

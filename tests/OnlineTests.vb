@@ -24,7 +24,6 @@ Public Class OnlineFixture
         ' A fresh install has sent no online order yet.
         File.Delete(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "aumet_order_tracking_history.json"))
         FreshCatalogue()
-        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
     ''' <summary>No marketplace catalogue downloaded on this machine yet.</summary>

@@ -61,11 +61,7 @@ Public Class PurchasingTests
     ''' <summary>A product of boxes of smallPerBox units; cost and selling price per box.</summary>
     Private Function NewProduct(cost As Decimal, selling As Decimal, smallPerBox As Decimal, Optional hasExpiry As Boolean = False) As Tuple(Of String, Integer)
         Dim code = Unique("P")
-        Dim subCategory = CInt(Scalar("SELECT ISNULL(MIN(ID),0) FROM dbo.SubCategory"))
-        If subCategory = 0 Then
-            subCategory = 1
-            Scalar("INSERT INTO dbo.SubCategory (ID, SubCategoryName, Category) VALUES (1, N'عام', N'عام')")
-        End If
+        Dim subCategory = CInt(Scalar("SELECT MIN(ID) FROM dbo.SubCategory"))
         Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
         Scalar("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, SmallUnitQty, SmallUnitName, DefaultPurchaseUnit, product_has_expire) " &
                "VALUES (@p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7, N'شريط', N'Large', @p8)",

@@ -28,8 +28,7 @@ Public Class ReportsFixture
         frmPOS.WarmUpRuntimeSchema(Cs)
         ProductUnitHelper.EnsureProductUnitSchema()
         AppRuntimeSettings.SetSettingValue("Purchase", "ProductCardUpdateMode", "3")
-        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام';
-INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description,SmallUnitQty,DefaultPurchaseUnit,product_has_expire) VALUES
+        Exec("INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description,SmallUnitQty,DefaultPurchaseUnit,product_has_expire) VALUES
  (101,N'AMX',N'Amoxil',N'6220101',30,50,0,0,0,0,1,N'',1,N'Large',0),(102,N'PAN',N'Panadol',N'6220102',6,10,0,0,0,0,1,N'',1,N'Large',0),(103,N'VTC',N'Vitamin C',N'6220103',20,25,0,0,0,0,1,N'',1,N'Large',0);
 INSERT dbo.Salesman(SM_ID,Salesman_ID,Name,CommissionPer,Address,City,ContactNo,EmailID,Remarks,State,ZipCode) VALUES(7,N'S7',N'Karim',5,N'',N'',N'',N'',N'',N'',N'');
 INSERT dbo.Customer(ID,CustomerID,Name,Gender,Address,City,State,ZipCode,ContactNo,EmailID,Remarks,CustomerType,PaymentMethodCode) VALUES(50,N'C50',N'Mona Ali',N'',N'',N'',N'',N'',N'',N'',N'',N'Regular',4);")

@@ -26,8 +26,7 @@ Public Class SalesFixture
         WarehouseId = WarehouseHelper.GetDefaultWarehouseId(Cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value
         ' A box of 10 strips at 50 (cost 30), a plain item at 10 (cost 6), a customer with a phone
         ' and a delivery representative.
-        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام';
-INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES
+        Exec("INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES
  (101,N'BOX1',N'Amoxil 500',N'6220001',30,50,0,0,0,0,1,N''),(102,N'TAB1',N'Panadol',N'6220002',6,10,0,0,0,0,1,N'');
 UPDATE dbo.Product SET LargeUnitName=N'علبة', MediumUnitName=N'شريط', SmallUnitName=N'شريط', LargeUnitQty=1, MediumUnitQty=10, SmallUnitQty=10 WHERE PID=101;
 INSERT dbo.Customer(ID,CustomerID,Name,Gender,Address,City,State,ZipCode,ContactNo,EmailID,Remarks,CustomerType,PaymentMethodCode) VALUES(50,N'C50',N'Mona Ali',N'',N'Nasr City',N'',N'',N'',N'01001234567',N'',N'',N'Regular',1);

@@ -20,8 +20,6 @@ Public Class StockFixture
         _savedConnection = AppRuntimeSettings.GetSettingValue("Database", "ConnectionString", "")
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
-        ProductUnitHelper.EnsureProductUnitSchema()
-        Exec("INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
     End Sub
 
     Public Sub Exec(sql As String, ParamArray args As Object())
@@ -32,10 +30,11 @@ Public Class StockFixture
         Return TestSql.Scalar(Cs, sql, args)
     End Function
 
-    ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock.</summary>
+    ''' <summary>A product with its units (1 box = 2 strips = 20 tablets) and no stock, under the
+    ''' sub-category a fresh install has.</summary>
     Public Function AddProduct(code As String, name As String, Optional cost As Decimal = 10D, Optional price As Decimal = 15D) As Integer
         Dim id = CInt(Scalar("SELECT ISNULL(MAX(PID),0)+1 FROM dbo.Product"))
-        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, @p3, @p4, @p5, 0, 2, 20)",
+        Exec("INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) SELECT @p0, @p1, @p2, MIN(ID), @p3, @p4, @p5, 0, 2, 20 FROM dbo.SubCategory",
              id, code, name, cost, price, "B" & code)
         ProductUnitHelper.InvalidateProductUnitCaches(id)
         Return id
@@ -559,6 +558,39 @@ Public Class StockTests
                 StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
                 Assert.Equal(14D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
                 Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ProductPriceChangeLog WHERE ProductID=@p0", pid)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' A product saved on the card with no sub-category picked is found by the sales (F2), purchase
+    ' and stock-count lookups and by label printing, which list only products with one.
+    <Fact>
+    Public Sub ProductSavedOnTheCardIsFoundByTheLookups()
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                StockFixture.Field(Of TextBox)(card, "txtProductCode").Text = "LK1"
+                StockFixture.Field(Of TextBox)(card, "txtProductName").Text = "Looked up item"
+                StockFixture.Field(Of TextBox)(card, "txtBarcode").Text = "6221000000028"
+                StockFixture.Field(Of CheckBox)(card, "chkHasExpiry").Checked = False
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                _fx.AddStock(CInt(_fx.Scalar("SELECT PID FROM dbo.Product WHERE ProductCode=N'LK1'")), 20D)
+                For Each lookup As Form In {New frmProductSalesLookup(), New frmProductPurchaseLookup(), New frmProductAuditLookup()}
+                    lookup.Show(menu)
+                    StockFixture.Field(Of TextBox)(lookup, "txtSearch").Text = "LK1"
+                    StockFixture.Field(Of Button)(lookup, "btnSearch").PerformClick()
+                    Dim grid = StockFixture.Field(Of DataGridView)(lookup, "dgw")
+                    MessageBoxAnswers.Pump(Function() grid.Rows.Count > 0)
+                    Assert.Equal(1, grid.Rows.Count)
+                Next
+                Dim labels = StockFixture.Click(Of frmBarcodeLabelPrinting)(menu, "BarcodeLabelPrintingToolStripMenuItem")
+                Dim scan = StockFixture.Field(Of TextBox)(labels, "txtProductCode")
+                scan.Text = "6221000000028"
+                StockFixture.Invoke(labels, "txtProductCode_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+                Assert.Equal(1, StockFixture.Field(Of ListView)(labels, "listView1").Items.Count)
             End Using
         Finally
             StockFixture.CloseAll()
