@@ -427,7 +427,8 @@ SELECT ISNULL(TotalPaid,0), ISNULL(Balance,0) FROM dbo.InvoiceInfo WHERE Inv_ID=
     ''' Writes the invoice on the screen. finalize = True completes the sale (status 1); otherwise
     ''' it is saved suspended (status 0) with its stock reserved, marked as a delivery invoice when
     ''' deliverySuspended. An edited invoice must still have the revision it was loaded with.
-    ''' Returns the invoice id. This is the step behind the licence check.
+    ''' Returns the invoice id. This is the step behind the licence check. A completed sale is
+    ''' handed to the branch sync for the head office.
     ''' </summary>
     Friend Function PersistInvoice(finalize As Boolean, deliverySuspended As Boolean, parts As List(Of InvoicePaymentPartInfo), paymentMethodCode As Integer, actor As String) As Integer
         ProductUnitHelper.EnsureProductUnitSchema()
@@ -533,6 +534,7 @@ VALUES(@ID,@No,@Date,@Customer,@Net,@Paid,@Balance,@Remarks,@Salesman,@DiscountP
         txtID.Text = invoiceId.ToString()
         _loadedStatus = If(finalize, 1, 0)
         CaptureInvoiceEditRevision(invoiceId)
+        If finalize Then BranchOperationalSyncHelper.TryQueueBranchDocument(cs, BranchOperationalSyncHelper.BranchDocumentKind.Sale, invoiceId)
         Return invoiceId
     End Function
 

@@ -246,6 +246,7 @@ Partial Public Class frmSalesReturn
     ''' with, each line is checked against what is left to return, stock goes back to the
     ''' invoice's warehouse, the refund leaves its account (from this shift's drawer for a POS
     ''' point) or the currency drawer, and the ledger, audit and the invoice's return status follow.
+    ''' The saved return, and its invoice with the new return status, are handed to the branch sync.
     ''' Returns the return id.
     ''' </summary>
     Friend Function PersistReturn(actor As String) As Integer
@@ -339,6 +340,8 @@ VALUES(@ID,@Product,@Sold,@Price,@Amount,@Barcode,@Qty,@VATPer,0,@DiscountPer,0,
                 txtReturnNo.Text = returnNo
             End Using
         End Using
+        BranchOperationalSyncHelper.TryQueueBranchDocument(cs, BranchOperationalSyncHelper.BranchDocumentKind.SalesReturn, returnId)
+        BranchOperationalSyncHelper.TryQueueBranchDocument(cs, BranchOperationalSyncHelper.BranchDocumentKind.Sale, _invoiceId)
         Return returnId
     End Function
 

@@ -25,6 +25,8 @@ Public Class BranchFixture
         HqCs = ModCS.cs        ' Items are made before the branch's package, so the branch has them too (1 box = 2 strips
         ' = 20 tablets).
         ProductUnitHelper.EnsureProductUnitSchema()
+        ' The sales screen's columns, as the program's start adds them; the package carries them.
+        frmPOS.WarmUpRuntimeSchema(HqCs)
         Scalar(HqCs, "INSERT INTO dbo.SubCategory (ID, SubCategoryName, CategoryID, Category) SELECT 1, N'عام', CategoryID, CategoryName FROM dbo.Category WHERE CategoryName=N'عام'")
         For i = 1 To 6
             Scalar(HqCs, "INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, 40, 60, @p1, 0, 2, 20)",
@@ -497,6 +499,36 @@ Public Class BranchesTests
         Finally
             StockFixture.CloseAll()
         End Try
+    End Sub
+
+    ' J-J07: a sale and its return saved at the branch from the menu reach the head office on the
+    ' next sync, with no resend.
+    <Fact>
+    Public Sub BranchSaleAndReturnSavedReachTheHeadOffice()
+        Dim pid = _fx.ProductId("BT4")
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.BranchCs, pid, 100D, Date.Now, _fx.WarehouseName(_fx.BranchId), warehouseId:=_fx.BranchId, referenceId:=1)
+        Dim invoiceId, returnId As Integer, invoiceNo = ""
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim menu = OpenMenu(False)
+                Dim sale = StockFixture.Click(Of frmPOS)(menu, "POSToolStripMenuItem")
+                sale.AddSelectedSaleProductToGrid(pid, "BT4", "صنف فروع 4", "BT4", 40D, 60D, 0D, "", 2D, 1, "")
+                invoiceId = sale.PersistInvoice(True, False, sale.BuildPaymentParts(1, False), 1, "admin")
+                invoiceNo = sale.txtInvoiceNo.Text
+                Dim ret = StockFixture.Click(Of frmSalesReturn)(menu, "SalesReturnToolStripMenuItem")
+                ret.cmbRefundAccount.SelectedIndex = 0
+                Assert.True(ret.LoadInvoice(invoiceNo))
+                ret.dgw.Rows(0).Cells("colReturnQty").Value = 1D
+                returnId = ret.PersistReturn("admin")
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+        ' The sale goes twice: when saved, and with its return status when the return is saved.
+        DPump(Function() CInt(_fx.Scalar(_fx.BranchCs, "SELECT COUNT(*) FROM dbo.SyncOutbox WHERE (EntityType=N'SalesRep' AND EntityKey=@p0) OR (EntityType=N'BranchDocRep' AND EntityKey=@p1)", _fx.BranchId & "|" & invoiceId, _fx.BranchId & "|SalesReturn|" & returnId)) = 3)
+        _fx.Sync(_fx.BranchCs, _fx.HqCs)
+        Assert.Equal("Partial", CStr(_fx.Scalar(_fx.HqCs, "SELECT SalesReturnStatusName FROM dbo.RepSalesHeader WHERE SourceWarehouseID=@p0 AND SourceDocumentID=@p1 AND InvoiceNo=@p2", _fx.BranchId, invoiceId, invoiceNo)))
+        Assert.Equal(1, CInt(_fx.Scalar(_fx.HqCs, "SELECT COUNT(*) FROM dbo.RepBranchDocHeader WHERE SourceWarehouseID=@p0 AND DocType=N'SalesReturn' AND SourceDocumentID=@p1", _fx.BranchId, returnId)))
     End Sub
 
     ' J-J10: at the branch, today's sale is missing at the head office; resending the period's
