@@ -5,7 +5,7 @@ Imports WeifenLuo.WinFormsUI.Docking
 ' screen through ShowScreen. Screens of an area are joined in that area's frmMainMenu.<Area>.vb.
 Public Class frmMainMenu
     Private ReadOnly _clock As New Timer With {.Interval = 1000}
-    Private ReadOnly _branchSyncTimer As New Timer With {.Interval = 60000}
+    Private ReadOnly _branchSyncTimer As New Timer With {.Interval = 15000}
     Private _branchSyncRunning As Boolean
 
     ''' <summary>

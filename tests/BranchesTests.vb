@@ -614,7 +614,8 @@ Public Class BranchesTests
     End Sub
 
     ' J-J11: a message that could not leave (its target had no address) shows as failed in the
-    ' sync history with its attempt; once the address is known, retry sends it on the next pass.
+    ' sync history with its attempt; once the address is known, retry sends it on the main menu's
+    ' next pass.
     <Fact>
     Public Sub SyncHistoryShowsTheFailedMessageAndRetrySendsIt()
         Dim pid = _fx.ProductId("BT5")
@@ -639,11 +640,13 @@ Public Class BranchesTests
                 Dim status = StockFixture.Field(Of Label)(screen, "lblStatus")
                 DPump(Function() status.Text.StartsWith("هتتعاد"))
                 Assert.Contains("صادر 1،", status.Text)
+                ' The open main menu's own cycle, every 15 seconds as the screen says, sends it.
+                DPump(Function() CInt(_fx.Scalar(_fx.HqCs, "SELECT COUNT(*) FROM dbo.SyncOutbox WHERE EntityType=N'BranchStockTransfer' AND Status<>2")) = 0)
             End Using
         Finally
             StockFixture.CloseAll()
         End Try
-        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        _fx.Sync(_fx.BranchCs)
         Assert.Equal("SENT", CStr(_fx.Scalar(_fx.BranchCs, "SELECT Status FROM dbo.BranchStockTransfer WHERE TransferNo=@p0", transferNo)))
     End Sub
 
