@@ -12,11 +12,11 @@ Public Class frmSetting
     Private _saveSalesSettingsButton As Button
 
     ''' <summary>
-    ''' True while frmSetting_Load fills the general controls. Their change handlers save right
-    ''' away, so without this flag loading would write every value straight back and trigger the
-    ''' live refresh of open inventory forms.
+    ''' True until frmSetting_Load has filled the general controls, the designer's own values
+    ''' included. Their change handlers save right away, so without this flag loading would write
+    ''' every value straight back and trigger the live refresh of open inventory forms.
     ''' </summary>
-    Private _isLoadingSettings As Boolean = False
+    Private _isLoadingSettings As Boolean = True
 
     Public Sub New()
         MyBase.New()

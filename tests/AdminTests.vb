@@ -110,8 +110,9 @@ Public Class AdminTests
 #End Region
 
 #Region "Jobs"
-    ' J-L01: the settings screen from the menu saves an option to AppSettings.ini, the pharmacy
-    ' reserves to the database, and checks the update server named in the settings.
+    ' J-L01: the settings screen from the menu saves an option to AppSettings.ini, which it shows
+    ' again when reopened, the pharmacy reserves to the database, and checks the update server
+    ' named in the settings.
     <Fact>
     Public Sub SettingsScreenSavesOptionsAndChecksForUpdate()
         Dim build = AppUpdateHelper.GetBuildUtc(Application.ExecutablePath)
@@ -146,6 +147,15 @@ Public Class AdminTests
         End Using
         Assert.Equal(12, AppRuntimeSettings.GetPeriodicInventoryRecentAuditAlertDays())
         Assert.Contains("RecentAuditAlertDays=12", File.ReadAllText(Path.Combine(Application.StartupPath, "AppSettings.ini")))
+        ' Opened again, the screen shows the saved days.
+        Dim shown = 0D
+        Using New ModalDriver(Of frmSetting)(Sub(frm)
+                                                 shown = F(Of NumericUpDown)(frm, "numPeriodicInventoryAlertDays").Value
+                                                 frm.Close()
+                                             End Sub)
+            StockFixture.Click(Of Form)(MenuOf(), "ToolStripMenuItemSetting")
+        End Using
+        Assert.Equal(12D, shown)
         Assert.Contains("تم حفظ نسب الصيدلية.", _answers.Texts)
         Assert.Equal({3D, 4.5D, 6D}, SalesPricingPolicy.LoadPharmacyReserves(_fx.Cs))
         Assert.StartsWith("تم حفظ الإعدادات.", zkStatus)
