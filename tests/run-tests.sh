@@ -40,16 +40,16 @@ if [ $# -gt 0 ]; then
 else
   runs=($(grep -ho '^Public Class [A-Za-z0-9_]*Tests\b' tests/*.vb | awk '{print $3}' | sort -u))
 fi
-rc=0
+rc=0 missing=0
 for c in "${runs[@]}"; do
   if [ "$c" = all ]; then filter=("$@"); else filter=(-class "Sales_and_Inventory_System.Tests.$c"); fi
   # Each process starts as a fresh install: no settings files beside the program, a new profile.
   rm -rf "$bin"/*.ini "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
   HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
     mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
-  [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; }
+  [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; missing=$((missing + 1)); }
 done
 attrs=$(cat "$out"/*.xml 2>/dev/null | grep -o '<assembly [^>]*>')
 num() { echo "$attrs" | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | awk '{s+=$1} END {print s+0}'; }
-echo "$(num passed) passed, $(( $(num failed) + $(num errors) )) failed"
+echo "$(num passed) passed, $(( $(num failed) + $(num errors) + missing )) failed"
 exit $rc
