@@ -359,6 +359,32 @@ Public Class CustomersTests
         Assert.Equal({"تسجيل الطلب", "تم الإبلاغ يدويًا"}, steps.Where(Function(s) Not s.Contains("كشكول")))
     End Sub
 
+    ' J-B05: the requests screen's WhatsApp notice claims the told request with its phone and
+    ' records the try (no WhatsApp linked here, so it is logged as failed); a request not yet
+    ' arrived is skipped.
+    <Fact>
+    Public Sub WhatsAppNoticeFromTheRequestsScreenIsRecordedWithThePhone()
+        Dim customer = NewCustomer(Unique("سامي "), "01012342222")
+        Dim told = NewRequest(customer, "سامي", NewProduct("قطرة"), "قطرة", 1D)
+        Dim waiting = NewRequest(customer, "سامي", NewProduct("لبوس"), "لبوس", 1D)
+        Dim requests = StockFixture.Click(Of frmCustomerRequests)(OpenMenu(), "CustomerRequestsToolStripMenuItem")
+        Dim Pick = Sub(id As Integer)
+                       requests.dgw.ClearSelection()
+                       requests.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = id).Selected = True
+                   End Sub
+        Pick(told)
+        requests.btnNotified.PerformClick()
+        For Each id In {told, waiting}
+            Pick(id)
+            requests.btnNotify.PerformClick()
+            MessageBoxAnswers.Pump(Function() requests.btnNotify.Enabled)
+        Next
+        Assert.DoesNotContain(_answers.Texts, Function(t) t.Contains("Invalid column"))
+        Assert.Contains(_answers.Texts, Function(t) t.Contains("مش واصل/محجوز: 1"))
+        Assert.Equal("01011112222|فشل إبلاغ العميل", CStr(_fx.Scalar("SELECT n.Phone+N'|'+l.Action FROM dbo.CustomerRequestNotification n JOIN dbo.CustomerRequestLog l ON l.RequestID=n.RequestID AND l.Action LIKE N'%إبلاغ العميل' WHERE n.RequestID=@p0", told)))
+        Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.CustomerRequestNotification WHERE RequestID=@p0", waiting)))
+    End Sub
+
     ' J-B07: the purchase of a requested item shows a notice with the customer's name; its button
     ' opens the requests, where the request has arrived.
     <Fact>

@@ -325,6 +325,10 @@ Public Class Interpreter
                 Dim it As New List(Of Token)(item)
                 If it.Count >= 3 AndAlso verb = "UPDATE" AndAlso it(0).IsWord("DELETED") AndAlso it(1).IsOp(".") Then oldValues.Add(Tuple.Create(returning.Where(Function(x) x.IsOp(",")).Count(), it(2).Text))
                 If it.Count >= 3 AndAlso it(0).IsWord("INSERTED", "DELETED") AndAlso it(1).IsOp(".") Then it.RemoveRange(0, 2)
+                ' inserted.col inside an expression (ISNULL(inserted.Phone,N'') AS Phone) is the row RETURNING gives
+                For i = it.Count - 3 To 0 Step -1
+                    If it(i).IsWord("INSERTED") AndAlso it(i + 1).IsOp(".") AndAlso (i = 0 OrElse Not it(i - 1).IsOp(".")) Then it.RemoveRange(i, 2)
+                Next
                 returning.AddRange(it)
             Next
             Dim cut = e
