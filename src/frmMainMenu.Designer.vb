@@ -89,6 +89,7 @@ Partial Class frmMainMenu
         Me.الارباحToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.EmployeesToolStripMenuItemGroup = New System.Windows.Forms.ToolStripMenuItem()
         Me.employeesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
+        Me.المستخدمينToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.securityRolesToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.AttendanceToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
         Me.EmployeeAccountReportToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem()
@@ -418,7 +419,7 @@ Partial Class frmMainMenu
         '
         'EmployeesToolStripMenuItemGroup
         '
-        Me.EmployeesToolStripMenuItemGroup.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.employeesToolStripMenuItem, Me.securityRolesToolStripMenuItem, Me.AttendanceToolStripMenuItem, Me.EmployeeAccountReportToolStripMenuItem})
+        Me.EmployeesToolStripMenuItemGroup.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.employeesToolStripMenuItem, Me.المستخدمينToolStripMenuItem, Me.securityRolesToolStripMenuItem, Me.AttendanceToolStripMenuItem, Me.EmployeeAccountReportToolStripMenuItem})
         Me.EmployeesToolStripMenuItemGroup.Name = "EmployeesToolStripMenuItemGroup"
         Me.EmployeesToolStripMenuItemGroup.Text = "الموظفين"
         '
@@ -426,6 +427,11 @@ Partial Class frmMainMenu
         '
         Me.employeesToolStripMenuItem.Name = "employeesToolStripMenuItem"
         Me.employeesToolStripMenuItem.Text = "الموظفين"
+        '
+        'المستخدمينToolStripMenuItem
+        '
+        Me.المستخدمينToolStripMenuItem.Name = "المستخدمينToolStripMenuItem"
+        Me.المستخدمينToolStripMenuItem.Text = "المستخدمين"
         '
         'securityRolesToolStripMenuItem
         '
@@ -597,6 +603,7 @@ Partial Class frmMainMenu
     Friend WithEvents الارباحToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents EmployeesToolStripMenuItemGroup As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents employeesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents المستخدمينToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents securityRolesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents AttendanceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents EmployeeAccountReportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem

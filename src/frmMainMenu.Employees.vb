@@ -1,10 +1,16 @@
-' The employees menu: employee editor, security roles, attendance and the employee account report
-' (with the fingerprint tab), each behind its catalogue key.
+' The employees menu: the employee and user lists (each opening the employee editor), security
+' roles, attendance and the employee account report (with the fingerprint tab), each behind its
+' catalogue key.
 Partial Class frmMainMenu
 
     Private Sub employeesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles employeesToolStripMenuItem.Click
         If Not HasScreenPermission("employees", employeesToolStripMenuItem.Text) Then Return
-        ShowScreen(New frmEmployeeEditor() With {.CurrentUserId = lblUser.Text.Trim()})
+        ShowScreen(New frmEmployeeList() With {.CurrentUserId = lblUser.Text.Trim()})
+    End Sub
+
+    Private Sub المستخدمينToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles المستخدمينToolStripMenuItem.Click
+        If Not HasScreenPermission("users", المستخدمينToolStripMenuItem.Text) Then Return
+        ShowScreen(New frmEmployeeList(True) With {.CurrentUserId = lblUser.Text.Trim()})
     End Sub
 
     Private Sub securityRolesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles securityRolesToolStripMenuItem.Click

@@ -125,37 +125,47 @@ Public Class EmployeesJobTests
         GetType(Control).GetMethod("OnKeyDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Enter)})
     End Sub
 
+    ''' <summary>The names the list shows.</summary>
+    Private Shared Function Names(list As frmEmployeeList) As List(Of String)
+        Return list.grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("FullName").Value)).ToList()
+    End Function
+
     ' J-K01
     <Fact>
     Public Sub EmployeeEditor_SavesTheEmployeeWithUserRoleSalaryAndRelatives()
         Dim role = _fx.AddRole("Pharmacist", "pos_sales")
         Using answers As New MessageBoxAnswers()
-            Dim editor = _fx.Open(Of frmEmployeeEditor)(_fx.Menu("admin", "Admin").employeesToolStripMenuItem)
-            E(Of Object)(editor, "txtEmployeeName").Text = "Sara Ali"
-            E(Of Object)(editor, "txtBiometricCode").Text = "15"
-            E(Of Object)(editor, "chkProgramUser").Checked = True
-            E(Of Object)(editor, "txtProgramUserId").Text = "sara"
-            E(Of Object)(editor, "txtProgramPassword").Text = "s1"
-            E(Of Object)(editor, "txtProgramPasswordConfirm").Text = "s1"
-            E(Of Object)(editor, "cboAssignedRole").SelectedValue = role.RoleID
-            For Each list In E(Of FlowLayoutPanel)(editor, "flpPermissionGroups").Controls.OfType(Of GroupBox)().SelectMany(Function(g) g.Controls.OfType(Of CheckedListBox)())
-                For i = 0 To list.Items.Count - 1
-                    If list.Items(i).ToString() = "إمكانية عمل مرتجع بيع" Then list.SetItemChecked(i, True)
-                Next
-            Next
-            E(Of Object)(editor, "tabMain").SelectedTab = E(Of Object)(editor, "tabSalary")
-            E(Of Object)(editor, "dtSalaryApplyDate").Value = New Date(2026, 1, 1)
-            E(Of Object)(editor, "nudBasicSalary").Value = 4000D
-            E(Of Object)(editor, "nudOvertimeRate").Value = 20D
-            E(Of Object)(editor, "btnAddSalary").PerformClick()
-            E(Of Object)(editor, "tabMain").SelectedTab = E(Of Object)(editor, "tabRelatives")
-            E(Of Object)(editor, "txtRelativeName").Text = "Omar"
-            E(Of Object)(editor, "cboRelativeRelationship").Text = "ابن"
-            E(Of Object)(editor, "btnAddRelative").PerformClick()
-            E(Of Object)(editor, "btnSave").PerformClick()
-
+            Dim employees = _fx.Open(Of frmEmployeeList)(_fx.Menu("admin", "Admin").employeesToolStripMenuItem)
+            Using New DialogDriver(Of frmEmployeeEditor)(Sub(editor)
+                                                             E(Of Object)(editor, "txtEmployeeName").Text = "Sara Ali"
+                                                             E(Of Object)(editor, "txtBiometricCode").Text = "15"
+                                                             E(Of Object)(editor, "chkProgramUser").Checked = True
+                                                             E(Of Object)(editor, "txtProgramUserId").Text = "sara"
+                                                             E(Of Object)(editor, "txtProgramPassword").Text = "s1"
+                                                             E(Of Object)(editor, "txtProgramPasswordConfirm").Text = "s1"
+                                                             E(Of Object)(editor, "cboAssignedRole").SelectedValue = role.RoleID
+                                                             For Each list In E(Of FlowLayoutPanel)(editor, "flpPermissionGroups").Controls.OfType(Of GroupBox)().SelectMany(Function(g) g.Controls.OfType(Of CheckedListBox)())
+                                                                 For i = 0 To list.Items.Count - 1
+                                                                     If list.Items(i).ToString() = "إمكانية عمل مرتجع بيع" Then list.SetItemChecked(i, True)
+                                                                 Next
+                                                             Next
+                                                             E(Of Object)(editor, "tabMain").SelectedTab = E(Of Object)(editor, "tabSalary")
+                                                             E(Of Object)(editor, "dtSalaryApplyDate").Value = New Date(2026, 1, 1)
+                                                             E(Of Object)(editor, "nudBasicSalary").Value = 4000D
+                                                             E(Of Object)(editor, "nudOvertimeRate").Value = 20D
+                                                             E(Of Object)(editor, "btnAddSalary").PerformClick()
+                                                             E(Of Object)(editor, "tabMain").SelectedTab = E(Of Object)(editor, "tabRelatives")
+                                                             E(Of Object)(editor, "txtRelativeName").Text = "Omar"
+                                                             E(Of Object)(editor, "cboRelativeRelationship").Text = "ابن"
+                                                             E(Of Object)(editor, "btnAddRelative").PerformClick()
+                                                             E(Of Object)(editor, "btnSave").PerformClick()
+                                                             If Not editor.IsDisposed Then editor.Close()
+                                                         End Sub)
+                employees.btnNew.PerformClick()
+            End Using
+            ' The list reloads with the saved employee.
             Assert.Contains("تم حفظ بيانات الموظف بنجاح.", answers.Texts)
-            Assert.True(editor.IsDisposed)
+            Assert.Contains("Sara Ali", Names(employees))
         End Using
         Dim id = Convert.ToInt32(_fx.Scalar("SELECT EmployeeID FROM dbo.Employee WHERE ProgramUserID=N'sara'"))
         Dim saved = EmployeeHelper.GetEmployeeById(_fx.Cs, id)
@@ -166,6 +176,54 @@ Public Class EmployeesJobTests
         Assert.Equal("Omar|ابن", saved.Relatives.Single().RelativeName & "|" & saved.Relatives.Single().Relationship)
         ' The program user signs in through Registration with the encrypted password.
         Assert.Equal(ModFunc.Encrypt("s1") & "|Pharmacist|" & saved.RegistrationID, Convert.ToString(_fx.Scalar("SELECT RTRIM(Password)+N'|'+RTRIM(UserType)+N'|'+CAST(ID AS nvarchar(10)) FROM dbo.Registration WHERE UserID=N'sara'")))
+    End Sub
+
+    ' J-K01: a saved employee is found in the list, opened by a double click and changed, and copied
+    ' into a new one (the copy keeping the name is refused); the deleted are shown on request and
+    ' «المستخدمين» lists the program users only.
+    <Fact>
+    Public Sub EmployeeList_OpensChangesAndCopiesASavedEmployee()
+        _fx.AddEmployee("E800", "Mona Saad")
+        _fx.AddEmployee("E801", "Karim Adel", userId:="karim")
+        EmployeeHelper.SoftDeleteEmployee(_fx.Cs, _fx.AddEmployee("E802", "Mona Gone"))
+        Using answers As New MessageBoxAnswers()
+            Dim menu = _fx.Menu("admin", "Admin")
+            Dim employees = _fx.Open(Of frmEmployeeList)(menu.employeesToolStripMenuItem)
+            employees.txtKeyword.Text = "Mona"
+            PressEnter(employees.txtKeyword)
+            Assert.Equal({"Mona Saad"}, Names(employees))
+            Dim title = ""
+            Using New DialogDriver(Of frmEmployeeEditor)(Sub(editor)
+                                                             title = editor.Text
+                                                             E(Of Object)(editor, "txtMobile").Text = "01099990000"
+                                                             E(Of Object)(editor, "btnSave").PerformClick()
+                                                             If Not editor.IsDisposed Then editor.Close()
+                                                         End Sub)
+                GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(employees.grid, {New DataGridViewCellEventArgs(0, 0)})
+            End Using
+            Assert.Equal("تعديل بيانات الموظف Mona Saad", title)
+            Assert.Equal("01099990000", CStr(employees.grid.Rows(0).Cells("MobileNo").Value))
+
+            Dim refused = ""
+            Using New DialogDriver(Of frmEmployeeEditor)(Sub(editor)
+                                                             E(Of Object)(editor, "btnSave").PerformClick()
+                                                             refused = answers.Texts.Last()
+                                                             E(Of Object)(editor, "txtEmployeeName").Text = "Mona Copy"
+                                                             E(Of Object)(editor, "btnSave").PerformClick()
+                                                             If Not editor.IsDisposed Then editor.Close()
+                                                         End Sub)
+                employees.btnCopy.PerformClick()
+            End Using
+            Assert.Contains("اسم الموظف موجود مسبقاً", refused)
+            Assert.Equal({"Mona Copy", "Mona Saad"}, Names(employees))
+            Assert.Equal("01099990000|True", CStr(_fx.Scalar("SELECT MobileNo+N'|'+CASE WHEN EmployeeCode<>N'E800' THEN N'True' ELSE N'False' END FROM dbo.Employee WHERE FullName=N'Mona Copy'")))
+            employees.chkDeleted.Checked = True
+            Assert.Equal("Mona Gone|محذوف", Names(employees).Last() & "|" & CStr(employees.grid.Rows(2).Cells("StatusText").Value))
+
+            Dim users = _fx.Open(Of frmEmployeeList)(menu.المستخدمينToolStripMenuItem)
+            Assert.Contains("Karim Adel", Names(users))
+            Assert.DoesNotContain("Mona Saad", Names(users))
+        End Using
     End Sub
 
     ' J-K02
@@ -186,9 +244,9 @@ Public Class EmployeesJobTests
         _fx.AddEmployee("C1", "Cashier One", userId:="cash1", role:=EmployeeHelper.GetSecurityRoleByName(_fx.Cs, "Cashier"))
         Dim menu = _fx.Menu("cash1", "Cashier")
         Using answers As New MessageBoxAnswers()
-            Dim before = Application.OpenForms.OfType(Of frmEmployeeEditor)().Count()
+            Dim before = Application.OpenForms.OfType(Of frmEmployeeList)().Count()
             menu.employeesToolStripMenuItem.PerformClick()
-            Assert.Equal(before, Application.OpenForms.OfType(Of frmEmployeeEditor)().Count())
+            Assert.Equal(before, Application.OpenForms.OfType(Of frmEmployeeList)().Count())
             Assert.Contains(answers.Texts, Function(t) t.StartsWith("ليس لديك صلاحية لفتح شاشة"))
             Assert.IsType(Of frmEmployeeAttendance)(_fx.Open(Of frmEmployeeAttendance)(menu.AttendanceToolStripMenuItem))
         End Using
