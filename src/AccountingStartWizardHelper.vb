@@ -108,6 +108,12 @@ Public Module AccountingStartWizardHelper
 
     Public Function StartAccountingFromDraft(cs As String, draft As DataSet, reviewer As String) As Integer
         Dim lines As DataTable = draft.Tables("Lines")
+        ' No stock and no balance (the pharmacy confirmed it holds no goods): there is no opening to
+        ' post, so accounting starts from zero on the start day, as an empty database does (no journal: 0).
+        If lines.Select("Qty<>0 OR Debit<>0 OR Credit<>0").Length = 0 Then
+            AccountingJournalHelper.ReadAccountingTable(cs, "UPDATE dbo.AccountingAutomation SET Enabled=1,ZeroOpening=1,StartDate=(SELECT StartDate FROM dbo.AccountingCutover WHERE ID=1),LastResult=N'بداية من الصفر؛ الصيدلية مفيهاش بضاعة ولا أرصدة افتتاحية.' WHERE ID=1")
+            Return 0
+        End If
         ' The draft must be saved first, because approval works on the returned draft id.
         Dim draftId As Integer = AccountingClientStartHelper.SaveClientStartDraft(cs, lines, CStr(draft.ExtendedProperties("SourceHash")), reviewer)
         Return AccountingClientStartHelper.ApproveClientStartDraft(cs, draftId, reviewer, False, True)

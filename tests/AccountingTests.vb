@@ -25,8 +25,8 @@ Public Class AccountingFixture
         AccountingStartWizardHelper.StartAccountingFromDraft(Cs, AccountingStartWizardHelper.PrepareAccountingStartDraft(Cs), "admin")
     End Sub
 
-    ''' <summary>A new client database, made the working one, with the stocked product.</summary>
-    Private Shared Function CreateDatabase(name As String) As String
+    ''' <summary>A new client database, made the working one, with the product, stocked unless told not.</summary>
+    Friend Shared Function CreateDatabase(name As String, Optional stocked As Boolean = True) As String
         Dim server = "Data Source=127.0.0.1," & Environment.GetEnvironmentVariable("SQL_STANDIN_PORT") & ";User ID=sa;Password=x;"
         Dim created As Boolean, err = "", dbCs = ""
         Using New MessageBoxAnswers()
@@ -37,6 +37,7 @@ Public Class AccountingFixture
         frmPOS.WarmUpRuntimeSchema(cs)
         ProductUnitHelper.EnsureProductUnitSchema()
         Exec(cs, "INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES(102,N'TAB1',N'Panadol',N'6220002',6,10,0,0,0,0,1,N'')")
+        If Not stocked Then Return cs
         Dim warehouse = WarehouseHelper.GetDefaultWarehouseId(cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value
         StockMovementHelper.ApplyStockChange(cs, StockMovementHelper.UnifiedStockChangeType.OpeningBalance, 102, 50D, Date.Now.AddDays(-1), "", "", Nothing, "", "", "OB", Nothing, warehouse)
         Return cs
@@ -282,6 +283,41 @@ Public Class AccountingTests
             Dim opening = AccountingJournalHelper.ReadAccountingTable(cs, "SELECT o.StartDate,a.Code,l.Debit,l.Credit FROM dbo.AccountingOpening o JOIN dbo.AccountingJournalLine l ON l.JournalID=o.JournalID JOIN dbo.AccountingAccount a ON a.AccountID=l.AccountID ORDER BY l.LineID")
             Assert.Equal(Date.Today, CDate(opening.Rows(0)("StartDate")))
             Assert.Equal({"104 300.00/0.00", "OPEN-PENDING 0.00/300.00"}, opening.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Code")) & " " & CDec(r("Debit")).ToString("0.00") & "/" & CDec(r("Credit")).ToString("0.00")))
+        Finally
+            _fx.Use()
+        End Try
+    End Sub
+
+    ' J-I03: a pharmacy with products but no stock, started from the wizard once its warning is
+    ' answered Yes, starts from zero, and the automation then posts its cash movement.
+    <Fact>
+    Public Sub StartWizard_StartsAPharmacyWithoutStockFromZero()
+        Try
+            Dim cs = AccountingFixture.CreateDatabase("AccountingNoStock", stocked:=False)
+            Dim banner = ""
+            Dim ui As New AccountingUi()
+            Using ui
+                ui.OnDialog = Sub(dialog)
+                                  If TypeOf dialog IsNot frmAccountingStartWizard Then Return
+                                  Dim step4 = AccountingUi.Field(Of Label)(dialog, "step4Status")
+                                  AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
+                                  AccountingUi.Click(dialog, "حفظ يوم البداية")
+                                  AccountingUi.WaitFor(Function() step4.Text.StartsWith("مفيش بضاعة") AndAlso Not dialog.UseWaitCursor)
+                                  AccountingUi.Click(dialog, "ابدأ الحسابات")
+                                  AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
+                                  banner = AccountingUi.Field(Of Label)(dialog, "banner").Text
+                                  dialog.Close()
+                              End Sub
+                AccountingUi.Click(ui.OpenJournal(), "بدء الحسابات خطوة بخطوة (الأسهل)")
+            End Using
+            Assert.Contains(ui.Messages, Function(m) m.EndsWith("متأكد إن الصيدلية مفيهاش بضاعة؟"))
+            Assert.Equal("✓ الحسابات شغالة", banner)
+            Dim safeId = CInt(AccountingJournalHelper.ReadAccountingTable(cs, "SELECT MIN(AccountID) FROM dbo.FinanceAccount WHERE AccountType=0").Rows(0)(0))
+            Dim movement = FinanceMovementHelper.SaveFinanceMovement(cs, New FinanceMovementSaveRequest With {
+                .MovementDate = Date.Now, .OperationName = "توريد", .FromTypeKey = "OTHER", .FromEntityCode = "ACCOUNT-NOTIFICATION", .FromEntityName = "تسوية",
+                .ToTypeKey = "SAFE", .ToEntityId = safeId, .ToEntityName = "الخزنة الرئيسية", .Reason = "توريد نقدية", .Amount = 40D, .UserId = "admin"})
+            AccountingOperationalPostingHelper.RunAutomaticAccounting(cs)
+            Assert.Equal({"40.00/40.00"}, AccountingFixture.JournalTotals(cs, "j.JournalID=(SELECT JournalID FROM dbo.AccountingAutoPosting WHERE SourceKind='MOVEMENT' AND SourceID=" & movement.MovementId & ")"))
         Finally
             _fx.Use()
         End Try
