@@ -218,6 +218,8 @@ Public Class frmCurrencies
                                           Dim roAll As Boolean = BranchReadOnlyHelper.IsBranchMasterDataReadOnly(cn)
                                           Return Tuple.Create(list, settings, roAll)
                                       End Function)
+            ' The screen may have been closed while the currencies loaded.
+            If IsDisposed Then Return
             ' Clears rows because this also runs again after every save.
             grid.Rows.Clear()
             For Each cur As CurrencyHelper.CurrencyInfo In data.Item1

@@ -124,7 +124,8 @@ Public Class frmLegacySalesInvoices
         AddColumn(dgvInvoices, "delivery", "توصيل", 110)
         AddColumn(dgvInvoices, "source", "مصدر الطلب", 90)
         AddColumn(dgvInvoices, "notes", "ملاحظات", 140)
-        AddHandler dgvInvoices.SelectionChanged, Sub() ShowItems()
+        ' Mono raises SelectionChanged while the closed screen is disposed, after the items grid is gone.
+        AddHandler dgvInvoices.SelectionChanged, Sub() If Not Disposing Then ShowItems()
 
         AddColumn(dgvItems, "n", "م", 45)
         AddColumn(dgvItems, "code", "كود الصنف", 90)

@@ -23,7 +23,9 @@ Partial Public Class frmPeriodicInventory
             UpdateDifferenceForRow(row)
             MarkAuditDirty()
         ElseIf columnName = "colNewExpiry" Then
-            row.Cells("colNewExpiry").Value = NormalizeExpiryText(row.Cells("colNewExpiry").Value)
+            ' Only a changed text is written back: Mono raises CellValueChanged for an equal value too.
+            Dim expiry = NormalizeExpiryText(row.Cells("colNewExpiry").Value)
+            If Not Equals(row.Cells("colNewExpiry").Value, expiry) Then row.Cells("colNewExpiry").Value = expiry
             MarkAuditDirty()
         ElseIf columnName = "colSellingPrice" Then
             UpdateAuditRowBaseSellingPrice(row)

@@ -111,7 +111,9 @@ Partial Public Class frmSuspendedSalesInvoices
 
     Private Sub dgwInvoices_SelectionChanged(sender As Object, e As EventArgs) Handles dgwInvoices.SelectionChanged
         ' Every selection change reloads the items, which also resets the stored revision for the
-        ' newly selected invoice.
+        ' newly selected invoice. Mono raises it while the closed screen is disposed, after the
+        ' items grid is gone.
+        If Disposing Then Return
         LoadSelectedInvoiceItems()
         LoadSelectedInvoiceDeliveryLog(False)
     End Sub

@@ -415,21 +415,27 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-H01: a currency added with its rate is saved and its first rate goes into the rate log.
+    ' J-H01: two currencies added with their rates are saved and their first rates go into the rate
+    ' log; the screen closed at once, while it reloads, shows nothing more.
     <Fact>
     Public Sub CurrenciesSaveARateAndLogIt()
         Using ui As New FinanceUi()
             Dim frm = ui.Open(Of frmCurrencies)(ui.Menu.CurrenciesMenuItem)
             FinanceUi.WaitFor(Function() FinanceUi.Field(Of Boolean)(frm, "_loaded"))
             Dim grid = FinanceUi.Field(Of DataGridView)(frm, "grid")
+            grid.Rows.Add("SAR", "ريال سعودي", "Saudi Riyal", "SR", "13.4", "0", "0.5", "English", True, "")
             grid.Rows.Add("CHF", "فرنك سويسري", "Swiss Franc", "Fr", "50.25", "10", "0.5", "English", True, "")
             grid.CurrentCell = grid.Rows(grid.Rows.Count - 2).Cells("colRate")
             Assert.Equal("مثال: 1 CHF = 50.25 جنيه   |   صنف بـ 100 جنيه = 2 Fr   (بزيادة 10%: 2 Fr)", FinanceUi.Field(Of Label)(frm, "lblExample").Text)
             FinanceUi.Field(Of Button)(frm, "btnSave").PerformClick()
             FinanceUi.WaitFor(Function() ui.Messages.Contains("اتحفظت العملات والإعدادات."))
-            Assert.Contains("اتحفظت العملات والإعدادات.", ui.Messages)
+            Dim shown = ui.Messages.Count, closed = Date.Now
+            frm.Close()
+            FinanceUi.WaitFor(Function() ui.Messages.Count > shown OrElse Date.Now > closed.AddSeconds(3))
+            Assert.Equal("اتحفظت العملات والإعدادات.", ui.Messages.Last())
             Assert.Equal(50.25D, CDec(FinanceFixture.Scalar("SELECT Rate FROM dbo.Currency WHERE CurrencyCode = N'CHF'")))
             Assert.Equal(50.25D, CDec(FinanceFixture.Scalar("SELECT NewRate FROM dbo.CurrencyRateLog WHERE CurrencyCode = N'CHF' AND OldRate IS NULL")))
+            Assert.Equal(13.4D, CDec(FinanceFixture.Scalar("SELECT NewRate FROM dbo.CurrencyRateLog WHERE CurrencyCode = N'SAR' AND OldRate IS NULL")))
         End Using
     End Sub
 

@@ -56,27 +56,13 @@ INSERT dbo.Employee(EmployeeCode,FullName,IsDeliveryRepresentative) VALUES(N'D1'
         Return StockMovementHelper.GetStockBalance(Cs, productId, Nothing, WarehouseId)
     End Function
 
-    ''' <summary>
-    ''' Disposes the open windows that match, owned ones first. Mono's grids raise their selection
-    ''' events while they are torn down, after the screen's other controls are gone.
-    ''' </summary>
+    ''' <summary>Closes the open windows that match, owned ones first, as their close buttons do.</summary>
     Public Shared Sub CloseScreens(which As Func(Of Form, Boolean))
         For Each f In Application.OpenForms.Cast(Of Form)().Where(which).OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
             f.Owner = Nothing
-            Try
-                ' Emptied while the screen is whole, its grids raise nothing during the teardown.
-                For Each grid In Descendants(f).OfType(Of DataGridView)().Where(Function(g) g.DataSource Is Nothing)
-                    grid.Rows.Clear()
-                Next
-                f.Dispose()
-            Catch ex As Exception When TypeOf ex Is NullReferenceException OrElse TypeOf ex Is InvalidOperationException
-            End Try
+            If Not f.IsDisposed Then f.Close()
         Next
     End Sub
-
-    Private Shared Function Descendants(parent As Control) As IEnumerable(Of Control)
-        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(Descendants(c)))
-    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         CloseScreens(Function(f) True)
@@ -142,6 +128,16 @@ Public Class SalesTests
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
     End Function
 
+    ''' <summary>Closes a screen as its close button does: it goes with no message and the menu stays.</summary>
+    Private Sub CloseAsAUser(screen As Form)
+        Dim shown = _answers.Texts.Count
+        screen.Close()
+        Application.DoEvents()
+        Assert.True(screen.IsDisposed)
+        Assert.Equal(shown, _answers.Texts.Count)
+        Assert.False(_fx.Menu.IsDisposed)
+    End Sub
+
     Private Function InvoiceCount() As Integer
         Return CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.InvoiceInfo"))
     End Function
@@ -171,7 +167,8 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
     End Sub
 
     ' J-A02, J-A04: delivery sales wait in the suspended list; two ticked and saved go through the
-    ' confirmation and are refused by the licence; a deleted one leaves the list with its log row.
+    ' confirmation and are refused by the licence; a deleted one leaves the list with its log row;
+    ' the screen then closes.
     <Fact>
     Public Sub SuspendedInvoices_ListBulkSaveAndDelete()
         Dim first = SuspendDelivery(1D, 2D), second = SuspendDelivery(0D, 3D)
@@ -197,6 +194,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.DoesNotContain(second, ListedIds(screen))
         Assert.Equal(tablets + 3D, _fx.Stock(102))
         Assert.Equal(1L, CLng(_fx.Scalar("SELECT COUNT(*) FROM dbo.SuspendedSaleDeletion WHERE InvoiceID=@p0", second)))
+        CloseAsAUser(screen)
     End Sub
 
     ' J-A02 lines: a line deleted from a suspended invoice leaves it and goes back to stock; an
@@ -347,7 +345,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
     End Sub
 
     ' J-A08: the old system's invoices of the sale's customer, found by phone in
-    ' LegacySalesInvoices.json, with the lines of the chosen one.
+    ' LegacySalesInvoices.json, with the lines of the chosen one; the screen then closes.
     <Fact>
     Public Sub LegacyInvoices_FindTheCustomersOldInvoices()
         File.WriteAllText(frmLegacySalesInvoices.DataFilePath, "{""invoices"":[
@@ -363,6 +361,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         MessageBoxAnswers.Pump(Function() invoices.Rows.Count > 0)
         Assert.Equal({"A-1"}, invoices.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("no").Value)))
         Assert.Equal("Panadol", CStr(items.Rows(0).Cells("name").Value))
+        CloseAsAUser(screen)
     End Sub
 
     ' J-A09: the product card of a sale line: stock and sales of the period in the chosen unit.

@@ -269,25 +269,39 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E04: a scanned item counted 5 boxes against 7 is saved final; the difference is posted.
+    ' J-E04: a scanned item counted 5 boxes against 7, and an item tracked by expiry counted 4
+    ' boxes against 3 with its new expiry, are saved final; both differences are posted and the
+    ' screen closes as its close button closes it.
     <Fact>
     Public Sub PeriodicInventoryFinalSavePostsTheDifference()
-        Dim pid = _fx.AddProduct("PI1", "Counted item")
+        Dim pid = _fx.AddProduct("PI1", "Counted item"), dated = _fx.AddProduct("PI2", "Counted dated item")
+        _fx.Exec("UPDATE dbo.Product SET product_has_expire=1 WHERE PID=@p0", dated)
         _fx.AddStock(pid, 140D)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, dated, 60D, Date.Now, _fx.WarehouseName(1), expiryDate:=New Date(2027, 12, 1), warehouseId:=1, referenceId:=1)
         Dim menu = _fx.OpenMainMenu()
         Try
             Using answers As New MessageBoxAnswers()
                 Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
                 WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
-                StockFixture.Field(Of TextBox)(screen, "txtScan").Text = "BPI1"
-                StockFixture.Invoke(screen, "txtScan_KeyDown", StockFixture.Field(Of TextBox)(screen, "txtScan"), New KeyEventArgs(Keys.Enter))
                 Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgwAudit")
-                Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
-                Assert.Equal(7D, CDec(Val(row.Cells("colCurrentQty").Value)))
-                row.Cells("colNewQty").Value = "5"
+                For Each counted In {(Id:=pid, Barcode:="BPI1", Boxes:="5", Expiry:=""), (Id:=dated, Barcode:="BPI2", Boxes:="4", Expiry:="0628")}
+                    StockFixture.Field(Of TextBox)(screen, "txtScan").Text = counted.Barcode
+                    StockFixture.Invoke(screen, "txtScan_KeyDown", StockFixture.Field(Of TextBox)(screen, "txtScan"), New KeyEventArgs(Keys.Enter))
+                    Dim row = grid.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = counted.Id)
+                    If counted.Id = pid Then Assert.Equal(7D, CDec(Val(row.Cells("colCurrentQty").Value)))
+                    row.Cells("colNewQty").Value = counted.Boxes
+                    If counted.Expiry <> "" Then row.Cells("colNewExpiry").Value = counted.Expiry
+                Next
                 StockFixture.Field(Of Button)(screen, "btnSaveFinal").PerformClick()
+                Dim shown = answers.Texts.Count
+                screen.Close()
+                Application.DoEvents()
+                Assert.True(screen.IsDisposed)
+                Assert.False(menu.IsDisposed)
+                Assert.Equal(shown, answers.Texts.Count)
             End Using
             Assert.Equal(100D, _fx.Balance(pid))
+            Assert.Equal(80D, _fx.Balance(dated))
             Assert.Equal(0, CInt(_fx.Scalar("SELECT TOP 1 StatusID FROM dbo.PeriodicInventoryHeader ORDER BY AuditID DESC")))
         Finally
             StockFixture.CloseAll()
