@@ -185,7 +185,8 @@ Public Class frmStockTransfersReport
                                                      ShowItems()
                                                      ShowPrintRows()
                                                  End Sub
-        AddHandler grid.SelectionChanged, Sub() ShowItems()
+        ' Mono raises SelectionChanged while the closed screen is disposed, after the items grid is gone.
+        AddHandler grid.SelectionChanged, Sub() If Not Disposing Then ShowItems()
         AddHandler Load, Sub()
                              Try
                                  LoadPlaces()

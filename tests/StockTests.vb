@@ -93,11 +93,7 @@ Public Class StockFixture
     Public Shared Sub CloseAll()
         For Each f In Application.OpenForms.Cast(Of Form)().OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
             f.Owner = Nothing
-            Try
-                f.Dispose()
-            Catch ex As InvalidOperationException
-                ' Mono tears a grid's columns down before its SelectionChanged handlers.
-            End Try
+            f.Dispose()
         Next
     End Sub
 
@@ -293,12 +289,7 @@ Public Class StockTests
                     If counted.Expiry <> "" Then row.Cells("colNewExpiry").Value = counted.Expiry
                 Next
                 StockFixture.Field(Of Button)(screen, "btnSaveFinal").PerformClick()
-                Dim shown = answers.Texts.Count
-                screen.Close()
-                Application.DoEvents()
-                Assert.True(screen.IsDisposed)
-                Assert.False(menu.IsDisposed)
-                Assert.Equal(shown, answers.Texts.Count)
+                CloseAsAUser(screen, menu, answers)
             End Using
             Assert.Equal(100D, _fx.Balance(pid))
             Assert.Equal(80D, _fx.Balance(dated))
@@ -306,6 +297,16 @@ Public Class StockTests
         Finally
             StockFixture.CloseAll()
         End Try
+    End Sub
+
+    ' Closes a screen as its close button does: it goes with no message and the menu stays.
+    Private Shared Sub CloseAsAUser(screen As Form, menu As frmMainMenu, answers As MessageBoxAnswers)
+        Dim shown = answers.Texts.Count
+        screen.Close()
+        Application.DoEvents()
+        Assert.True(screen.IsDisposed)
+        Assert.False(menu.IsDisposed)
+        Assert.Equal(shown, answers.Texts.Count)
     End Sub
 
     ' Opens the count screen from the menu, scans the item, enters the counted boxes and saves.
@@ -486,7 +487,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E10: the transfers report lists the voucher's line.
+    ' J-E10: the transfers report lists the voucher's line, and closes.
     <Fact>
     Public Sub TransfersReportListsTheVoucherLine()
         Dim pid = _fx.AddProduct("WT3", "Reported transfer item")
@@ -500,6 +501,7 @@ Public Class StockTests
                 StockFixture.Field(Of Button)(report, "btnSearch").PerformClick()
                 Dim grid = StockFixture.Field(Of DataGridView)(report, "grid")
                 Assert.Contains(grid.Rows.Cast(Of DataGridViewRow)(), Function(r) r.Cells.Cast(Of DataGridViewCell)().Any(Function(c) CStr(c.FormattedValue) = transferNo))
+                CloseAsAUser(report, menu, answers)
             End Using
         Finally
             StockFixture.CloseAll()
