@@ -35,7 +35,6 @@ Public Class AccountingFixture
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Dim cs = ModCS.cs
         frmPOS.WarmUpRuntimeSchema(cs)
-        ProductUnitHelper.EnsureProductUnitSchema()
         Exec(cs, "INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES(102,N'TAB1',N'Panadol',N'6220002',6,10,0,0,0,0,1,N'')")
         If Not stocked Then Return cs
         Dim warehouse = WarehouseHelper.GetDefaultWarehouseId(cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value

@@ -22,11 +22,11 @@ Public Class BranchFixture
             If Not InitialDatabaseSetupHelper.EnsureInvDatabaseReady(server, dbCs, created, err, "BranchesTests") Then Throw New InvalidOperationException(err)
         End Using
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
-        HqCs = ModCS.cs        ' Items are made before the branch's package, so the branch has them too (1 box = 2 strips
-        ' = 20 tablets).
-        ProductUnitHelper.EnsureProductUnitSchema()
+        HqCs = ModCS.cs
         ' The sales screen's columns, as the program's start adds them; the package carries them.
         frmPOS.WarmUpRuntimeSchema(HqCs)
+        ' Items are made before the branch's package, so the branch has them too (1 box = 2 strips
+        ' = 20 tablets).
         For i = 1 To 6
             Scalar(HqCs, "INSERT INTO dbo.Product (PID, ProductCode, ProductName, SubCategoryID, CostPrice, SellingPrice, Barcode, product_has_expire, MediumUnitQty, SmallUnitQty) VALUES (@p0, @p1, @p2, 1, 40, 60, @p1, 0, 2, 20)",
                    i, "BT" & i.ToString(), "صنف فروع " & i.ToString())

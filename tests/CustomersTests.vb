@@ -19,7 +19,6 @@ Public Class CustomersFixture
         End Using
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
-        ProductUnitHelper.EnsureProductUnitSchema()
         ' The caller-ID listener's port: a free one of this machine.
         Dim probe As New TcpListener(Net.IPAddress.Loopback, 0)
         probe.Start()

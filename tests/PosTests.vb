@@ -26,7 +26,6 @@ Public Class PosFixture
         ' item at 10 with 50 in stock, a salesman on 5% and a credit customer with a phone.
         Exec("INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES
  (101,N'BOX1',N'Amoxil 500',N'6220001',30,50,20,0,0,0,1,N''),(102,N'TAB1',N'Panadol',N'6220002',6,10,0,14,0,0,1,N'')")
-        ProductUnitHelper.EnsureProductUnitSchema()
         Exec("UPDATE dbo.Product SET LargeUnitName=N'علبة', MediumUnitName=N'شريط', SmallUnitName=N'شريط', LargeUnitQty=1, MediumUnitQty=10, SmallUnitQty=10, MediumUnitSaleExtra=1, SmallUnitSaleExtra=1, MaxSaleDiscountPercent=15 WHERE PID=101;
 INSERT dbo.Salesman(SM_ID,Salesman_ID,Name,CommissionPer,Address,City,ContactNo,EmailID,Remarks,State,ZipCode) VALUES(7,N'S7',N'Karim',5,N'',N'',N'',N'',N'',N'',N'');
 INSERT dbo.Customer(ID,CustomerID,Name,Gender,Address,City,State,ZipCode,ContactNo,EmailID,Remarks,CustomerType,PaymentMethodCode) VALUES(50,N'C50',N'Mona Ali',N'',N'',N'',N'',N'',N'01001234567',N'',N'',N'Regular',4);")

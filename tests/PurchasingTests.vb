@@ -13,7 +13,6 @@ Public Class PurchasingTests
     Public Sub New(db As StartDatabase)
         _db = db
         AppRuntimeSettings.SetSettingValue("Purchase", "ProductCardUpdateMode", "2")
-        ProductUnitHelper.EnsureProductUnitSchema()
         SupplierStatusHelper.EnsureSupplierStatusSchema(_db.ConnectionString)
     End Sub
 

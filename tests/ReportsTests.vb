@@ -26,7 +26,6 @@ Public Class ReportsFixture
         AppRuntimeSettings.SetSettingValue("Database", "ConnectionString", dbCs)
         Cs = ModCS.cs
         frmPOS.WarmUpRuntimeSchema(Cs)
-        ProductUnitHelper.EnsureProductUnitSchema()
         AppRuntimeSettings.SetSettingValue("Purchase", "ProductCardUpdateMode", "3")
         Exec("INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description,SmallUnitQty,DefaultPurchaseUnit,product_has_expire) VALUES
  (101,N'AMX',N'Amoxil',N'6220101',30,50,0,0,0,0,1,N'',1,N'Large',0),(102,N'PAN',N'Panadol',N'6220102',6,10,0,0,0,0,1,N'',1,N'Large',0),(103,N'VTC',N'Vitamin C',N'6220103',20,25,0,0,0,0,1,N'',1,N'Large',0);
@@ -164,10 +163,7 @@ Public Class ReportsTests
         _answers.Dispose()
         For Each f In Application.OpenForms.Cast(Of Form)().Where(Function(x) Not TypeOf x Is frmMainMenu).OrderBy(Function(x) If(x.Owner Is Nothing, 1, 0)).ToList()
             f.Owner = Nothing
-            Try
-                f.Dispose()
-            Catch ex As InvalidOperationException
-            End Try
+            f.Dispose()
         Next
     End Sub
 

@@ -22,7 +22,6 @@ Public Class SalesFixture
         End Using
         Cs = ModCS.cs
         frmPOS.WarmUpRuntimeSchema(Cs)
-        ProductUnitHelper.EnsureProductUnitSchema()
         WarehouseId = WarehouseHelper.GetDefaultWarehouseId(Cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value
         ' A box of 10 strips at 50 (cost 30), a plain item at 10 (cost 6), a customer with a phone
         ' and a delivery representative.
