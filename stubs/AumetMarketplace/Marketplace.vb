@@ -3,11 +3,21 @@
 ' points here: login by mobile, the pharmacy profile, the distributors, bulk orders (send, list,
 ' items, place), product search and offers, the cart, and the pharmacy's orders. The account,
 ' distributors and products come from a JSON data file; orders and carts are kept in that file.
+' It answers plain HTTP on 127.0.0.1 and, given --https-address, HTTPS on that address under the
+' marketplace's own name (marketplace.aumet.com, which the hosts file points there), the address
+' the catalogue and pricing client insists on, with a certificate for that name made at start.
 '
-'   mono AumetMarketplaceStandIn.exe --data marketplace.json [--port 8047]
+'   dotnet AumetMarketplaceStandIn.dll --data marketplace.json [--port 8047]
+'          [--https-address 127.0.0.3 [--https-port 443] [--cert-out marketplace.pem]]
+Imports System.Collections.Specialized
 Imports System.IO
 Imports System.Net
+Imports System.Net.Security
+Imports System.Net.Sockets
+Imports System.Security.Cryptography
+Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
+Imports System.Web
 Imports Newtonsoft.Json.Linq
 
 Public Class Marketplace
@@ -48,18 +58,10 @@ Public Class Marketplace
             Catch
                 Return
             End Try
-            Dim status = 200, body As JToken
-            Try
-                Dim request = context.Request
-                Dim text = New StreamReader(request.InputStream, Encoding.UTF8).ReadToEnd()
-                SyncLock gate
-                    body = Answer(request.HttpMethod, request.Url.AbsolutePath, request.QueryString,
-                                  If(request.Headers("Authorization"), ""), If(text = "", New JObject, JToken.Parse(text)), status)
-                End SyncLock
-            Catch ex As Exception
-                status = 400 : body = New JObject From {{"message", ex.Message}}
-            End Try
-            Dim bytes = Encoding.UTF8.GetBytes(body.ToString(Newtonsoft.Json.Formatting.None))
+            Dim request = context.Request
+            Dim status = 200
+            Dim bytes = Respond(request.HttpMethod, request.Url, If(request.Headers("Authorization"), ""),
+                                New StreamReader(request.InputStream, Encoding.UTF8).ReadToEnd(), status)
             context.Response.StatusCode = status
             context.Response.ContentType = "application/json; charset=utf-8"
             context.Response.OutputStream.Write(bytes, 0, bytes.Length)
@@ -67,12 +69,93 @@ Public Class Marketplace
         End While
     End Sub
 
+    ''' <summary>The JSON reply to one call, whichever listener took it.</summary>
+    Private Function Respond(method As String, url As Uri, auth As String, text As String, ByRef status As Integer) As Byte()
+        Dim body As JToken
+        Try
+            SyncLock gate
+                body = Answer(method, url.AbsolutePath, HttpUtility.ParseQueryString(url.Query), auth,
+                              If(text = "", New JObject, JToken.Parse(text)), url.GetLeftPart(UriPartial.Authority), status)
+            End SyncLock
+        Catch ex As Exception
+            status = 400 : body = New JObject From {{"message", ex.Message}}
+        End Try
+        Return Encoding.UTF8.GetBytes(body.ToString(Newtonsoft.Json.Formatting.None))
+    End Function
+
+    ''' <summary>Also answers over HTTPS on the address, under hostName, with a certificate for
+    ''' that name made now and written to certOut (PEM) for the machine to trust.</summary>
+    Public Sub StartTls(address As IPAddress, port As Integer, hostName As String, certOut As String)
+        Dim certificate As X509Certificate2
+        Using key = RSA.Create(2048)
+            Dim request As New CertificateRequest("CN=" & hostName, key, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1)
+            Dim names As New SubjectAlternativeNameBuilder()
+            names.AddDnsName(hostName)
+            request.CertificateExtensions.Add(names.Build())
+            Using made = request.CreateSelfSigned(DateTimeOffset.Now.AddDays(-1), DateTimeOffset.Now.AddYears(1))
+                File.WriteAllText(certOut, made.ExportCertificatePem())
+                certificate = X509CertificateLoader.LoadPkcs12(made.Export(X509ContentType.Pfx), Nothing)
+            End Using
+        End Using
+        Dim tls As New TcpListener(address, port)
+        tls.Start()
+        Dim t As New Threading.Thread(
+            Sub()
+                While True
+                    Dim client = tls.AcceptTcpClient()
+                    Threading.ThreadPool.QueueUserWorkItem(Sub() ServeTls(client, certificate, hostName))
+                End While
+            End Sub) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    ''' <summary>One HTTPS request: its head, its body by Content-Length, and the reply; the
+    ''' connection closes after it.</summary>
+    Private Sub ServeTls(client As TcpClient, certificate As X509Certificate2, hostName As String)
+        Using client
+        Using stream As New SslStream(client.GetStream())
+            Try
+                stream.AuthenticateAsServer(certificate, False, System.Security.Authentication.SslProtocols.Tls12, False)
+                Dim head As New List(Of Byte)
+                Do
+                    Dim b = stream.ReadByte()
+                    If b < 0 Then Return
+                    head.Add(CByte(b))
+                Loop Until head.Count >= 4 AndAlso head(head.Count - 1) = 10 AndAlso head(head.Count - 2) = 13 AndAlso head(head.Count - 3) = 10
+                Dim lines = Encoding.ASCII.GetString(head.ToArray()).TrimEnd().Split(vbCrLf)
+                Dim headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                For Each line In lines.Skip(1)
+                    Dim colon = line.IndexOf(":"c)
+                    If colon > 0 Then headers(line.Substring(0, colon).Trim()) = line.Substring(colon + 1).Trim()
+                Next
+                Dim length = If(headers.ContainsKey("Content-Length"), CInt(headers("Content-Length")), 0)
+                Dim body(length - 1) As Byte, read = 0
+                While read < length
+                    Dim n = stream.Read(body, read, length - read)
+                    If n <= 0 Then Exit While
+                    read += n
+                End While
+                Dim parts = lines(0).Split(" "c)
+                Dim status = 200
+                Dim payload = Respond(parts(0), New Uri("https://" & hostName & parts(1)), If(headers.ContainsKey("Authorization"), headers("Authorization"), ""),
+                                      Encoding.UTF8.GetString(body), status)
+                stream.Write(Encoding.ASCII.GetBytes("HTTP/1.1 " & status & " " & If(status = 200, "OK", "Error") & vbCrLf &
+                    "Content-Type: application/json; charset=utf-8" & vbCrLf & "Content-Length: " & payload.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf))
+                stream.Write(payload)
+                stream.Flush()
+            Catch ex As Exception
+                Console.Error.WriteLine("request failed: " & ex.Message)
+            End Try
+        End Using
+        End Using
+    End Sub
+
     Private Function Fail(ByRef status As Integer, code As Integer, message As String) As JToken
         status = code
         Return New JObject From {{"message", message}}
     End Function
 
-    Private Function Answer(method As String, path As String, query As Specialized.NameValueCollection, auth As String, body As JToken, ByRef status As Integer) As JToken
+    Private Function Answer(method As String, path As String, query As NameValueCollection, auth As String, body As JToken, origin As String, ByRef status As Integer) As JToken
         Dim account = CType(data("account"), JObject)
         Dim parts = path.Trim("/"c).Split("/"c)
         If method = "POST" AndAlso path = "/api/users/login-by-mobile-number" Then
@@ -95,7 +178,7 @@ Public Class Marketplace
                 data("bulk_orders").Value(Of JArray).Add(New JObject From {{"id", id}, {"pharmacy_id", body("pharmacy_id")}, {"created_at", Now.ToString("yyyy-MM-dd HH:mm:ss")},
                     {"products", body("products")}, {"distributors", If(body("distributors"), New JArray)}})
                 Save()
-                Return New JObject From {{"data", New JObject From {{"redirect_url", BaseUrl & "/pharmacy/bulk-order?bulk_order_id=" & id}}}}
+                Return New JObject From {{"data", New JObject From {{"redirect_url", origin & "/pharmacy/bulk-order?bulk_order_id=" & id}}}}
             Case parts.Length = 4 AndAlso parts(1) = "bulk-order" AndAlso parts(3) = "list"
                 Return New JObject From {{"data", New JArray(data("bulk_orders").Where(Function(b) CInt(b("pharmacy_id")) = CInt(parts(2))).Select(
                     Function(b) New JObject From {{"id", b("id")}, {"created_at", b("created_at")}, {"items_count", b("products").Count()}, {"status", If(BulkItems(b).All(Function(i) CStr(i("status")) = "placed"), "placed", "pending")}}))}}
@@ -119,7 +202,7 @@ Public Class Marketplace
         Return Fail(status, 404, "Not found")
     End Function
 
-    Private Shared Function Page(list As JArray, query As Specialized.NameValueCollection, sizeKey As String) As JObject
+    Private Shared Function Page(list As JArray, query As NameValueCollection, sizeKey As String) As JObject
         Dim size = Math.Max(1, CInt(If(query(sizeKey), "20")))
         Dim pageNo = Math.Max(1, CInt(If(query("page"), "1")))
         Return New JObject From {{"data", New JArray(list.Skip((pageNo - 1) * size).Take(size))},
@@ -163,25 +246,37 @@ Public Class Marketplace
         Return New JObject From {{"data", order}}
     End Function
 
-    ''' <summary>Catalogue search by name or barcode ("s" or "task"), or the live offers of one product.</summary>
-    Private Function Products(query As Specialized.NameValueCollection) As JToken
+    ''' <summary>The live offers of the catalogue, cheapest first, each with its product and
+    ''' distributor nested: those of one product, or of the products whose name or barcode holds
+    ''' the term ("s" or "task"); grouped by product_id, each product's cheapest offer alone.</summary>
+    Private Function Products(query As NameValueCollection) As JToken
         Dim rows As New JArray
         Dim term = If(query("s"), If(query("task"), "")).Trim()
         For Each product In data("products")
-            If query("product_id") IsNot Nothing Then
-                If CStr(product("id")) <> query("product_id") Then Continue For
-                For Each offer In product("offers")
-                    Dim distributor = data("distributors").FirstOrDefault(Function(d) CInt(d("id")) = CInt(offer("entity_id")))
-                    rows.Add(New JObject From {{"id", offer("id")}, {"product_id", product("id")}, {"entity_id", offer("entity_id")}, {"seller_id", offer("entity_id")}, {"status", 1},
-                        {"stock", offer("stock")}, {"unit_price", offer("unit_price")}, {"best_price", offer("best_price")}, {"discounts", If(offer("discounts"), New JArray)},
-                        {"entity", New JObject From {{"id", offer("entity_id")}, {"name", distributor?("name")}}}})
-                Next
-            ElseIf term = "ad" OrElse term = "" OrElse CStr(product("barcode")) = term OrElse (CStr(product("name_en")) & " " & CStr(product("name_ar"))).IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0 Then
-                rows.Add(New JObject From {{"product_id", product("id")}, {"product_name_en", product("name_en")}, {"product_name_ar", product("name_ar")}, {"name", product("name_en")},
-                    {"bar_code", product("barcode")}, {"barcode", product("barcode")}, {"unit_price", product("offers").Min(Function(o) CDec(o("unit_price")))}})
-            End If
+            If query("product_id") IsNot Nothing AndAlso CStr(product("id")) <> query("product_id") Then Continue For
+            If Not (term = "ad" OrElse term = "" OrElse CStr(product("barcode")) = term OrElse
+                    (CStr(product("name_en")) & " " & CStr(product("name_ar"))).IndexOf(term, StringComparison.OrdinalIgnoreCase) >= 0) Then Continue For
+            Dim offers = product("offers").Select(Function(o) Listed(product, o)).
+                Where(Function(o) query("country_id") Is Nothing OrElse CStr(o("entity")("country")("id")) = query("country_id")).
+                OrderBy(Function(o) CDec(o("best_price"))).ToList()
+            For Each offer In If(query("group_by") = "product_id", offers.Take(1), offers)
+                rows.Add(offer)
+            Next
         Next
         Return Page(rows, query, "result_per_page")
+    End Function
+
+    ''' <summary>An offer as the marketplace lists it; its discount is what best_price takes off
+    ''' unit_price.</summary>
+    Private Function Listed(product As JToken, offer As JToken) As JObject
+        Dim distributor = data("distributors").Single(Function(d) CInt(d("id")) = CInt(offer("entity_id")))
+        Dim unit = CDec(offer("unit_price")), best = CDec(offer("best_price"))
+        Return New JObject From {{"id", offer("id")}, {"product_id", product("id")}, {"entity_id", offer("entity_id")}, {"seller_id", offer("entity_id")}, {"status", 1},
+            {"stock", offer("stock")}, {"unit_price", unit}, {"best_price", best},
+            {"discounts", If(best < unit, New JArray(New JObject From {{"discount", Math.Round((unit - best) * 100D / unit, 2)}}), New JArray)},
+            {"product_name_en", product("name_en")}, {"product_name_ar", product("name_ar")}, {"name", product("name_en")}, {"bar_code", product("barcode")}, {"barcode", product("barcode")},
+            {"product", New JObject From {{"id", product("id")}, {"label", New JObject From {{"name", product("name_en")}}}, {"name_ar", product("name_ar")}, {"bar_code", product("barcode")}}},
+            {"entity", New JObject From {{"id", distributor("id")}, {"name", distributor("name")}, {"country", New JObject From {{"id", distributor("country_id")}}}}}}
     End Function
 
     Private Function CartItems(method As String, cartId As String, body As JToken) As JToken
@@ -204,14 +299,21 @@ Public Class Marketplace
     End Sub
 
     Public Shared Function Main(args As String()) As Integer
-        Dim file = "marketplace.json", port = 8047
+        Dim file = "marketplace.json", port = 8047, httpsAddress As String = Nothing, httpsPort = 443, certOut = "marketplace.pem"
         For i = 0 To args.Length - 2
-            If args(i) = "--data" Then file = args(i + 1)
-            If args(i) = "--port" Then port = CInt(args(i + 1))
+            Select Case args(i)
+                Case "--data" : file = args(i + 1)
+                Case "--port" : port = CInt(args(i + 1))
+                Case "--https-address" : httpsAddress = args(i + 1)
+                Case "--https-port" : httpsPort = CInt(args(i + 1))
+                Case "--cert-out" : certOut = args(i + 1)
+            End Select
         Next
         Dim server As New Marketplace(file, port)
         server.Start()
-        Console.WriteLine("Aumet marketplace stand-in on " & server.BaseUrl & ", data in " & Path.GetFullPath(file))
+        If httpsAddress IsNot Nothing Then server.StartTls(IPAddress.Parse(httpsAddress), httpsPort, "marketplace.aumet.com", certOut)
+        Console.WriteLine("Aumet marketplace stand-in on " & server.BaseUrl & If(httpsAddress Is Nothing, "", " and on https://marketplace.aumet.com (" & httpsAddress & ":" & httpsPort & "), certificate in " & Path.GetFullPath(certOut)) &
+                          ", data in " & Path.GetFullPath(file))
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
         Return 0
     End Function
