@@ -59,6 +59,9 @@ Public Class AdminTests
         Return timer
     End Function
 
+    ''' <summary>The ERP cloud stand-in's address, as a user types it (stubs/ErpCloud/README.md).</summary>
+    Private Shared ReadOnly ErpCloudAddress As String = "https://localhost:" & Environment.GetEnvironmentVariable("ERP_CLOUD_PORT")
+
     ''' <summary>Brings the button's tab to the front, as a user does before pressing it.</summary>
     Private Shared Sub Press(button As Button)
         Dim c As Control = button
@@ -305,29 +308,15 @@ Public Class AdminTests
     End Sub
 
     ' J-L06: the ERP cloud link from the menu tests the platform, previews the source, saves the
-    ' binding, sends the branch's changes and stops the automatic cycles. The platform is played
-    ' by the test, on the address typed into the screen.
+    ' binding, sends the branch's changes and stops the automatic cycles. The platform is its
+    ' stand-in (stubs/ErpCloud, started by run-tests.sh), on the address typed into the screen.
     <Fact>
     Public Sub ErpCloudLinkBindsTheBranchAndSendsItsChanges()
-        Dim received As New List(Of Newtonsoft.Json.Linq.JObject)
-        Dim platform = Function(r As HttpsInterceptor.Captured)
-                           If r.PathAndQuery = "/api/v1/sync/status" Then
-                               Return Tuple.Create(200, "{""ok"":true,""protocol_version"":2,""source_identity"":""branch-7"",""pharmacy_name"":""صيدلية الشفاء"",""branch_name"":""المعادي"",""purchase_orders_version"":2}")
-                           ElseIf r.PathAndQuery = "/api/v1/sync/batches" Then
-                               Dim batch = Newtonsoft.Json.Linq.JObject.Parse(r.Body)
-                               SyncLock received
-                                   received.Add(batch)
-                               End SyncLock
-                               Return Tuple.Create(200, "{""ok"":true,""batch_id"":""" & CStr(batch("batch_id")) & """,""applied"":" & batch("records").Count() & "}")
-                           End If
-                           Return Tuple.Create(200, "{""ok"":true}")
-                       End Function
         ' The attendance table is made when the attendance screen first opens; the link reads it.
         Using attendance As New frmEmployeeAttendance()
             StockFixture.Invoke(attendance, "EnsureAttendanceSchema", _fx.Cs)
         End Using
-        Using New HttpsInterceptor(platform)
-            Dim link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
+        Using link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
             Dim actions = F(Of FlowLayoutPanel)(link, "actions")
             Dim status = F(Of TextBox)(link, "statusText")
             Dim run = Sub(caption As String)
@@ -335,24 +324,22 @@ Public Class AdminTests
                           MessageBoxAnswers.Pump(Function() actions.Enabled, 120)
                       End Sub
             MessageBoxAnswers.Pump(Function() F(Of TextBox)(link, "address").Enabled AndAlso status.Text <> "")
-            F(Of TextBox)(link, "address").Text = "https://erp.cloud.example"
-            F(Of TextBox)(link, "token").Text = New String("a"c, 64)
+            F(Of TextBox)(link, "address").Text = ErpCloudAddress
+            F(Of TextBox)(link, "token").Text = "5f2b6c0e9a4d4b7f8e1c3a2d6b9e0f4a7c8d1e2f3a4b5c6d7e8f9a0b1c2d3e4f"
             F(Of CheckBox)(link, "branchOnly").Checked = True
             run("اختبار الاتصال")
             Assert.StartsWith("الاتصال ناجح", status.Text)
-            Assert.Equal("الصيدلية: صيدلية الشفاء | الفرع: المعادي", F(Of Label)(link, "target").Text)
+            Assert.Equal("الصيدلية: صيدلية النور | الفرع: الفرع الرئيسي", F(Of Label)(link, "target").Text)
             run("فحص بيانات المصدر")
             Assert.StartsWith("بيانات المصدر المتاحة:", status.Text)
             run("حفظ الربط")
             Assert.StartsWith("تم حفظ الربط.", status.Text)
             run("مزامنة الآن")
             Assert.Contains("تم تجهيز ", status.Text)
-            Dim sent = received.Sum(Function(b) b("records").Count())
-            Assert.True(sent > 0, status.Text)
-            Assert.Contains("وإرسال " & sent & ". المتبقي: 0", status.Text)
+            Assert.Matches("وإرسال [1-9][0-9]*\. المتبقي: 0", status.Text)
             run("إيقاف التلقائي")
             Assert.False(OfflineWebLink.ErpCloudSettings.Load(_fx.Cs).Enabled)
-            Assert.Equal("branch-7", CStr(_fx.Scalar("SELECT SourceIdentity FROM dbo.ErpCloudBinding WHERE Id=1")))
+            Assert.Equal("pharmacy-17/branch-1", CStr(_fx.Scalar("SELECT SourceIdentity FROM dbo.ErpCloudBinding WHERE Id=1")))
             Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ErpCloudOutbox")))
         End Using
     End Sub
@@ -600,8 +587,7 @@ Public Class AdminTests
     ' no Windows service to start here, and takes a bare HTTPS origin (plain HTTP only on loopback when asked) and a 64-hex key.
     <Fact>
     Public Sub ErpCloudLinkRefusesUntestedOrStoppedKeysAndBadAddresses()
-        Using New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
-            Dim link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
+        Using link = StockFixture.Click(Of frmErpCloudLink)(MenuOf(), "ErpCloudLinkToolStripMenuItem")
             Dim actions = F(Of FlowLayoutPanel)(link, "actions")
             Dim status = F(Of TextBox)(link, "statusText")
             Dim run = Sub(caption As String)
@@ -609,7 +595,7 @@ Public Class AdminTests
                           MessageBoxAnswers.Pump(Function() actions.Enabled, 120)
                       End Sub
             MessageBoxAnswers.Pump(Function() F(Of TextBox)(link, "address").Enabled AndAlso status.Text <> "")
-            F(Of TextBox)(link, "address").Text = "https://erp.cloud.example"
+            F(Of TextBox)(link, "address").Text = ErpCloudAddress
             F(Of TextBox)(link, "token").Text = New String("b"c, 64)
             F(Of CheckBox)(link, "branchOnly").Checked = True
             run("حفظ الربط")

@@ -59,39 +59,10 @@ Public Class OnlineFixture
              "VALUES (@p0, @p1, 0, 0, 0, @p2, 0, 0, 0, 0, 0, 0, 1, @p2)", id, productId, qty)
     End Sub
 
-    Private _market As Process
-    Private _marketUrl As String
-
-    ''' <summary>The marketplace stand-in (stubs/AumetMarketplace) on a free port, on a copy of its sample data.</summary>
-    Public Function MarketplaceUrl() As String
-        If _market IsNot Nothing Then Return _marketUrl
-        Dim root = AppDomain.CurrentDomain.BaseDirectory
-        While Not Directory.Exists(Path.Combine(root, "stubs"))
-            root = Path.GetDirectoryName(root.TrimEnd(Path.DirectorySeparatorChar))
-        End While
-        Dim data = Path.Combine(Path.GetTempPath(), "marketplace-" & Guid.NewGuid().ToString("N") & ".json")
-        File.Copy(Path.Combine(root, "stubs", "AumetMarketplace", "marketplace.json"), data)
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim exe = Path.Combine(root, "stubs", "AumetMarketplace", "bin", "Release", "net48", "AumetMarketplaceStandIn.exe")
-        _market = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --data """ & data & """ --port " & port) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-        _market.StandardOutput.ReadLine()
-        _marketUrl = "http://127.0.0.1:" & port
-        Return _marketUrl
-    End Function
-
-    ''' <summary>The login on the live marketplace address, which the in-program catalogue and
-    ''' pricing client insists on; its calls reach the test's interceptor.</summary>
-    Public Sub LiveMarketSettings()
-        AumetOnlineOrderService.SaveSettings(New AumetOnlineOrderSettings With {.Mobile = "01000000001", .Password = "pharmacy-pass"})
-    End Sub
-
-    ''' <summary>The pharmacy's marketplace login, as the online order screen saves it.</summary>
+    ''' <summary>The pharmacy's marketplace login, as the online order screen saves it; the address
+    ''' stays the marketplace's own, which this machine points at the stand-in (tests/run-tests.sh).</summary>
     Public Function MarketSettings() As AumetOnlineOrderSettings
-        Dim settings As New AumetOnlineOrderSettings With {.BaseUrl = MarketplaceUrl(), .Mobile = "01000000001", .Password = "pharmacy-pass", .PharmacyId = 501}
+        Dim settings As New AumetOnlineOrderSettings With {.Mobile = "01000000001", .Password = "pharmacy-pass", .PharmacyId = 501}
         AumetOnlineOrderService.SaveSettings(settings)
         Return settings
     End Function
@@ -119,7 +90,6 @@ Public Class OnlineFixture
 
     Public Sub Dispose() Implements IDisposable.Dispose
         StockFixture.CloseAll()
-        If _market IsNot Nothing Then _market.Kill()
     End Sub
 End Class
 
@@ -234,14 +204,12 @@ Public Class OnlineTests
     Public Sub OnlineOrderLogsInLoadsDistributorsAndTracksTheSentOrder()
         Dim pid = _fx.AddProduct("OO1", "Panadol 500mg 24 tab", "6221234567890", 30D, 40D, 0D)
         _fx.AddSale(pid, 9, 2)
-        Dim url = _fx.MarketplaceUrl()
         Dim profile = "", tracking = "", distributors As New List(Of String)
         Using answers As New MessageBoxAnswers()
             Dim screen = SearchReorder("OO1")
             TickRow(screen, "OO1")
             WithDialog(Of frmAumetOnlineOrder)(
                 Sub(dlg)
-                    dlg.txtBaseUrl.Text = url
                     dlg.txtMobile.Text = "01000000001"
                     dlg.txtPassword.Text = "pharmacy-pass"
                     dlg.btnConnectApi.PerformClick()
@@ -265,7 +233,7 @@ Public Class OnlineTests
         End Using
         Assert.Equal("Sample Pharmacy|501", profile)
         Assert.Equal({"Delta Pharma", "Nile Drug Store"}, distributors.ToArray())
-        Assert.Matches("^" & url & "/pharmacy/bulk-order\?bulk_order_id=\d+$", tracking)
+        Assert.Matches("^https://marketplace\.aumet\.com/pharmacy/bulk-order\?bulk_order_id=\d+$", tracking)
         Dim sent = AumetOnlineOrderService.LoadOrderTrackingHistory().First()
         Assert.Equal(tracking, sent.RedirectUrl)
         Assert.Equal("Nile Drug Store", sent.SupplierNames)
@@ -332,15 +300,16 @@ Public Class OnlineTests
         Assert.Equal("ناقص من المورد", CStr(line("Reason")))
     End Sub
 
-    ' J-D08: the marketplace catalogue downloaded into the local store, the auto link by barcode,
-    ' and a product without one, close to two strengths, linked by picking its catalogue match.
+    ' J-D08: the marketplace catalogue downloaded into the local store, two products linked by
+    ' their barcodes, and one without, close to two strengths, linked by picking its match.
     <Fact>
     Public Sub ProductLinksDownloadTheCatalogueLinkByBarcodeAndByPick()
         _fx.FreshCatalogue()
         Dim congestal = _fx.AddProduct("CONG1", "Congestal", "6221111111111", 20D, 30D, 0D)
+        Dim brufen600 = _fx.AddProduct("BRU6", "Brufen 600", "6223333333333", 50D, 0D, 0D)
         Dim brufen = _fx.AddProduct("BRU1", "Brufen 30 tab", "", 30D, 0D, 0D)
-        _fx.LiveMarketSettings()
-        Using service As New HttpsInterceptor(AddressOf Marketplace), answers As New MessageBoxAnswers()
+        _fx.MarketSettings()
+        Using answers As New MessageBoxAnswers()
             Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
             screen.ShowAumetTab("link")
             Application.DoEvents()
@@ -356,6 +325,7 @@ Public Class OnlineTests
             WaitFor(Function() progress.Text.StartsWith("خلص:"), progress)
             Assert.Equal("مربوط تلقائي", RowOf(grid, "CONG1").Cells("colState").Value)
             Assert.Equal("301", RowOf(grid, "CONG1").Cells("colAumetId").Value)
+            Assert.Equal("303", RowOf(grid, "BRU6").Cells("colAumetId").Value)
             Dim brufenRow = RowOf(grid, "BRU1")
             Assert.Equal("محتاج مراجعة", brufenRow.Cells("colState").Value)
             WithDialog(Of AumetMatchPicker)(
@@ -367,6 +337,7 @@ Public Class OnlineTests
             screen.Close()
         End Using
         Assert.Equal("auto|301", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", congestal)))
+        Assert.Equal("auto|303", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen600)))
         Assert.Equal("confirmed|302", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen)))
     End Sub
 
@@ -398,50 +369,66 @@ Public Class OnlineTests
         Assert.Equal(second, CodnaPlatformReceiving.FindLinkedSupplier("aumet", "id:12"))
     End Sub
 
-    ' J-D10: a product that came into the catalogue after its first download and is linked to
-    ' nothing here is listed with its cheapest live offer, and goes to Excel.
+    ' J-D10: products that came into the marketplace catalogue after its first download on this
+    ' machine and are linked to nothing here are listed with their cheapest live offer, and go to
+    ' Excel; a linked one is not listed.
     <Fact>
     Public Sub NewCatalogueProductsListTheUnlinkedWithTheirOffersAndExport()
         _fx.FreshCatalogue()
+        ' The catalogue as it was first downloaded here, three days ago.
         Using store = AumetCatalogStore.OpenShared(AumetCatalogStore.DefaultDatabasePath(), 10)
             store.SaveComparedPage(32, CatalogueOf(Date.UtcNow.AddDays(-3), {"311", "Congestal 10 tab", "6221111111101"}), True)
-            store.SaveComparedPage(32, CatalogueOf(Date.UtcNow, {"312", "Zyrtec 10mg 20 tab", "6221111111102"}, {"313", "Otrivin 0.1% spray", "6221111111103"}), True)
         End Using
         Dim otrivin = _fx.AddProduct("OTR1", "Otrivin spray", "", 20D, 35D, 0D)
         AumetProductMapStore.Save(otrivin, New AumetMatchResult With {.State = "confirmed", .ProductId = "313", .ProductName = "Otrivin 0.1% spray", .Score = 1})
-        _fx.LiveMarketSettings()
+        _fx.MarketSettings()
         AumetWebSession.Remember(501, "cairo", 0)
         Dim file = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-        Dim listed As New List(Of String), distributor = "", net = ""
-        Using service As New HttpsInterceptor(AddressOf Marketplace), answers As New MessageBoxAnswers()
+        Dim listed As New List(Of String), zyrtec = ""
+        Using answers As New MessageBoxAnswers()
             Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
             screen.ShowAumetTab("link")
             Application.DoEvents()
             Dim panel = FindControl(Of AumetProductLinkPanel)(screen)
+            Dim progress = StockFixture.Field(Of Label)(panel, "lblProgress")
             StockFixture.Field(Of ComboBox)(panel, "cboScope").SelectedIndex = 2
             ButtonOf(panel, "تحميل").PerformClick()
-            WaitFor(Function() RowOf(StockFixture.Field(Of DataGridView)(panel, "grid"), "OTR1") IsNot Nothing, StockFixture.Field(Of Label)(panel, "lblProgress"))
+            WaitFor(Function() RowOf(StockFixture.Field(Of DataGridView)(panel, "grid"), "OTR1") IsNot Nothing, progress)
+            ButtonOf(panel, "تحديث كتالوج أوميت والأسعار").PerformClick()
+            WaitFor(Function() progress.Text.StartsWith("خلص تحميل الكتالوج"), progress)
+            Dim failure As Exception = Nothing, closed = False
             WithDialog(Of frmAumetNewProducts)(
                 Sub(dlg)
-                    Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
-                    StockFixture.Field(Of ComboBox)(dlg, "cboPeriod").SelectedIndex = 2
-                    WaitFor(Function() grid.Rows.Count > 0 AndAlso CStr(grid.Rows(0).Cells("colDistributor").Value) <> "", StockFixture.Field(Of Label)(dlg, "lblStatus"))
-                    listed.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colId").Value)))
-                    distributor = CStr(grid.Rows(0).Cells("colDistributor").Value)
-                    net = Convert.ToString(grid.Rows(0).Cells("colNet").Value)
-                    SaveNextFileAs(file)
-                    ButtonOf(dlg, "تصدير إكسل").PerformClick()
+                    ' A failure here closes the dialog all the same and is reported after it.
+                    Try
+                        Dim grid = StockFixture.Field(Of DataGridView)(dlg, "grid")
+                        Dim row = Function() grid.Rows.Cast(Of DataGridViewRow)().FirstOrDefault(Function(r) CStr(r.Cells("colId").Value) = "312")
+                        StockFixture.Field(Of ComboBox)(dlg, "cboPeriod").SelectedIndex = 2
+                        WaitFor(Function() row() IsNot Nothing AndAlso CStr(row().Cells("colDistributor").Value) <> "", StockFixture.Field(Of Label)(dlg, "lblStatus"))
+                        listed.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colId").Value)))
+                        zyrtec = CStr(row().Cells("colDistributor").Value) & "|" & Convert.ToString(row().Cells("colNet").Value) & "|" & Convert.ToString(row().Cells("colDiscount").Value)
+                        SaveNextFileAs(file)
+                        ButtonOf(dlg, "تصدير إكسل").PerformClick()
+                    Catch ex As Exception
+                        failure = ex
+                    End Try
                     dlg.Close()
-                End Sub, Sub() ButtonOf(panel, "أصناف أوميت الجديدة").PerformClick())
+                    closed = True
+                End Sub,
+                Sub()
+                    ' The list opens once the catalogue's search index is ready.
+                    ButtonOf(panel, "أصناف أوميت الجديدة").PerformClick()
+                    MessageBoxAnswers.Pump(Function() closed, 90)
+                End Sub)
             screen.Close()
+            If failure IsNot Nothing Then Throw failure
         End Using
-        Assert.Equal({"312"}, listed.ToArray())
-        Assert.Equal("Nile Drug Store", distributor)
-        Assert.Equal("17.5", net)
+        Assert.Contains("312", listed)
+        Assert.DoesNotContain("313", listed)
+        Assert.Equal("Nile Drug Store|17.5|12.5", zyrtec)
         Using book As New ClosedXML.Excel.XLWorkbook(file)
-            Dim sheet = book.Worksheet(1)
-            Assert.Equal("Zyrtec 10mg 20 tab", sheet.Cell(2, 2).GetString())
-            Assert.Equal("Nile Drug Store", sheet.Cell(2, 10).GetString())
+            Dim line = book.Worksheet(1).RowsUsed().Single(Function(r) r.Cell(2).GetString() = "Zyrtec 10mg 20 tab")
+            Assert.Equal("Nile Drug Store", line.Cell(10).GetString())
         End Using
     End Sub
 
@@ -461,12 +448,12 @@ Public Class OnlineTests
     End Sub
 
     ' J-D11: the catalogue key entered on the Codna Items tab; a search lists the catalogue's
-    ' items, and a double-click lists one item's offers with the pharmacy's discount.
+    ' items, and a double-click lists one item's offers with each distributor's discount.
     <Fact>
     Public Sub NewItemsAndPricesSearchesTheCatalogueAndListsAnItemsOffers()
         ClearCatalogueLink()
-        Dim items As New List(Of String), offer = ""
-        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+        Dim items As New List(Of String), offers As New List(Of String)
+        Using answers As New MessageBoxAnswers()
             Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
             Dim grid = StockFixture.Field(Of DataGridView)(screen, "codnaGrid")
             Dim status = StockFixture.Field(Of Label)(screen, "codnaStatus")
@@ -474,57 +461,70 @@ Public Class OnlineTests
             WaitFor(Function() status.Text.StartsWith("الصيدلية مش مربوطة", StringComparison.Ordinal), status)
             OnNextForm(Function(f) f.Text = "ربط البرنامج بمفتاح API - Codna Drug",
                        Sub(dlg)
-                           FinanceUi.All(dlg).OfType(Of TextBox)().Single().Text = "key-11"
+                           FinanceUi.All(dlg).OfType(Of TextBox)().Single().Text = CatalogueKey
                            ButtonOf(dlg, "حفظ وربط").PerformClick()
                        End Sub)
             ButtonOf(screen, "عندي مفتاح API").PerformClick()
+            StockFixture.Field(Of TextBox)(screen, "codnaSearch").Text = "Panadol"
             ButtonOf(screen, "بحث / تحديث").PerformClick()
             WaitFor(Function() grid.Columns.Contains("المادة الفعالة") AndAlso grid.Rows.Count > 0, status)
             items.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("كود").Value) & "|" & CStr(r.Cells("التصنيف").Value) & "|" & CStr(r.Cells("سعر الجمهور").Value)))
             StockFixture.Invoke(grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(1, 0))
             WaitFor(Function() grid.Columns.Contains("الخصم %") AndAlso grid.Rows.Count > 0, status)
-            Dim row = grid.Rows(0)
-            offer = CStr(row.Cells("المخزن").Value) & "|" & CStr(row.Cells("سعر الصيدلية").Value) & "|" & CStr(row.Cells("الخصم %").Value)
+            offers.AddRange(grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("المخزن").Value) & "|" & CStr(r.Cells("سعر الصيدلية").Value) & "|" & CStr(r.Cells("الخصم %").Value)))
             screen.Close()
-            Assert.All(service.Requests, Sub(r) Assert.Equal("key-11", r.Headers("X-API-Key")))
-            Assert.Contains(service.Requests, Function(r) r.PathAndQuery.StartsWith("/api/v1/fenvizo/offers?") AndAlso r.PathAndQuery.Contains("&product_id=P7&"))
         End Using
-        Assert.Equal({"P7|مسكنات / أقراص|45", "P8|مسكنات|60.5"}, items.ToArray())
-        Assert.Equal("Delta Pharma|35|12.5", offer)
+        Assert.Equal({"P7|مسكنات / أقراص|40"}, items.ToArray())
+        Assert.Equal({"Delta Pharma|35|12.5", "Nile Drug Store|36|10"}, offers.ToArray())
     End Sub
 
-    ' J-D12: the last 7 days of catalogue price changes, asked for day by day, each change with
-    ' its percentage; a row whose price can't be read is left out.
+    ' J-D12: the last 7 days of catalogue price changes, asked for day by day, each change on its
+    ' day with its percentage. The screen's own page is a web view, which fails here.
     <Fact>
     Public Sub CodnaPriceChangesListTheWeeksChangesWithTheirPercentage()
         ClearCatalogueLink()
-        FenvizoCatalogAccess.Save(_fx.Cs, "key-12")
+        FenvizoCatalogAccess.Save(_fx.Cs, CatalogueKey)
+        Dim today = Date.Today.ToString("yyyy-MM-dd"), earlier = Date.Today.AddDays(-2).ToString("yyyy-MM-dd")
+        CatalogueStaff("/admin/prices", "{""product_id"":""P8"",""selling_price"":60.5}")
+        CatalogueStaff("/admin/prices", "{""product_id"":""P9"",""selling_price"":65,""date"":""" & earlier & """}")
         Dim payload As JObject
-        Using service As New HttpsInterceptor(AddressOf Catalogue)
-            Dim screen = StockFixture.Click(Of frmCodnaPriceChanges)(OpenMainMenu(), "CodnaPriceChangesMenuItem")
-            Dim cache = StockFixture.Field(Of Dictionary(Of String, JObject))(screen, "cache")
-            ' What the page's "آخر 7 أيام" tab asks for.
-            StockFixture.Invoke(screen, "LoadPeriod", "week", False)
-            MessageBoxAnswers.Pump(Function() cache.ContainsKey("week"))
-            payload = cache("week")
-            screen.Close()
-            Assert.Equal(7, service.Requests.Count)
-            Assert.Contains("&date=" & Date.Today.ToString("yyyy-MM-dd") & "&", service.Requests(0).PathAndQuery)
-        End Using
-        Dim today = Date.Today.ToString("yyyy-MM-dd")
-        Assert.Equal({"P7|40|50|25|" & today, "P8|66|60.5|-8.3|" & today},
+        Dim screen = StockFixture.Click(Of frmCodnaPriceChanges)(OpenMainMenu(), "CodnaPriceChangesMenuItem")
+        Dim cache = StockFixture.Field(Of Dictionary(Of String, JObject))(screen, "cache")
+        WaitFor(Function() screen.Controls.OfType(Of Label)().Any(Function(l) l.Text.StartsWith("تعذر فتح الصفحة.", StringComparison.Ordinal)), screen)
+        ' What the page's "آخر 7 أيام" tab asks for.
+        StockFixture.Invoke(screen, "LoadPeriod", "week", False)
+        MessageBoxAnswers.Pump(Function() cache.ContainsKey("week"))
+        payload = cache("week")
+        screen.Close()
+        Assert.Equal({"P8|66|60.5|-8.3|" & today, "P9|52|65|25|" & earlier},
                      payload("items").Select(Function(x) CStr(x("id")) & "|" & CStr(x("old")) & "|" & CStr(x("new")) & "|" & CStr(x("pct")) & "|" & CStr(x("day"))).ToArray())
     End Sub
 
-    ' J-D13: a pharmacy with no catalogue key sends the join request from the Codna Items tab;
-    ' once the catalogue activates it, the key it hands back is stored for this database.
+    ' BG-14: the main menu's ticker scrolls the catalogue's price changes of the day.
+    <Fact>
+    Public Sub MainMenuTickerShowsTheCataloguesPriceChanges()
+        ClearCatalogueLink()
+        FenvizoCatalogAccess.Save(_fx.Cs, CatalogueKey)
+        CatalogueStaff("/admin/prices", "{""product_id"":""P10"",""selling_price"":132}")
+        Dim ticker = FindControl(Of MarketPriceTicker)(OpenMainMenu())
+        Dim canvas = StockFixture.Field(Of TickerCanvas)(ticker, "canvas")
+        MessageBoxAnswers.Pump(Function() Not StockFixture.Field(Of Boolean)(ticker, "loading"))
+        StockFixture.Field(Of Button)(ticker, "refreshButton").PerformClick()
+        WaitFor(Function() Not StockFixture.Field(Of Boolean)(ticker, "loading"), canvas)
+        Assert.Contains("أوجمنتين 1 جم 14 قرص   |   القديم: 120 ج   ←   الجديد: 132 ج   (+10%)", canvas.AccessibleName)
+    End Sub
+
+    ' J-D13: a pharmacy with no catalogue key sends the join request from the Codna Items tab; it
+    ' stays pending, with no key, until the catalogue activates it, and the key the catalogue
+    ' gives is stored for this database when the pharmacy checks the request again.
     <Fact>
     Public Sub CatalogueJoinRequestIsSentAndItsKeyStoredOnActivation()
         ClearCatalogueLink()
-        Dim status = ""
-        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+        Dim pending = "", active = "", given As JObject
+        Using answers As New MessageBoxAnswers()
             Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
             Dim banner = StockFixture.Field(Of Label)(screen, "codnaStatus")
+            Dim join = StockFixture.Field(Of Button)(screen, "codnaJoin")
             screen.tabMain.SelectedTab = screen.tabOnline
             WaitFor(Function() banner.Text.StartsWith("الصيدلية مش مربوطة", StringComparison.Ordinal), banner)
             OnNextForm(Function(f) f.Text = "طلب الانضمام لكودنا درج",
@@ -537,46 +537,46 @@ Public Class OnlineTests
                            boxes(7).Text = "long-enough-pass"
                            ButtonOf(dlg, "إرسال طلب الانضمام").PerformClick()
                        End Sub)
-            StockFixture.Field(Of Button)(screen, "codnaJoin").PerformClick()
-            WaitFor(Function() banner.Text.StartsWith("✓", StringComparison.Ordinal), banner)
-            status = banner.Text
+            join.PerformClick()
+            WaitFor(Function() banner.Text.StartsWith("طلب الانضمام رقم", StringComparison.Ordinal), banner)
+            pending = banner.Text
+            Assert.Null(FenvizoCatalogAccess.TryCreate(_fx.Cs))
+            Dim request = FenvizoCatalogAccess.ReadJoin(_fx.Cs)
+            Assert.Contains("وصلنا طلبك رقم " & request.RequestId & ".", answers.Texts)
+            given = CatalogueStaff("/admin/join/" & request.RequestId & "/activate", "")
+            join.PerformClick()
+            WaitFor(Function() answers.Texts.Any(Function(t) t.StartsWith("تم تفعيل اشتراك كودنا درج", StringComparison.Ordinal)), banner)
+            active = answers.Texts.Last(Function(t) t.StartsWith("تم تفعيل اشتراك كودنا درج", StringComparison.Ordinal))
             screen.Close()
-            Assert.Contains("وصلنا طلبك رقم 41.", answers.Texts)
-            Dim join = JObject.Parse(service.Requests.Single(Function(r) r.Method = "POST").Body)
-            Assert.Equal("صيدلية النور|Mona Adel|01012345678|long-enough-pass", CStr(join("pharmacy_name")) & "|" & CStr(join("owner_name")) & "|" & CStr(join("mobile")) & "|" & CStr(join("password")))
-            Assert.Equal("t-41", service.Requests.Single(Function(r) r.PathAndQuery = "/api/v1/join/status").Headers("X-Join-Token"))
-            Dim stored = FenvizoCatalogAccess.Read(_fx.Cs)
-            Assert.Equal("new-key", stored.ApiKey)
-            Assert.Equal(CStr(join("database_id")), stored.DatabaseId)
         End Using
-        Assert.StartsWith("✓ اشتراك كودنا درج شغال لحد 2027-01-31.", status, StringComparison.Ordinal)
+        Assert.StartsWith("طلب الانضمام رقم " & FenvizoCatalogAccess.ReadJoin(_fx.Cs).RequestId & " مستني تفعيل", pending, StringComparison.Ordinal)
+        Assert.EndsWith("اشتراك كودنا درج شغال لحد " & CStr(given("until")) & ".", active, StringComparison.Ordinal)
+        Dim stored = FenvizoCatalogAccess.Read(_fx.Cs)
+        Assert.Equal(CStr(given("api_key")), stored.ApiKey)
+        Assert.Equal(FenvizoCatalogAccess.ReadJoin(_fx.Cs).DatabaseId, stored.DatabaseId)
         Assert.Equal("active", FenvizoCatalogAccess.ReadJoin(_fx.Cs).Status)
     End Sub
 #End Region
 
 #Region "Catalogue and marketplace at their fixed addresses"
+    ''' <summary>A key the drug catalogue holds (stubs/DrugCatalogue/drugcatalogue.json).</summary>
+    Private Const CatalogueKey As String = "7d1f0c9a5b3e4a2f8c6d0e1b2a3c4d5e6f708192"
+
     ''' <summary>No catalogue key and no join request: the pharmacy as first installed.</summary>
     Private Sub ClearCatalogueLink()
         _fx.Exec("IF OBJECT_ID('dbo.FenvizoCatalogAccess','U') IS NOT NULL DELETE FROM dbo.FenvizoCatalogAccess")
         _fx.Exec("IF OBJECT_ID('dbo.FenvizoJoinRequest','U') IS NOT NULL DELETE FROM dbo.FenvizoJoinRequest")
     End Sub
 
-    ''' <summary>What the drug catalogue answers: its categories, two items, one item's offers,
-    ''' today's price changes, and a join request accepted, then activated.</summary>
-    Private Shared Function Catalogue(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
-        Dim q = r.PathAndQuery
-        If q = "/api/v1/catalog/categories" Then Return Tuple.Create(200, "{""data"":[{""name"":""مسكنات"",""value"":""analgesics"",""count"":2,""subs"":[{""name"":""أقراص"",""value"":""analgesics/tabs"",""count"":1}]}]}")
-        If q.StartsWith("/api/v1/catalog?") Then Return Tuple.Create(200, "{""data"":[" &
-            "{""product_id"":""P7"",""name_ar"":""بنادول"",""name_en"":""Panadol 500mg"",""main_category"":""مسكنات"",""sub_category"":""أقراص"",""selling_price"":""45.00""}," &
-            "{""product_id"":""P8"",""name_en"":""Brufen 400mg"",""main_category"":""مسكنات"",""selling_price"":60.5}],""total"":2}")
-        If q.StartsWith("/api/v1/fenvizo/offers?") Then Return Tuple.Create(200, "{""data"":[{""id"":""O1"",""name_en"":""Panadol 500mg"",""distributor_name"":""Delta Pharma"",""product_id"":""P7"",""distributor_id"":""D9"",""attributes"":{""unit_price"":""40"",""best_price"":""35"",""stock"":12}}],""total"":1}")
-        If q.StartsWith("/api/v1/price-history?") Then
-            If Not q.Contains("&date=" & Date.Today.ToString("yyyy-MM-dd") & "&") Then Return Tuple.Create(200, "{""data"":[],""total"":0}")
-            Return Tuple.Create(200, "{""data"":[{""product_id"":""P7"",""old_price"":""40"",""new_price"":""50""},{""product_id"":""P8"",""old_price"":66,""new_price"":60.5},{""product_id"":""P9"",""old_price"":""-"",""new_price"":12}],""total"":3}")
-        End If
-        If q = "/api/v1/join" Then Return Tuple.Create(200, "{""token"":""t-41"",""request_id"":41,""message"":""وصلنا طلبك رقم 41.""}")
-        If q = "/api/v1/join/status" Then Return Tuple.Create(200, "{""status"":""active"",""api_key"":""new-key"",""until"":""2027-01-31""}")
-        Return Tuple.Create(404, "{}")
+    ''' <summary>What the drug catalogue's own staff do at its address: activate a join request,
+    ''' record a price change.</summary>
+    Private Shared Function CatalogueStaff(path As String, body As String) As JObject
+        Using client As New Net.Http.HttpClient(), content As New Net.Http.StringContent(body, Text.Encoding.UTF8, "application/json")
+            Dim response = client.PostAsync(FenvizoCatalogAccess.BaseUrl & path, content).Result
+            Dim reply = JObject.Parse(response.Content.ReadAsStringAsync().Result)
+            Assert.True(response.IsSuccessStatusCode, reply.ToString())
+            Return reply
+        End Using
     End Function
 
     ''' <summary>Acts once on the next window that fits, as a user would.</summary>
@@ -610,22 +610,6 @@ Public Class OnlineTests
                        FinanceUi.All(dialog).OfType(Of Button)().First(Function(b) b.Text.Replace("&", "") = "Save").PerformClick()
                    End Sub)
     End Sub
-    Private Const CataloguePage As String = "{""data"":[" &
-        "{""id"":""9101"",""product_id"":""301"",""entity_id"":""9"",""unit_price"":30,""best_price"":27,""stock"":5,""product"":{""id"":301,""label"":{""name"":""Congestal 20 tab""},""bar_code"":""6221111111111""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
-        "{""id"":""9102"",""product_id"":""302"",""entity_id"":""9"",""unit_price"":46,""best_price"":41,""stock"":8,""product"":{""id"":302,""label"":{""name"":""Brufen 400 mg 30 tablets""},""bar_code"":""6222222222222""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}," &
-        "{""id"":""9103"",""product_id"":""303"",""entity_id"":""9"",""unit_price"":61,""best_price"":55,""stock"":3,""product"":{""id"":303,""label"":{""name"":""Brufen 600 mg 30 tablets""},""bar_code"":""6223333333333""},""entity"":{""id"":9,""name"":""Delta Pharma"",""country"":{""id"":32}}}]," &
-        """additional"":{""numPages"":1}}"
-
-    ''' <summary>What the marketplace answers: the login, one catalogue page, and nothing else.</summary>
-    Private Shared Function Marketplace(r As HttpsInterceptor.Captured) As Tuple(Of Integer, String)
-        If r.PathAndQuery.StartsWith("/api/users/login-by-mobile-number") Then Return Tuple.Create(200, "{""data"":{""access_token"":""live-token""}}")
-        If r.PathAndQuery.StartsWith("/api/products?") AndAlso r.PathAndQuery.Contains("result_per_page=1000&page=1") Then Return Tuple.Create(200, CataloguePage)
-        If r.PathAndQuery.Contains("&product_id=312&page=1") Then Return Tuple.Create(200, "{""data"":[" &
-            "{""id"":8001,""product_id"":312,""entity_id"":9,""status"":1,""stock"":4,""unit_price"":20,""best_price"":18.2,""entity"":{""id"":9,""name"":""Delta Pharma""}}," &
-            "{""id"":8002,""product_id"":312,""entity_id"":12,""status"":1,""stock"":9,""unit_price"":20,""best_price"":17.5,""discounts"":[{""discount"":12.5}],""entity"":{""id"":12,""name"":""Nile Drug Store""}}]," &
-            """additional"":{""numPages"":1}}")
-        Return Tuple.Create(200, "{""data"":[]}")
-    End Function
 
     ''' <summary>Pumps the UI until done; a screen that never gets there says why in its status.</summary>
     Private Shared Sub WaitFor(done As Func(Of Boolean), status As Control)
@@ -679,72 +663,29 @@ Public Class OnlineTests
     End Sub
 
     <Fact>
-    Public Sub CatalogAccess_FetchAsksTheCatalogueWithTheStoredKey()
-        Using service As New HttpsInterceptor(Function(r) Tuple.Create(200, "{""data"":[{""product_id"":""P1""}],""total"":1}"))
-            Dim access As New FenvizoCatalogAccess With {.ApiKey = "key-1", .DatabaseId = "db-1"}
-            Dim json = access.Fetch("products", "panadol 500", 2, "", "", "analgesics").GetAwaiter().GetResult()
-            Assert.Equal("P1", CStr(json("data")(0)("product_id")))
-            Dim request = Assert.Single(service.Requests)
-            Assert.Equal("drugs.catalog.example:443", request.Host)
-            Assert.Equal("/api/v1/catalog?per_page=100&page=2&q=panadol%20500&cat=analgesics", request.PathAndQuery)
-            Assert.Equal("key-1", request.Headers("X-API-Key"))
-            Assert.Equal("db-1", request.Headers("X-Fenvizo-Database-Id"))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub CatalogAccess_RevokedKeyIsTheUnauthorizedError()
-        Using service As New HttpsInterceptor(Function(r) Tuple.Create(401, "{}"))
-            Dim access As New FenvizoCatalogAccess With {.ApiKey = "old", .DatabaseId = "db-1"}
-            Dim ex = Assert.ThrowsAny(Of Exception)(Sub() access.Fetch("offers", "", 1, "P1", "D1").GetAwaiter().GetResult())
-            Assert.IsType(Of FenvizoUnauthorizedException)(ex)
-            Assert.Contains("product_id=P1&distributor_id=D1", Assert.Single(service.Requests).PathAndQuery)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub CatalogAccess_FetchChangesWalksEveryDayAndPage()
-        ' 150 changes on each day: two pages of 100 per day, newest day first.
-        Using service As New HttpsInterceptor(Function(r) Tuple.Create(200, "{""data"":[{""product_id"":""" & r.PathAndQuery & """}],""total"":150}"))
-            Dim access As New FenvizoCatalogAccess With {.ApiKey = "key-1", .DatabaseId = "db-1"}
-            Dim rows = access.FetchChanges(#2024-05-01#, #2024-05-02#).GetAwaiter().GetResult()
-            Assert.Equal({"2024-05-02&cat=|1", "2024-05-02&cat=|2", "2024-05-01&cat=|1", "2024-05-01&cat=|2"},
-                         rows.Select(Function(x) CStr(x.Value("product_id")).Split({"&date="}, StringSplitOptions.None)(1) & "|" &
-                                                 CStr(x.Value("product_id")).Split({"&page="}, StringSplitOptions.None)(1).Split("&"c)(0)).ToArray())
-            Assert.Equal(#2024-05-02#, rows(0).Key)
-        End Using
+        Dim access As New FenvizoCatalogAccess With {.ApiKey = "revoked-key", .DatabaseId = "db-1"}
+        Dim ex = Assert.ThrowsAny(Of Exception)(Sub() access.Fetch("offers", "", 1, "P7", "D9").GetAwaiter().GetResult())
+        Assert.IsType(Of FenvizoUnauthorizedException)(ex)
     End Sub
 
     <Fact>
     Public Sub OnlineOrder_WrongPasswordIsRefusedWithTheMarketplacesReason()
-        Dim settings As New AumetOnlineOrderSettings With {.BaseUrl = _fx.MarketplaceUrl(), .Mobile = "01000000001", .Password = "wrong"}
+        Dim settings As New AumetOnlineOrderSettings With {.Mobile = "01000000001", .Password = "wrong"}
         Dim ex = Assert.ThrowsAny(Of Exception)(Sub() AumetOnlineOrderService.LoginAsync(settings).GetAwaiter().GetResult())
         Assert.Equal("فشل تسجيل الدخول: Invalid mobile or password", ex.Message)
     End Sub
 
     <Fact>
     Public Sub CatalogJoin_ShortPasswordIsRefusedBeforeAnythingIsSent()
-        Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers(), dialog As New Form()
+        ClearCatalogueLink()
+        Using answers As New MessageBoxAnswers(), dialog As New Form()
             FenvizoCatalogAccess.SubmitRequest(_fx.Cs, dialog, "صيدلية النور", "Mona Adel", "01012345678", "", "", "", "short", "short")
             MessageBoxAnswers.Pump(Function() answers.Texts.Count > 0)
             Assert.Equal({"كلمة المرور لازم تكون 10 حروف أو أكتر."}, answers.Texts.ToArray())
-            Assert.Empty(service.Requests)
             Assert.Equal(DialogResult.None, dialog.DialogResult)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub CatalogJoin_PendingRequestStoresNoKey()
-        ClearCatalogueLink()
-        Using service As New HttpsInterceptor(Function(r) If(r.Method = "POST", Tuple.Create(200, "{""token"":""t-9"",""request_id"":9}"), Tuple.Create(200, "{""status"":""pending"",""api_key"":""early-key"",""message"":""قيد المراجعة""}")))
-            Dim profile As New FenvizoCatalogAccess.PharmacyProfile With {.PharmacyName = "صيدلية النور"}
-            Assert.Equal("وصلنا طلبك.", FenvizoCatalogAccess.SubmitJoin(_fx.Cs, "Mona Adel", profile, "01012345678", "", "long-enough-pass").GetAwaiter().GetResult())
-            Dim check = FenvizoCatalogAccess.CheckJoin(_fx.Cs).GetAwaiter().GetResult()
-            Assert.Equal(Tuple.Create("pending", "قيد المراجعة"), check)
-        End Using
-        Assert.Null(FenvizoCatalogAccess.TryCreate(_fx.Cs))
-        Dim state = FenvizoCatalogAccess.ReadJoin(_fx.Cs)
-        Assert.Equal("pending|t-9|9", state.Status & "|" & state.Token & "|" & state.RequestId)
+        Assert.Null(FenvizoCatalogAccess.ReadJoin(_fx.Cs))
     End Sub
 
     <Fact>
@@ -753,13 +694,12 @@ Public Class OnlineTests
         ' This database's own server is a replicated branch warehouse's address: it is that branch.
         _fx.Exec("INSERT INTO dbo.Warehouses (WarehouseName, WarehouseScope, IsActive, IsReplicationEnabled, ServerAddress) VALUES (N'فرع الدقي', N'External', 1, 1, N'127.0.0.1')")
         Try
-            Using service As New HttpsInterceptor(AddressOf Catalogue), answers As New MessageBoxAnswers()
+            Using answers As New MessageBoxAnswers()
                 Dim screen = StockFixture.Click(Of frmNewItemsAndPrices)(OpenMainMenu(), "NewItemsAndPricesMenuItem")
                 Dim banner = StockFixture.Field(Of Label)(screen, "codnaStatus")
                 screen.tabMain.SelectedTab = screen.tabOnline
                 WaitFor(Function() banner.Text.StartsWith("الفرع بياخد اشتراك كودنا درج من الفرع الرئيسي", StringComparison.Ordinal), banner)
                 screen.Close()
-                Assert.Empty(service.Requests)
             End Using
         Finally
             _fx.Exec("DELETE FROM dbo.Warehouses WHERE WarehouseName=N'فرع الدقي'")

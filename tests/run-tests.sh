@@ -8,6 +8,8 @@ dotnet build -c Release tests/SalesandInventorySystem.Tests.vbproj -nologo -v q 
 dotnet build -c Release stubs/SqlServer/SqlServerStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
 dotnet build -c Release stubs/LammaService/LammaService.vbproj -nologo -v q -clp:NoSummary || exit 1
 dotnet build -c Release stubs/AumetMarketplace/AumetMarketplaceStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
+dotnet build -c Release stubs/DrugCatalogue/DrugCatalogueStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
+dotnet build -c Release stubs/ErpCloud/ErpCloudStandIn.vbproj -nologo -v q -clp:NoSummary || exit 1
 
 # The SQL Server stand-in, on a free loopback port with a fresh data folder; the tests find it
 # through SQL_STANDIN_PORT and reach it through the program's own settings.
@@ -27,7 +29,29 @@ if command -v cupsd >/dev/null && ! lpstat -p PDF >/dev/null 2>&1; then
   pgrep -x cupsd >/dev/null || { cupsd -f >/dev/null 2>&1 & cupspid=$!; sleep 1; }
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null && lpadmin -d PDF
 fi
-trap 'kill $sqlpid $branchpid ${cupspid:-} 2>/dev/null; rm -rf "$sqldata"' EXIT
+# The online services, reached as a user's run reaches them (README, "Stand-ins"), on copies of their
+# sample data: the marketplace and the drug catalogue at the addresses the program fixes, on port 443
+# of the loopback addresses the hosts file gives their names (one already answering there is used as
+# it is), and the ERP cloud platform on a free port of localhost (ERP_CLOUD_PORT); each certificate
+# is trusted in Mono's machine store, since each test class runs with a HOME of its own.
+cp stubs/AumetMarketplace/marketplace.json stubs/DrugCatalogue/drugcatalogue.json stubs/ErpCloud/erpcloud.json "$sqldata"/
+export ERP_CLOUD_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 &
+online=($!)
+if ! (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null; then
+  dotnet stubs/AumetMarketplace/bin/Release/net10.0/AumetMarketplaceStandIn.dll --data "$sqldata/marketplace.json" --https-address 127.0.0.3 --cert-out "$sqldata/marketplace.pem" \
+    --port "$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')" >"$sqldata/marketplace.log" 2>&1 &
+  online+=($!)
+fi
+if ! (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null; then
+  dotnet stubs/DrugCatalogue/bin/Release/net10.0/DrugCatalogueStandIn.dll --data "$sqldata/drugcatalogue.json" --address 127.0.0.4 --cert-out "$sqldata/drugcatalogue.pem" >"$sqldata/drugcatalogue.log" 2>&1 &
+  online+=($!)
+fi
+trap 'kill $sqlpid $branchpid ${cupspid:-} ${online[*]} 2>/dev/null; rm -rf "$sqldata"' EXIT
+for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null && break; sleep 0.2; done
+for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example"; do grep -qx "$host" /etc/hosts || printf '\n%s\n' "$host" >>/etc/hosts; done
+mkdir -p /usr/share/.mono/new-certs/Trust
+for pem in "$sqldata"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48
