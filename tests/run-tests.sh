@@ -49,7 +49,9 @@ if ! (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null; then
 fi
 trap 'kill $sqlpid $branchpid ${cupspid:-} ${online[*]} 2>/dev/null; rm -rf "$sqldata"' EXIT
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null && break; sleep 0.2; done
-for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example"; do grep -qx "$host" /etc/hosts || printf '\n%s\n' "$host" >>/etc/hosts; done
+for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example"; do
+  grep -qx "$host" /etc/hosts || { [ -z "$(tail -c1 /etc/hosts)" ] || echo >>/etc/hosts; echo "$host" >>/etc/hosts; }
+done
 mkdir -p /usr/share/.mono/new-certs/Trust
 for pem in "$sqldata"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
