@@ -485,8 +485,7 @@ Public Class OnlineTests
         ClearCatalogueLink()
         FenvizoCatalogAccess.Save(_fx.Cs, CatalogueKey)
         Dim today = Date.Today.ToString("yyyy-MM-dd"), earlier = Date.Today.AddDays(-2).ToString("yyyy-MM-dd")
-        CatalogueStaff("/admin/prices", "{""product_id"":""P8"",""selling_price"":60.5}")
-        CatalogueStaff("/admin/prices", "{""product_id"":""P9"",""selling_price"":65,""date"":""" & earlier & """}")
+        Dim fall = PriceChange("P8", 30D, ""), rise = PriceChange("P9", 90D, earlier)
         Dim payload As JObject
         Dim screen = StockFixture.Click(Of frmCodnaPriceChanges)(OpenMainMenu(), "CodnaPriceChangesMenuItem")
         Dim cache = StockFixture.Field(Of Dictionary(Of String, JObject))(screen, "cache")
@@ -496,8 +495,10 @@ Public Class OnlineTests
         MessageBoxAnswers.Pump(Function() cache.ContainsKey("week"))
         payload = cache("week")
         screen.Close()
-        Assert.Equal({"P8|66|60.5|-8.3|" & today, "P9|52|65|25|" & earlier},
-                     payload("items").Select(Function(x) CStr(x("id")) & "|" & CStr(x("old")) & "|" & CStr(x("new")) & "|" & CStr(x("pct")) & "|" & CStr(x("day"))).ToArray())
+        Dim listed = payload("items").Select(Function(x) CStr(x("id")) & "|" & CStr(x("old")) & "|" & CStr(x("new")) & "|" & CStr(x("pct")) & "|" & CStr(x("day"))).ToList()
+        Assert.Contains("P8|" & fall & "|" & today, listed)
+        Assert.Contains("P9|" & rise & "|" & earlier, listed)
+        Assert.True(listed.IndexOf("P8|" & fall & "|" & today) < listed.IndexOf("P9|" & rise & "|" & earlier), "newest day first")
     End Sub
 
     ' BG-14: the main menu's ticker scrolls the catalogue's price changes of the day.
@@ -505,13 +506,14 @@ Public Class OnlineTests
     Public Sub MainMenuTickerShowsTheCataloguesPriceChanges()
         ClearCatalogueLink()
         FenvizoCatalogAccess.Save(_fx.Cs, CatalogueKey)
-        CatalogueStaff("/admin/prices", "{""product_id"":""P10"",""selling_price"":132}")
+        Dim change = CatalogueStaff("/admin/prices", "{""product_id"":""P10"",""selling_price"":" & (110 + New Random().Next(1000) / 100D).ToString(Globalization.CultureInfo.InvariantCulture) & "}")
         Dim ticker = FindControl(Of MarketPriceTicker)(OpenMainMenu())
         Dim canvas = StockFixture.Field(Of TickerCanvas)(ticker, "canvas")
         MessageBoxAnswers.Pump(Function() Not StockFixture.Field(Of Boolean)(ticker, "loading"))
         StockFixture.Field(Of Button)(ticker, "refreshButton").PerformClick()
         WaitFor(Function() Not StockFixture.Field(Of Boolean)(ticker, "loading"), canvas)
-        Assert.Contains("أوجمنتين 1 جم 14 قرص   |   القديم: 120 ج   ←   الجديد: 132 ج   (+10%)", canvas.AccessibleName)
+        Assert.Contains("أوجمنتين 1 جم 14 قرص   |   القديم: " & CDec(change("old_price")).ToString("0.##", Globalization.CultureInfo.InvariantCulture) &
+                        " ج   ←   الجديد: " & CDec(change("new_price")).ToString("0.##", Globalization.CultureInfo.InvariantCulture) & " ج", canvas.AccessibleName)
     End Sub
 
     ' J-D13: a pharmacy with no catalogue key sends the join request from the Codna Items tab; it
@@ -567,6 +569,17 @@ Public Class OnlineTests
         _fx.Exec("IF OBJECT_ID('dbo.FenvizoCatalogAccess','U') IS NOT NULL DELETE FROM dbo.FenvizoCatalogAccess")
         _fx.Exec("IF OBJECT_ID('dbo.FenvizoJoinRequest','U') IS NOT NULL DELETE FROM dbo.FenvizoJoinRequest")
     End Sub
+
+    ''' <summary>A new public price for the product, about the given one, recorded by the catalogue's staff
+    ''' on the day (today when empty); gives "old|new|percentage" as the price changes list shows them.</summary>
+    Private Shared Function PriceChange(productId As String, about As Decimal, day As String) As String
+        Dim price = about + New Random().Next(1000) / 100D
+        Dim change = CatalogueStaff("/admin/prices", "{""product_id"":""" & productId & """,""selling_price"":" & price.ToString(Globalization.CultureInfo.InvariantCulture) &
+                                    If(day = "", "", ",""date"":""" & day & """") & "}")
+        Dim before = CDec(change("old_price"))
+        Return before.ToString("0.##", Globalization.CultureInfo.InvariantCulture) & "|" & price.ToString("0.##", Globalization.CultureInfo.InvariantCulture) & "|" &
+               Math.Round((price - before) * 100D / before, 1).ToString(Globalization.CultureInfo.InvariantCulture)
+    End Function
 
     ''' <summary>What the drug catalogue's own staff do at its address: activate a join request,
     ''' record a price change.</summary>

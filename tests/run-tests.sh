@@ -29,31 +29,43 @@ if command -v cupsd >/dev/null && ! lpstat -p PDF >/dev/null 2>&1; then
   pgrep -x cupsd >/dev/null || { cupsd -f >/dev/null 2>&1 & cupspid=$!; sleep 1; }
   lpadmin -p PDF -v cups-pdf:/ -m lsb/usr/cups-pdf/CUPS-PDF_opt.ppd -E 2>/dev/null && lpadmin -d PDF
 fi
-# The online services, reached as a user's run reaches them (README, "Stand-ins"), on copies of their
-# sample data: the marketplace and the drug catalogue at the addresses the program fixes, on port 443
-# of the loopback addresses the hosts file gives their names (one already answering there is used as
-# it is), and the ERP cloud platform on a free port of localhost (ERP_CLOUD_PORT); each certificate
-# is trusted in Mono's machine store, since each test class runs with a HOME of its own.
-cp stubs/AumetMarketplace/marketplace.json stubs/DrugCatalogue/drugcatalogue.json stubs/ErpCloud/erpcloud.json "$sqldata"/
-export ERP_CLOUD_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
-dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 &
-online=($!)
-if ! (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null; then
-  dotnet stubs/AumetMarketplace/bin/Release/net10.0/AumetMarketplaceStandIn.dll --data "$sqldata/marketplace.json" --https-address 127.0.0.3 --cert-out "$sqldata/marketplace.pem" \
-    --port "$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')" >"$sqldata/marketplace.log" 2>&1 &
-  online+=($!)
+# The online services, reached as a user's run reaches them (README, "Stand-ins"). The marketplace
+# and the drug catalogue answer at the addresses the program fixes, port 443 of the loopback
+# addresses the hosts file gives their names, their certificates trusted in Mono's machine store.
+# One pair, on copies of the sample data, serves the runs on this machine at a time: the run that
+# finds none starts them, each run holds a shared lock while it runs, and the last one out stops
+# them. The ERP cloud platform is this run's own, on a free port of localhost (ERP_CLOUD_PORT),
+# trusted in each test class's HOME.
+online=/tmp/online-standins
+exec 8>>"$online.start" 9>>"$online.users"
+flock -x 8; flock -s 9
+if ! (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null || ! (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null; then
+  [ -f "$online/pids" ] && kill $(cat "$online/pids") 2>/dev/null && sleep 1
+  rm -rf "$online"; mkdir -p "$online"
+  cp stubs/AumetMarketplace/marketplace.json stubs/DrugCatalogue/drugcatalogue.json "$online"/
+  nohup dotnet stubs/AumetMarketplace/bin/Release/net10.0/AumetMarketplaceStandIn.dll --data "$online/marketplace.json" --https-address 127.0.0.3 --cert-out "$online/marketplace.pem" \
+    --port "$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')" >"$online/marketplace.log" 2>&1 8>&- 9>&- &
+  echo $! >>"$online/pids"
+  nohup dotnet stubs/DrugCatalogue/bin/Release/net10.0/DrugCatalogueStandIn.dll --data "$online/drugcatalogue.json" --address 127.0.0.4 --cert-out "$online/drugcatalogue.pem" >"$online/drugcatalogue.log" 2>&1 8>&- 9>&- &
+  echo $! >>"$online/pids"
+  for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null && break; sleep 0.2; done
 fi
-if ! (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null; then
-  dotnet stubs/DrugCatalogue/bin/Release/net10.0/DrugCatalogueStandIn.dll --data "$sqldata/drugcatalogue.json" --address 127.0.0.4 --cert-out "$sqldata/drugcatalogue.pem" >"$sqldata/drugcatalogue.log" 2>&1 &
-  online+=($!)
-fi
-trap 'kill $sqlpid $branchpid ${cupspid:-} ${online[*]} 2>/dev/null; rm -rf "$sqldata"' EXIT
-for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null && break; sleep 0.2; done
+flock -u 8
 for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example"; do
   grep -qx "$host" /etc/hosts || { [ -z "$(tail -c1 /etc/hosts)" ] || echo >>/etc/hosts; echo "$host" >>/etc/hosts; }
 done
 mkdir -p /usr/share/.mono/new-certs/Trust
-for pem in "$sqldata"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
+for pem in "$online"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
+export ERP_CLOUD_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
+cp stubs/ErpCloud/erpcloud.json "$sqldata"/
+dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 &
+erppid=$!
+for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && break; sleep 0.2; done
+stop_online() {
+  flock -u 9; flock -xn 9 || return 0
+  for pid in $(cat "$online/pids"); do kill $pid 2>/dev/null && while kill -0 $pid 2>/dev/null; do sleep 0.1; done; done
+}
+trap 'kill $sqlpid $branchpid ${cupspid:-} $erppid 2>/dev/null; rm -rf "$sqldata"; stop_online' EXIT
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
 # AppSettings.ini) is the test output folder.
 bin=tests/bin/Release/net48
@@ -71,6 +83,8 @@ for c in "${runs[@]}"; do
   if [ "$c" = all ]; then filter=("$@"); else filter=(-class "Sales_and_Inventory_System.Tests.$c"); fi
   # Each process starts as a fresh install: no settings files beside the program, a new profile.
   rm -rf "$bin"/*.ini "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
+  mkdir -p "$HOME_FOR_TESTS/.config/.mono/new-certs/Trust"
+  cp "$sqldata/erpcloud.pem" "$HOME_FOR_TESTS/.config/.mono/new-certs/Trust/$(openssl x509 -hash -noout -in "$sqldata/erpcloud.pem").0"
   HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
     mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
   [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; }
