@@ -40,7 +40,6 @@ online=/tmp/online-standins
 exec 8>>"$online.start" 9>>"$online.users"
 flock -x 8; flock -s 9
 if ! (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null || ! (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null; then
-  [ -f "$online/pids" ] && kill $(cat "$online/pids") 2>/dev/null && sleep 1
   rm -rf "$online"; mkdir -p "$online"
   cp stubs/AumetMarketplace/marketplace.json stubs/DrugCatalogue/drugcatalogue.json "$online"/
   nohup dotnet stubs/AumetMarketplace/bin/Release/net10.0/AumetMarketplaceStandIn.dll --data "$online/marketplace.json" --https-address 127.0.0.3 --cert-out "$online/marketplace.pem" \
@@ -49,13 +48,13 @@ if ! (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null || ! (exec 3<>/dev/tcp/127.0.0
   nohup dotnet stubs/DrugCatalogue/bin/Release/net10.0/DrugCatalogueStandIn.dll --data "$online/drugcatalogue.json" --address 127.0.0.4 --cert-out "$online/drugcatalogue.pem" >"$online/drugcatalogue.log" 2>&1 8>&- 9>&- &
   echo $! >>"$online/pids"
   for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.3/443) 2>/dev/null && (exec 3<>/dev/tcp/127.0.0.4/443) 2>/dev/null && break; sleep 0.2; done
+  mkdir -p /usr/share/.mono/new-certs/Trust
+  for pem in "$online"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
 fi
 flock -u 8
 for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example"; do
   grep -qx "$host" /etc/hosts || { [ -z "$(tail -c1 /etc/hosts)" ] || echo >>/etc/hosts; echo "$host" >>/etc/hosts; }
 done
-mkdir -p /usr/share/.mono/new-certs/Trust
-for pem in "$online"/*.pem; do cp "$pem" /usr/share/.mono/new-certs/Trust/"$(openssl x509 -hash -noout -in "$pem")".0; done
 export ERP_CLOUD_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 cp stubs/ErpCloud/erpcloud.json "$sqldata"/
 dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 &
@@ -63,7 +62,8 @@ erppid=$!
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && break; sleep 0.2; done
 stop_online() {
   flock -u 9; flock -xn 9 || return 0
-  for pid in $(cat "$online/pids"); do kill $pid 2>/dev/null && while kill -0 $pid 2>/dev/null; do sleep 0.1; done; done
+  for pid in $(cat "$online/pids" 2>/dev/null); do kill $pid 2>/dev/null && while kill -0 $pid 2>/dev/null; do sleep 0.1; done; done
+  rm -f "$online/pids"
 }
 trap 'kill $sqlpid $branchpid ${cupspid:-} $erppid 2>/dev/null; rm -rf "$sqldata"; stop_online' EXIT
 # The runner is copied beside the program so that Application.StartupPath (where the program keeps
