@@ -12,10 +12,7 @@
 Imports System.Collections.Specialized
 Imports System.IO
 Imports System.Net
-Imports System.Net.Security
 Imports System.Net.Sockets
-Imports System.Security.Cryptography
-Imports System.Security.Cryptography.X509Certificates
 Imports System.Text
 Imports System.Web
 Imports Newtonsoft.Json.Linq
@@ -60,8 +57,8 @@ Public Class Marketplace
             End Try
             Dim request = context.Request
             Dim status = 200
-            Dim bytes = Respond(request.HttpMethod, request.Url, If(request.Headers("Authorization"), ""),
-                                New StreamReader(request.InputStream, Encoding.UTF8).ReadToEnd(), status)
+            Dim bytes = Encoding.UTF8.GetBytes(Respond(request.HttpMethod, request.Url, If(request.Headers("Authorization"), ""),
+                                New StreamReader(request.InputStream, Encoding.UTF8).ReadToEnd(), status))
             context.Response.StatusCode = status
             context.Response.ContentType = "application/json; charset=utf-8"
             context.Response.OutputStream.Write(bytes, 0, bytes.Length)
@@ -70,7 +67,7 @@ Public Class Marketplace
     End Sub
 
     ''' <summary>The JSON reply to one call, whichever listener took it.</summary>
-    Private Function Respond(method As String, url As Uri, auth As String, text As String, ByRef status As Integer) As Byte()
+    Private Function Respond(method As String, url As Uri, auth As String, text As String, ByRef status As Integer) As String
         Dim body As JToken
         Try
             SyncLock gate
@@ -80,74 +77,23 @@ Public Class Marketplace
         Catch ex As Exception
             status = 400 : body = New JObject From {{"message", ex.Message}}
         End Try
-        Return Encoding.UTF8.GetBytes(body.ToString(Newtonsoft.Json.Formatting.None))
+        Return body.ToString(Newtonsoft.Json.Formatting.None)
     End Function
 
     ''' <summary>Also answers over HTTPS on the address, under hostName, with a certificate for
     ''' that name made now and written to certOut (PEM) for the machine to trust.</summary>
     Public Sub StartTls(address As IPAddress, port As Integer, hostName As String, certOut As String)
-        Dim certificate As X509Certificate2
-        Using key = RSA.Create(2048)
-            Dim request As New CertificateRequest("CN=" & hostName, key, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1)
-            Dim names As New SubjectAlternativeNameBuilder()
-            names.AddDnsName(hostName)
-            request.CertificateExtensions.Add(names.Build())
-            Using made = request.CreateSelfSigned(DateTimeOffset.Now.AddDays(-1), DateTimeOffset.Now.AddYears(1))
-                File.WriteAllText(certOut, made.ExportCertificatePem())
-                certificate = X509CertificateLoader.LoadPkcs12(made.Export(X509ContentType.Pfx), Nothing)
-            End Using
-        End Using
+        Dim certificate = TlsJsonServer.MakeCertificate(hostName, certOut)
         Dim tls As New TcpListener(address, port)
         tls.Start()
         Dim t As New Threading.Thread(
-            Sub()
-                While True
-                    Dim client = tls.AcceptTcpClient()
-                    Threading.ThreadPool.QueueUserWorkItem(Sub() ServeTls(client, certificate, hostName))
-                End While
-            End Sub) With {.IsBackground = True}
+            Sub() TlsJsonServer.Serve(tls, certificate,
+                        Function(method, target, headers, body)
+                            Dim status = 200
+                            Dim payload = Respond(method, New Uri("https://" & hostName & target), If(headers.ContainsKey("Authorization"), headers("Authorization"), ""), body, status)
+                            Return Tuple.Create(status, payload)
+                        End Function)) With {.IsBackground = True}
         t.Start()
-    End Sub
-
-    ''' <summary>One HTTPS request: its head, its body by Content-Length, and the reply; the
-    ''' connection closes after it.</summary>
-    Private Sub ServeTls(client As TcpClient, certificate As X509Certificate2, hostName As String)
-        Using client
-        Using stream As New SslStream(client.GetStream())
-            Try
-                stream.AuthenticateAsServer(certificate, False, System.Security.Authentication.SslProtocols.Tls12, False)
-                Dim head As New List(Of Byte)
-                Do
-                    Dim b = stream.ReadByte()
-                    If b < 0 Then Return
-                    head.Add(CByte(b))
-                Loop Until head.Count >= 4 AndAlso head(head.Count - 1) = 10 AndAlso head(head.Count - 2) = 13 AndAlso head(head.Count - 3) = 10
-                Dim lines = Encoding.ASCII.GetString(head.ToArray()).TrimEnd().Split(vbCrLf)
-                Dim headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-                For Each line In lines.Skip(1)
-                    Dim colon = line.IndexOf(":"c)
-                    If colon > 0 Then headers(line.Substring(0, colon).Trim()) = line.Substring(colon + 1).Trim()
-                Next
-                Dim length = If(headers.ContainsKey("Content-Length"), CInt(headers("Content-Length")), 0)
-                Dim body(length - 1) As Byte, read = 0
-                While read < length
-                    Dim n = stream.Read(body, read, length - read)
-                    If n <= 0 Then Exit While
-                    read += n
-                End While
-                Dim parts = lines(0).Split(" "c)
-                Dim status = 200
-                Dim payload = Respond(parts(0), New Uri("https://" & hostName & parts(1)), If(headers.ContainsKey("Authorization"), headers("Authorization"), ""),
-                                      Encoding.UTF8.GetString(body), status)
-                stream.Write(Encoding.ASCII.GetBytes("HTTP/1.1 " & status & " " & If(status = 200, "OK", "Error") & vbCrLf &
-                    "Content-Type: application/json; charset=utf-8" & vbCrLf & "Content-Length: " & payload.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf))
-                stream.Write(payload)
-                stream.Flush()
-            Catch ex As Exception
-                Console.Error.WriteLine("request failed: " & ex.Message)
-            End Try
-        End Using
-        End Using
     End Sub
 
     Private Function Fail(ByRef status As Integer, code As Integer, message As String) As JToken

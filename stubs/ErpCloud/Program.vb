@@ -10,11 +10,7 @@
 ' address is then https://localhost:<port>.
 Imports System.IO
 Imports System.Net
-Imports System.Net.Security
 Imports System.Net.Sockets
-Imports System.Security.Cryptography
-Imports System.Security.Cryptography.X509Certificates
-Imports System.Text
 Imports System.Text.Json.Nodes
 
 Module Program
@@ -38,75 +34,19 @@ Module Program
         End If
         data = JsonNode.Parse(File.ReadAllText(dataFile)).AsObject()
         If data("received") Is Nothing Then data("received") = New JsonObject()
-        Dim certificate = MakeCertificate(certOut)
+        Dim certificate = TlsJsonServer.MakeCertificate("localhost", certOut)
         Dim listener As New TcpListener(IPAddress.Loopback, port)
         listener.Start()
         Console.WriteLine("ERP cloud stand-in listening on https://localhost:" & CType(listener.LocalEndpoint, IPEndPoint).Port & ", certificate in " & Path.GetFullPath(certOut))
-        While True
-            Dim client = listener.AcceptTcpClient()
-            Threading.ThreadPool.QueueUserWorkItem(Sub() Serve(client, certificate))
-        End While
+        TlsJsonServer.Serve(listener, certificate,
+              Function(method, target, headers, body)
+                  Dim token = If(headers.ContainsKey("Authorization") AndAlso headers("Authorization").StartsWith("Bearer "), headers("Authorization").Substring(7).Trim(), "")
+                  SyncLock gate
+                      Dim answer = Reply(method, target, token, body)
+                      Return Tuple.Create(answer.Item1, answer.Item2.ToJsonString())
+                  End SyncLock
+              End Function)
     End Sub
-
-    Private Function MakeCertificate(pemPath As String) As X509Certificate2
-        Using key = RSA.Create(2048)
-            Dim request As New CertificateRequest("CN=localhost", key, HashAlgorithmName.SHA256, RSASignaturePadding.Pkcs1)
-            Dim names As New SubjectAlternativeNameBuilder()
-            names.AddDnsName("localhost")
-            request.CertificateExtensions.Add(names.Build())
-            Using made = request.CreateSelfSigned(DateTimeOffset.Now.AddDays(-1), DateTimeOffset.Now.AddYears(1))
-                File.WriteAllText(pemPath, made.ExportCertificatePem())
-                Return X509CertificateLoader.LoadPkcs12(made.Export(X509ContentType.Pfx), Nothing)
-            End Using
-        End Using
-    End Function
-
-    Private Sub Serve(client As TcpClient, certificate As X509Certificate2)
-        Using client
-        Using tls As New SslStream(client.GetStream())
-            Try
-                tls.AuthenticateAsServer(certificate, False, System.Security.Authentication.SslProtocols.Tls12, False)
-                Dim head = ReadHead(tls).Split(vbCrLf)
-                Dim parts = head(0).Split(" "c)
-                Dim headers As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-                For Each line In head.Skip(1)
-                    Dim colon = line.IndexOf(":"c)
-                    If colon > 0 Then headers(line.Substring(0, colon).Trim()) = line.Substring(colon + 1).Trim()
-                Next
-                Dim length = If(headers.ContainsKey("Content-Length"), Integer.Parse(headers("Content-Length")), 0)
-                Dim body(length - 1) As Byte, read = 0
-                While read < length
-                    Dim n = tls.Read(body, read, length - read)
-                    If n <= 0 Then Exit While
-                    read += n
-                End While
-                Dim token = If(headers.ContainsKey("Authorization") AndAlso headers("Authorization").StartsWith("Bearer "), headers("Authorization").Substring(7).Trim(), "")
-                Dim answer As Tuple(Of Integer, JsonObject)
-                SyncLock gate
-                    answer = Reply(parts(0), parts(1), token, Encoding.UTF8.GetString(body))
-                End SyncLock
-                Dim payload = Encoding.UTF8.GetBytes(answer.Item2.ToJsonString())
-                Dim responseHead = Encoding.ASCII.GetBytes("HTTP/1.1 " & answer.Item1 & " " & If(answer.Item1 = 200, "OK", "Error") & vbCrLf &
-                                                   "Content-Type: application/json; charset=utf-8" & vbCrLf & "Content-Length: " & payload.Length & vbCrLf & "Connection: close" & vbCrLf & vbCrLf)
-                tls.Write(responseHead)
-                tls.Write(payload)
-                tls.Flush()
-            Catch ex As Exception
-                Console.Error.WriteLine("request failed: " & ex.Message)
-            End Try
-        End Using
-        End Using
-    End Sub
-
-    Private Function ReadHead(stream As Stream) As String
-        Dim bytes As New List(Of Byte)
-        Do
-            Dim b = stream.ReadByte()
-            If b < 0 Then Exit Do
-            bytes.Add(CByte(b))
-        Loop Until bytes.Count >= 4 AndAlso bytes(bytes.Count - 1) = 10 AndAlso bytes(bytes.Count - 2) = 13 AndAlso bytes(bytes.Count - 3) = 10
-        Return Encoding.ASCII.GetString(bytes.ToArray()).TrimEnd()
-    End Function
 
     ''' <summary>The reply to one call: 401 for an unknown key, 404 for an unknown path, 422 for a bad batch.</summary>
     Private Function Reply(method As String, path As String, token As String, body As String) As Tuple(Of Integer, JsonObject)
