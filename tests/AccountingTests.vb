@@ -260,6 +260,25 @@ Public Class AccountingTests
         Assert.Equal({"250.00/250.00"}, _fx.JournalTotals("j.Description=N'زيادة رأس المال نقدًا'"))
     End Sub
 
+    ' Opens the start wizard from the journal screen, saves today as the start day, waits for step 4
+    ' to read readyText, starts accounting and gives the banner it then shows.
+    Private Shared Function StartFromTheWizard(ui As AccountingUi, readyText As String) As String
+        Dim banner = ""
+        ui.OnDialog = Sub(dialog)
+                          If TypeOf dialog IsNot frmAccountingStartWizard Then Return
+                          Dim step4 = AccountingUi.Field(Of Label)(dialog, "step4Status")
+                          AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
+                          AccountingUi.Click(dialog, "حفظ يوم البداية")
+                          AccountingUi.WaitFor(Function() step4.Text.StartsWith(readyText) AndAlso Not dialog.UseWaitCursor)
+                          AccountingUi.Click(dialog, "ابدأ الحسابات")
+                          AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
+                          banner = AccountingUi.Field(Of Label)(dialog, "banner").Text
+                          dialog.Close()
+                      End Sub
+        AccountingUi.Click(ui.OpenJournal(), "بدء الحسابات خطوة بخطوة (الأسهل)")
+        Return banner
+    End Function
+
     ' J-I03: the start wizard, opened from the journal screen, starts accounting today with the
     ' stock counted before it (50 x 6) against the opening differences under review.
     <Fact>
@@ -267,17 +286,7 @@ Public Class AccountingTests
         Try
             Dim cs = _fx.Unstarted("AccountingWizard")
             Using ui As New AccountingUi()
-                ui.OnDialog = Sub(dialog)
-                                  If TypeOf dialog IsNot frmAccountingStartWizard Then Return
-                                  Dim step4 = AccountingUi.Field(Of Label)(dialog, "step4Status")
-                                  AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
-                                  AccountingUi.Click(dialog, "حفظ يوم البداية")
-                                  AccountingUi.WaitFor(Function() step4.Text.StartsWith("جاهز") AndAlso Not dialog.UseWaitCursor)
-                                  AccountingUi.Click(dialog, "ابدأ الحسابات")
-                                  AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
-                                  dialog.Close()
-                              End Sub
-                AccountingUi.Click(ui.OpenJournal(), "بدء الحسابات خطوة بخطوة (الأسهل)")
+                StartFromTheWizard(ui, "جاهز")
             End Using
             Dim opening = AccountingJournalHelper.ReadAccountingTable(cs, "SELECT o.StartDate,a.Code,l.Debit,l.Credit FROM dbo.AccountingOpening o JOIN dbo.AccountingJournalLine l ON l.JournalID=o.JournalID JOIN dbo.AccountingAccount a ON a.AccountID=l.AccountID ORDER BY l.LineID")
             Assert.Equal(Date.Today, CDate(opening.Rows(0)("StartDate")))
@@ -296,18 +305,7 @@ Public Class AccountingTests
             Dim banner = ""
             Dim ui As New AccountingUi()
             Using ui
-                ui.OnDialog = Sub(dialog)
-                                  If TypeOf dialog IsNot frmAccountingStartWizard Then Return
-                                  Dim step4 = AccountingUi.Field(Of Label)(dialog, "step4Status")
-                                  AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
-                                  AccountingUi.Click(dialog, "حفظ يوم البداية")
-                                  AccountingUi.WaitFor(Function() step4.Text.StartsWith("مفيش بضاعة") AndAlso Not dialog.UseWaitCursor)
-                                  AccountingUi.Click(dialog, "ابدأ الحسابات")
-                                  AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
-                                  banner = AccountingUi.Field(Of Label)(dialog, "banner").Text
-                                  dialog.Close()
-                              End Sub
-                AccountingUi.Click(ui.OpenJournal(), "بدء الحسابات خطوة بخطوة (الأسهل)")
+                banner = StartFromTheWizard(ui, "مفيش بضاعة")
             End Using
             Assert.Contains(ui.Messages, Function(m) m.EndsWith("متأكد إن الصيدلية مفيهاش بضاعة؟"))
             Assert.Equal("✓ الحسابات شغالة", banner)
