@@ -57,7 +57,7 @@ for host in "127.0.0.3 marketplace.aumet.com" "127.0.0.4 drugs.catalog.example";
 done
 export ERP_CLOUD_PORT=$(python3 -c 'import socket; s=socket.socket(); s.bind(("127.0.0.1",0)); print(s.getsockname()[1])')
 cp stubs/ErpCloud/erpcloud.json "$sqldata"/
-dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 &
+dotnet stubs/ErpCloud/bin/Release/net10.0/ErpCloudStandIn.dll --data "$sqldata/erpcloud.json" --port "$ERP_CLOUD_PORT" --cert-out "$sqldata/erpcloud.pem" >"$sqldata/erpcloud.log" 2>&1 8>&- 9>&- &
 erppid=$!
 for i in $(seq 100); do (exec 3<>/dev/tcp/127.0.0.1/$ERP_CLOUD_PORT) 2>/dev/null && break; sleep 0.2; done
 stop_online() {
@@ -85,8 +85,10 @@ for c in "${runs[@]}"; do
   rm -rf "$bin"/*.ini "$bin"/SQLSettings.dat "$bin"/*.log "$bin"/PerfLogs; HOME_FOR_TESTS="$(mktemp -d)"
   mkdir -p "$HOME_FOR_TESTS/.config/.mono/new-certs/Trust"
   cp "$sqldata/erpcloud.pem" "$HOME_FOR_TESTS/.config/.mono/new-certs/Trust/$(openssl x509 -hash -noout -in "$sqldata/erpcloud.pem").0"
-  HOME="$HOME_FOR_TESTS" timeout 900 xvfb-run -a -s "-screen 0 1280x1024x24" \
-    mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" || rc=1
+  # timeout's own child is the test process, so one that hangs is ended; neither holds this run's
+  # lock on the online stand-ins.
+  HOME="$HOME_FOR_TESTS" xvfb-run -a -s "-screen 0 1280x1024x24" \
+    timeout 900 mono "$bin/xunit.console.exe" "$bin/SalesandInventorySystem.Tests.dll" -noshadow -parallel none -xml "$out/$c.xml" "${filter[@]}" 8>&- 9>&- || rc=1
   [ -f "$out/$c.xml" ] || { echo "$c: no test results"; rc=1; missing=$((missing + 1)); }
 done
 attrs=$(cat "$out"/*.xml 2>/dev/null | grep -o '<assembly [^>]*>')
