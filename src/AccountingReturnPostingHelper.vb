@@ -152,7 +152,7 @@ COMMIT;")
             ' The reversal given must be the one of the latest version, not of an older revision.
             If IsDBNull(currentHeader("ReversalJournalID")) OrElse CInt(currentHeader("ReversalJournalID")) <> previousReversalId Then _
                 Throw New ApplicationException("يجب عكس آخر قيد معتمد أولًا؛ أعد المعاينة.")
-            If correctionDate.Value.Date < CDate(currentHeader("ReversalDate")).Date OrElse correctionDate.Value.Date < entryDate.Date Then _
+            If correctionDate.Value.Date < CDate(currentHeader("ReversalDate")).Date OrElse correctionDate.Value.Date < CDate(header("Date")).Date Then _
                 Throw New ApplicationException("تاريخ التصحيح لا يسبق تاريخ العكس أو تاريخ المرتجع.")
             entryDate = correctionDate.Value.Date
             nextRevision = CInt(currentHeader("RevisionNo")) + 1
