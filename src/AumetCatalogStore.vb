@@ -273,11 +273,13 @@ Public NotInheritable Class AumetCatalogStore
     Function SavePublicPrices(countryId As Integer, root As JObject) As Integer
         EnsureFenvizoTables()
         Dim country = countryId.ToString(Globalization.CultureInfo.InvariantCulture)
-        ' The collection time is stored as given. ObservedAt values are compared as text
-        ' elsewhere, so they order correctly only in the UTC "o" format.
+        ' The collection time is stored as UTC "o" text when it parses. ObservedAt values are
+        ' compared as text elsewhere, so they order correctly only in the UTC "o" format.
         Dim observedText = Value(root, "fenvizo_collected_at")
         If observedText Is Nothing Then observedText = DateTime.UtcNow.ToString("o", Globalization.CultureInfo.InvariantCulture)
-        Dim observed = observedText
+        Dim parsedAt As DateTimeOffset
+        Dim observed = If(DateTimeOffset.TryParse(observedText, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.AssumeUniversal, parsedAt),
+                          parsedAt.UtcDateTime.ToString("o", Globalization.CultureInfo.InvariantCulture), observedText)
         Dim data = TryCast(root("data"), JArray)
         If data Is Nothing Then Return 0
         Dim changed = 0
