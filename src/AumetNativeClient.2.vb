@@ -169,9 +169,9 @@ Public NotInheritable Class AumetNativeClient
                 Continue For
             Catch ex As HttpRequestException
                 If attempt >= Retries Then
-                    ' Mode 0 means the failure came before the send began. Later failures are
+                    ' Mode 0 or 1 means the failure came before a reply arrived. Later failures are
                     ' reported with the start of the reply text.
-                    If mode = 0 Then Throw New AumetNativeException("network", "تعذر الوصول لأوميت - تأكد من الإنترنت.")
+                    If mode <= 1 Then Throw New AumetNativeException("network", "تعذر الوصول لأوميت - تأكد من الإنترنت.")
                     Throw New AumetNativeException("bad_json", "رد أوميت لم يُفهم بعد عدة محاولات. رأس الرد: " & Shorten(text))
                 End If
                 Continue For
@@ -187,11 +187,12 @@ Public NotInheritable Class AumetNativeClient
             If code = 401 Then Throw New AumetNativeException("auth", "فشل تسجيل الدخول لأوميت (موبايل/باسورد غلط أو منتهي).")
             If code = 429 Then Throw New AumetNativeException("rate", "أوميت طلبت إبطاء — حاول تاني بعد شوية.")
             ' Only statuses below 200 or from 500 up are retried. Other 4xx replies apart from 401
-            ' and 429 fall through, and their body is parsed and returned like a success.
+            ' and 429 are thrown at once as an HTTP error.
             If code < 200 OrElse code >= 500 Then
                 If attempt >= Retries Then Throw New AumetNativeException("http", "خطأ غير متوقع من أوميت (HTTP " & code & ").")
                 Continue For
             End If
+            If code >= 400 Then Throw New AumetNativeException("http", "خطأ غير متوقع من أوميت (HTTP " & code & ").")
             Dim root As JToken
             Try
                 root = JToken.Parse(text)
