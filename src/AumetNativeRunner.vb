@@ -287,6 +287,7 @@ Partial Public NotInheritable Class AumetNativeRunner
             ' A skip clears the plan so the item shows no offer and no cart quantity.
             item.Match = New AumetMatchResult With {.State = "excluded", .Method = "manual"}
             item.Plan = Nothing
+            item.InCart = 0D
         Else
             item.Match = New AumetMatchResult With {.State = "confirmed", .ProductId = choice.ProductId,
                 .ProductName = choice.Name, .ProductPrice = choice.Price, .Score = 1, .Method = "manual"}
