@@ -72,14 +72,15 @@ Public NotInheritable Class AumetOnlineOrderService
         AppRuntimeSettings.SetIntegerSetting("AumetOnlineOrder", "PharmacyId", settings.PharmacyId)
     End Sub
 
-    Public Shared Function LoadOrderTrackingHistory() As List(Of AumetOrderTrackingInfo)
+    Public Shared Function LoadOrderTrackingHistory(Optional throwOnError As Boolean = False) As List(Of AumetOrderTrackingInfo)
         Dim historyPath = GetOrderTrackingHistoryFilePath()
 
         If Not File.Exists(historyPath) Then
             Return New List(Of AumetOrderTrackingInfo)()
         End If
 
-        ' An unreadable or unparseable history file yields an empty list instead of an exception.
+        ' An unreadable or unparseable history file yields an empty list instead of an exception,
+        ' unless throwOnError is set, so an append does not overwrite the file with a partial list.
         Try
             Dim json = File.ReadAllText(historyPath, Encoding.UTF8).Trim()
             If json = "" Then Return New List(Of AumetOrderTrackingInfo)()
@@ -89,7 +90,7 @@ Public NotInheritable Class AumetOnlineOrderService
 
             ' Sorted newest first by CreatedAt, whatever order the file holds.
             Return items.OrderByDescending(Function(item) item.CreatedAt).ToList()
-        Catch
+        Catch When Not throwOnError
             Return New List(Of AumetOrderTrackingInfo)()
         End Try
     End Function
@@ -101,12 +102,11 @@ Public NotInheritable Class AumetOnlineOrderService
     Public Shared Sub AppendOrderTrackingHistory(entry As AumetOrderTrackingInfo)
         If entry Is Nothing Then Return
 
-        Dim history = LoadOrderTrackingHistory()
-        history.Insert(0, entry)
-
         Dim saveErrors As New List(Of String)()
 
         Try
+            Dim history = LoadOrderTrackingHistory(True)
+            history.Insert(0, entry)
             SaveOrderTrackingHistory(history)
         Catch ex As Exception
             saveErrors.Add("النسخة المحلية: " & ex.Message)
