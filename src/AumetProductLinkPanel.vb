@@ -566,6 +566,8 @@ Partial Public Class AumetProductLinkPanel
             DropIndex()
         Catch ex As Exception
             lblProgress.Text = "تعذر تحميل الكتالوج: " & ex.Message
+            ' Pages saved before the error are kept, so the index is rebuilt for them as well.
+            DropIndex()
         Finally
             ' Clearing cts makes the other long actions available again.
             cts.Dispose() : cts = Nothing
@@ -727,6 +729,7 @@ Partial Public Class AumetProductLinkPanel
             Return
         End If
         If Not Await EnsureIndexAsync() Then Return
+        If cts IsNot Nothing Then Return
         Dim targets As List(Of AumetLinkRow) = rows.Where(
             Function(r) r.State = "" OrElse r.State = "none" OrElse (includeReview AndAlso r.State = "review")).ToList()
         If targets.Count = 0 Then
@@ -749,13 +752,15 @@ Partial Public Class AumetProductLinkPanel
         Dim linked As Integer = 0, toReview As Integer = 0, notFound As Integer = 0
         Dim client As AumetNativeClient = Nothing
         Dim started = DateTime.Now
+        ' A local copy keeps the background work on this index even if DropIndex runs meanwhile.
+        Dim catalogIndex = index
         Try
             For i As Integer = 0 To targets.Count - 1
                 token.ThrowIfCancellationRequested()
                 Dim row = targets(i)
                 ' Matching and saving run off the UI thread.
                 Dim res As AumetMatchResult =
-                    Await Task.Run(Function() AumetProductLinking.MatchLocal(index, row, AumetProductLinking.LargeUnitPrice(row)))
+                    Await Task.Run(Function() AumetProductLinking.MatchLocal(catalogIndex, row, AumetProductLinking.LargeUnitPrice(row)))
                 If res.State = "none" AndAlso online Then
                     ' The online client connects lazily, only on the first local miss, and is
                     ' reused for later rows. Finally disposes it.
@@ -766,7 +771,7 @@ Partial Public Class AumetProductLinkPanel
                 End If
                 ' Each result is saved as soon as it is matched, so a stop or an error keeps the
                 ' rows done so far.
-                Await Task.Run(Sub() AumetProductLinking.Apply(row, res, index))
+                Await Task.Run(Sub() AumetProductLinking.Apply(row, res, catalogIndex))
                 Select Case res.State
                     Case "auto" : linked += 1
                     Case "review" : toReview += 1
