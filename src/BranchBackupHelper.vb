@@ -174,8 +174,11 @@ SELECT
 
                 ' Chr(0) means no backup is due. Pending uploads are still retried.
                 Dim kind As Char = DecideBackupKind(cn)
-                If kind <> Chr(0) Then TakeBackup(cn, kind)
-                UploadPendingBackups(cn, hqShare, GetBranchFolderName(connectionString))
+                Try
+                    If kind <> Chr(0) Then TakeBackup(cn, kind)
+                Finally
+                    UploadPendingBackups(cn, hqShare, GetBranchFolderName(connectionString))
+                End Try
             End Using
         Finally
             SyncLock _runLock
@@ -346,9 +349,9 @@ SELECT
             ' آخر كاملة من كل أسبوع لحد 4 أسابيع
             Dim weeks As New HashSet(Of String)()
             For Each f In fulls
-                ' Weeks start on Saturday and are keyed "week-year" from LastWriteTime. Iterating
+                ' Weeks start on Saturday and are keyed by that Saturday's date from LastWriteTime. Iterating
                 ' newest first makes the first file seen per week that week's newest.
-                Dim key As String = System.Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(f.LastWriteTime, System.Globalization.CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Saturday).ToString() & "-" & f.LastWriteTime.Year.ToString()
+                Dim key As String = f.LastWriteTime.Date.AddDays(-((CInt(f.LastWriteTime.DayOfWeek) + 1) Mod 7)).ToString("yyyyMMdd")
                 ' AndAlso stops new weeks from being added once 4 are held.
                 If weeks.Count < KeepWeeklyFulls AndAlso weeks.Add(key) Then keep.Add(f.Name)
             Next
