@@ -2065,7 +2065,7 @@ UPDATE dbo.Warehouses SET ServerAddress = @Hq WHERE IsHeadOffice = 1 AND ISNULL(
         End If
 
         ' Sets the seed to the highest copied ID so new rows continue after it.
-        If TableHasIdentityColumn(targetConnection, tableName) Then
+        If dt.Rows.Count > 0 AndAlso TableHasIdentityColumn(targetConnection, tableName) Then
             ReseedIdentity(targetConnection, tableName)
         End If
     End Sub
