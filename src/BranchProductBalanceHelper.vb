@@ -835,7 +835,8 @@ VALUES
                     tx.Commit()
                     Return True
                 Catch
-                    tx.Rollback()
+                    ' A failing rollback is ignored so the original exception is the one rethrown.
+                    Try : tx.Rollback() : Catch : End Try
                     Throw
                 End Try
             End Using
