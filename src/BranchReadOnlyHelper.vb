@@ -34,7 +34,8 @@ Public Module BranchReadOnlyHelper
         Try
             isBranch = BranchSyncHelper.IsCurrentDatabaseExternalBranch(connectionString)
         Catch
-            isBranch = False
+            ' Treat an unanswered check as read-only and leave the cache untouched.
+            Return True
         End Try
 
         SyncLock _cacheLock
