@@ -200,8 +200,8 @@ END;
 
 IF NOT EXISTS (SELECT 1 FROM dbo.SyncClientProfile WHERE ProfileID = 1)
 BEGIN
-    INSERT INTO dbo.SyncClientProfile (ProfileID, BranchWarehouseID, BranchWarehouseName, MasterServerAddress, IsSyncEnabled)
-    VALUES (1, NULL, NULL, NULL, 0);
+    EXEC(N'INSERT INTO dbo.SyncClientProfile (ProfileID, BranchWarehouseID, BranchWarehouseName, MasterServerAddress, IsSyncEnabled)
+    VALUES (1, NULL, NULL, NULL, 0);');
 END;"
 
             Using con As New SqlConnection(connectionString)
@@ -596,7 +596,7 @@ WHERE ProfileID=1", con)
         If currentServer = "" Then Return New BranchSyncClientProfile()
 
         Using cmd As New SqlCommand("
-SELECT TOP 1
+SELECT
     WarehouseID,
     ISNULL(WarehouseName, N'') AS WarehouseName,
     ISNULL(ServerAddress, N'') AS ServerAddress
