@@ -11,6 +11,7 @@ Public Module CallerIdIntegration
     Private _cancel As CancellationTokenSource
     Private _callPollTimer As System.Windows.Forms.Timer
     Private _callPollBusy As Integer
+    Private _lastPolledCallId As Integer
     Private _lastStartError As String = ""
     Private ReadOnly _seenCallIds As New HashSet(Of Integer)()
     Private ReadOnly _sessionStartedAt As Date = Date.Now.AddSeconds(-3)
@@ -442,6 +443,7 @@ Public Module CallerIdIntegration
                 End Using
             End Using
         Catch
+            Return True
         End Try
         Return False
     End Function
@@ -510,9 +512,10 @@ Public Module CallerIdIntegration
                 End Using
             End If
 
-            Using cmd As New SqlCommand("SELECT TOP 10 ID,CallerNumber,ISNULL(CustomerCode,N''),ISNULL(CustomerName,N'') FROM dbo.IncomingCallLog WHERE ReceivedAt>=@Started AND HandledAt IS NULL ORDER BY ID", con)
+            Using cmd As New SqlCommand("SELECT TOP 10 ID,CallerNumber,ISNULL(CustomerCode,N''),ISNULL(CustomerName,N'') FROM dbo.IncomingCallLog WHERE ReceivedAt>=@Started AND HandledAt IS NULL AND ID>@LastID ORDER BY ID", con)
                 cmd.CommandTimeout = 10
                 cmd.Parameters.AddWithValue("@Started", _sessionStartedAt)
+                cmd.Parameters.AddWithValue("@LastID", _lastPolledCallId)
                 Using dr As SqlDataReader = cmd.ExecuteReader()
                     While dr.Read()
                         result.NewCalls.Add(Tuple.Create(dr.GetInt32(0), dr.GetString(1), New CallerCustomerInfo() With {.CustomerCode = dr.GetString(2), .CustomerName = dr.GetString(3)}))
@@ -534,6 +537,7 @@ Public Module CallerIdIntegration
             End If
         End If
         For Each item In result.NewCalls
+            If item.Item1 > _lastPolledCallId Then _lastPolledCallId = item.Item1
             If _seenCallIds.Add(item.Item1) Then IncomingCallPopup.ShowCall(item.Item2, item.Item3, item.Item1)
         Next
     End Sub
