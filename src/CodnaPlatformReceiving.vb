@@ -25,6 +25,7 @@ Public NotInheritable Class CodnaPlatformReceiving
         ' skips them. Each statement checks whether its object exists first, so running it against
         ' an existing database changes nothing.
         If Not schemaReady Then
+            Try
             For Each s As String In {
 "IF OBJECT_ID(N'dbo.FenvizoSupplierPlatformLink',N'U') IS NULL CREATE TABLE dbo.FenvizoSupplierPlatformLink (Platform NVARCHAR(30) NOT NULL, ExternalKey NVARCHAR(100) NOT NULL, ExternalName NVARCHAR(250) NULL, SupplierID INT NOT NULL, UpdatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaSupplierPlatformLink_UpdatedAt DEFAULT(GETDATE()), CONSTRAINT PK_CodnaSupplierPlatformLink PRIMARY KEY (Platform, ExternalKey));",
 "IF OBJECT_ID(N'dbo.FenvizoPlatformReceipt',N'U') IS NULL CREATE TABLE dbo.FenvizoPlatformReceipt (ReceiptID INT IDENTITY(1,1) NOT NULL PRIMARY KEY, Platform NVARCHAR(30) NOT NULL, OrderKey NVARCHAR(100) NOT NULL, SupplierID INT NULL, CreatedAt DATETIME NOT NULL CONSTRAINT DF_CodnaPlatformReceipt_CreatedAt DEFAULT(GETDATE()), UserName NVARCHAR(150) NULL, Status NVARCHAR(100) NOT NULL, LinesJson NVARCHAR(MAX) NOT NULL);",
@@ -34,6 +35,10 @@ Public NotInheritable Class CodnaPlatformReceiving
             ' This is set only after all three statements succeed. If any one throws, the next
             ' Open tries the whole set again.
             schemaReady = True
+            Catch
+                cn.Dispose()
+                Throw
+            End Try
         End If
         Return cn
     End Function
