@@ -543,7 +543,7 @@ FROM dbo.CurrencyCashMovement m WITH (UPDLOCK, HOLDLOCK) WHERE ID = @ID", cn, tr
                 If Not ReversibleCurrencyMovementTypes.Contains(movementType) Then
                     Throw New InvalidOperationException("«" & GetCurrencyMovementTypeName(movementType) & "» جاية من مستند (فاتورة، مرتجع، وردية)، وبتتصلّح من المستند نفسه.")
                 End If
-                EnsureMoneyIsHere(isBranch, cn, tr, fromAccountId, toAccountId)
+                EnsureMoneyIsHere(isBranch, cn, tr, Math.Min(fromAccountId, toAccountId), Math.Max(fromAccountId, toAccountId))
                 Dim note As String = "إلغاء «" & GetCurrencyMovementTypeName(movementType) & "» رقم " & movementId & " - " & reason.Trim()
                 Dim newId As Long
 
@@ -676,7 +676,8 @@ FROM dbo.FinanceMovement WHERE MovementID = @F", cn, tr)
         Using cn As New SqlConnection(connectionString)
             cn.Open()
             Using tr = cn.BeginTransaction()
-                EnsureMoneyIsHere(isBranch, cn, tr, fromAccountId, toAccountId)
+                EnsureMoneyIsHere(isBranch, cn, tr, Math.Min(fromAccountId, toAccountId), Math.Max(fromAccountId, toAccountId))
+                If toAccountId > 0 AndAlso toAccountId < fromAccountId Then LockAccount(cn, tr, toAccountId)
                 ' The currency is taken from the source account. PostCurrencyCashMovement refuses
                 ' a destination in another currency, and the EGP value moves at the source's
                 ' average.
