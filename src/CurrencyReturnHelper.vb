@@ -115,9 +115,6 @@ ORDER BY CASE WHEN c.CurrencyCode = @Inv THEN 0 ELSE 1 END, c.SortOrder", cn)
                             opt.Rate = invoiceSettled(code)
                             opt.RateSource = "سعر الفاتورة"
                         End If
-                        ' Every option is rounded to 0.01, whatever RoundingStep the currency row
-                        ' holds.
-                        opt.RoundingStep = 0.01D
                         list.Add(opt)
                     End While
                 End Using
