@@ -389,6 +389,7 @@ WHERE ISNULL(OrderNo, ID) = @OrderNo;", cn, tr)
                 Next
             End Using
         Catch
+            Throw
         End Try
     End Sub
 
