@@ -796,6 +796,7 @@ WHERE r.ID=@ID AND r.Status IN (0,1,2)
                 End Using
             End Using
         Catch
+            count = 0
         End Try
         Return count
     End Function
