@@ -31,7 +31,8 @@ Public Module DefaultSalesmanHelper
                     End Using
                 End Using
             End Using
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, String.Empty, MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
 
         combo.DropDownStyle = ComboBoxStyle.DropDownList
