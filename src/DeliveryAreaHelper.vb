@@ -292,6 +292,18 @@ END;"
                 areaName = Convert.ToString(selectCmd.ExecuteScalar()).Trim()
             End Using
 
+            If areaName <> "" Then
+                Using stateFallbackCmd As New SqlCommand(
+                    "UPDATE dbo.Customer
+ SET State=@AreaName
+ WHERE ISNULL(DeliveryAreaID, 0)=@AreaID
+   AND LTRIM(RTRIM(ISNULL(State, N'')))=''", con)
+                    stateFallbackCmd.Parameters.AddWithValue("@AreaName", areaName)
+                    stateFallbackCmd.Parameters.AddWithValue("@AreaID", areaId)
+                    stateFallbackCmd.ExecuteNonQuery()
+                End Using
+            End If
+
             ' Links are cleared before the row is deleted. The DDL declares no foreign key, so
             ' this step alone stops customers pointing at a missing AreaID.
             Using updateCustomerCmd As New SqlCommand(
@@ -307,16 +319,6 @@ END;"
                 deleteCmd.Parameters.AddWithValue("@AreaID", areaId)
                 deleteCmd.ExecuteNonQuery()
             End Using
-
-            If areaName <> "" Then
-                Using stateFallbackCmd As New SqlCommand(
-                    "UPDATE dbo.Customer
- SET State=@AreaName
- WHERE LTRIM(RTRIM(ISNULL(State, N'')))=''", con)
-                    stateFallbackCmd.Parameters.AddWithValue("@AreaName", areaName)
-                    stateFallbackCmd.ExecuteNonQuery()
-                End Using
-            End If
         End Using
     End Sub
 
@@ -369,6 +371,7 @@ BEGIN
     INNER JOIN dbo.DeliveryArea da
         ON LTRIM(RTRIM(ISNULL(c.State, N''))) = LTRIM(RTRIM(ISNULL(da.AreaName, N'')))
     WHERE ISNULL(c.DeliveryAreaID, 0) = 0
+      AND (SELECT COUNT(*) FROM dbo.DeliveryArea d2 WHERE LTRIM(RTRIM(ISNULL(d2.AreaName, N''))) = LTRIM(RTRIM(ISNULL(c.State, N'')))) = 1
       AND LTRIM(RTRIM(ISNULL(c.State, N''))) <> N'';
 END;"
 
