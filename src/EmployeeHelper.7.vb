@@ -286,7 +286,7 @@ WHERE c.object_id = OBJECT_ID(N'dbo.Registration')
     ''' An empty table gives 1; a highest ID of 41 gives 42.
     ''' </summary>
     Private Function GetNextRegistrationId(cn As SqlConnection, tr As SqlTransaction) As Integer
-        Using cm As New SqlCommand("SELECT ISNULL(MAX(ID),0) + 1 FROM dbo.Registration", cn)
+        Using cm As New SqlCommand("SELECT ISNULL(MAX(ID),0) + 1 FROM dbo.Registration WITH (UPDLOCK, HOLDLOCK)", cn)
             If tr IsNot Nothing Then cm.Transaction = tr
             Dim obj = cm.ExecuteScalar()
             Return CInt(Val((If(obj, CType(0, Object))).ToString()))
@@ -317,15 +317,15 @@ ORDER BY CASE WHEN ID IS NULL THEN 1 ELSE 0 END, ID", cn)
         If RegistrationIdIsIdentity(cn, tr) Then Exit Sub
 
         ' Each pass numbers every NULL-ID row sharing one trimmed user ID with the same new ID.
-        ' The loop ends when no NULL-ID row is left, or when the picked user ID is blank; a blank
-        ' user ID ends the whole routine.
+        ' Blank user IDs sort last, so the loop ends when no NULL-ID row is left or only rows with
+        ' a blank user ID remain.
         Do
             Dim pendingUserId As String = ""
             Using cm As New SqlCommand("
 SELECT TOP 1 LTRIM(RTRIM(ISNULL(UserID,N'')))
 FROM dbo.Registration
 WHERE ID IS NULL
-ORDER BY UserID", cn)
+ORDER BY CASE WHEN LTRIM(RTRIM(ISNULL(UserID,N'')))=N'' THEN 1 ELSE 0 END, UserID", cn)
                 If tr IsNot Nothing Then cm.Transaction = tr
                 Dim obj = cm.ExecuteScalar()
                 If obj Is Nothing OrElse obj Is DBNull.Value Then Exit Do
