@@ -204,6 +204,7 @@ Public Module EmployeeMasterSyncHelper
         End If
 
         ' Any operation other than DELETE is applied as an upsert.
+        payload.Role.RoleID = ResolveLocalRoleId(connectionString, payload.Role)
         EmployeeHelper.SaveSecurityRole(connectionString, payload.Role)
         Return True
     End Function
@@ -240,6 +241,7 @@ Public Module EmployeeMasterSyncHelper
         ' The role is saved first, and the id SaveSecurityRole returns replaces the master's
         ' RoleID, because role ids differ between databases.
         If payload.Role IsNot Nothing AndAlso payload.Role.RoleName.Trim() <> "" Then
+            payload.Role.RoleID = ResolveLocalRoleId(connectionString, payload.Role)
             Dim localRoleId As Integer = EmployeeHelper.SaveSecurityRole(connectionString, payload.Role)
             payload.Employee.RoleID = localRoleId
             payload.Employee.RoleName = payload.Role.RoleName.Trim()
