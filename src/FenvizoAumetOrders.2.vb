@@ -191,7 +191,7 @@ Public NotInheritable Class FenvizoAumetOrders
             Dim item = TryCast(token, JObject)
             If item Is Nothing Then Continue For
 
-            Dim code = Convert.ToString(item.Value(Of String)("code")).Trim()
+            Dim code = If(item.Value(Of String)("code"), "").Trim()
             ' Items for codes that are not in the tracked set are ignored.
             If code = "" OrElse Not products.ContainsKey(code) Then Continue For
 
