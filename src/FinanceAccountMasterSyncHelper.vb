@@ -50,9 +50,12 @@ Public Module FinanceAccountMasterSyncHelper
             End If
         End If
 
-        ' An UPSERT for an account that cannot be loaded queues nothing. A DELETE may be queued
-        ' with an empty payload.
+        ' An UPSERT for an account that cannot be loaded queues nothing. A DELETE queued without a
+        ' payload carries only the account id.
         If normalizedOperation = FinanceAccountMasterOperationUpsert AndAlso payloadJson = "" Then Return 0
+        If normalizedOperation = FinanceAccountMasterOperationDelete AndAlso payloadJson = "" Then
+            payloadJson = JsonConvert.SerializeObject(New FinanceAccountMasterSyncPayload() With {.AccountID = accountId})
+        End If
 
         Dim rowIdentifier = accountId.ToString()
         Dim statusQueued As Integer = 0
