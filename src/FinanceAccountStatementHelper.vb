@@ -364,6 +364,10 @@ Public Module FinanceAccountStatementHelper
             ' Balance-before sources date split payments by PaymentDate. This sum moves each
             ' payment to its invoice date instead. Example: invoice on day 1, 100 paid on day 3,
             ' @before day 2: the payment is added here.
+            Dim splitCash = "ISNULL(ip.PaymentMethodCode,0) IN(1,2)"
+            Dim parentCode = Col(schema, "InvoiceInfo", "ii", "PaymentMethodCode", "0")
+            Dim parentMatch = "(" & Col(schema, "InvoiceInfo", "ii", "FinanceAccountID", "0") & "=0 OR " &
+                parentCode & "<>8) AND " & AccountMatch(schema, "InvoiceInfo", "ii", splitCash)
             Using adjust As New SqlCommand("SELECT ISNULL(SUM(" &
                 "CASE WHEN ii.InvoiceDate<@before AND ISNULL(ip.PaymentDate,ii.InvoiceDate)>=@before THEN ip.TotalPaid " &
                 "WHEN ii.InvoiceDate>=@before AND ISNULL(ip.PaymentDate,ii.InvoiceDate)<@before THEN -ip.TotalPaid " &
@@ -371,8 +375,8 @@ Public Module FinanceAccountStatementHelper
                 "FROM dbo.InvoiceInfo ii JOIN dbo.Invoice_Payment ip ON ip.InvoiceID=ii.Inv_ID" & vbLf &
                 "WHERE " & Col(schema, "InvoiceInfo", "ii", "InvoiceStatus", "1") & "<>2 " &
                 "AND ISNULL(ip.PaymentMethodCode,0) NOT IN(4,5) AND ISNULL(ip.TotalPaid,0)>0" & vbLf &
-                "AND (ip.FinanceAccountID=@id OR (ip.FinanceAccountID IS NULL AND @type=1 " &
-                "AND ISNULL(ip.PaymentMethodCode,0) IN(1,2) AND EXISTS(SELECT 1 FROM dbo.PosShift ps WHERE ps.ShiftID=ii.ShiftID AND ps.CashPointID=@id)))", cn, tx)
+                "AND (ip.FinanceAccountID=@id OR (ISNULL(ip.FinanceAccountID,0)=0 AND ((" & parentMatch & ") OR (@type=1 AND " & parentCode & "=8 " &
+                "AND " & splitCash & " AND EXISTS(SELECT 1 FROM dbo.PosShift ps WHERE ps.ShiftID=ii.ShiftID AND ps.CashPointID=@id)))))", cn, tx)
                 adjust.Parameters.Add("@id", SqlDbType.Int).Value = accountId
                 adjust.Parameters.Add("@type", SqlDbType.Int).Value = accountType
                 ' beforeDate is truncated, so nothing from that day counts as before.
