@@ -177,13 +177,13 @@ BEGIN
     IF COL_LENGTH('dbo.FinanceMovement', 'CreatedByUserID') > 0 AND COL_LENGTH('dbo.FinanceMovement', 'CreatedByUserID') < 100 ALTER TABLE dbo.FinanceMovement ALTER COLUMN CreatedByUserID NVARCHAR(50) NULL;
     IF COL_LENGTH('dbo.FinanceMovement', 'CreatedByUserName') > 0 AND COL_LENGTH('dbo.FinanceMovement', 'CreatedByUserName') < 200 ALTER TABLE dbo.FinanceMovement ALTER COLUMN CreatedByUserName NVARCHAR(100) NULL;
 
-    UPDATE dbo.FinanceMovement
+    EXEC(N'UPDATE dbo.FinanceMovement
     SET MovementDate = ISNULL(MovementDate, GETDATE()),
         CreatedAt = ISNULL(CreatedAt, ISNULL(MovementDate, GETDATE()))
     WHERE MovementDate IS NULL OR CreatedAt IS NULL;
 
     ALTER TABLE dbo.FinanceMovement ALTER COLUMN MovementDate DATETIME NOT NULL;
-    ALTER TABLE dbo.FinanceMovement ALTER COLUMN CreatedAt DATETIME NOT NULL;
+    ALTER TABLE dbo.FinanceMovement ALTER COLUMN CreatedAt DATETIME NOT NULL;');
 END;
 
 IF NOT EXISTS (SELECT 1 FROM sys.indexes WHERE name = N'IX_FinanceMovement_Date' AND object_id = OBJECT_ID(N'dbo.FinanceMovement'))
@@ -911,6 +911,8 @@ END"
                 ' Net cash handed over. Example: gross 5000.00 and debt 1200.00 give 3800.00; a
                 ' debt of 5000.00 gives 0 and no cash movement.
                 Dim netNumber = gross - preview.DebtAmount
+                ' The paying account row is locked above, so its balance is checked again here.
+                If Not CheckFinanceAccountCanPay(connectionString, request.FromTypeKey, request.FromEntityId, request.FromEntityName, netNumber, msg) Then Throw New InvalidOperationException(msg)
                 ' The "N" GUID format is 32 hex digits without hyphens. This text goes into both
                 ' movements' Notes and, cut to 150 characters, into the ledger rows of the debt
                 ' movement.
@@ -1203,6 +1205,12 @@ END"
                         End If
                         If request.ToEntityId IsNot Nothing AndAlso IsFinancialMovementType(request.ToTypeKey) Then
                             CashTransitHelper.RejectManualTransitAccount(cn, tr, request.ToEntityId.Value)
+                        End If
+
+                        ' The paying account row is locked until commit and its balance read again.
+                        If Not request.BalanceAlreadyChecked AndAlso IsFinancialMovementType(request.FromTypeKey) AndAlso NormalizeInt(request.FromEntityId) > 0 Then
+                            LockFinanceAccountRow(cn, tr, request.FromEntityId.Value)
+                            If Not CheckFinanceAccountCanPay(connectionString, request.FromTypeKey, request.FromEntityId, request.FromEntityName, request.Amount, balanceMessage) Then Throw New InvalidOperationException(balanceMessage)
                         End If
 
                         ' The movement row keeps the requested destination even when the cash is
@@ -1556,6 +1564,13 @@ WHERE MovementID=@MovementID", cn)
         End If
         Return 0
     End Function
+
+    Private Sub LockFinanceAccountRow(cn As SqlConnection, tr As SqlTransaction, accountId As Integer)
+        Using cmd As New SqlCommand("SELECT 1 FROM dbo.FinanceAccount WITH (UPDLOCK,HOLDLOCK) WHERE AccountID=@AccountID", cn, tr)
+            cmd.Parameters.AddWithValue("@AccountID", accountId)
+            cmd.ExecuteScalar()
+        End Using
+    End Sub
 
     ''' <summary>
     ''' Blank or whitespace text is stored as NULL rather than an empty string.
