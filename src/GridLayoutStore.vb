@@ -35,6 +35,7 @@ Public NotInheritable Class GridLayoutStore
     ''' </summary>
     Private ReadOnly saveTimer As New Timer() With {.Interval = 700}
     Private applying As Boolean = False
+    Private headerMenu As ContextMenuStrip
 
     ' أحجام خط جاهزة للاختيار (صغير/عادي/كبير/كبير جداً)
     Public Shared ReadOnly FontSizes() As Single = {8.25F, 9.0F, 10.0F, 11.0F}
@@ -69,6 +70,7 @@ Public NotInheritable Class GridLayoutStore
         AddHandler grid.Disposed, Sub()
                                       store.saveTimer.Stop()
                                       store.saveTimer.Dispose()
+                                      If store.headerMenu IsNot Nothing Then store.headerMenu.Dispose()
                                   End Sub
         Dim pForm = grid.FindForm()
         ' The FormClosing save writes any change still waiting on the timer. It is hooked up
@@ -220,7 +222,9 @@ Public NotInheritable Class GridLayoutStore
     ' ── قائمة الكليك اليمين على الهيدر: أعمدة + حجم خط + رجوع ───────────
     Private Sub OnHeaderClick(sender As Object, e As DataGridViewCellMouseEventArgs)
         If e.Button <> MouseButtons.Right Then Exit Sub
+        If headerMenu IsNot Nothing Then headerMenu.Dispose()
         Dim menu As New ContextMenuStrip() With {.RightToLeft = RightToLeft.Yes}
+        headerMenu = menu
 
         ' 1) إظهار/إخفاء الأعمدة (الترتيب بسحب العناوين نفسه وبيتحفظ لوحده)
         Dim colsMenu As New ToolStripMenuItem("الأعمدة الظاهرة")
@@ -287,7 +291,13 @@ Public NotInheritable Class LocalScreenSettings
         Dim values As Dictionary(Of String, String) = Nothing
         Try
             If File.Exists(filePath) Then
-                values = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(File.ReadAllText(filePath, System.Text.Encoding.UTF8))
+                Dim loaded = JsonConvert.DeserializeObject(Of Dictionary(Of String, String))(File.ReadAllText(filePath, System.Text.Encoding.UTF8))
+                If loaded IsNot Nothing Then
+                    values = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                    For Each kv In loaded
+                        values(kv.Key) = kv.Value
+                    Next
+                End If
             End If
         Catch
             ' A corrupt file gives empty settings. The next SetValue overwrites that file.
