@@ -57,7 +57,7 @@ BEGIN
  WorkflowState=CASE WHEN ISNULL(i.InvoiceStatus,1)=2 THEN 2 WHEN ISNULL(i.InvoiceStatus,1)=1 THEN 1
  WHEN i.WorkflowState=3 OR ISNULL(i.IsDeliverySuspended,0)=1 OR ISNULL(i.StockPosted,0)=1 THEN 3 ELSE 0 END,
  CreatedOnPC=CASE WHEN d.Inv_ID IS NULL THEN HOST_NAME() ELSE d.CreatedOnPC END,
- FinalizedOnPC=CASE WHEN ISNULL(i.InvoiceStatus,1)=1 AND (d.Inv_ID IS NULL OR ISNULL(d.InvoiceStatus,0)<>1)
+ FinalizedOnPC=CASE WHEN ISNULL(i.InvoiceStatus,1)=1 AND (d.Inv_ID IS NULL OR ISNULL(d.InvoiceStatus,1)<>1)
  THEN HOST_NAME() ELSE d.FinalizedOnPC END,
  EditRevision=ISNULL(d.EditRevision,0)+1
  FROM dbo.InvoiceInfo h JOIN inserted i ON i.Inv_ID=h.Inv_ID LEFT JOIN deleted d ON d.Inv_ID=i.Inv_ID;
@@ -95,7 +95,7 @@ BEGIN
  WorkflowState=CASE WHEN ISNULL(i.InvoiceStatus,1)=2 THEN 2 WHEN ISNULL(i.InvoiceStatus,1)=1 THEN 1
  WHEN i.WorkflowState=3 OR ISNULL(i.IsDeliverySuspended,0)=1 OR ISNULL(i.StockPosted,0)=1 THEN 3 ELSE 0 END,
  CreatedOnPC=CASE WHEN d.Inv_ID IS NULL THEN HOST_NAME() ELSE d.CreatedOnPC END,
- FinalizedOnPC=CASE WHEN ISNULL(i.InvoiceStatus,1)=1 AND (d.Inv_ID IS NULL OR ISNULL(d.InvoiceStatus,0)<>1)
+ FinalizedOnPC=CASE WHEN ISNULL(i.InvoiceStatus,1)=1 AND (d.Inv_ID IS NULL OR ISNULL(d.InvoiceStatus,1)<>1)
  THEN HOST_NAME() ELSE d.FinalizedOnPC END,
  EditRevision=ISNULL(d.EditRevision,0)+1
  FROM dbo.InvoiceInfo h JOIN inserted i ON i.Inv_ID=h.Inv_ID LEFT JOIN deleted d ON d.Inv_ID=i.Inv_ID;
@@ -183,7 +183,7 @@ SELECT * FROM dbo.InvoiceInfo WHERE Inv_ID=@ID;", cn, tr)
         End Using
         If header.Rows.Count <> 1 Then Throw New InvalidOperationException("الفاتورة غير موجودة.")
         inv = header.Rows(0)
-        If Convert.ToInt32(inv("InvoiceStatus")) = 2 Then Throw New InvalidOperationException("الفاتورة محذوفة.")
+        If inv("InvoiceStatus") IsNot DBNull.Value AndAlso Convert.ToInt32(inv("InvoiceStatus")) = 2 Then Throw New InvalidOperationException("الفاتورة محذوفة.")
         ' Nothing is posted when the caller does not force it, StockPosted is false and no active
         ' sale movement exists.
         If Not forcePost AndAlso Not Convert.ToBoolean(inv("StockPosted")) AndAlso revision = 0 Then Return
@@ -282,6 +282,7 @@ SELECT CASE WHEN EXISTS(SELECT * FROM wanted EXCEPT SELECT * FROM posted)
                 cmd.Parameters.AddWithValue("@ID", invoiceId)
                 Dim status = cmd.ExecuteScalar()
                 If status Is Nothing Then Throw New InvalidOperationException("الفاتورة غير موجودة.")
+                If status Is DBNull.Value Then status = 1
                 ' An invoice that is already deleted returns without writing anything. Only status
                 ' 0 counts as pending.
                 If Convert.ToInt32(status) = 2 Then Return
