@@ -167,6 +167,7 @@ Public Class frmInvoicePaymentDetails
         tbl.RowStyles.Add(New RowStyle(SizeType.Percent, 100))
         tbl.RowStyles.Add(New RowStyle(SizeType.Absolute, 56))
         Controls.Add(tbl)
+        tbl.BringToFront()
 
         ConfigureLabel(lblAmount, "المبلغ:")
         ConfigureLabel(lblAccount, "الحساب:")
