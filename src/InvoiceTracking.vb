@@ -242,7 +242,13 @@ Public NotInheritable Class SqlWriteBatch
 
     Public Sub Execute()
         If _sql.Length = 0 Then Return
-        Using cmd As New SqlCommand(_sql.ToString(), _cn, _tr) : cmd.Parameters.AddRange(_parameters.ToArray()) : cmd.ExecuteNonQuery() : End Using
+        Using cmd As New SqlCommand(_sql.ToString(), _cn, _tr)
+            Try
+                cmd.Parameters.AddRange(_parameters.ToArray()) : cmd.ExecuteNonQuery()
+            Finally
+                cmd.Parameters.Clear()
+            End Try
+        End Using
         ' Cleared only after a successful run; if the call throws, the pending text and parameters
         ' stay. _commandIndex is never reset, so suffixes stay unique across flushes.
         _sql.Clear() : _parameters.Clear()
