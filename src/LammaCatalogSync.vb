@@ -414,7 +414,7 @@ WHERE s.RowHash IS NULL OR s.RowHash <> l.H ORDER BY l.Code", cn)
         ' remote catalog and local state, so every live product is sent again.
         If stateCount = 0 OrElse Not String.Equals(stored, keyHash, StringComparison.OrdinalIgnoreCase) Then
             Await LammaClient.ClearCatalogAsync(cfg)
-            Using cmd As New SqlCommand("DELETE FROM dbo.LammaCatalogSyncState; UPDATE dbo.WhatsAppConfig SET LammaCatalogKeyHash=@K WHERE ID=1;", cn)
+            Using cmd As New SqlCommand("DELETE FROM dbo.LammaCatalogSyncState; DELETE FROM dbo.LammaCustomerSyncState; UPDATE dbo.WhatsAppConfig SET LammaCatalogKeyHash=@K WHERE ID=1;", cn)
                 cmd.Parameters.AddWithValue("@K", keyHash)
                 cmd.ExecuteNonQuery()
             End Using
