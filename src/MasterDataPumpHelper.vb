@@ -61,7 +61,6 @@ Public Module MasterDataPumpHelper
             If String.Equals(_readyConnection, connectionString, StringComparison.Ordinal) AndAlso _readyIsHq = isHq Then
                 Return isHq
             End If
-        End SyncLock
 
         Using cn As New SqlConnection(connectionString)
             cn.Open()
@@ -98,7 +97,6 @@ WHEN NOT MATCHED THEN INSERT (EntityType, EntityKey, ChangedAt) VALUES (s.Entity
             End If
         End Using
 
-        SyncLock _readyLock
             _readyConnection = connectionString
             _readyIsHq = isHq
         End SyncLock
