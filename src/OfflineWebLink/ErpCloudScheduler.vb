@@ -1,7 +1,7 @@
 Namespace OfflineWebLink
 Public Module ErpCloudScheduler
     Private timer As Threading.Timer
-    Private ReadOnly stopping As New Threading.CancellationTokenSource
+    Private stopping As New Threading.CancellationTokenSource
     Private active As Integer
     Private connection As String
     Private nextRunUtc As Date = Date.MinValue
@@ -9,6 +9,7 @@ Public Module ErpCloudScheduler
     Public Sub Start(connectionString As String)
         If timer IsNot Nothing Then Exit Sub
         connection = connectionString
+        If stopping.IsCancellationRequested Then stopping = New Threading.CancellationTokenSource
         ' Ticks every 30 seconds, the first after 30. A second Start is ignored.
         timer = New Threading.Timer(AddressOf Tick, Nothing, 30000, 30000)
     End Sub
