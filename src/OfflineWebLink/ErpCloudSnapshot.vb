@@ -53,7 +53,7 @@ Public Class ErpCloudSnapshot
                 {"name", T(r("ProductName"))},
                 {"warehouse", T(r("WarehouseName"))},
                 {"quantity", N(r("quantity"), "quantity")},
-                {"cost_value", N(Convert.ToDecimal(r("quantity")) * Convert.ToDecimal(r("CostPrice")), "cost_value (quantity * CostPrice)")},
+                {"cost_value", N(If(r("quantity") Is DBNull.Value, 0D, Convert.ToDecimal(r("quantity"))) * If(r("CostPrice") Is DBNull.Value, 0D, Convert.ToDecimal(r("CostPrice"))), "cost_value (quantity * CostPrice)")},
                 {"selling_price", N(r("SellingPrice"), "SellingPrice")},
                 {"expiry_date", D(r("ExpiryDate"))}
             }
