@@ -147,7 +147,7 @@ Public Class ErpCloudStore
                 Dim rate As Decimal
                 ' Rates from 0 to 100 inclusive are kept. Unparseable, negative or over-100 values
                 ' are removed: "12.5" stays, "150" and "-1" go.
-                If Not (Decimal.TryParse(data("discount_rate").ToString(), Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, rate) AndAlso rate >= 0) OrElse rate > 100 Then
+                If Not (Decimal.TryParse(Convert.ToString(TryCast(data("discount_rate"), JValue)?.Value, System.Globalization.CultureInfo.InvariantCulture), Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, rate) AndAlso rate >= 0) OrElse rate > 100 Then
                     data.Remove("discount_rate")
                     changed = True
                 End If
