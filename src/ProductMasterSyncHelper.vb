@@ -51,6 +51,10 @@ Public Module ProductMasterSyncHelper
             Return 0
         End If
 
+        If payloadJson = "" AndAlso normalizedOperation = ProductMasterOperationDelete Then
+            payloadJson = JsonConvert.SerializeObject(New ProductMasterSyncPayload() With {.PID = productId})
+        End If
+
         Dim queuedCount As Integer = 0
         For Each targetWarehouse In BranchSyncHelper.GetExternalReplicationTargets(connectionString)
             ' Targets without a positive warehouse ID or a server address are skipped and not
@@ -543,8 +547,9 @@ WHERE p.PID=@ProductID"
         If safeGroupName = "" Then Return DBNull.Value
 
         If groupId.HasValue AndAlso groupId.Value > 0 Then
-            Using existingByIdCommand As New SqlCommand("SELECT TOP 1 1 FROM dbo.Product_groups WHERE GroupID=@GroupID", connection, transaction)
+            Using existingByIdCommand As New SqlCommand("SELECT TOP 1 1 FROM dbo.Product_groups WHERE GroupID=@GroupID AND LTRIM(RTRIM(GroupNameAr))=@GroupNameAr", connection, transaction)
                 existingByIdCommand.Parameters.AddWithValue("@GroupID", groupId.Value)
+                existingByIdCommand.Parameters.AddWithValue("@GroupNameAr", safeGroupName)
                 If existingByIdCommand.ExecuteScalar() IsNot Nothing Then
                     Using updateCommand As New SqlCommand("UPDATE dbo.Product_groups SET GroupNameAr=@GroupNameAr WHERE GroupID=@GroupID", connection, transaction)
                         updateCommand.Parameters.AddWithValue("@GroupNameAr", safeGroupName)
@@ -577,13 +582,14 @@ WHERE p.PID=@ProductID"
                                               descriptionId As Integer?,
                                               descriptionNameAr As String) As Object
         Dim safeDescriptionName = (If(descriptionNameAr, "")).Trim()
-        ' Same rules as product groups: blank name gives NULL, then match by ID, then by trimmed
-        ' name, then insert.
+        ' Same rules as product groups: blank name gives NULL, then match by ID with the same
+        ' trimmed name, then by trimmed name, then insert.
         If safeDescriptionName = "" Then Return DBNull.Value
 
         If descriptionId.HasValue AndAlso descriptionId.Value > 0 Then
-            Using existingByIdCommand As New SqlCommand("SELECT TOP 1 1 FROM dbo.Product_description WHERE ProductDescriptionID=@ProductDescriptionID", connection, transaction)
+            Using existingByIdCommand As New SqlCommand("SELECT TOP 1 1 FROM dbo.Product_description WHERE ProductDescriptionID=@ProductDescriptionID AND LTRIM(RTRIM(ProductDescriptionNameAr))=@Name", connection, transaction)
                 existingByIdCommand.Parameters.AddWithValue("@ProductDescriptionID", descriptionId.Value)
+                existingByIdCommand.Parameters.AddWithValue("@Name", safeDescriptionName)
                 If existingByIdCommand.ExecuteScalar() IsNot Nothing Then
                     Using updateCommand As New SqlCommand("UPDATE dbo.Product_description SET ProductDescriptionNameAr=@Name WHERE ProductDescriptionID=@ProductDescriptionID", connection, transaction)
                         updateCommand.Parameters.AddWithValue("@Name", safeDescriptionName)
