@@ -480,7 +480,7 @@ WHERE sc.ID=@ID", cn)
 
         ' A match on either the Arabic or the English name is enough to treat the unit as
         ' existing.
-        Using byNameCmd As New SqlCommand("SELECT TOP 1 UnitID FROM dbo.UnitMaster WHERE LTRIM(RTRIM(ISNULL(ArabicName,N'')))=@ArabicName OR LTRIM(RTRIM(ISNULL(EnglishName,N'')))=@EnglishName", cn)
+        Using byNameCmd As New SqlCommand("SELECT TOP 1 UnitID FROM dbo.UnitMaster WHERE (@ArabicName<>N'' AND LTRIM(RTRIM(ISNULL(ArabicName,N'')))=@ArabicName) OR (@EnglishName<>N'' AND LTRIM(RTRIM(ISNULL(EnglishName,N'')))=@EnglishName)", cn)
             byNameCmd.Parameters.AddWithValue("@ArabicName", arabicName.Trim())
             byNameCmd.Parameters.AddWithValue("@EnglishName", englishName.Trim())
             Dim existingId = byNameCmd.ExecuteScalar()
@@ -544,7 +544,7 @@ WHERE c.object_id = OBJECT_ID(N'dbo." & tableName.Replace("'", "''") & "')
             cmd.Parameters.AddWithValue("@ColumnName", columnName)
             ' ExecuteScalar returns Nothing when there is no row, so 0 is substituted before
             ' converting.
-            Return CInt(Val((If(cmd.ExecuteScalar(), CObj(0))).ToString())) > 0
+            Return Convert.ToInt32(If(cmd.ExecuteScalar(), CObj(0))) > 0
         End Using
     End Function
 End Module
