@@ -312,6 +312,7 @@ END", cn)
                 Return CloneProductUnitInfo(_productUnitInfoCache(productId))
             End If
         End SyncLock
+        Dim loadFailed As Boolean = False
         Try
             ' Ensure Product table has all unit columns before the SELECT (runs only once per session)
             EnsureProductUnitSchema()
@@ -328,17 +329,19 @@ END", cn)
             End Using
         Catch
             ' schema not yet deployed
+            loadFailed = True
         End Try
 
-        ' A failed read, or a PID with no row, still leaves defaults that are cached here. The
-        ' product then keeps default units until its cache entry is invalidated.
+        ' A PID with no row still leaves defaults that are cached here; after a failed read the
+        ' defaults are returned but not cached. The product then keeps default units until its
+        ' cache entry is invalidated.
         NormalizeUnitInfo(info)
         ' Names from UnitMaster replace the stored names whenever the unit id is found there.
         ResolveUnitNamesFromIds(info)
         SyncLock _cacheSyncRoot
             ' The cache and the caller each get their own copy, so neither can change the cached
             ' entry later.
-            _productUnitInfoCache(productId) = CloneProductUnitInfo(info)
+            If Not loadFailed Then _productUnitInfoCache(productId) = CloneProductUnitInfo(info)
         End SyncLock
         Return CloneProductUnitInfo(info)
     End Function
@@ -735,6 +738,11 @@ END", cn)
             If unitId = info.SmallUnitID Then Return 3
         End If
 
+        ' A display name produced by GetUnitsDataTable identifies its own level.
+        For Each row As DataRow In GetUnitsDataTable(info).Rows
+            If String.Equals(unitKey, row("DisplayName").ToString(), StringComparison.OrdinalIgnoreCase) Then Return CInt(row("UnitLevel"))
+        Next
+
         ' Strip " (qty)" suffix that was added when two units share the same ArabicName
         Dim cleanKey As String = unitKey
         Dim parenIdx As Integer = unitKey.IndexOf("("c)
@@ -818,7 +826,7 @@ END", cn)
     End Function
 
     Public Function ConvertBaseQtyForDisplay(info As ProductUnitInfo, baseQty As Decimal, context As StockDisplayContext) As Decimal
-        Return Math.Round(ConvertSmallQtyToUnit(info, baseQty, GetDefaultDisplayUnitName(info, context)), 4)
+        Return Math.Round(ConvertSmallQtyToUnitByLevel(info, baseQty, GetDefaultDisplayUnitLevel(info, context)), 4)
     End Function
 
     Public Function ConvertBaseQtyForDisplay(productId As Integer, baseQty As Decimal, context As StockDisplayContext) As Decimal
@@ -988,7 +996,7 @@ END", cn)
     End Function
 
     Public Function ConvertSmallQtyToUnitById(info As ProductUnitInfo, baseQty As Decimal, unitId As Integer) As Decimal
-        Return ConvertSmallQtyToUnit(info, baseQty, GetUnitNameById(info, unitId))
+        Return ConvertSmallQtyToUnitByLevel(info, baseQty, GetLevelByUnitId(info, unitId))
     End Function
 
     Public Function ConvertUnitQtyToSmall(info As ProductUnitInfo, qty As Decimal, unitName As String) As Decimal
@@ -1008,7 +1016,7 @@ END", cn)
     End Function
 
     Public Function ConvertUnitQtyToSmallById(info As ProductUnitInfo, qty As Decimal, unitId As Integer) As Decimal
-        Return ConvertUnitQtyToSmall(info, qty, GetUnitNameById(info, unitId))
+        Return ConvertUnitQtyToSmallByLevel(info, qty, GetLevelByUnitId(info, unitId))
     End Function
 
     ' Price conversion: Convert a price stored per one default unit to price per target unit
@@ -1210,7 +1218,13 @@ END", cn)
         Try
             Using cn As New SqlClient.SqlConnection(cs)
                 cn.Open()
-                Dim sql As String = "SELECT CASE WHEN COL_LENGTH('dbo.Product', 'product_has_expire') IS NOT NULL THEN ISNULL(product_has_expire, CASE WHEN ExpiryDate IS NULL AND ManufacturingDate IS NULL THEN 0 ELSE 1 END) ELSE CASE WHEN ExpiryDate IS NULL AND ManufacturingDate IS NULL THEN 0 ELSE 1 END END FROM Product WHERE PID=@id"
+                Dim hasFlagColumn As Boolean
+                Using chk As New SqlClient.SqlCommand("SELECT COL_LENGTH('dbo.Product', 'product_has_expire')", cn)
+                    hasFlagColumn = Not IsDBNull(chk.ExecuteScalar())
+                End Using
+                Dim sql As String = If(hasFlagColumn,
+                    "SELECT CAST(ISNULL(product_has_expire, CASE WHEN ExpiryDate IS NULL AND ManufacturingDate IS NULL THEN 0 ELSE 1 END) AS INT) FROM Product WHERE PID=@id",
+                    "SELECT CASE WHEN ExpiryDate IS NULL AND ManufacturingDate IS NULL THEN 0 ELSE 1 END FROM Product WHERE PID=@id")
                 Using cmd As New SqlClient.SqlCommand(sql, cn)
                     cmd.Parameters.AddWithValue("@id", productId)
                     Dim res = cmd.ExecuteScalar()
