@@ -260,11 +260,11 @@ Public Module ShortageNotebookHelper
 "    UpdatedBy = @UpdatedBy," & vbLf &
 "    SourceForm = CASE WHEN @SourceForm = '' THEN SourceForm ELSE @SourceForm END," & vbLf &
 "    SourceDocumentNo = CASE WHEN @SourceDocumentNo = '' THEN SourceDocumentNo ELSE @SourceDocumentNo END," & vbLf &
-"    Notes = CASE" & vbLf &
+"    Notes = LEFT(CASE" & vbLf &
 "                WHEN @Notes = '' THEN Notes" & vbLf &
 "                WHEN ISNULL(Notes, '') = '' THEN @Notes" & vbLf &
 "                ELSE Notes + CHAR(13) + CHAR(10) + @Notes" & vbLf &
-"            END" & vbLf &
+"            END, 1000)" & vbLf &
 "WHERE EntryID = @EntryID"
 
                 Using cmd As New SqlCommand(updateSql, con)
@@ -698,7 +698,7 @@ Public Module ShortageNotebookHelper
 "    RTRIM(ISNULL(p.ProductCode, '')) AS ProductCode," & vbLf &
 "    RTRIM(ISNULL(p.ProductName, '')) AS ProductName," & vbLf &
 "    CAST(ISNULL(p.ReorderPoint, 0) AS DECIMAL(18,4)) AS ReorderPoint," & vbLf &
-"    CAST(ISNULL(SUM(sm.SignedQty), 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0) AS CurrentQty" & vbLf &
+"    CAST(ISNULL(SUM(sm.SignedQty), 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1) AS CurrentQty" & vbLf &
 "FROM dbo.Product p" & vbLf &
 "LEFT JOIN dbo.StockMovement sm" & vbLf &
 "    ON sm.ProductID = p.PID" & If(warehouseId.HasValue, " AND sm.WarehouseID = @WarehouseID", "") & vbLf &
