@@ -165,10 +165,29 @@ Public Module SqlNetworkSetupHelper
             ' /y also stops dependent services without prompting.
             lines.Add("net stop """ & instance.ServiceName & """ /y")
             lines.Add("net start """ & instance.ServiceName & """")
+            ' Dependent services that were running are started again after the engine.
+            For Each dep In GetRunningDependents(instance.ServiceName)
+                lines.Add("net start """ & dep & """")
+            Next
         End If
 
         lines.Add("echo === DONE ===")
         Return lines
+    End Function
+
+    Public Function GetRunningDependents(serviceName As String) As List(Of String)
+        Dim result As New List(Of String)
+        Try
+            Using sc As New ServiceController(serviceName)
+                For Each dep As ServiceController In sc.DependentServices
+                    If dep.Status = ServiceControllerStatus.Running Then result.Add(dep.ServiceName)
+                    dep.Dispose()
+                Next
+            End Using
+        Catch
+
+        End Try
+        Return result
     End Function
 
     ''' <summary>بيكتب السكريبت في ملف ويشغله بصلاحية الأدمن (UAC).</summary>
