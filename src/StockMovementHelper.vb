@@ -1509,7 +1509,7 @@ ORDER BY s.ProductCode, s.Barcode, s.ProductName;"
         ' whether Product.ExpiryDate holds a non-blank value. A product that is not found counts
         ' as untracked and passes.
         Using command As New SqlClient.SqlCommand("SELECT TOP 1 RTRIM(ISNULL(ProductCode, N'')) AS ProductCode, RTRIM(ISNULL(ProductName, N'')) AS ProductName, CASE " & _
-            "    WHEN COL_LENGTH('dbo.Product','product_has_expire') IS NOT NULL THEN ISNULL(product_has_expire, 0) " & _
+            If(TableHasColumn(connection, transaction, "Product", "product_has_expire"), "    WHEN COL_LENGTH('dbo.Product','product_has_expire') IS NOT NULL THEN ISNULL(product_has_expire, 0) ", "") & _
             "    WHEN NULLIF(LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(50), ExpiryDate), ''))), '') IS NULL THEN 0 " & _
             "    ELSE 1 END AS HasExpiryTracking FROM dbo.Product WHERE PID=@ProductID", connection)
             If transaction IsNot Nothing Then
@@ -1556,8 +1556,8 @@ ORDER BY s.ProductCode, s.Barcode, s.ProductName;"
             Return normalizedExpiryDate
         End If
 
-        Const sql As String = "SELECT TOP 1 CASE " &
-                              "    WHEN COL_LENGTH('dbo.Product','product_has_expire') IS NOT NULL THEN ISNULL(product_has_expire, 0) " &
+        Dim sql As String = "SELECT TOP 1 CASE " &
+                              If(TableHasColumn(connection, transaction, "Product", "product_has_expire"), "    WHEN COL_LENGTH('dbo.Product','product_has_expire') IS NOT NULL THEN ISNULL(product_has_expire, 0) ", "") &
                               "    WHEN NULLIF(LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(50), ExpiryDate), ''))), '') IS NULL THEN 0 " &
                               "    ELSE 1 END " &
                               "FROM dbo.Product WHERE PID=@ProductID"
