@@ -34,8 +34,8 @@ Public Module SupplierStatusHelper
         Dim checks = New List(Of KeyValuePair(Of String, String)) From {
             New KeyValuePair(Of String, String)("فواتير مشتريات", "SELECT TOP 1 1 FROM dbo.Stock WHERE SupplierID=@ID"),
             New KeyValuePair(Of String, String)("دفعات للمورد", "IF OBJECT_ID(N'dbo.Payment',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.Payment WHERE SupplierID=@ID"),
-            New KeyValuePair(Of String, String)("حركات أو رصيد افتتاحي في كشف حساب المورد", "IF OBJECT_ID(N'dbo.SupplierLedgerBook',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.SupplierLedgerBook WHERE LTRIM(RTRIM(ISNULL(PartyID,'')))=@Code AND (ISNULL(Debit,0)<>0 OR ISNULL(Credit,0)<>0)"),
-            New KeyValuePair(Of String, String)("حركات مالية (صرف وتوريد)", "IF OBJECT_ID(N'dbo.FinanceMovement',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.FinanceMovement WHERE (FromTypeKey=N'SUPPLIER' AND (FromEntityID=@ID OR LTRIM(RTRIM(ISNULL(FromEntityCode,'')))=@Code)) OR (ToTypeKey=N'SUPPLIER' AND (ToEntityID=@ID OR LTRIM(RTRIM(ISNULL(ToEntityCode,'')))=@Code))"),
+            New KeyValuePair(Of String, String)("حركات أو رصيد افتتاحي في كشف حساب المورد", "IF OBJECT_ID(N'dbo.SupplierLedgerBook',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.SupplierLedgerBook WHERE @Code<>'' AND LTRIM(RTRIM(ISNULL(PartyID,'')))=@Code AND (ISNULL(Debit,0)<>0 OR ISNULL(Credit,0)<>0)"),
+            New KeyValuePair(Of String, String)("حركات مالية (صرف وتوريد)", "IF OBJECT_ID(N'dbo.FinanceMovement',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.FinanceMovement WHERE (FromTypeKey=N'SUPPLIER' AND (FromEntityID=@ID OR (@Code<>'' AND LTRIM(RTRIM(ISNULL(FromEntityCode,'')))=@Code))) OR (ToTypeKey=N'SUPPLIER' AND (ToEntityID=@ID OR (@Code<>'' AND LTRIM(RTRIM(ISNULL(ToEntityCode,'')))=@Code)))"),
             New KeyValuePair(Of String, String)("قيود على حسابه في شجرة الحسابات", "IF OBJECT_ID(N'dbo.AccountingPartyAccount',N'U') IS NOT NULL SELECT TOP 1 1 FROM dbo.AccountingPartyAccount p JOIN dbo.AccountingJournalLine l ON l.AccountID=p.AccountID WHERE p.PartyType=N'SUPPLIER' AND p.PartyID=@ID")}
         Using conn As New SqlConnection(connectionString)
             conn.Open()
