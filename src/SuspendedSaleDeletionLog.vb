@@ -169,10 +169,11 @@ FROM @d d LEFT JOIN dbo.Product p ON p.PID=d.ProductID;"
         ' The check looks only at the item table. DDL runs inside the caller's transaction only
         ' when that table is missing.
         If Not _schemaReady Then
+            Dim schemaFound As Boolean
             Using c As New SqlCommand("SELECT CASE WHEN OBJECT_ID('dbo.SuspendedSaleDeletionItem','U') IS NULL THEN 0 ELSE 1 END", cn, tr)
-                _schemaReady = CInt(c.ExecuteScalar()) = 1
+                schemaFound = CInt(c.ExecuteScalar()) = 1
             End Using
-            If Not _schemaReady Then EnsureSuspendedSaleDeletionSchema(cn, tr)
+            If Not schemaFound Then EnsureSuspendedSaleDeletionSchema(cn, tr) : _schemaReady = False
         End If
         Using c As New SqlCommand(RecordSql, cn, tr)
             c.Parameters.AddWithValue("@ID", invoiceId)
@@ -207,7 +208,7 @@ SELECT d.DeletionID, d.InvoiceID AS [رقم], ISNULL(d.InvoiceNo,N'') AS [رقم
        d.DeletedAt AS [ت.الحذف], d.DeviceName AS [إسم الجهاز], d.DeletionKind AS [طبيعة الحذف]
 FROM dbo.SuspendedSaleDeletion d
 WHERE d.DeletedAt>=@From AND d.DeletedAt<@To
-  AND (@User=N'' OR ISNULL(d.DeletedBy,N'')=@User)
+  AND (@User=N'' OR ISNULL(LTRIM(RTRIM(d.DeletedBy)),N'')=@User)
   AND (@Kind=N'' OR d.DeletionKind=@Kind)
 ORDER BY d.DeletedAt DESC, d.DeletionID DESC;"
         Dim dt As New DataTable()
