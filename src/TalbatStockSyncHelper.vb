@@ -1152,7 +1152,7 @@ ORDER BY RTRIM(ISNULL(p.ProductName, N'')), RTRIM(ISNULL(p.ProductCode, N''))", 
             WriteTalbatSyncLog("Using external deactive file: " & oldDeactiveFilePath)
             Return New TalbatGeneratedFileInfo() With {
                 .LocalFilePath = oldDeactiveFilePath,
-                .RemoteFileName = oldDeactiveFileName,
+                .RemoteFileName = generatedDeactiveFile.RemoteFileName,
                 .ItemCount = CountTalbatCsvItems(oldDeactiveFilePath)
             }
         End If
@@ -1236,6 +1236,7 @@ ORDER BY RTRIM(ISNULL(p.ProductName, N'')), RTRIM(ISNULL(p.ProductCode, N''))", 
         Dim request = DirectCast(WebRequest.Create(requestUri), FtpWebRequest)
         request.Method = WebRequestMethods.Ftp.UploadFile
         request.Credentials = New NetworkCredential(settings.FtpUsername.Trim(), settings.FtpPassword)
+        request.EnableSsl = (settings.FtpUrl & "").Trim().StartsWith("ftps://", StringComparison.OrdinalIgnoreCase)
         request.UseBinary = True
         request.UsePassive = True
         request.KeepAlive = False
