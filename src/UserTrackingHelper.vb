@@ -511,9 +511,8 @@ Public Module UserTrackingHelper
 
     Private Function BackfillColumn(cn As SqlConnection, table As String, target As String, kind As String, expression As String) As Boolean
         Using cmd As New SqlCommand("SELECT CASE WHEN OBJECT_ID(N'dbo." & table &
-                                     "',N'U') IS NULL OR COL_LENGTH(N'dbo." & table &
-                                     "',N'" & target & "') IS NULL THEN 0 ELSE 1 END", cn)
-            ' A missing table or target column counts as success so it does not block marking the
+                                     "',N'U') IS NULL THEN 0 ELSE 1 END", cn)
+            ' A missing table counts as success so it does not block marking the
             ' backfill done.
             If CInt(cmd.ExecuteScalar()) = 0 Then Return True
         End Using
@@ -524,6 +523,11 @@ Public Module UserTrackingHelper
                 If IsDBNull(cmd.ExecuteScalar()) Then Return True
             End Using
         Next
+        ' A missing target column means the schema step has not completed yet, so the state stays
+        ' unmarked and the pass reruns next session.
+        Using cmd As New SqlCommand("SELECT COL_LENGTH(N'dbo." & table & "',N'" & target & "')", cn)
+            If IsDBNull(cmd.ExecuteScalar()) Then Return False
+        End Using
 
         Dim triggers As New List(Of String)
         ' Other enabled triggers are switched off during each batch so backfill updates do not
