@@ -130,7 +130,12 @@ CREATE TABLE dbo.WhatsAppOptOut (
         End SyncLock
 
         If Not schemaReady Then
-            EnsureGuardSchema(cn)
+            Try
+                EnsureGuardSchema(cn)
+            Catch
+                cn.Dispose()
+                Throw
+            End Try
             SyncLock _guardSchemaReadyFor
                 _guardSchemaReadyFor.Add(connKey)
             End SyncLock
