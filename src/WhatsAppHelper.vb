@@ -135,7 +135,7 @@ Module WhatsAppHelper
     ''' </summary>
     Public Function SendWelcomeWhatsAppAfterSave(customerCode As String) As Boolean
         Try
-            Return SendWelcomeWhatsAppAfterSaveAsync(customerCode).GetAwaiter().GetResult()
+            Return Task.Run(Function() SendWelcomeWhatsAppAfterSaveAsync(customerCode)).GetAwaiter().GetResult()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "WhatsApp Debug", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
@@ -144,7 +144,7 @@ Module WhatsAppHelper
 
     Public Function SendSaleWhatsAppAfterSave(customerCode As String, invoiceNo As String, netTotal As Decimal, Optional responsibleUserName As String = "") As Boolean
         Try
-            Return SendSaleWhatsAppAfterSaveAsync(customerCode, invoiceNo, netTotal, responsibleUserName).GetAwaiter().GetResult()
+            Return Task.Run(Function() SendSaleWhatsAppAfterSaveAsync(customerCode, invoiceNo, netTotal, responsibleUserName)).GetAwaiter().GetResult()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "WhatsApp Debug", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
@@ -167,7 +167,7 @@ Module WhatsAppHelper
 
     Public Function SendCustomMessage(recipientMobile As String, message As String) As Boolean
         Try
-            Return SendCustomMessageAsync(recipientMobile, message).GetAwaiter().GetResult()
+            Return Task.Run(Function() SendCustomMessageAsync(recipientMobile, message)).GetAwaiter().GetResult()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "WhatsApp Debug", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return False
@@ -1025,7 +1025,7 @@ Module WhatsAppHelper
             Dim status As String =
                 sessionStatus.ToLower().Trim()
 
-            Return status.Contains("connected") _
+            Return (status.Contains("connected") AndAlso Not status.Contains("disconnect")) _
                 OrElse status.Contains("متصل")
 
         Catch
@@ -1218,7 +1218,7 @@ Module WhatsAppHelper
         Dim sessionStatus As String = Await GetSessionStatusAsync(settings)
         Dim status As String = sessionStatus.ToLower().Trim()
 
-        If Not status.Contains("connected") AndAlso Not status.Contains("متصل") Then
+        If (Not status.Contains("connected") OrElse status.Contains("disconnect")) AndAlso Not status.Contains("متصل") Then
             Throw New Exception("السيشن غير متصلة أو غير جاهزة للإرسال")
         End If
 
