@@ -331,18 +331,22 @@ WHERE ID = @ID AND Status IN (0, 1, 2)
                 End Using
             End If
             Dim ids As New DataTable()
-            ' At most 20 pending orders are returned per call, in ID order.
-            Using cmd As New SqlCommand("SELECT TOP 20 ID, ISNULL(ContactName, N''), ISNULL(Fulfillment, N''), ISNULL(Address, N'') FROM dbo.WhatsAppOrder WHERE ID > @Last AND Status = 0 ORDER BY ID", conn)
+            Dim maxId As Integer
+            ' أقصى ID سُحب خلاص — pending أو لأ — ده اللي التنبيه ينطلق من بعده مرة تانية.
+            Using cmd As New SqlCommand("SELECT ISNULL(MAX(ID), @Last) FROM dbo.WhatsAppOrder WHERE ID > @Last", conn)
                 cmd.Parameters.AddWithValue("@Last", lastSeenId)
+                maxId = Convert.ToInt32(cmd.ExecuteScalar())
+            End Using
+            ' At most 20 pending orders are returned per call, in ID order.
+            Using cmd As New SqlCommand("SELECT TOP 20 ID, ISNULL(ContactName, N''), ISNULL(Fulfillment, N''), ISNULL(Address, N'') FROM dbo.WhatsAppOrder WHERE ID > @Last AND ID <= @Max AND Status = 0 ORDER BY ID", conn)
+                cmd.Parameters.AddWithValue("@Last", lastSeenId)
+                cmd.Parameters.AddWithValue("@Max", maxId)
                 Using adapter As New SqlDataAdapter(cmd)
                     adapter.Fill(ids)
                 End Using
             End Using
-            ' أقصى ID سُحب خلاص — pending أو لأ — ده اللي التنبيه ينطلق من بعده مرة تانية.
-            Using cmd As New SqlCommand("SELECT ISNULL(MAX(ID), @Last) FROM dbo.WhatsAppOrder WHERE ID > @Last", conn)
-                cmd.Parameters.AddWithValue("@Last", lastSeenId)
-                lastSeenId = Convert.ToInt32(cmd.ExecuteScalar())
-            End Using
+            ' When the 20-row cap is reached, the mark stops at the last returned order so the rest come on the next call.
+            lastSeenId = If(ids.Rows.Count = 20, Convert.ToInt32(ids.Rows(19)(0)), maxId)
             For Each r As DataRow In ids.Rows
                 Dim orderId = Convert.ToInt32(r(0))
                 ' Any Fulfillment value other than "delivery", compared without regard to case, is
