@@ -616,9 +616,13 @@ FROM dbo.WhatsAppOrderLine l WHERE l.OrderID=@ID ORDER BY l.ID", cn)
                 SetLineRequest(connectionString, lineId, reqId)
                 done += 1
             Catch ex As Exception
-                ' Puts the line back to NULL after a failed save, which frees the claim so the
-                ' line can be converted again later.
-                SetLineRequest(connectionString, lineId, Nothing)
+                ' Puts the line back to NULL after a failed save or link, which frees the claim so
+                ' the line can be converted again later.
+                Try
+                    SetLineRequest(connectionString, lineId, Nothing)
+                Catch relEx As Exception
+                    problems.Add(name & ": " & relEx.Message)
+                End Try
                 problems.Add(name & ": " & ex.Message)
             End Try
         Next
@@ -713,6 +717,7 @@ FROM dbo.WhatsAppOrderLine l WHERE l.OrderID=@ID ORDER BY l.ID", cn)
                 End Using
             End Using
         Catch
+            Throw
         End Try
     End Sub
 
