@@ -184,9 +184,30 @@ Public Class WhatsAppWebBackgroundSender
             End If
         Next
 
-        ' The caller still gets False even if this native Enter sends the message.
+        ' A native Enter is sent only when the composer still holds the expected text, and the
+        ' caller then gets True. Otherwise nothing is sent and the caller gets False.
+        Dim verifyScript As String =
+            "(function () {" &
+            "  function normalizeText(value) {" &
+            "    return (value || '').replace(/\s+/g, ' ').trim();" &
+            "  }" &
+            "  var composer = document.querySelector('footer [contenteditable=""true""][role=""textbox""]') ||" &
+            "                 document.querySelector('div[contenteditable=""true""][data-tab][role=""textbox""]') ||" &
+            "                 document.querySelector('div[contenteditable=""true""][data-tab]') ||" &
+            "                 document.querySelector('div[contenteditable=""true""][role=""textbox""]');" &
+            "  if (!composer) { return false; }" &
+            "  var expectedText = normalizeText(" & serializedMessage & ");" &
+            "  var currentText = normalizeText(composer.innerText || composer.textContent || composer.value || '');" &
+            "  return expectedText.length === 0 || currentText.indexOf(expectedText) >= 0;" &
+            "})();"
+        Dim verifyResult As String = Await webView.CoreWebView2.ExecuteScriptAsync(verifyScript)
+        If Not String.Equals(verifyResult, "true", StringComparison.OrdinalIgnoreCase) Then
+            Return False
+        End If
+
         Await DispatchEnterWithDevToolsAsync()
-        Return False
+        Await Task.Delay(1200)
+        Return True
     End Function
 
     Private Async Function DispatchEnterWithDevToolsAsync() As Task
