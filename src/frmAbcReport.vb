@@ -52,6 +52,7 @@ Public Class frmAbcReport
     ''' </summary>
     Private _selectProduct As Integer
     Private _drilling As Boolean
+    Private _rangeDays As Decimal = 1
 
     Public Sub New()
         Text = "تحليل ABC"
@@ -346,6 +347,7 @@ OPTION (RECOMPILE)"
         Classify(fetched)
         _rows = fetched
         _loaded = True
+        _rangeDays = CDec(Math.Max(1, (dtpTo.Value - dtpFrom.Value).TotalDays))
         ' The old drill is cleared before refilling so its filter and warehouse restriction are
         ' not applied to the new rows.
         ClearDrill(False)
@@ -413,7 +415,7 @@ OPTION (RECOMPILE)"
         Dim classFilter As String = Convert.ToString(cmbClass.SelectedItem)
         ' The range is at least one day, so a span under a day cannot inflate the daily rate used
         ' for days of cover.
-        Dim rangeDays As Decimal = CDec(Math.Max(1, (dtpTo.Value - dtpFrom.Value).TotalDays))
+        Dim rangeDays As Decimal = _rangeDays
 
         Dim anyWarehouseNames As Boolean = _rows.Any(Function(x) x.WarehouseName <> "")
         grid.Columns("colWarehouse").Visible = anyWarehouseNames
@@ -824,6 +826,7 @@ OPTION (RECOMPILE)"
             _warehouse = warehouse
             ' The hover index is reset because the bars are rebuilt for the new data.
             _hoverBar = -1
+            _bars.Clear()
             Replay()
         End Sub
 
@@ -902,14 +905,15 @@ OPTION (RECOMPILE)"
                 End Using
             End Using
             ' The clip is restored afterwards so the sheen ellipse does not limit later drawing.
-            Dim old As Region = g.Clip
-            Using clip As GraphicsPath = RoundRect(r, 14)
-                g.SetClip(clip)
-                Using sheen As New SolidBrush(Color.FromArgb(28, 255, 255, 255))
-                    g.FillEllipse(sheen, r.X - r.Height \ 2, r.Y - r.Height \ 3, r.Height * 2, r.Height * 2)
+            Using old As Region = g.Clip
+                Using clip As GraphicsPath = RoundRect(r, 14)
+                    g.SetClip(clip)
+                    Using sheen As New SolidBrush(Color.FromArgb(28, 255, 255, 255))
+                        g.FillEllipse(sheen, r.X - r.Height \ 2, r.Y - r.Height \ 3, r.Height * 2, r.Height * 2)
+                    End Using
                 End Using
+                g.Clip = old
             End Using
-            g.Clip = old
         End Sub
 
         Private Shared Function Mix(ByVal a As Color, ByVal b As Color, ByVal amount As Double) As Color
