@@ -257,7 +257,7 @@ Public Class frmAccountingJournal
                                                                             End Function)
                                              If IsDisposed Then Return
                                              note.Text = "تم اعتماد المرتجع " & id.ToString() & " بالقيد " & journalId.ToString() & ". لم تتغير بيانات التشغيل."
-                                             ReloadHistory()
+                                             ReloadHistoryAfterSave()
                                          Catch ex As Exception
                                              ' After a failed post the outcome is unknown here,
                                              ' and the candidate is already cleared. The message
@@ -346,7 +346,7 @@ Public Class frmAccountingJournal
                                          bar.Enabled = False
                                          Try
                                              Dim reversalId = Await Task.Run(Function() AccountingReturnReversalHelper.ReverseReviewedReturn(connectionString, id, journal, journalDate, reason, userName))
-                                             If Not IsDisposed Then noteLabel.Text = "تم حفظ قيد العكس " & reversalId.ToString() & ". القيد الأصلي محفوظ؛ لم تتغير بيانات التشغيل." : ReloadHistory()
+                                             If Not IsDisposed Then noteLabel.Text = "تم حفظ قيد العكس " & reversalId.ToString() & ". القيد الأصلي محفوظ؛ لم تتغير بيانات التشغيل." : ReloadHistoryAfterSave()
                                          Catch ex As Exception
                                              If Not IsDisposed Then noteLabel.Text = "تعذر إكمال العكس: " & ex.Message & " أعد عرض القيد للتحقق من الحالة."
                                          Finally
@@ -459,7 +459,7 @@ Public Class frmAccountingJournal
                                                                     End Function)
                                             If IsDisposed Then Return
                                             saleReviewNote.Text = "تم اعتماد الفاتورة " & sale.ToString() & " بالقيد " & id.ToString() & ". لم تُعدّل الفاتورة أو المخزون."
-                                            ReloadHistory()
+                                            ReloadHistoryAfterSave()
                                         Catch ex As Exception
                                             ' The candidate is already cleared, so a retry starts
                                             ' from a new preview.
@@ -551,7 +551,7 @@ Public Class frmAccountingJournal
                                                bar.Enabled = False
                                                Try
                                                    Dim reversalId = Await Task.Run(Function() AccountingSalesPostingHelper.ReverseReviewedSale(connectionString, sale, id, reversalDate, reason, userName))
-                                                   If Not IsDisposed Then saleNote.Text = "تم حفظ قيد العكس رقم " & reversalId.ToString() & ". القيد الأصلي محفوظ للمراجعة." : ReloadHistory()
+                                                   If Not IsDisposed Then saleNote.Text = "تم حفظ قيد العكس رقم " & reversalId.ToString() & ". القيد الأصلي محفوظ للمراجعة." : ReloadHistoryAfterSave()
                                                Catch ex As Exception
                                                    If Not IsDisposed Then saleNote.Text = "تعذر إكمال العكس: " & ex.Message & " أعد عرض القيد للتحقق من حالته."
                                                Finally
@@ -1147,6 +1147,18 @@ Public Class frmAccountingJournal
 
     Private Sub ReloadHistory()
         ApplyHistory(ReadHistoryTable(fromDate.Value.Date, toDate.Value.Date))
+    End Sub
+
+    ''' <summary>
+    ''' Refreshes the history after a committed save. A refresh failure is shown on its own and
+    ''' does not change the caller's saved-status text.
+    ''' </summary>
+    Private Sub ReloadHistoryAfterSave()
+        Try
+            ReloadHistory()
+        Catch ex As Exception
+            ShowError(ex)
+        End Try
     End Sub
 
     Private Sub ApplyHistory(ByVal data As DataTable)
