@@ -237,8 +237,8 @@ Public Class frmAccountingStartWizard
 
     Private Sub ApplyProblemEdit(ByVal rowIndex As Integer)
         ' The draft is Nothing until a start day exists. Row indexes from the grid can also be -1.
-        If rowIndex < 0 OrElse rowIndex >= problemRows.Rows.Count OrElse draft Is Nothing Then Exit Sub
-        Dim edit = problemRows.Rows(rowIndex)
+        If rowIndex < 0 OrElse rowIndex >= problems.Rows.Count OrElse draft Is Nothing Then Exit Sub
+        Dim edit = CType(problems.Rows(rowIndex).DataBoundItem, DataRowView).Row
         ' Single quotes are doubled so a key that contains an apostrophe still forms a valid
         ' Select filter.
         Dim found = draft.Tables("Lines").Select("Key='" & CStr(edit("Key")).Replace("'", "''") & "'")
@@ -277,6 +277,7 @@ Public Class frmAccountingStartWizard
     End Function
 
     Private _branch As String = ""
+    Private _savedStart As Date
     Private _hasStock As Boolean
     Private _problemCount As Integer
 
@@ -295,6 +296,7 @@ Public Class frmAccountingStartWizard
                 banner.BackColor = Color.SteelBlue
                 If st.StartDate.HasValue Then
                     startDate.Value = st.StartDate.Value
+                    _savedStart = st.StartDate.Value
                     step1Status.Text = "✓ يوم البداية: " & st.StartDate.Value.ToString("yyyy/MM/dd") & " (تقدر تغيّره قبل ما تبدأ الحسابات)"
                     step1Status.ForeColor = Color.ForestGreen
                 Else
@@ -342,7 +344,7 @@ Public Class frmAccountingStartWizard
                                "متأكد إن الصيدلية مفيهاش بضاعة؟", Text, MessageBoxButtons.YesNo,
                                MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2) <> DialogResult.Yes Then Exit Function
         End If
-        If MessageBox.Show("الحسابات هتبدأ دلوقتي من يوم " & startDate.Value.ToString("yyyy/MM/dd") & "." & vbCrLf &
+        If MessageBox.Show("الحسابات هتبدأ دلوقتي من يوم " & _savedStart.ToString("yyyy/MM/dd") & "." & vbCrLf &
                            If(_problemCount > 0, _problemCount.ToString("N0", System.Globalization.CultureInfo.InvariantCulture) & " صنف من غير تكلفة هيتحسبوا بصفر تحت المراجعة." & vbCrLf, "") &
                            "بعد كده مش هينفع تغيّر يوم البداية، والتصحيح بيكون بقيد من المحاسب." & vbCrLf & vbCrLf & "نبدأ؟",
                            Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Function
