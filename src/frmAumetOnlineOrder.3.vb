@@ -72,7 +72,7 @@ Partial Public Class frmAumetOnlineOrder
             ' Tries the invariant culture first, then falls back to the current culture, so "2.5"
             ' and a locale form like "2,5" can both parse. A blank cell becomes 0 and is then
             ' rejected by the check below.
-            If rawQty = "" OrElse Not Decimal.TryParse(rawQty, NumberStyles.Any, CultureInfo.InvariantCulture, requiredQty) Then
+            If rawQty = "" OrElse Not Decimal.TryParse(rawQty, NumberStyles.Float, CultureInfo.InvariantCulture, requiredQty) Then
                 If rawQty = "" Then
                     Decimal.TryParse("0", requiredQty)
                 ElseIf Not Decimal.TryParse(rawQty, requiredQty) Then
