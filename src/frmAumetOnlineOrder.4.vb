@@ -23,8 +23,10 @@ Partial Public Class frmAumetOnlineOrder
 
         Try
             SetBusyState(True)
-            ' Unlike search and order loading, this step does not sign in first. It sends whatever
-            ' _bearerToken currently holds.
+            ' Like search and order loading, this step signs in first when no token is held.
+            If Not Await EnsureAuthenticatedAsync() Then
+                Return
+            End If
             Dim result = Await AumetOnlineOrderService.PlaceBulkOrderAsync(_settings, selectedItem.ItemId, _bearerToken)
             txtSentBulkOrderDetails.Text = result.RawJson
             AppendStatus(result.Message)
