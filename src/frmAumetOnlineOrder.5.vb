@@ -85,7 +85,7 @@ Partial Public Class frmAumetOnlineOrder
             SetBusyState(True)
             ' Ensure re-login
             _bearerToken = ""
-            Await LoadProfileAsync()
+            If Not Await LoadProfileAsync() Then Exit Try
             MessageBox.Show("تم الاتصال وتحميل بيانات الصيدلية.", "تم", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             AppendStatus("خطأ: " & ex.Message)
