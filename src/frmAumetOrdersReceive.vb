@@ -606,10 +606,10 @@ Public Class frmAumetOrdersReceive
     Private Async Function ShowOrderAsync() As Task
         If loadingDetails OrElse gridOrders.CurrentRow Is Nothing Then Return
         Dim order As AumetOrderSummaryInfo = TryCast(gridOrders.CurrentRow.Tag, AumetOrderSummaryInfo)
-        ' Reselecting the order already shown does nothing, so a repeated SelectionChanged for the
-        ' same row keeps the user's edits. loadingDetails drops selections made while a load is
-        ' still awaiting.
-        If order Is Nothing OrElse (currentOrder IsNot Nothing AndAlso currentOrder.OrderId = order.OrderId) Then Return
+        ' Reselecting the order already shown with its details does nothing, so a repeated
+        ' SelectionChanged for the same row keeps the user's edits. A selection made while a load
+        ' is still awaiting is shown when that load finishes.
+        If order Is Nothing OrElse (currentOrder IsNot Nothing AndAlso currentDetails IsNot Nothing AndAlso currentOrder.OrderId = order.OrderId) Then Return
         ' The flag and currentOrder are set before the await. The Finally clears the flag even
         ' when EnsureLoginAsync fails and returns early.
         loadingDetails = True
@@ -636,6 +636,9 @@ Public Class frmAumetOrdersReceive
             lblStatus.Text = "تعذر تحميل تفاصيل الأوردر: " & exT.Message
         Finally
             loadingDetails = False
+            If gridOrders.CurrentRow IsNot Nothing AndAlso gridOrders.CurrentRow.Tag IsNot order Then
+                Dim pending As Task = ShowOrderAsync()
+            End If
         End Try
     End Function
 
