@@ -1525,6 +1525,7 @@ Public Class frmBarcodeLabelPrinting
     Private isBulkChecking As Boolean = False
 
     Private Sub chckboxallitems_CheckedChanged(sender As Object, e As EventArgs) Handles chckboxallitems.CheckedChanged
+        If isBulkChecking Then Exit Sub
         If listView1.Items.Count = 0 Then Exit Sub
 
         ' The flag makes listView1_ItemChecked ignore the per-row events raised by this loop.
