@@ -171,6 +171,7 @@ Public Class frmBranchCashTransfer
         ' for in the meantime is dropped.
         If _busy Then Return
         _busy = True
+        UpdateReceiveButtons()
         lblStatus.ForeColor = Color.DimGray
         lblStatus.Text = "جاري التحميل..."
         ' Values are read on the UI thread before Task.Run, so the background work never touches
