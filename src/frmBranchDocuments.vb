@@ -2,6 +2,7 @@ Partial Public Class frmBranchDocuments
     Inherits Form
 
     Private _loading As Boolean
+    Private _linesVersion As Integer
 
     Public Sub New()
         Text = "حركة الفروع"
@@ -147,6 +148,7 @@ Partial Public Class frmBranchDocuments
                 ' the previous results on screen.
                 gridDocs.Rows.Clear()
                 gridLines.Rows.Clear()
+                _linesVersion += 1
 
                 Dim totalsByKind As New Dictionary(Of String, Decimal)
                 Dim countByKind As New Dictionary(Of String, Integer)
@@ -191,6 +193,7 @@ Partial Public Class frmBranchDocuments
             btnShow.Enabled = True
             _loading = False
         End Try
+        Await LoadLinesAsync()
     End Function
 
     Private Async Function LoadLinesAsync() As Task
@@ -202,10 +205,13 @@ Partial Public Class frmBranchDocuments
         Dim kind As String = Convert.ToString(gridDocs.SelectedRows(0).Cells("colKindKey").Value)
         Dim repID As Integer = Convert.ToInt32(gridDocs.SelectedRows(0).Cells("colRepId").Value)
         Dim cs As String = ModCS.cs
+        _linesVersion += 1
+        Dim version As Integer = _linesVersion
 
         Dim table As Data.DataTable
         Try
             table = Await Task.Run(Function() BranchViewsHelper.GetBranchDocumentLines(cs, kind, repID))
+            If version <> _linesVersion Then Return
 
             gridLines.Rows.Clear()
             For Each row As Data.DataRow In table.Rows
@@ -217,6 +223,7 @@ Partial Public Class frmBranchDocuments
                     Convert.ToDecimal(row("LineTotal")).ToString("N2"))
             Next
         Catch ex As Exception
+            If version <> _linesVersion Then Return
             gridLines.Rows.Clear()
             lblTotals.Text = "تعذر تحميل التفاصيل: " & ex.Message
         End Try
