@@ -1,4 +1,7 @@
 Partial Public Class frmBranchFinanceBalances
+    Private loadVersion As Integer
+    Private totalRowFont As Font
+
     Sub New()
         Me.Text = "أرصدة خزن الفروع"
         Me.RightToLeft = System.Windows.Forms.RightToLeft.Yes
@@ -31,6 +34,7 @@ Partial Public Class frmBranchFinanceBalances
         AddHandler btnRefresh.Click, Async Sub() Await LoadAsync()
         AddHandler chkInactive.CheckedChanged, Async Sub() Await LoadAsync()
         AddHandler Me.Shown, Async Sub() Await LoadAsync()
+        AddHandler Me.Disposed, Sub() If totalRowFont IsNot Nothing Then totalRowFont.Dispose()
     End Sub
 
     Public Sub Reset()
@@ -38,7 +42,8 @@ Partial Public Class frmBranchFinanceBalances
 
     Private Sub AddTotalRow(caption As String, total As Decimal)
         Dim i = grid.Rows.Add(caption, "", "", total.ToString("N2"), "")
-        grid.Rows(i).DefaultCellStyle.Font = New Font(grid.Font, FontStyle.Bold)
+        If totalRowFont Is Nothing Then totalRowFont = New Font(grid.Font, FontStyle.Bold)
+        grid.Rows(i).DefaultCellStyle.Font = totalRowFont
         grid.Rows(i).DefaultCellStyle.BackColor = Color.WhiteSmoke
     End Sub
 
@@ -54,10 +59,13 @@ Partial Public Class frmBranchFinanceBalances
 
     Private Async Function LoadAsync() As Task
         Dim connStr = ModCS.cs
+        loadVersion += 1
+        Dim myVersion = loadVersion
         btnRefresh.Enabled = False
         lblStatus.Text = "جاري التحميل..."
         Try
             Dim rows = Await Task.Run(Function() BranchFinanceSyncHelper.GetBranchFinanceBalances(connStr))
+            If myVersion <> loadVersion Then Return
 
             Dim showInactive = chkInactive.Checked
             grid.Rows.Clear()
@@ -103,10 +111,10 @@ Partial Public Class frmBranchFinanceBalances
                                 "لسه مفيش أرصدة وصلت من الفروع.",
                                "الأرصدة زي ما الفروع بعتتها. الرصيد بيتبعت لما يتغير، فوقت آخر تحديث هو آخر حركة على الخزنة.")
         Catch ex As Exception
-            lblStatus.Text = "تعذر التحميل: " & ex.Message
+            If myVersion = loadVersion Then lblStatus.Text = "تعذر التحميل: " & ex.Message
         Finally
             ' Runs on failure too, so a failed load never leaves refresh disabled.
-            btnRefresh.Enabled = True
+            If myVersion = loadVersion Then btnRefresh.Enabled = True
         End Try
     End Function
 End Class
