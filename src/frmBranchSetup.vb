@@ -123,6 +123,7 @@ Partial Public Class frmBranchSetup
         Dim server As String = cs
 
         btnCreate.Enabled = False
+        btnRenew.Enabled = False
         UseWaitCursor = True
         lblProgress.ForeColor = System.Drawing.Color.DimGray
         ' Progress is reported from the worker thread, so the text is marshalled with BeginInvoke.
@@ -172,6 +173,7 @@ Partial Public Class frmBranchSetup
         Finally
             ' Controls are re-enabled whether the work succeeded, failed or threw.
             btnCreate.Enabled = True
+            btnRenew.Enabled = True
             UseWaitCursor = False
         End Try
     End Function
