@@ -441,6 +441,7 @@ Partial Public Class frmBranchStockTransfer
         ' A second call while a load is running returns at once rather than queueing.
         If _busy Then Return
         _busy = True
+        UpdateReceiveButtons()
         lblStatus.ForeColor = Color.DimGray
         lblStatus.Text = "جاري التحميل..."
         Dim connStr As String = ModCS.cs
@@ -464,8 +465,11 @@ Partial Public Class frmBranchStockTransfer
 
             ' حفظ اختيار المخزن لو القائمة اتعيدت تحميل
             Dim keepFrom As Object = cmbFrom.SelectedValue
+            RemoveHandler cmbFrom.SelectedIndexChanged, AddressOf OnFromChanged
             BindWarehouses(cmbFrom, info.Warehouses)
             If keepFrom IsNot Nothing Then cmbFrom.SelectedValue = keepFrom
+            AddHandler cmbFrom.SelectedIndexChanged, AddressOf OnFromChanged
+            If Not Object.Equals(keepFrom, cmbFrom.SelectedValue) Then OnFromChanged(cmbFrom, EventArgs.Empty) Else Await LoadExpiryAsync()
             ' cmbInto gets its own copy of the table. Two combos bound to the same DataTable share
             ' one position through the form's BindingContext, so choosing in one would move the
             ' other.
