@@ -253,7 +253,14 @@ Public Class frmCallerLinkSettings
             chkDeviceCalls.Checked,
             chkDeviceSms.Checked,
             chkDeviceActive.Checked)
+        Dim savedDeviceId = txtDeviceId.Text.Trim()
         LoadDevices()
+        For Each gridRow As DataGridViewRow In dgvDevices.Rows
+            If gridRow.Cells.Count > 1 AndAlso Convert.ToString(gridRow.Cells(0).Value) = savedDeviceId Then
+                dgvDevices.CurrentCell = gridRow.Cells(1)
+                Exit For
+            End If
+        Next
         RefreshQr()
         MessageBox.Show("تم حفظ الموبايل في قاعدة البيانات. امسح QR بهذا الموبايل.", "ربط الموبايل", MessageBoxButtons.OK, MessageBoxIcon.Information)
     End Sub
