@@ -108,6 +108,7 @@ Partial Public Class frmChangeWarehouse
                     ' Tests can finish after the form is closed, and BeginInvoke on a disposed
                     ' form throws.
                     If Me.IsDisposed Then Return
+                    Try
                     Me.BeginInvoke(CType(Sub()
                                              ' Guards against the grid having fewer rows than when
                                              ' the test started.
@@ -118,6 +119,9 @@ Partial Public Class frmChangeWarehouse
                                                  End If
                                              End If
                                          End Sub, MethodInvoker))
+                    Catch ex As InvalidOperationException
+                        ' The form was closed between the check and the call; nothing left to update.
+                    End Try
                 End Sub))
         Next
         Await Task.WhenAll(testTasks)
