@@ -467,7 +467,12 @@ Public Class frmCurrencyCash
     Private Async Function NewSafeAsync() As Task
         Dim conn = cs
         Dim currencies As List(Of CurrencyHelper.CurrencyInfo)
-        currencies = Await Task.Run(Function() CurrencyHelper.LoadCurrencies(conn, True))
+        Try
+            currencies = Await Task.Run(Function() CurrencyHelper.LoadCurrencies(conn, True))
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End Try
         If currencies.Count = 0 Then
             MessageBox.Show("مفيش عملة مفعّلة. فعّلها الأول من «العملات وأسعار الصرف».", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
@@ -641,9 +646,14 @@ Public Class frmCurrencyCash
         End If
 
         Dim egpTargets As DataTable
-        egpTargets = Await Task.Run(Function()
-                                        Return FinanceAccountHelper.GetFinanceAccountsForCombo(conn, FinanceAccountType.Safe, FinanceAccountType.Bank)
-                                    End Function)
+        Try
+            egpTargets = Await Task.Run(Function()
+                                            Return FinanceAccountHelper.GetFinanceAccountsForCombo(conn, FinanceAccountType.Safe, FinanceAccountType.Bank)
+                                        End Function)
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End Try
         If egpTargets.Rows.Count = 0 Then
             MessageBox.Show("مفيش خزنة أو بنك بالجنيه يستلم.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
