@@ -800,7 +800,7 @@ Public Class frmCustomerRecord1
         ' act on the clicked customer.
         dgw.ClearSelection()
         dgw.Rows(e.RowIndex).Selected = True
-        dgw.CurrentCell = dgw.Rows(e.RowIndex).Cells(e.ColumnIndex)
+        If e.ColumnIndex >= 0 Then dgw.CurrentCell = dgw.Rows(e.RowIndex).Cells(e.ColumnIndex)
     End Sub
 
     Private Sub dgw_ColumnHeaderMouseClick(ByVal sender As Object, ByVal e As DataGridViewCellMouseEventArgs) Handles dgw.ColumnHeaderMouseClick
@@ -912,8 +912,16 @@ Public Class frmCustomerRecord1
 
             Dim sent As Boolean = Await WhatsAppHelper.SendWelcomeWhatsAppAfterSaveAsync(customerCode)
             If sent Then
-                ' Only the displayed row is updated; the grid is not reloaded.
+                ' The displayed row and the cached row are updated; the grid is not reloaded.
                 UpdateCustomerWhatsAppTrackingDisplay(row)
+                If customerListTable IsNot Nothing Then
+                    For Each cachedRow As DataRow In customerListTable.Rows
+                        If String.Equals(Convert.ToString(cachedRow("CustomerID")).Trim(), customerCode, StringComparison.Ordinal) Then
+                            cachedRow("WhatsAppSendCount") = CInt(Val(cachedRow("WhatsAppSendCount").ToString())) + 1
+                            cachedRow("WhatsAppLastSentAt") = Date.Now
+                        End If
+                    Next
+                End If
                 MessageBox.Show("تم إرسال رسالة واتساب بنجاح", "واتساب", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 MessageBox.Show("تعذر إرسال رسالة واتساب", "واتساب", MessageBoxButtons.OK, MessageBoxIcon.Warning)
