@@ -612,6 +612,9 @@ ORDER BY ID", cn)
     End Sub
 
     Private Sub txtProductCode_Leave(sender As Object, e As EventArgs) Handles txtProductCode.Leave
+        ' Only a code typed by the user reloads the product, so the loaded unit is kept otherwise.
+        If Not txtProductCode.Modified Then Exit Sub
+        txtProductCode.Modified = False
         LoadProductByCode()
     End Sub
 
