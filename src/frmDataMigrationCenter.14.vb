@@ -24,7 +24,7 @@ Partial Public Class frmDataMigrationCenter
             Dim program2IntCodeExpression As String = Me.BuildSourceTextExpressionByColumn("p", If(info Is Nothing, "", info.Program2IntCodeColumn), 100)
             ' Prefers the Arabic description and falls back to the English one when the Arabic is
             ' empty. If both are empty the result is N''.
-            Dim program2ProductDescriptionExpression As String = If(info IsNot Nothing AndAlso info.HasItemFormatsTable, _
+            Dim program2ProductDescriptionExpression As String = If(info IsNot Nothing AndAlso info.HasItemFormatsTable AndAlso info.HasItemFormatId AndAlso info.Program2ProductDescriptionIdColumn <> "", _
                                                                     "LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(200), COALESCE(NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameArColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''), NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameEnColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''))), N'')))", _
                                                                     "N''")
             Dim program2ProducerCompanyExpression As String = If(info IsNot Nothing AndAlso info.HasProducerCompaniesTable AndAlso info.HasItemProducerCompanyId, _
