@@ -109,7 +109,7 @@ Partial Public Class frmDataMigrationCenter
                 ' DECIMAL(18,4) step.
                 Dim query As String =
                     "SELECT" & vbCrLf &
-                    "    LTRIM(RTRIM(CONVERT(NVARCHAR(50), p.product_code))) AS ProductCode," & vbCrLf &
+                    "    LTRIM(RTRIM(CONVERT(NVARCHAR(50), p." & EscapeSqlIdentifier(productCodeColumn) & "))) AS ProductCode," & vbCrLf &
                     "    " & warehouseNameSourceSql & " AS WarehouseName," & vbCrLf &
                     "    SUM((" & quantitySql & ") * " & unitSql & ") AS Qty," & vbCrLf &
                     "    " & expirySelectSql & " AS ExpiryDate," & vbCrLf &
@@ -119,9 +119,9 @@ Partial Public Class frmDataMigrationCenter
                     "    ON b." & EscapeSqlIdentifier(productIdColumn) & " = p." & EscapeSqlIdentifier(productCodeSourceIdColumn) & vbCrLf &
                     storeCatalogJoinSql & vbCrLf &
                     "WHERE ISNULL(p." & EscapeSqlIdentifier(productCodeSourceIdColumn) & ", 0) <> 0" & vbCrLf &
-                    "  AND LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(50), p.product_code), N''))) <> N''" & vbCrLf &
+                    "  AND LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(50), p." & EscapeSqlIdentifier(productCodeColumn) & "), N''))) <> N''" & vbCrLf &
                     "GROUP BY" & vbCrLf &
-                    "    LTRIM(RTRIM(CONVERT(NVARCHAR(50), p.product_code)))," & vbCrLf &
+                    "    LTRIM(RTRIM(CONVERT(NVARCHAR(50), p." & EscapeSqlIdentifier(productCodeColumn) & ")))," & vbCrLf &
                     "    " & warehouseNameSourceSql & "," & vbCrLf &
                     "    " & expirySelectSql & vbCrLf &
                     "HAVING ABS(SUM(" & quantitySql & ")) >= 0.00005" & vbCrLf &
