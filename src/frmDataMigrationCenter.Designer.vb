@@ -405,7 +405,7 @@ Partial Public Class frmDataMigrationCenter
         Me.txtSourceUser.Font = New System.Drawing.Font("Tahoma", 9.0!)
         Me.txtSourceUser.Location = New System.Drawing.Point(345, 43)
         Me.txtSourceUser.Name = "txtSourceUser"
-        Me.txtSourceUser.PasswordChar = Global.Microsoft.VisualBasic.ChrW(56)
+        Me.txtSourceUser.PasswordChar = Global.Microsoft.VisualBasic.ChrW(0)
         Me.txtSourceUser.Size = New System.Drawing.Size(221, 26)
         Me.txtSourceUser.TabIndex = 5
         Me.txtSourceUser.Text = "migration_user"
