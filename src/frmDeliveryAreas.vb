@@ -58,9 +58,10 @@ Public Class frmDeliveryAreas
         Dim decimalValue As Decimal
 
         ' The current culture is tried first and the invariant culture second, so both "1,5" under
-        ' a comma-decimal culture and "1.5" are accepted. NumberStyles.Any also allows currency
-        ' symbols, group separators and "(5)" as -5, which is rejected below.
-        If Decimal.TryParse(If(value, "").Trim(), NumberStyles.Any, CultureInfo.CurrentCulture, decimalValue) Then
+        ' a comma-decimal culture and "1.5" are accepted. The current-culture attempt does not allow
+        ' group separators, so a point is never taken as one there. Both attempts allow currency
+        ' symbols and "(5)" as -5, which is rejected below.
+        If Decimal.TryParse(If(value, "").Trim(), NumberStyles.Any And Not NumberStyles.AllowThousands, CultureInfo.CurrentCulture, decimalValue) Then
             Return decimalValue
         End If
 
