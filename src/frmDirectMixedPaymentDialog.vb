@@ -144,7 +144,7 @@ Public Class frmDirectMixedPaymentDialog
             value = 0
             Return True
         End If
-        If (Decimal.TryParse(text, NumberStyles.Number, CultureInfo.InvariantCulture, value) OrElse Decimal.TryParse(text, NumberStyles.Number, CultureInfo.CurrentCulture, value)) Then
+        If (Decimal.TryParse(text, NumberStyles.Number And Not NumberStyles.AllowThousands, CultureInfo.InvariantCulture, value) OrElse Decimal.TryParse(text, NumberStyles.Number, CultureInfo.CurrentCulture, value)) Then
             value = Math.Round(value, 2)
             Return (value >= 0)
         End If
