@@ -94,9 +94,10 @@ Public Class frmEmployeeAttendance
         EmployeeHelper.EnsureEmployeeSchema(cs)
         EnsureAttendanceSchema(cs)
 
-        ' The default period runs from today's midnight to the current moment.
+        ' The default period runs from today's midnight to its last second, so sessions checked in
+        ' after the screen opened are still reported.
         dtpReportFrom.Value = Date.Today
-        dtpReportTo.Value = Date.Now
+        dtpReportTo.Value = Date.Today.AddDays(1).AddSeconds(-1)
         rdoReportSpecificEmployee.Checked = True
         txtCheckInCode.Focus()
 
@@ -166,7 +167,7 @@ Public Class frmEmployeeAttendance
         txtReportEmployee.Text = ""
         rdoReportSpecificEmployee.Checked = True
         dtpReportFrom.Value = Date.Today
-        dtpReportTo.Value = Date.Now
+        dtpReportTo.Value = Date.Today.AddDays(1).AddSeconds(-1)
         LoadReportGrid()
     End Sub
 
