@@ -358,7 +358,7 @@ Partial Class frmEmployeeEditor
         Me.Label11.Name = "Label11"
         Me.Label11.Size = New System.Drawing.Size(114, 20)
         Me.Label11.TabIndex = 42
-        Me.Label11.Text = "الخدمة العسكرية"
+        Me.Label11.Text = "الحالة الاجتماعية"
         '
         'Label10
         '
