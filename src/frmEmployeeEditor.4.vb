@@ -126,10 +126,23 @@ Partial Public Class frmEmployeeEditor
         If filterText = "" Then
             _roleScreensBinding.RemoveFilter()
         Else
+            filterText = EscapeLikeValue(filterText)
             _roleScreensBinding.Filter = "DisplayText LIKE '%" & filterText & "%' OR ScreenKey LIKE '%" & filterText & "%'"
         End If
         UpdateRoleScreenSummary()
     End Sub
+
+    Private Shared Function EscapeLikeValue(ByVal value As String) As String
+        Dim sb As New System.Text.StringBuilder()
+        For Each ch As Char In value
+            If ch = "["c OrElse ch = "]"c OrElse ch = "*"c OrElse ch = "%"c Then
+                sb.Append("[").Append(ch).Append("]")
+            Else
+                sb.Append(ch)
+            End If
+        Next
+        Return sb.ToString()
+    End Function
 
     ''' <summary>
     ''' This counts only the rows the grid currently holds, so with a filter active both numbers
@@ -147,11 +160,18 @@ Partial Public Class frmEmployeeEditor
     End Sub
 
     Private Sub SetRoleScreenSelection(ByVal isAllowed As Boolean, ByVal visibleOnly As Boolean)
-        For Each row As DataGridViewRow In dgvRoleScreens.Rows
-            If row.IsNewRow Then Continue For
-            If visibleOnly AndAlso Not row.Visible Then Continue For
-            row.Cells("Allowed").Value = isAllowed
-        Next
+        Dim screensTable As DataTable = TryCast(_roleScreensBinding.DataSource, DataTable)
+        If Not visibleOnly AndAlso screensTable IsNot Nothing Then
+            For Each screenRow As DataRow In screensTable.Rows
+                screenRow("Allowed") = isAllowed
+            Next
+        Else
+            For Each row As DataGridViewRow In dgvRoleScreens.Rows
+                If row.IsNewRow Then Continue For
+                If visibleOnly AndAlso Not row.Visible Then Continue For
+                row.Cells("Allowed").Value = isAllowed
+            Next
+        End If
         ' Bulk changes are marked dirty explicitly as well as through CellValueChanged.
         MarkRoleEditorDirty()
         UpdateRoleScreenSummary()
@@ -225,12 +245,14 @@ Partial Public Class frmEmployeeEditor
             .IsActive = Me.chkRoleIsActive.Checked
         }
 
-        For Each row As DataGridViewRow In dgvRoleScreens.Rows
-            If row.IsNewRow Then Continue For
-            If SafeObjectToBoolean(row.Cells("Allowed").Value) Then
-                info.AllowedScreenKeys.Add(SafeObjectToText(row.Cells("ScreenKey").Value))
-            End If
-        Next
+        Dim screensTable As DataTable = TryCast(_roleScreensBinding.DataSource, DataTable)
+        If screensTable IsNot Nothing Then
+            For Each screenRow As DataRow In screensTable.Rows
+                If SafeObjectToBoolean(screenRow("Allowed")) Then
+                    info.AllowedScreenKeys.Add(SafeObjectToText(screenRow("ScreenKey")))
+                End If
+            Next
+        End If
 
         Return info
     End Function
