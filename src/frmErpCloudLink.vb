@@ -22,6 +22,7 @@ Public Class frmErpCloudLink
     Private busy As Boolean
     Private serviceInstallButton As Button
     Private serviceHostAllowed As Boolean
+    Private historyLocked As Boolean
 
     Public Sub New(connectionString As String)
         dbConnection = connectionString
@@ -157,7 +158,7 @@ Public Class frmErpCloudLink
         token.Enabled = Not value
         ' The start date can be edited only before a binding exists. If loading settings failed,
         ' saved is Nothing and the picker stays disabled.
-        history.Enabled = Not value AndAlso saved IsNot Nothing AndAlso saved.SourceIdentity = ""
+        history.Enabled = Not value AndAlso Not historyLocked AndAlso saved IsNot Nothing AndAlso saved.SourceIdentity = ""
         ' Scheduling belongs to the Windows service once installed; the in-app
         ' toggle would conflict with it.
         Dim serviceInstalled = OfflineWebLink.ErpCloudServiceSupport.IsInstalled(dbConnection)
@@ -219,6 +220,7 @@ Public Class frmErpCloudLink
                         saved.HistoryFrom = CDate(servedHistory).Date
                         history.Value = saved.HistoryFrom
                         history.Enabled = False
+                        historyLocked = True
                     End If
                 End Using
             End Using
