@@ -1497,6 +1497,14 @@ Partial Class frmFinanceMovement
         ' pointId of 0 means no point filter.
         Dim pointId As Integer = If(reportMode = FinanceMovementReportMode.IndirectOnly AndAlso restrictedPosIds IsNot Nothing, FinanceRuntimeContext.CurrentPosPointId, 0)
         Dim sourceTable As DataTable = FinanceMovementHelper.GetFinanceMovementReportTable(ModCS.cs, Me.dtpDateFrom.Value, Me.dtpDateTo.Value, reportMode, pointId)
+        ' With no active POS point, such a user sees the indirect movements of the allowed points.
+        If reportMode = FinanceMovementReportMode.IndirectOnly AndAlso restrictedPosIds IsNot Nothing AndAlso pointId <= 0 Then
+            sourceTable = sourceTable.Clone()
+            For Each allowedPointId As Integer In restrictedPosIds
+                sourceTable.Merge(FinanceMovementHelper.GetFinanceMovementReportTable(ModCS.cs, Me.dtpDateFrom.Value, Me.dtpDateTo.Value, reportMode, allowedPointId))
+            Next
+            sourceTable = New DataView(sourceTable, "", "MovementDate DESC, Notes DESC", DataViewRowState.CurrentRows).ToTable()
+        End If
         ' A Nothing list from EmployeeHelper means the user has no restriction of that kind.
         If reportMode = FinanceMovementReportMode.DirectOnly AndAlso (restrictedPosIds IsNot Nothing OrElse restrictedSafeIds IsNot Nothing) Then
             sourceTable = FilterDirectMovementsByCashAccess(sourceTable, restrictedPosIds, restrictedSafeIds)
