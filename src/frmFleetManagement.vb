@@ -262,7 +262,7 @@ Public Class frmFleetManagement
 		txtPhone.Text = info.ContactNo
 		txtAddress.Text = info.AddressText
 		txtRemarks.Text = info.DeliveryRemarks
-		txtTrackingNote.Text = info.LastNote
+		txtTrackingNote.Clear()
 		LoadSelectedOrderHistory(info.InvoiceId)
 	End Sub
 
