@@ -272,6 +272,9 @@ Public Class frmIncomingCallReport
         dgw.DataSource = Nothing
         dgwSms.DataSource = Nothing
         RefreshSummary()
+        lblSmsTotal.Text = "إجمالي الرسائل: " & 0
+        lblSmsSent.Text = "تم إرسالها: " & 0
+        lblSmsFailed.Text = "رسائل فاشلة: " & 0
     End Sub
 
     Private Sub btnClose_Click(sender As Object, e As EventArgs) Handles btnClose.Click
