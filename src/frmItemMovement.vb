@@ -404,7 +404,8 @@ Public Class frmItemMovement
                    ""),
                 item.BatchNo,
                 GetMovementReasonDisplay(item),
-                item.ReferenceNo
+                item.ReferenceNo,
+                (rows.Count + 1).ToString()
             )
             ' Negative running balances are red. Sold-without-stock movements are red while
             ' unsettled and dark green once settled.
@@ -688,7 +689,6 @@ Public Class frmItemMovement
                 sql.Append("FROM dbo.SaleWithoutStock w WHERE w.StockMovementID = StockMovement.MovementID AND w.Status <> " & "3" & ") AS WithoutStock ")
                 sql.Append("INNER JOIN dbo.Product ON Product.PID = StockMovement.ProductID ")
                 sql.Append("LEFT OUTER JOIN dbo.Warehouses ON Warehouses.WarehouseID = StockMovement.WarehouseID ")
-                sql.Append("LEFT OUTER JOIN dbo.Registration AS MovementUser ON LTRIM(RTRIM(ISNULL(MovementUser.UserID, ''))) = LTRIM(RTRIM(ISNULL(StockMovement.UserID, ''))) ")
                 sql.Append("LEFT OUTER JOIN dbo.Employee AS MovementEmployee ON MovementEmployee.EmployeeID = StockMovement.EmployeeID ")
                 ' Each header join also tests MovementType, so a ReferenceID only matches the
                 ' table for its own movement type.
@@ -776,6 +776,11 @@ Public Class frmItemMovement
     ''' The display-unit list is built only once. Later resets just reselect the first unit.
     ''' </summary>
     Sub Reset()
+        movementItems.Clear()
+        openingBalanceBase = 0D
+        periodChangeBase = 0D
+        currentBalanceBase = 0D
+        summaryProductId = Nothing
         LoadWarehouseFilter()
         If cmbDisplayUnit.Items.Count = 0 Then
             LoadDisplayUnitOptions()
