@@ -30,6 +30,9 @@ Public Class frmItemSalesReport
     Private _menuProductId As Integer = 0
     ' الصنف اللي جنبه زر الماوس اليمين
     Private _lastPeriodCaption As String = ""
+    Private _lastFrom, _lastTo As DateTime
+    Private _lastPending As Boolean
+    Private _lastWarehouseId As Integer?
     Private ReadOnly _lossFont As Font = New Font("Tahoma", 9.5F, FontStyle.Bold)
 
     Public Sub New()
@@ -674,6 +677,7 @@ OPTION (RECOMPILE)"
         ' The caption is updated only after a successful query; ShowDetails shows it as the period
         ' label.
         _lastPeriodCaption = "من " & dtpFrom.Value.ToString("dd/MM/yyyy HH:mm") & " إلى " & dtpTo.Value.ToString("dd/MM/yyyy HH:mm") & If(wh.HasValue, " — " & WarehouseHelper.GetSelectedWarehouseName(cmbWarehouse), "")
+        _lastFrom = dtpFrom.Value : _lastTo = dtpTo.Value : _lastPending = chkPending.Checked : _lastWarehouseId = wh
         FillGrid(products)
         Cursor = Cursors.Default
     End Sub
@@ -779,7 +783,8 @@ OPTION (RECOMPILE)"
         ' warehouse, platform and salesman only.
         Dim factor = ProductUnitHelper.GetFactorToSmall(item.Units, level)
         If factor <= 0 Then factor = 1
-        Dim wh = WarehouseHelper.GetSelectedWarehouseId(cmbWarehouse)
+        Dim wh = _lastWarehouseId
+        If wh IsNot Nothing AndAlso Not WarehouseLockHelper.EnsureWarehouseUnlocked(Me, wh, Nothing) Then Exit Sub
         Dim dt As New DataTable()
         Try
             Using cn As New SqlConnection(cs)
@@ -792,7 +797,7 @@ FROM dbo.Invoice_Product d JOIN dbo.InvoiceInfo h ON h.Inv_ID = d.InvoiceID
 LEFT JOIN dbo.Customer c ON c.ID = h.CustomerID LEFT JOIN dbo.Employee e ON e.EmployeeID = h.EmployeeID
 WHERE d.ProductID = @pid AND h.InvoiceDate >= @d1 AND h.InvoiceDate <= @d2
   AND (ISNULL(h.InvoiceStatus,1) = 1 OR (@pending = 1 AND h.InvoiceStatus = 3))
-  AND (@wh IS NULL OR ISNULL(h.StoreID,0) = @wh)" & PlatformFilterSql("h") & SalesmanFilterSql("h") & "
+  AND (@wh IS NULL OR ISNULL(h.StoreID,0) = @wh) " & WarehouseLockHelper.GetHiddenWarehouseFilterSql(Me, "h.StoreID", Nothing) & PlatformFilterSql("h") & SalesmanFilterSql("h") & "
 UNION ALL
 SELECT N'مرتجع', RTRIM(CAST(ISNULL(sr.SRNo,'') AS nvarchar(50))), sr.[Date], RTRIM(ISNULL(c.Name,N'')), RTRIM(ISNULL(e.FullName,N'')),
  CAST(-ISNULL(r.BaseReturnQty, ISNULL(r.ReturnQty,0) * CASE WHEN ISNULL(r.UnitQty,0) > 0 THEN r.UnitQty ELSE 1 END) / @factor AS decimal(18,2)),
@@ -800,16 +805,16 @@ SELECT N'مرتجع', RTRIM(CAST(ISNULL(sr.SRNo,'') AS nvarchar(50))), sr.[Date]
 FROM dbo.SalesReturn_Join r JOIN dbo.SalesReturn sr ON sr.SR_ID = r.SalesReturnID
 LEFT JOIN dbo.InvoiceInfo h ON h.Inv_ID = sr.SalesID
 LEFT JOIN dbo.Customer c ON c.ID = h.CustomerID LEFT JOIN dbo.Employee e ON e.EmployeeID = sr.EmployeeID
-WHERE r.ProductID = @pid AND sr.[Date] >= @d1 AND sr.[Date] <= @d2 AND (@wh IS NULL OR ISNULL(sr.StoreID,0) = @wh)" & PlatformFilterSql("h") & SalesmanFilterSql("h") & "
+WHERE r.ProductID = @pid AND sr.[Date] >= @d1 AND sr.[Date] <= @d2 AND (@wh IS NULL OR ISNULL(sr.StoreID,0) = @wh) " & WarehouseLockHelper.GetHiddenWarehouseFilterSql(Me, "sr.StoreID", Nothing) & PlatformFilterSql("h") & SalesmanFilterSql("h") & "
 ORDER BY 3", cn)
                     cmd.Parameters.Add("@platform", SqlDbType.NVarChar, 50).Value = SelectedPlatform()
                     cmd.Parameters.Add("@salesman", SqlDbType.Int).Value = SelectedSalesmanValue()
                     cmd.Parameters.Add("@pid", SqlDbType.Int).Value = item.ProductId
                     ' Precision 18, scale 4 keeps fractional unit factors intact in the division.
                     cmd.Parameters.Add("@factor", SqlDbType.Decimal).Value = factor : cmd.Parameters("@factor").Precision = 18 : cmd.Parameters("@factor").Scale = 4
-                    cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = dtpFrom.Value
-                    cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpTo.Value
-                    cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(chkPending.Checked, 1, 0)
+                    cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = _lastFrom
+                    cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = _lastTo
+                    cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(_lastPending, 1, 0)
                     cmd.Parameters.Add("@wh", SqlDbType.Int).Value = If(wh.HasValue, CType(wh.Value, Object), DBNull.Value)
                     Using da As New SqlDataAdapter(cmd)
                         da.Fill(dt)
@@ -988,7 +993,7 @@ ORDER BY 3", cn)
                 g.DrawString("مبيعات الأصناف", largeFont, Brushes.Black, New RectangleF(b.Left, y, b.Width, 26), cc)
                 y += 26
                 ' صف التواريخ: "من [تاريخ] إلى [تاريخ]" بدون فاصلة
-                Dim dateParts As String() = {"من", dtpFrom.Value.ToString("yyyy/MM/dd  HH:mm"), "إلى", dtpTo.Value.ToString("yyyy/MM/dd  HH:mm")}
+                Dim dateParts As String() = {"من", _lastFrom.ToString("yyyy/MM/dd  HH:mm"), "إلى", _lastTo.ToString("yyyy/MM/dd  HH:mm")}
                 Dim gaps As Single() = {8.0F, 40.0F, 8.0F, 0.0F}
                 Dim partWidths As Single() = dateParts.Select(Function(p) g.MeasureString(p, headerInfoFont).Width).ToArray()
                 ' The date row is laid out as one centered block drawn from its right edge
