@@ -445,7 +445,7 @@ Public Class frmLegacySalesInvoices
                     Case "آ"c, "أ"c, "إ"c : ch = "ا"c
                     Case "ة"c : ch = "ه"c
                     Case "ى"c : ch = "ي"c
-                    Case "ؤ"c
+                    Case "ؤ"c : ch = "و"c
                 End Select
                 sb.Append(ch)
             End If
