@@ -294,6 +294,8 @@ Partial Public Class frmNewItemsAndPrices
             Catch ex As Exception
                 ' Removing the key lets a later selection retry from scratch.
                 aumetWebViews.Remove(key)
+                tab.Controls.Remove(view)
+                view.Dispose()
                 If Not IsDisposed Then aumetWebStatus.Text = "تعذر فتح أوميت. تأكد من الإنترنت وتثبيت Microsoft Edge WebView2."
             End Try
         End If
