@@ -240,7 +240,7 @@ Partial Public Class frmNewItemsAndPrices
             ' default 75 column.
             column.FillWeight = If(column.Name = "الصنف", 260, If(column.Name = "المادة الفعالة" OrElse column.Name = "المخزن", 160,
                                    If(column.Name = "التصنيف" OrElse column.Name = "الشركة", 120, If(column.Name.StartsWith("كود") OrElse column.Name = "الكمية" OrElse column.Name = "عدد العروض" OrElse column.Name = "المخازن", 55, 75))))
-            column.MinimumWidth = If(column.Name = "الصنف", 220, CodnaMaxPagesPerDay)
+            column.MinimumWidth = If(column.Name = "الصنف", 220, 50)
         Next
     End Sub
 
