@@ -43,8 +43,8 @@ Partial Public Class frmPeriodicInventory
                             dtpAuditDate.Value = Convert.ToDateTime(reader("AuditDate"))
                         End If
                         txtNotes.Text = If(reader.IsDBNull(reader.GetOrdinal("Notes")), "", reader("Notes").ToString())
-                        ' Val turns a non-numeric status into 0.
-                        _loadedStatus = CType(CInt(Val(reader("StatusID"))), PeriodicAuditStatus)
+                        ' Val turns a non-numeric status into 0. A NULL status counts as incomplete.
+                        _loadedStatus = If(reader.IsDBNull(reader.GetOrdinal("StatusID")), PeriodicAuditStatus.Incomplete, CType(CInt(Val(reader("StatusID"))), PeriodicAuditStatus))
                         txtAuditStatus.Text = GetStatusText(_loadedStatus)
                         WarehouseHelper.SelectWarehouseInCombo(cmbWarehouse, If(reader.IsDBNull(reader.GetOrdinal("WarehouseID")), CType(Nothing, Integer?), CInt(Val(reader("WarehouseID")))), If(reader.IsDBNull(reader.GetOrdinal("WarehouseName")), "", reader("WarehouseName").ToString()))
                         ' These values are read back from the combo after selection, so they hold
@@ -292,7 +292,7 @@ Partial Public Class frmPeriodicInventory
             "VALUES" & vbCrLf &
             "(@WarehouseID, @WarehouseName, @ProductID, @Barcode, @Qty, @SignedQty, @ExpiryDate, @BatchNo, @MovementType, @AdjustmentReason, @MovementDate, @ReferenceNo, @ReferenceID, @UserID, @EmployeeID)",
             connection, transaction)
-            command.Parameters.AddWithValue("@WarehouseID", CType(warehouseId, Object))
+            command.Parameters.AddWithValue("@WarehouseID", If(warehouseId.HasValue, CType(warehouseId.Value, Object), DBNull.Value))
             command.Parameters.AddWithValue("@WarehouseName", If(String.IsNullOrWhiteSpace(warehouseName), DBNull.Value, CType(warehouseName.Trim(), Object)))
             command.Parameters.AddWithValue("@ProductID", productId)
             command.Parameters.AddWithValue("@Barcode", "")
