@@ -231,7 +231,8 @@ VALUES
             If currentText.EndsWith(scanCode, StringComparison.OrdinalIgnoreCase) Then
                 sourceTextBox.Text = currentText.Substring(0, currentText.Length - scanCode.Length)
             Else
-                Dim visibleLength As Integer = Math.Min(currentText.Length, scanCode.Length)
+                ' Only the first key of the burst reaches the box before the burst is detected.
+                Dim visibleLength As Integer = Math.Min(currentText.Length, 1)
                 Dim visibleSuffix As String = scanCode.Substring(0, visibleLength)
                 If currentText.EndsWith(visibleSuffix, StringComparison.OrdinalIgnoreCase) Then
                     sourceTextBox.Text = currentText.Substring(0, currentText.Length - visibleLength)
@@ -245,6 +246,8 @@ VALUES
         If sourceComboBox IsNot Nothing AndAlso sourceComboBox.DropDownStyle <> ComboBoxStyle.DropDownList Then
             If sourceComboBox.Text.EndsWith(scanCode, StringComparison.OrdinalIgnoreCase) Then
                 sourceComboBox.Text = sourceComboBox.Text.Substring(0, sourceComboBox.Text.Length - scanCode.Length)
+            ElseIf sourceComboBox.Text.EndsWith(scanCode.Substring(0, 1), StringComparison.OrdinalIgnoreCase) Then
+                sourceComboBox.Text = sourceComboBox.Text.Substring(0, sourceComboBox.Text.Length - 1)
             End If
         End If
     End Sub
