@@ -224,7 +224,7 @@ Public Class frmPeriodicInventoryRecord
                         ' grid keeps its previous rows.
                         dgw.Rows.Clear()
                         While rdr.Read()
-                            Dim statusId As Integer = CInt(Val(rdr(3)))
+                            Dim statusId As Integer = If(IsDBNull(rdr(3)), 2, CInt(Val(rdr(3))))
                             Dim statusText As String
                             ' This mapping matches ISNULL(StatusID,2) in the SQL: 0 is final, 1 is
                             ' pending, and any other value is incomplete.
