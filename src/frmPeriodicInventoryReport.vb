@@ -321,7 +321,7 @@ ORDER BY LTRIM(RTRIM(CategoryName))"
 
         ' A missing column or a null value counts as 0, so the totals never fail on blank audit
         ' values.
-        Return CDec(Val(row(columnName).ToString()))
+        Return Convert.ToDecimal(row(columnName))
     End Function
 
     Private Sub RefreshSummary(ByVal data As DataTable)
