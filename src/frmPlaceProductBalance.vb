@@ -26,12 +26,15 @@ Public Class frmPlaceProductBalance
     Private _places As List(Of BranchViewsHelper.PlaceInfo)
     Private _productId As Integer
     Private _loadVersion As Integer
+    Private _searchVersion As Integer
+    Private ReadOnly _boldFont As Font
 
     Public Sub New()
         Text = "رصيد الصنف في الأماكن"
         RightToLeft = RightToLeft.Yes
         RightToLeftLayout = True
         Font = New Font("Tahoma", 10)
+        _boldFont = New Font(Font, FontStyle.Bold)
         ClientSize = New Size(900, 560)
         StartPosition = FormStartPosition.CenterParent
 
@@ -79,6 +82,7 @@ Public Class frmPlaceProductBalance
         End Sub
         AddHandler gridProducts.SelectionChanged, Async Sub() Await LoadBalanceForSelectionAsync()
         AddHandler btnRefresh.Click, Async Sub() Await LoadBalanceAsync()
+        AddHandler Me.Disposed, Sub() _boldFont.Dispose()
         AddHandler Me.Shown, Sub()
                                  Try
                                      ' Setting the splitter can throw when the container is too
@@ -112,8 +116,11 @@ Public Class frmPlaceProductBalance
         If key = "" Then Return
         ' Disabled while the search runs and re-enabled whether it succeeds or fails.
         btnSearch.Enabled = False
+        _searchVersion += 1
+        Dim version = _searchVersion
         Try
             Dim dt = Await Task.Run(Function() BranchViewsHelper.FindProductsForBalance(cs, key))
+            If version <> _searchVersion OrElse Me.IsDisposed Then Return
             gridProducts.Rows.Clear()
             For Each row As DataRow In dt.Rows
                 gridProducts.Rows.Add(row("PID"), row("ProductCode"), row("ProductName"))
@@ -194,7 +201,7 @@ Public Class frmPlaceProductBalance
                         gridBalance.Rows.Add(r.Place.Name, br.WarehouseName, br.Qty.ToString("0.##"), UnitsText(unitInfo, br.Qty), "")
                     Next
                     Dim ri = gridBalance.Rows.Add("إجمالي " & r.Place.Name, "", r.Total.ToString("0.##"), UnitsText(unitInfo, r.Total), state)
-                    gridBalance.Rows(ri).DefaultCellStyle.Font = New Font(gridBalance.Font, FontStyle.Bold)
+                    gridBalance.Rows(ri).DefaultCellStyle.Font = _boldFont
                     gridBalance.Rows(ri).DefaultCellStyle.BackColor = Color.WhiteSmoke
                 ElseIf r.Rows.Count = 1 Then
                     gridBalance.Rows.Add(r.Place.Name, r.Rows(0).WarehouseName, r.Total.ToString("0.##"), UnitsText(unitInfo, r.Total), state)
@@ -207,7 +214,7 @@ Public Class frmPlaceProductBalance
                 total += r.Total
             Next
             Dim gi = gridBalance.Rows.Add("الإجمالي في كل الأماكن", "", total.ToString("0.##"), UnitsText(unitInfo, total), "")
-            gridBalance.Rows(gi).DefaultCellStyle.Font = New Font(gridBalance.Font, FontStyle.Bold)
+            gridBalance.Rows(gi).DefaultCellStyle.Font = _boldFont
             gridBalance.Rows(gi).DefaultCellStyle.BackColor = Color.Gainsboro
 
             lblStatus.Text = If(offline = 0,
