@@ -32,8 +32,11 @@ Friend Class frmPosShiftClose
             End If
             _currencyDrawers = CurrencyShiftHelper.LoadShiftCurrencyDrawers(
                 cs, FinanceRuntimeContext.CurrentPosPointId, _currentShiftId)
-        Catch
+        Catch ex As Exception
             _currencyDrawers = New List(Of CurrencyShiftHelper.ShiftCurrencyDrawer)()
+            MessageBox.Show("تعذر تحميل أدراج العملات:" & vbCrLf & ex.Message &
+                            vbCrLf & vbCrLf & "الأدراج لسه بفلوسها؛ حوّل يدوي من «حسابات ← خزن وأدراج العملات الأجنبية».",
+                            "عملات الدرج", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
         ' With no foreign drawers, no pane is built and _currencyGrid stays Nothing.
         ' ReadCurrencyCounts then returns an empty list.
