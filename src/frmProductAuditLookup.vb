@@ -346,6 +346,7 @@ Public Class frmProductAuditLookup
         FocusSearchBox()
         If _initialLoadPending Then
             _initialLoadPending = False
+            SearchProducts()
         End If
     End Sub
 
@@ -737,20 +738,6 @@ Public Class frmProductAuditLookup
     End Sub
 
     ''' <summary>
-    ''' Falls back to the default display unit name when the chosen level has no name.
-    ''' </summary>
-    Private Function GetSelectedUnitName(item As ProductLookupItemData) As String
-        If item Is Nothing Then Return ""
-
-        Dim unitInfo As ProductUnitHelper.ProductUnitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName As String = ProductUnitHelper.GetUnitNameByLevel(unitInfo, GetSelectedUnitLevel())
-        If unitName = "" Then
-            unitName = ProductUnitHelper.GetDefaultDisplayUnitName(unitInfo, ProductUnitHelper.StockDisplayContext.PeriodicInventory)
-        End If
-        Return unitName
-    End Function
-
-    ''' <summary>
     ''' The barcode is not used. Any error yields 0, so the stock box shows 0 instead of failing.
     ''' </summary>
     Private Function GetWarehouseBalanceQty(productId As Integer, barcode As String) As Decimal
@@ -1088,10 +1075,10 @@ Public Class frmProductAuditLookup
         If item Is Nothing Then Exit Sub
 
         Dim unitInfo As ProductUnitHelper.ProductUnitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName As String = GetSelectedUnitName(item)
-        Dim displayPrice As Decimal = ProductUnitHelper.ConvertPriceFromDefaultUnit(unitInfo, item.CostPrice, unitInfo.DefaultPurchaseUnit, unitName)
-        Dim displaySellingPrice As Decimal = ProductUnitHelper.ConvertPriceFromDefaultUnit(unitInfo, item.SellingPrice, "Large", unitName)
-        Dim displayStock As Decimal = ProductUnitHelper.ConvertSmallQtyToUnit(unitInfo, GetWarehouseBalanceQty(item.ProductId, item.Barcode), unitName)
+        Dim unitLevel As Integer = GetSelectedUnitLevel()
+        Dim displayPrice As Decimal = ProductUnitHelper.ConvertPriceFromDefaultUnitByLevel(unitInfo, item.CostPrice, unitInfo.DefaultPurchaseUnit, unitLevel)
+        Dim displaySellingPrice As Decimal = ProductUnitHelper.ConvertPriceFromDefaultUnitByLevel(unitInfo, item.SellingPrice, "Large", unitLevel)
+        Dim displayStock As Decimal = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(unitInfo, GetWarehouseBalanceQty(item.ProductId, item.Barcode), unitLevel)
 
         txtSelectedPrice.Text = displayPrice.ToString("0.####")
         txtStock.Text = displayStock.ToString("0.####")
