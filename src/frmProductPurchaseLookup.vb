@@ -150,6 +150,7 @@ Partial Public Class frmProductPurchaseLookup
         FocusSearchBox()
         If _initialLoadPending Then
             _initialLoadPending = False
+            SearchProducts()
         End If
     End Sub
 
@@ -580,17 +581,6 @@ Partial Public Class frmProductPurchaseLookup
         End Try
     End Sub
 
-    Private Function GetSelectedUnitName(item As ProductLookupItemData) As String
-        If item Is Nothing Then Return ""
-
-        Dim unitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName = ProductUnitHelper.GetUnitNameByLevel(unitInfo, GetSelectedUnitLevel())
-        If unitName = "" Then
-            unitName = ProductUnitHelper.GetDefaultDisplayUnitName(unitInfo, ProductUnitHelper.StockDisplayContext.PurchaseLookup)
-        End If
-        Return unitName
-    End Function
-
     ''' <summary>
     ''' Scoped to the current warehouse filter, where Nothing means all warehouses. Any failure
     ''' shows 0.
@@ -850,10 +840,10 @@ Partial Public Class frmProductPurchaseLookup
         End If
 
         Dim selectedUnitInfo = ProductUnitHelper.LoadProductUnitInfo(selectedData.ProductId)
-        Dim selectedUnitName = GetSelectedUnitName(selectedData)
-        Dim selectedUnitCost = ProductUnitHelper.ConvertPriceFromDefaultUnit(selectedUnitInfo, selectedData.CostPrice, selectedUnitInfo.DefaultPurchaseUnit, selectedUnitName)
-        Dim selectedUnitSelling = ProductUnitHelper.ConvertPriceFromDefaultUnit(selectedUnitInfo, selectedData.SellingPrice, "Large", selectedUnitName)
-        Dim selectedUnitQty = ProductUnitHelper.ConvertSmallQtyToUnit(selectedUnitInfo, GetWarehouseBalanceQty(selectedData.ProductId, selectedData.Barcode), selectedUnitName)
+        Dim selectedUnitLevel = GetSelectedUnitLevel()
+        Dim selectedUnitCost = ProductUnitHelper.ConvertPriceFromDefaultUnitByLevel(selectedUnitInfo, selectedData.CostPrice, selectedUnitInfo.DefaultPurchaseUnit, selectedUnitLevel)
+        Dim selectedUnitSelling = ProductUnitHelper.ConvertPriceFromDefaultUnitByLevel(selectedUnitInfo, selectedData.SellingPrice, "Large", selectedUnitLevel)
+        Dim selectedUnitQty = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(selectedUnitInfo, GetWarehouseBalanceQty(selectedData.ProductId, selectedData.Barcode), selectedUnitLevel)
 
         txtSelectedPrice.Text = selectedUnitCost.ToString("0.####")
         txtStock.Text = selectedUnitQty.ToString("0.##")
@@ -1040,7 +1030,7 @@ Partial Public Class frmProductPurchaseLookup
                 ' On the grid with no row selected, the key is swallowed so focus cannot reach
                 ' empty detail fields.
                 If i = 0 AndAlso GetSelectedProductRow() Is Nothing Then Return True
-                Dim step_val As Integer = If(keyData = Keys.Enter, 1, -1)
+                Dim step_val As Integer = If(keyData = Keys.Enter OrElse keyData = Keys.Tab, 1, -1)
                 Dim j As Integer = i + step_val
                 While j >= 0 AndAlso j < controls.Length
                     If controls(j).CanSelect Then
