@@ -143,6 +143,7 @@ Public Class frmProductSalesLookup
         FocusSearchBox()
         If _initialLoadPending Then
             _initialLoadPending = False
+            SearchProducts()
         End If
     End Sub
 
@@ -475,22 +476,6 @@ Public Class frmProductSalesLookup
         End Try
     End Sub
 
-    ''' <summary>
-    ''' An empty name for the chosen level falls back to the default display unit.
-    ''' </summary>
-    Private Function GetSelectedUnitName(item As ProductLookupItemData) As String
-        If item Is Nothing Then
-            Return ""
-        End If
-
-        Dim unitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName = ProductUnitHelper.GetUnitNameByLevel(unitInfo, GetSelectedUnitLevel())
-        If unitName = "" Then
-            unitName = ProductUnitHelper.GetDefaultDisplayUnitName(unitInfo, ProductUnitHelper.StockDisplayContext.SalesLookup)
-        End If
-        Return unitName
-    End Function
-
     Private Function GetMonthStart(dateValue As Date) As Date
         Return New Date(dateValue.Year, dateValue.Month, 1)
     End Function
@@ -616,7 +601,7 @@ Public Class frmProductSalesLookup
     ''' normalized expiry and rounded to 4 places. usedProductWide is set True in both product-wide
     ''' cases, and the confirm step then sends an empty barcode.
     ''' </summary>
-    Private Function GetWarehouseExpiryBalances(productId As Integer, barcode As String, Optional ByRef usedProductWide As Boolean = False) As List(Of KeyValuePair(Of String, Decimal))
+    Private Function GetWarehouseExpiryBalances(productId As Integer, barcode As String, ByRef usedProductWide As Boolean) As List(Of KeyValuePair(Of String, Decimal))
         usedProductWide = False
 
         Dim cleanBarcode = If(barcode, "").Trim()
@@ -669,10 +654,7 @@ Public Class frmProductSalesLookup
         End If
 
         Dim unitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName = GetSelectedUnitName(item)
-        If String.IsNullOrWhiteSpace(unitName) Then
-            unitName = ProductUnitHelper.GetDefaultDisplayUnitName(unitInfo, ProductUnitHelper.StockDisplayContext.SalesLookup)
-        End If
+        Dim unitLevel = GetSelectedUnitLevel()
 
         Dim requestedUnits = CDec(Val(txtQty.Text))
         If requestedUnits <= 0D Then
@@ -680,7 +662,7 @@ Public Class frmProductSalesLookup
         End If
 
         For index = 0 To balances.Count - 1
-            Dim availableUnits = ProductUnitHelper.ConvertSmallQtyToUnit(unitInfo, balances(index).Value, unitName)
+            Dim availableUnits = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(unitInfo, balances(index).Value, unitLevel)
             If availableUnits >= requestedUnits Then
                 Return index
             End If
@@ -700,17 +682,14 @@ Public Class frmProductSalesLookup
         End If
 
         Dim unitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName = GetSelectedUnitName(item)
-        If String.IsNullOrWhiteSpace(unitName) Then
-            unitName = ProductUnitHelper.GetDefaultDisplayUnitName(unitInfo, ProductUnitHelper.StockDisplayContext.SalesLookup)
-        End If
+        Dim unitLevel = GetSelectedUnitLevel()
 
         For Each balance In balances
             If NormalizeExpiryText(balance.Key) <> normalizedExpiry Then
                 Continue For
             End If
 
-            Dim availableUnits = ProductUnitHelper.ConvertSmallQtyToUnit(unitInfo, balance.Value, unitName)
+            Dim availableUnits = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(unitInfo, balance.Value, unitLevel)
             Return availableUnits >= requestedUnits
         Next
 
@@ -1161,17 +1140,17 @@ Public Class frmProductSalesLookup
         End If
 
         Dim unitInfo = ProductUnitHelper.LoadProductUnitInfo(item.ProductId)
-        Dim unitName = GetSelectedUnitName(item)
+        Dim unitLevel = GetSelectedUnitLevel()
         Dim selectedExpiryStockBase = GetSelectedExpiryBalanceBase(item)
         Dim totalNotEndedStockBase = GetTotalNotEndedBalanceBase(item)
 
         ' The stored selling price is treated as the price of the "Large" unit and converted to
         ' the selected unit.
-        txtSelectedPrice.Text = ProductUnitHelper.ConvertPriceFromDefaultUnit(unitInfo, item.SellingPrice, "Large", unitName).ToString("0.####")
+        txtSelectedPrice.Text = ProductUnitHelper.ConvertPriceFromDefaultUnitByLevel(unitInfo, item.SellingPrice, "Large", unitLevel).ToString("0.####")
         ' The stock box shows the selected expiry only. The total box shows every not-ended expiry
         ' in the warehouse filter.
-        txtStock.Text = ProductUnitHelper.ConvertSmallQtyToUnit(unitInfo, selectedExpiryStockBase, unitName).ToString("0.####")
-        txtTotal.Text = ProductUnitHelper.ConvertSmallQtyToUnit(unitInfo, totalNotEndedStockBase, unitName).ToString("0.####")
+        txtStock.Text = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(unitInfo, selectedExpiryStockBase, unitLevel).ToString("0.####")
+        txtTotal.Text = ProductUnitHelper.ConvertSmallQtyToUnitByLevel(unitInfo, totalNotEndedStockBase, unitLevel).ToString("0.####")
     End Sub
 
     Private Sub ConfirmCurrentSelection()
