@@ -556,9 +556,9 @@ Public Class frmProductsLedger
 
             If applyDateFilter Then
                 cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = dtpDateFrom.Value
-                ' The upper bound is exclusive and one day past the picker value, time included.
-                ' Picking 10 Mar 15:30 counts payments before 11 Mar 15:30.
-                cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpDateTo.Value.AddDays(1)
+                ' The upper bound is exclusive and falls at midnight after the picked day.
+                ' Picking 10 Mar 15:30 counts payments before 11 Mar 00:00.
+                cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpDateTo.Value.Date.AddDays(1)
             End If
 
             If searchTerm <> "" Then
@@ -690,9 +690,8 @@ Public Class frmProductsLedger
 
             If applyDateFilter Then
                 cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = dtpDateFrom.Value
-                ' Same exclusive bound as the summary view: the picker value plus one day, with
-                ' its time kept.
-                cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpDateTo.Value.AddDays(1)
+                ' Same exclusive bound as the summary view: midnight after the picked day.
+                cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpDateTo.Value.Date.AddDays(1)
             End If
 
             If searchTerm <> "" Then
