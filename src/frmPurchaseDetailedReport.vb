@@ -30,6 +30,9 @@ Partial Public Class frmPurchaseDetailedReport
     Private _printPageNumber As Integer
     Private _printedAt As DateTime
     Private _searched As Boolean
+    Private _detailsGridActive As Boolean
+    Private _printRangeText As String = ""
+    Private _printFilterSummary As String = ""
 
     Public Sub New()
         _reportCulture.NumberFormat.NumberDecimalDigits = 2
@@ -303,6 +306,8 @@ Partial Public Class frmPurchaseDetailedReport
         AddHandler btnExport.Click, AddressOf btnExport_Click
         AddHandler btnClose.Click, AddressOf btnClose_Click
         AddHandler dgvInvoices.SelectionChanged, AddressOf dgvInvoices_SelectionChanged
+        AddHandler dgvDetails.Enter, Sub(s, ev) _detailsGridActive = True
+        AddHandler dgvInvoices.Enter, Sub(s, ev) _detailsGridActive = False
         AddHandler chkProfitWithBonus.CheckedChanged, AddressOf ProfitOption_CheckedChanged
         AddHandler chkProfitWithInvoiceDiscount.CheckedChanged, AddressOf ProfitOption_CheckedChanged
         ' Enter runs the search from any filter field.
@@ -432,7 +437,7 @@ Partial Public Class frmPurchaseDetailedReport
     End Sub
 
     Private Sub btnExport_Click(sender As Object, e As EventArgs)
-        If dgvDetails.Focused AndAlso dgvDetails.RowCount > 0 Then
+        If _detailsGridActive AndAlso dgvDetails.RowCount > 0 Then
             ModFunc.ExportExcel(dgvDetails)
         ElseIf dgvInvoices.RowCount > 0 Then
             ModFunc.ExportExcel(dgvInvoices)
@@ -552,6 +557,9 @@ Partial Public Class frmPurchaseDetailedReport
                 cn.Open()
                 Dim dt As DataTable = BuildInvoicesTable(cn)
                 dgvInvoices.DataSource = dt
+                ' The printed header describes the filters used for the rows just loaded.
+                _printRangeText = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
+                _printFilterSummary = BuildPrintFilterSummary()
 
                 ' Row 0 is selected and its details loaded directly, so the details grid matches
                 ' the first invoice right after a search.
@@ -1070,9 +1078,10 @@ ORDER BY sp.SP_ID"
 
                 If previewPrintController IsNot Nothing Then
                     Try
-                        ' The page count comes from the pages the controller last rendered, so it
-                        ' is read only after InvalidatePreview. A failure here falls back to a
+                        ' The document is rendered once through this controller, and the page
+                        ' count is read from the pages it produced. A failure here falls back to a
                         ' single page.
+                        _reportPrintDocument.Print()
                         Dim pageInfo As PreviewPageInfo() = previewPrintController.GetPreviewPageInfo()
                         pageCount = If(pageInfo IsNot Nothing AndAlso pageInfo.Length > 0, pageInfo.Length, 1)
                     Catch
@@ -1340,13 +1349,11 @@ ORDER BY sp.SP_ID"
 
                             y += 34
 
-                            ' The header reads the filter controls as they are when the page is
-                            ' drawn, not as they were when the search ran.
-                            Dim dateRangeText As String = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
+                            Dim dateRangeText As String = _printRangeText
                             graphics.DrawString(dateRangeText, infoFont, Brushes.Black, New RectangleF(bounds.Left, y, bounds.Width, 18), CreateCenteredRtlFormat())
                             y += 20
 
-                            graphics.DrawString(BuildPrintFilterSummary(), subInfoFont, Brushes.Black, New RectangleF(bounds.Left, y, bounds.Width, 18), CreateRightAlignedFormat())
+                            graphics.DrawString(_printFilterSummary & "    |    وقت الطباعة: " & _printedAt.ToString("yyyy/MM/dd HH:mm", _reportCulture), subInfoFont, Brushes.Black, New RectangleF(bounds.Left, y, bounds.Width, 18), CreateRightAlignedFormat())
                             y += 24
                         End Using
                     End Using
@@ -1363,8 +1370,7 @@ ORDER BY sp.SP_ID"
             "طريقة السداد: " & GetComboText(cmbPayment),
             "المورد: " & GetComboText(cmbSupplier),
             "الحالة: " & GetSelectedStateCaption(),
-            "حالة السداد: " & GetComboText(cmbPaidStatus),
-            "وقت الطباعة: " & _printedAt.ToString("yyyy/MM/dd HH:mm", _reportCulture)
+            "حالة السداد: " & GetComboText(cmbPaidStatus)
         }
 
         If txtSerial.Text.Trim() <> "" Then parts.Add("مسلسل: " & txtSerial.Text.Trim())
@@ -1646,7 +1652,7 @@ ORDER BY sp.SP_ID"
         ' PaperSize is given in hundredths of an inch: 827 x 1169 is A4, printed landscape.
         Dim paperSize As New PaperSize("A4", 827, 1169)
 
-        _reportPrintDocument.OriginAtMargins = True
+        _reportPrintDocument.OriginAtMargins = False
         _reportPrintDocument.DefaultPageSettings.Landscape = True
         _reportPrintDocument.DefaultPageSettings.Margins = margins
         _reportPrintDocument.DefaultPageSettings.PaperSize = paperSize
