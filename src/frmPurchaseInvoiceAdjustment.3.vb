@@ -154,7 +154,11 @@ ORDER BY AdjustmentID DESC", cn)
 
         If discountAmount < 0D Then discountAmount = 0D
         ' The discount amount is capped at the base amount.
-        If discountAmount > baseAmount Then discountAmount = baseAmount
+        If discountAmount > baseAmount Then
+            discountAmount = baseAmount
+            discountPer = If(baseAmount > 0D, 100D, 0D)
+        End If
+        If discountPer > 100D Then discountPer = 100D
 
         Dim afterDiscount As Decimal = Math.Max(baseAmount - discountAmount, 0D)
 
