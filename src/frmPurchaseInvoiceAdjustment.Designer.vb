@@ -340,7 +340,7 @@ Partial Class frmPurchaseInvoiceAdjustment
         Me.lblLastModifiedByValue.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
         Me.lblLastModifiedByValue.Location = New System.Drawing.Point(279, 33)
         Me.lblLastModifiedByValue.Name = "lblLastModifiedByValue"
-        Me.lblLastModifiedByValue.Size = New System.Drawing.Size(165, 30)
+        Me.lblLastModifiedByValue.Size = New System.Drawing.Size(120, 30)
         Me.lblLastModifiedByValue.TabIndex = 11
         Me.lblLastModifiedByValue.Text = "-"
         Me.lblLastModifiedByValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -349,7 +349,7 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblLastModifiedBy.BackColor = System.Drawing.Color.DarkSlateGray
         Me.lblLastModifiedBy.ForeColor = System.Drawing.Color.White
-        Me.lblLastModifiedBy.Location = New System.Drawing.Point(450, 33)
+        Me.lblLastModifiedBy.Location = New System.Drawing.Point(405, 33)
         Me.lblLastModifiedBy.Name = "lblLastModifiedBy"
         Me.lblLastModifiedBy.Size = New System.Drawing.Size(102, 30)
         Me.lblLastModifiedBy.TabIndex = 10
@@ -360,9 +360,9 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblCurrentUserValue.BackColor = System.Drawing.Color.WhiteSmoke
         Me.lblCurrentUserValue.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.lblCurrentUserValue.Location = New System.Drawing.Point(558, 33)
+        Me.lblCurrentUserValue.Location = New System.Drawing.Point(513, 33)
         Me.lblCurrentUserValue.Name = "lblCurrentUserValue"
-        Me.lblCurrentUserValue.Size = New System.Drawing.Size(165, 30)
+        Me.lblCurrentUserValue.Size = New System.Drawing.Size(120, 30)
         Me.lblCurrentUserValue.TabIndex = 9
         Me.lblCurrentUserValue.Text = "-"
         Me.lblCurrentUserValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -371,7 +371,7 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblCurrentUser.BackColor = System.Drawing.Color.DarkSlateGray
         Me.lblCurrentUser.ForeColor = System.Drawing.Color.White
-        Me.lblCurrentUser.Location = New System.Drawing.Point(729, 33)
+        Me.lblCurrentUser.Location = New System.Drawing.Point(639, 33)
         Me.lblCurrentUser.Name = "lblCurrentUser"
         Me.lblCurrentUser.Size = New System.Drawing.Size(95, 30)
         Me.lblCurrentUser.TabIndex = 8
@@ -382,7 +382,7 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblInvoiceStatusValue.BackColor = System.Drawing.Color.Moccasin
         Me.lblInvoiceStatusValue.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.lblInvoiceStatusValue.Location = New System.Drawing.Point(830, 33)
+        Me.lblInvoiceStatusValue.Location = New System.Drawing.Point(740, 33)
         Me.lblInvoiceStatusValue.Name = "lblInvoiceStatusValue"
         Me.lblInvoiceStatusValue.Size = New System.Drawing.Size(165, 30)
         Me.lblInvoiceStatusValue.TabIndex = 7
@@ -393,7 +393,7 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblInvoiceStatus.BackColor = System.Drawing.Color.DarkSlateGray
         Me.lblInvoiceStatus.ForeColor = System.Drawing.Color.White
-        Me.lblInvoiceStatus.Location = New System.Drawing.Point(1001, 33)
+        Me.lblInvoiceStatus.Location = New System.Drawing.Point(911, 33)
         Me.lblInvoiceStatus.Name = "lblInvoiceStatus"
         Me.lblInvoiceStatus.Size = New System.Drawing.Size(83, 30)
         Me.lblInvoiceStatus.TabIndex = 6
@@ -404,9 +404,9 @@ Partial Class frmPurchaseInvoiceAdjustment
         '
         Me.lblSupplierValue.BackColor = System.Drawing.Color.WhiteSmoke
         Me.lblSupplierValue.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle
-        Me.lblSupplierValue.Location = New System.Drawing.Point(965, 33)
+        Me.lblSupplierValue.Location = New System.Drawing.Point(1000, 33)
         Me.lblSupplierValue.Name = "lblSupplierValue"
-        Me.lblSupplierValue.Size = New System.Drawing.Size(160, 30)
+        Me.lblSupplierValue.Size = New System.Drawing.Size(125, 30)
         Me.lblSupplierValue.TabIndex = 5
         Me.lblSupplierValue.Text = "-"
         Me.lblSupplierValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
