@@ -484,12 +484,9 @@ Partial Public Class frmPurchaseOrderHistory
         If orderId <= 0 Then Return New List(Of FenvizoTrackedLine)()
         Dim lines = toolLines.Where(Function(l) l.OrderId = orderId).ToList()
         ' Lines missing from the preloaded set are fetched for this order alone. A failure there
-        ' gives an empty pane, not an error.
+        ' is passed on to the caller.
         If lines.Count = 0 Then
-            Try
-                lines = FenvizoAumetOrders.LoadLines(CType(order("CreatedAt"), Date).AddDays(-30), orderId)
-            Catch
-            End Try
+            lines = FenvizoAumetOrders.LoadLines(CType(order("CreatedAt"), Date).AddDays(-30), orderId)
         End If
         Return lines
     End Function
@@ -515,7 +512,15 @@ Partial Public Class frmPurchaseOrderHistory
             Return
         End If
 
-        For Each line In CurrentToolLines(order)
+        Dim lines As List(Of FenvizoTrackedLine)
+        Try
+            lines = CurrentToolLines(order)
+        Catch ex As Exception
+            toolActions.Visible = False
+            detailBox.Text &= " · تعذر تحميل الأصناف: " & ex.Message
+            Return
+        End Try
+        For Each line In lines
             ' Values fill cells by column index in the order the columns were added, starting with
             ' the unticked pick box. A user reordering the display does not change that index.
             Dim rowIndex = toolDetails.Rows.Add(False, line.ProductCode, line.ProductName, line.UnitName,
