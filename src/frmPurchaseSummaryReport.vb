@@ -20,6 +20,9 @@ Partial Public Class frmPurchaseSummaryReport
     Private _printPageNumber As Integer
     Private _printedAt As Date
     Private _searched As Boolean
+    Private _detailsGridLastFocused As Boolean
+    Private _printRangeText As String = ""
+    Private _printFilterSummary As String = ""
     ''' <summary>
     ''' Recovers the line quantity as LineTotal / Price and prices it at the selling price. For
     ''' example, LineTotal 120, Price 12 and SellingPrice 15 give 10 × 15 = 150. A zero or negative
@@ -286,6 +289,8 @@ Partial Public Class frmPurchaseSummaryReport
         AddHandler btnClose.Click, AddressOf btnClose_Click
         AddHandler chkSummaryOnly.CheckedChanged, AddressOf chkSummaryOnly_CheckedChanged
         AddHandler dgvInvoices.SelectionChanged, AddressOf dgvInvoices_SelectionChanged
+        AddHandler dgvDetails.Enter, Sub(s, e) _detailsGridLastFocused = True
+        AddHandler dgvInvoices.Enter, Sub(s, e) _detailsGridLastFocused = False
         AddHandler chkProfitWithBonus.CheckedChanged, AddressOf ProfitOption_CheckedChanged
         AddHandler chkProfitWithInvoiceDiscount.CheckedChanged, AddressOf ProfitOption_CheckedChanged
         AcceptButton = btnSearch
@@ -412,9 +417,9 @@ Partial Public Class frmPurchaseSummaryReport
         ExecuteConfiguredReportPrint()
     End Sub
     Private Sub btnExport_Click(sender As Object, e As EventArgs)
-        ' Details are exported only while the details grid has focus and has rows. Otherwise the
-        ' invoice grid is exported if it has rows.
-        If dgvDetails.Focused AndAlso dgvDetails.RowCount > 0 Then
+        ' Details are exported only when the details grid was the last grid focused and has rows.
+        ' Otherwise the invoice grid is exported if it has rows.
+        If _detailsGridLastFocused AndAlso dgvDetails.RowCount > 0 Then
             ModFunc.ExportExcel(dgvDetails)
             Return
         End If
@@ -573,6 +578,9 @@ Partial Public Class frmPurchaseSummaryReport
                 Dim invoicesTable As DataTable = BuildInvoicesTable(cn)
 
                 dgvInvoices.DataSource = invoicesTable
+                ' The printed header describes the filters used for the rows just loaded.
+                _printRangeText = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
+                _printFilterSummary = BuildPrintFilterSummary()
 
                 ' The first row is selected so the details grid always belongs to a visible
                 ' invoice. An empty result gets an empty details table that keeps the grid's
@@ -1308,11 +1316,16 @@ ORDER BY sp.SP_ID"
 
             If previewController IsNot Nothing Then
                 Try
-                    ' The page count is read only after the form is shown and the preview has been
-                    ' rendered. Any failure or empty result leaves it at 1.
+                    ' The preview control renders through its own controller, so after the form is
+                    ' shown the document is printed once through the captured controller to count
+                    ' the pages. Any failure or empty result leaves it at 1.
+                    _reportPrintDocument.Print()
                     Dim previewPageInfo As PreviewPageInfo() = previewController.GetPreviewPageInfo()
                     If previewPageInfo IsNot Nothing AndAlso previewPageInfo.Length > 0 Then
                         totalPages = previewPageInfo.Length
+                        For Each pageInfo As PreviewPageInfo In previewPageInfo
+                            pageInfo.Image.Dispose()
+                        Next
                     Else
                         totalPages = 1
                     End If
@@ -1444,7 +1457,7 @@ ORDER BY sp.SP_ID"
         ' Paper is given in hundredths of an inch, so 827 × 1169 is A4, printed in landscape.
         Dim reportPaper = New PaperSize("A4", 827, 1169)
 
-        _reportPrintDocument.OriginAtMargins = True
+        _reportPrintDocument.OriginAtMargins = False
         _reportPrintDocument.DefaultPageSettings.Landscape = True
         _reportPrintDocument.DefaultPageSettings.Margins = reportMargins
         _reportPrintDocument.DefaultPageSettings.PaperSize = reportPaper
@@ -1711,13 +1724,13 @@ ORDER BY sp.SP_ID"
                             graphics.DrawString("المشتريات خلال فترة", titleFont, whiteText, titleRect, CreateCenteredFormat())
                             y += 36
 
-                            Dim rangeText As String = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
+                            Dim rangeText As String = _printRangeText
                             graphics.DrawString(rangeText, secondaryFont, Brushes.Black, New RectangleF(bounds.Left, y, bounds.Width, 20), CreateCenteredRtlFormat())
                             y += 22
 
                             Dim filterRect As New RectangleF(bounds.Left, y, bounds.Width, 34)
                             graphics.DrawRectangle(Pens.Gray, Rectangle.Round(filterRect))
-                            graphics.DrawString(BuildPrintFilterSummary(), smallFont, Brushes.Black, filterRect, CreateRightAlignedFormat())
+                            graphics.DrawString(_printFilterSummary & "    |    وقت الطباعة: " & _printedAt.ToString("yyyy/MM/dd HH:mm", _reportCulture), smallFont, Brushes.Black, filterRect, CreateRightAlignedFormat())
                             y += 40
                         End Using
                     End Using
@@ -1734,8 +1747,7 @@ ORDER BY sp.SP_ID"
             "طريقة السداد: " & GetComboText(cmbPayment),
             "المورد: " & GetComboText(cmbSupplier),
             "الحالة: " & GetSelectedStateCaption(),
-            "حالة السداد: " & GetComboText(cmbPaidStatus),
-            "وقت الطباعة: " & _printedAt.ToString("yyyy/MM/dd HH:mm", _reportCulture)
+            "حالة السداد: " & GetComboText(cmbPaidStatus)
         }
 
         If txtSerial.Text.Trim() <> "" Then parts.Add("مسلسل الفاتورة: " & txtSerial.Text.Trim())
@@ -1863,7 +1875,9 @@ ORDER BY sp.SP_ID"
     Private Sub DrawCell(graphics As Graphics, rect As RectangleF, background As Brush, cellFont As Font, value As String)
         graphics.FillRectangle(background, rect)
         graphics.DrawRectangle(Pens.Gray, Rectangle.Round(rect))
-        graphics.DrawString(value, cellFont, Brushes.Black, rect, CreateCenteredFormat())
+        Using cellFormat As StringFormat = CreateCenteredFormat()
+            graphics.DrawString(value, cellFont, Brushes.Black, rect, cellFormat)
+        End Using
     End Sub
 
     Private Function GetPrintColumns(bounds As RectangleF, y As Single) As Dictionary(Of String, RectangleF)
