@@ -3,6 +3,8 @@ Imports Newtonsoft.Json.Linq
 Partial Public Class frmSalesBasedReorder
     Inherits WeifenLuo.WinFormsUI.Docking.DockContent
 
+    Private requiredQtyEdited As Boolean
+
     ' ── Aumet native (desktop) — shared setup, button bar, session & results ──
 
     Private Sub AddAumetBar()
@@ -411,7 +413,11 @@ Partial Public Class frmSalesBasedReorder
         ' A null value becomes "" and fails the parse. With a comma replaced and the invariant
         ' culture, "1,5" parses as 1.5. NumberStyles.Number accepts a leading minus, so negatives
         ' parse and are rejected by the caller.
-        Dim normalized = (If(text, "")).Trim().Replace(","c, "."c)
+        Dim chars = (If(text, "")).ToCharArray()
+        For i = 0 To chars.Length - 1
+            If Char.IsDigit(chars(i)) Then chars(i) = ChrW(AscW("0"c) + CInt(Char.GetNumericValue(chars(i))))
+        Next
+        Dim normalized = New String(chars).Trim().Replace(","c, "."c)
         Return Decimal.TryParse(normalized, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, qty)
     End Function
 
@@ -426,6 +432,7 @@ Partial Public Class frmSalesBasedReorder
             e.Cancel = True
         Else
             dgvReorder.Rows(e.RowIndex).ErrorText = ""
+            requiredQtyEdited = dgvReorder.IsCurrentCellDirty
         End If
     End Sub
 
@@ -433,6 +440,11 @@ Partial Public Class frmSalesBasedReorder
         If e.RowIndex < 0 OrElse e.ColumnIndex <> colRequiredQty.Index Then Return
         Dim row = dgvReorder.Rows(e.RowIndex)
         row.ErrorText = ""
+        If Not requiredQtyEdited Then
+            BeginInvoke(CType(AddressOf ApplyRowView, MethodInvoker))
+            Return
+        End If
+        requiredQtyEdited = False
         Dim qty As Decimal
         ' If the stored value cannot be read, it is treated as an explicit zero.
         If Not TryParseQty(Convert.ToString(row.Cells(e.ColumnIndex).Value), qty) OrElse qty < 0D Then qty = 0D
