@@ -340,6 +340,7 @@ OPTION (RECOMPILE)"
         Return list
     End Function
     Private Function LoadSelectedOnlineOrderProducts() As List(Of AumetBulkOrderProductInfo)
+        dgvReorder.EndEdit()
         Dim selectedProductIds As List(Of Integer) = GetSelectedProductIds()
         Dim products As New List(Of AumetBulkOrderProductInfo)()
 
