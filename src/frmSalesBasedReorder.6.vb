@@ -86,6 +86,7 @@ Partial Public Class frmSalesBasedReorder
         ctxOrder.Items.Add("أداة نواقص أوميت (المتصفح - احتياطي)", Nothing, AddressOf SendToAumetTool)
         ctxOrder.Items.Add("Bulk Order (الطريقة الحالية)", Nothing, AddressOf OpenAumetBulkOrder)
         ' The menu opens directly under the button's bottom edge.
+        AddHandler ctxOrder.Closed, Sub(s, a) Me.BeginInvoke(New Action(AddressOf ctxOrder.Dispose))
         ctxOrder.Show(btnOnlineOrder, New Point(0, btnOnlineOrder.Height))
     End Sub
     Private Sub SendToAumetTool(sender As Object, e As EventArgs)
