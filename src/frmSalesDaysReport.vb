@@ -508,7 +508,7 @@ Public Class frmSalesDaysReport
             Return 0
         End If
 
-        Return CDec(Val(row(columnName).ToString()))
+        Return Convert.ToDecimal(row(columnName))
     End Function
 
     ''' <summary>
@@ -682,8 +682,8 @@ Public Class frmSalesDaysReport
     End Sub
 
     ''' <summary>
-    ''' Counts rows of the grouped data. Each date, hour and warehouse group is one row, so the days
-    ''' or hours label is really a group count. Passing Nothing resets every label to zero.
+    ''' Counts distinct dates, or distinct date and hour pairs in hourly mode, across the grouped
+    ''' rows. Passing Nothing resets every label to zero.
     ''' </summary>
     Private Sub RefreshSummary(data As DataTable)
         Dim daysCount As Integer = 0
@@ -695,7 +695,13 @@ Public Class frmSalesDaysReport
         Dim discountTotal As Decimal = 0
 
         If data IsNot Nothing Then
-            daysCount = data.Rows.Count
+            If data.Columns.Contains(ColDate) Then
+                Dim keyColumns As New List(Of String) From {ColDate}
+                If data.Columns.Contains(ColHour) Then keyColumns.Add(ColHour)
+                daysCount = data.DefaultView.ToTable(True, keyColumns.ToArray()).Rows.Count
+            Else
+                daysCount = data.Rows.Count
+            End If
             For Each row As DataRow In data.Rows
                 invoiceCount += GetDataRowDecimal(row, ColInvoiceCount)
                 itemsCount += GetDataRowDecimal(row, ColItemsCount)
