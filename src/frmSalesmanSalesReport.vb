@@ -4,6 +4,10 @@ Public Class frmSalesmanSalesReport
     Private Const NoSalesmanText As String = "بدون مندوب"
 
     Private _lastPeriodCaption As String = ""
+    Private _lastFrom As DateTime
+    Private _lastTo As DateTime
+    Private _lastPending As Boolean
+    Private _lastWarehouseId As Integer?
 
     ''' <summary>
     ''' SmKey encodes who a row belongs to. Zero means no salesman, a positive key is a
@@ -243,6 +247,13 @@ Public Class frmSalesmanSalesReport
         ' invoice they came from. Sales and return amounts are item-line totals, not invoice
         ' GrandTotal. A null status counts as status 1, and status 3 is included only when
         ' @pending is 1. Both date bounds are inclusive down to the minute.
+        Dim commissionExpr As String
+        Try
+            commissionExpr = CommissionSql()
+        Catch ex As Exception
+            MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return
+        End Try
         Dim q As String =
             ";WITH sales AS (" & vbLf &
             " SELECT ISNULL(h.SalesmanID,0) AS SmKey," & vbLf &
@@ -269,7 +280,7 @@ Public Class frmSalesmanSalesReport
             "SELECT k.SmKey, " & DelegateCodeSql & " AS Code, " & DelegateNameSql & " AS DelegateName," & vbLf &
             " ISNULL(s.Invoices,0) AS Invoices, ISNULL(s.Amount,0) AS SalesAmount, ISNULL(s.Cost,0) AS SalesCost," & vbLf &
             " ISNULL(r.Amount,0) AS ReturnAmount, ISNULL(r.Cost,0) AS ReturnCost," & vbLf &
-            " CAST(" & CommissionSql() & " AS decimal(18,2)) AS Commission" & vbLf &
+            " CAST(" & commissionExpr & " AS decimal(18,2)) AS Commission" & vbLf &
             "FROM keys k" & vbLf &
             "LEFT JOIN sales s ON s.SmKey = k.SmKey" & vbLf &
             "LEFT JOIN rets r ON r.SmKey = k.SmKey" & vbLf &
@@ -306,6 +317,10 @@ Public Class frmSalesmanSalesReport
         ' ShowInvoices puts it in the detail subtitle.
         _lastPeriodCaption = "من " & dtpFrom.Value.ToString("dd/MM/yyyy HH:mm") & " إلى " & dtpTo.Value.ToString("dd/MM/yyyy HH:mm") &
                              If(warehouseId.HasValue, " — " & WarehouseHelper.GetSelectedWarehouseName(cmbWarehouse), "")
+        _lastFrom = dtpFrom.Value
+        _lastTo = dtpTo.Value
+        _lastPending = chkPending.Checked
+        _lastWarehouseId = warehouseId
 
         FillGrid(dt)
         Me.Cursor = Cursors.Default
@@ -382,7 +397,7 @@ Public Class frmSalesmanSalesReport
 
         Dim smKey As Integer = CInt(row.Tag)
         Dim smName As String = Convert.ToString(row.Cells("colName").Value)
-        Dim warehouseId As Integer? = WarehouseHelper.GetSelectedWarehouseId(cmbWarehouse)
+        Dim warehouseId As Integer? = _lastWarehouseId
 
         Dim dt As New DataTable()
         Try
@@ -418,9 +433,9 @@ Public Class frmSalesmanSalesReport
                 Using cmd As New Data.SqlClient.SqlCommand(q, cn)
                     cmd.CommandTimeout = 120
                     cmd.Parameters.Add("@sm", SqlDbType.Int).Value = smKey
-                    cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = dtpFrom.Value
-                    cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = dtpTo.Value
-                    cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(chkPending.Checked, 1, 0)
+                    cmd.Parameters.Add("@d1", SqlDbType.DateTime).Value = _lastFrom
+                    cmd.Parameters.Add("@d2", SqlDbType.DateTime).Value = _lastTo
+                    cmd.Parameters.Add("@pending", SqlDbType.Int).Value = If(_lastPending, 1, 0)
                     cmd.Parameters.Add("@wh", SqlDbType.Int).Value = If(warehouseId.HasValue, CType(warehouseId.Value, Object), DBNull.Value)
                     Using da As New Data.SqlClient.SqlDataAdapter(cmd)
                         da.Fill(dt)
