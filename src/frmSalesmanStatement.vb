@@ -84,6 +84,9 @@ Partial Public Class frmSalesmanStatement
                                    End Sub
         AddHandler chkAll.CheckedChanged, Sub() ApplySelectionState()
         AddHandler cmbSalesman.SelectedIndexChanged, AddressOf Salesman_Selected
+        AddHandler txtCode.PreviewKeyDown, Sub(s As Object, pe As PreviewKeyDownEventArgs)
+                                               If pe.KeyCode = Keys.Enter Then pe.IsInputKey = True
+                                           End Sub
         AddHandler txtCode.KeyDown, AddressOf Code_KeyDown
         AddHandler Load, AddressOf Form_Load
     End Sub
@@ -166,7 +169,7 @@ Partial Public Class frmSalesmanStatement
 
     ''' <summary>يحمل المناديب من جدول Salesman.</summary>
     Private Sub LoadSalesmen()
-        _salesmen = New DataTable()
+        Dim loaded As New DataTable()
         ' العمولة الثابتة اختيارية حسب وجود العمود في السيرفر (تفعيل الـMigration
         ' في السيرفر يكفي لظهورها دون الحاجة لتحديث البرنامج).
         Dim hasFixed As Boolean
@@ -184,9 +187,10 @@ Partial Public Class frmSalesmanStatement
                 If(hasFixed, "FixedCommission", "CAST(NULL AS decimal(18,4)) AS FixedCommission") &
                 " FROM dbo.Salesman ORDER BY [Name]"
             Using da As New SqlDataAdapter(sql, cn)
-                da.Fill(_salesmen)
+                da.Fill(loaded)
             End Using
         End Using
+        _salesmen = loaded
         ' Binding a DataSource raises SelectedIndexChanged and selects the first row. The flag
         ' stops Salesman_Selected from copying that row's code, and the next lines clear the
         ' selection again.
