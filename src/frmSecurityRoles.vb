@@ -315,6 +315,16 @@ Public Class frmSecurityRoles
     End Sub
 
     Private Sub SetRoleScreenSelection(isAllowed As Boolean, visibleOnly As Boolean)
+        ' 'All' works on the DataTable rows so rows hidden by the search filter are included.
+        Dim roleScreenTable = TryCast(_roleScreensBinding.DataSource, DataTable)
+        If Not visibleOnly AndAlso roleScreenTable IsNot Nothing Then
+            For Each dataRow As DataRow In roleScreenTable.Rows
+                If dataRow.RowState = DataRowState.Deleted Then Continue For
+                dataRow("Allowed") = isAllowed
+            Next
+            UpdateRoleScreenSummary()
+            Return
+        End If
         For Each row As DataGridViewRow In dgvRoleScreens.Rows
             If row.IsNewRow Then Continue For
             If visibleOnly AndAlso Not row.Visible Then Continue For
@@ -417,8 +427,8 @@ Public Class frmSecurityRoles
 
         Try
             EmployeeHelper.DeleteSecurityRole(cs, roleId)
-            ClearRoleEditor()
             LoadRoles()
+            ClearRoleEditor()
             MessageBox.Show("تم حذف الدور بنجاح.", "الأدوار", MessageBoxButtons.OK, MessageBoxIcon.Information)
         Catch ex As Exception
             MessageBox.Show(ex.Message, "الأدوار", MessageBoxButtons.OK, MessageBoxIcon.Error)
