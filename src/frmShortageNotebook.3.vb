@@ -357,35 +357,37 @@ Partial Public Class frmShortageNotebook
     'Move the details fields into a scrollable area and the save/close buttons
     'into a bar at the bottom of the popup.
     Private Sub CompactDetailsPanel()
-        Dim flow As New Panel() With {
-            .Dock = DockStyle.Fill,
-            .AutoScroll = True
-        }
-        Dim actions As New Panel() With {
-            .Dock = DockStyle.Bottom,
-            .Height = btnSaveEntry.Height + 12
-        }
+        If btnSaveEntry.Parent Is pnlDetails Then
+            Dim flow As New Panel() With {
+                .Dock = DockStyle.Fill,
+                .AutoScroll = True
+            }
+            Dim actions As New Panel() With {
+                .Dock = DockStyle.Bottom,
+                .Height = btnSaveEntry.Height + 12
+            }
 
-        ' The controls are copied to a list first because moving them out of pnlDetails.Controls
-        ' changes the collection being enumerated.
-        Dim detailControls As New List(Of Control)
-        For Each movedControl As Control In pnlDetails.Controls
-            detailControls.Add(movedControl)
-        Next
-        For Each movedControl As Control In detailControls
-            If movedControl Is btnSaveEntry OrElse movedControl Is btnCloseEntry Then
-                actions.Controls.Add(movedControl)
-                movedControl.Top = (actions.Height - movedControl.Height) \ 2
-            Else
-                flow.Controls.Add(movedControl)
-            End If
-        Next
-        pnlDetails.AutoScroll = False
-        pnlDetails.Controls.Add(actions)
-        pnlDetails.Controls.Add(flow)
-        ' Docking is laid out in reverse z-order. Bringing the Fill panel to the front makes it
-        ' take only the space left above the Bottom bar.
-        flow.BringToFront()
+            ' The controls are copied to a list first because moving them out of pnlDetails.Controls
+            ' changes the collection being enumerated.
+            Dim detailControls As New List(Of Control)
+            For Each movedControl As Control In pnlDetails.Controls
+                detailControls.Add(movedControl)
+            Next
+            For Each movedControl As Control In detailControls
+                If movedControl Is btnSaveEntry OrElse movedControl Is btnCloseEntry Then
+                    actions.Controls.Add(movedControl)
+                    movedControl.Top = (actions.Height - movedControl.Height) \ 2
+                Else
+                    flow.Controls.Add(movedControl)
+                End If
+            Next
+            pnlDetails.AutoScroll = False
+            pnlDetails.Controls.Add(actions)
+            pnlDetails.Controls.Add(flow)
+            ' Docking is laid out in reverse z-order. Bringing the Fill panel to the front makes it
+            ' take only the space left above the Bottom bar.
+            flow.BringToFront()
+        End If
 
         'Align the notes row's two lines horizontally so the value no longer sits
         'one line lower than its label.
