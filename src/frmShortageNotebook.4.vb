@@ -415,7 +415,7 @@ Partial Public Class frmShortageNotebook
             popupLeft = Math.Max(0, ClientSize.Width - pnlCategoryFilterPopup.Width - 4)
         End If
         If popupTop + pnlCategoryFilterPopup.Height > ClientSize.Height Then
-            popupTop = Math.Max(btnCategoryFilter.Top - pnlCategoryFilterPopup.Height, 0)
+            popupTop = Math.Max(buttonPosition.Y - btnCategoryFilter.Height - pnlCategoryFilterPopup.Height, 0)
         End If
 
         pnlCategoryFilterPopup.Location = New Point(popupLeft, popupTop)
@@ -438,6 +438,7 @@ Partial Public Class frmShortageNotebook
         ' The Arabic decimal separator and the comma are both read as a decimal point, so "1,250"
         ' becomes 1.25.
         normalized = normalized.Replace("٫", ".").Replace(","c, "."c)
+        normalized = New String(normalized.Select(Function(ch) If(Char.IsDigit(ch), ChrW(AscW("0"c) + CInt(Char.GetNumericValue(ch))), ch)).ToArray())
 
         Dim parsed As Decimal
         ' Invariant culture is tried first, then the current culture.
