@@ -130,11 +130,11 @@ SELECT
         WHEN LTRIM(RTRIM(ISNULL(p.Category, ''))) <> '' THEN p.Category
         ELSE ISNULL(sc.Category, '')
     END)) AS ProductCategory,
-    CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0) AS CurrentQty,
+    CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1) AS CurrentQty,
     CAST(ISNULL(p.ReorderPoint, 0) AS DECIMAL(18,4)) AS ReorderPoint,
-    CAST(ISNULL(SalesAgg.SoldQtyBase, 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0) AS SalesPeriodQty,
+    CAST(ISNULL(SalesAgg.SoldQtyBase, 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1) AS SalesPeriodQty,
     CAST(
-        (CAST(ISNULL(SalesAgg.SoldQtyBase, 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0)) / @SalesDays
+        (CAST(ISNULL(SalesAgg.SoldQtyBase, 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1)) / @SalesDays
         AS DECIMAL(18,4)
     ) AS AvgDailyConsumption,
     CASE
@@ -163,8 +163,8 @@ SELECT
     RTRIM(ISNULL(LatestNotebook.Notes, '')) AS Notes,
     RTRIM(ISNULL(LatestNotebook.SourceDocumentNo, '')) AS SourceDocumentNo,
     RTRIM(ISNULL(LatestNotebook.CreatedBy, '')) AS CreatedBy,
-    CAST(CASE WHEN (CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0)) <= 0 THEN 1 ELSE 0 END AS BIT) AS IsNoStock,
-    CAST(CASE WHEN ISNULL(p.ReorderPoint, 0) > 0 AND (CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / NULLIF(ISNULL(p.SmallUnitQty, 1), 0)) <= CAST(ISNULL(p.ReorderPoint, 0) AS DECIMAL(18,4)) THEN 1 ELSE 0 END AS BIT) AS IsReachedReorder,
+    CAST(CASE WHEN (CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1)) <= 0 THEN 1 ELSE 0 END AS BIT) AS IsNoStock,
+    CAST(CASE WHEN ISNULL(p.ReorderPoint, 0) > 0 AND (CAST(ISNULL(StockAgg.QtyBase, 0) AS DECIMAL(18,4)) / ISNULL(NULLIF(p.SmallUnitQty, 0), 1)) <= CAST(ISNULL(p.ReorderPoint, 0) AS DECIMAL(18,4)) THEN 1 ELSE 0 END AS BIT) AS IsReachedReorder,
     CAST(CASE WHEN ISNULL(LatestNotebook.EntryID, 0) > 0 THEN 1 ELSE 0 END AS BIT) AS HasNotebookEntry,
     CAST(ISNULL(LatestNotebook.ReasonManual, 0) AS BIT) AS IsManualEntry
 FROM dbo.Product p
@@ -504,8 +504,6 @@ OPTION (RECOMPILE)"
             txtSourceDocumentNo.Text = GetCellText(row, "colSourceDocumentNo")
             txtNotes.Text = GetCellText(row, "colNotes")
 
-            UpdatePendingQtyDisplay()
-
             ' EntryID is 0 when the product has no open notebook entry, because the query uses
             ' ISNULL. In that case only saving a new entry is allowed, not closing one.
             btnSaveEntry.Enabled = CInt(Val(row.Cells("colProductID").Value)) > 0
@@ -513,6 +511,8 @@ OPTION (RECOMPILE)"
         Finally
             detailsLoading = False
         End Try
+
+        UpdatePendingQtyDisplay()
     End Sub
 
     Private Sub ClearDetails()
