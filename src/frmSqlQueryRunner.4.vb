@@ -495,7 +495,7 @@ WHERE ma.MovementQty < 0
 ORDER BY LTRIM(RTRIM(ISNULL(p.ProductCode, N''))), ma.WarehouseName, ma.Barcode, ma.ExpiryDate;
 
 -- Uncomment after backup and review.
--- BEGIN TRANSACTION;
+-- BEGIN TRANSACTION;" & BuildMovementAggregateCte(movementFilter).Replace(ChrW(10), ChrW(10) & "-- ") & "
 -- INSERT INTO dbo.StockMovement
 -- (
 --     WarehouseID, WarehouseName, ProductID, Barcode, Qty, SignedQty, ExpiryDate,
