@@ -63,6 +63,7 @@ Public Class frmStockBulkUpdateDialog
         ' The Arabic decimal separator and the comma both become a dot, so the invariant parse
         ' sees one decimal mark.
         normalized = normalized.Replace("٫", ".").Replace(",", ".")
+        normalized = New String(normalized.Select(Function(ch) If(Char.IsDigit(ch), ChrW(AscW("0"c) + CInt(Char.GetNumericValue(ch))), ch)).ToArray())
 
         Dim decimalValue As Decimal
         If Decimal.TryParse(normalized, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, decimalValue) Then
