@@ -24,6 +24,10 @@ Partial Public Class frmStockIssueReceive
     ''' bound, so their SelectedIndexChanged does not start a load.
     ''' </summary>
     Private _busy As Boolean
+    ''' <summary>
+    ''' Raised by every line load. Only the newest load may fill the line grid.
+    ''' </summary>
+    Private _linesLoadId As Integer
 
     ''' <summary>
     ''' Sent quantity and prices are kept in base units. Unit.Factor turns display units into base
@@ -278,6 +282,8 @@ Partial Public Class frmStockIssueReceive
     End Function
 
     Private Async Function LoadLinesAsync() As Task
+        _linesLoadId += 1
+        Dim loadId As Integer = _linesLoadId
         Dim voucher As DataRow = SelectedVoucher()
         gridLines.Rows.Clear()
         _lines.Clear()
@@ -292,7 +298,7 @@ Partial Public Class frmStockIssueReceive
             Dim dt As DataTable = Await Task.Run(Function() BranchStockTransferHelper.LoadBranchStockTransferLines(cs, id))
             ' لو المستخدم غيّر الاختيار أثناء التحميل نرجع خالص.
             Dim current = SelectedVoucher()
-            If current Is Nothing OrElse CType(current("TransferGuid"), Guid) <> id Then Return
+            If loadId <> _linesLoadId OrElse current Is Nothing OrElse CType(current("TransferGuid"), Guid) <> id Then Return
             For Each r As DataRow In dt.Rows
                 Dim prodId As Integer = Convert.ToInt32(r("ProductID"))
                 Dim baseQty As Decimal = Convert.ToDecimal(r("BaseQty"))
