@@ -20,6 +20,7 @@ Public Class frmStockTransferRequest
     ''' reads them by that shared index.
     ''' </summary>
     Private _requestLineUnits As New List(Of Tuple(Of Integer, StockVoucherCommon.UnitChoice, Decimal))
+    Private _linesLoadVersion As Integer
 
     Private Sub ShowStatus(text As String, color As Color)
         lblStatus.ForeColor = color
@@ -312,7 +313,7 @@ Public Class frmStockTransferRequest
             ' A new line starts at quantity 1 and is then opened for editing in the quantity cell
             ' below.
             Dim line As RequestLine = Await Task.Run(Function() frmRequestItemsWizard.BuildLine(cs, pid, requester, supplier, 1D))
-            If line Is Nothing Then Return
+            If line Is Nothing OrElse _lines.Any(Function(l) l.ProductId = pid) Then Return
             _lines.Add(line)
             RefreshLines()
             gridLines.CurrentCell = gridLines.Rows(gridLines.Rows.Count - 1).Cells("colQty")
@@ -544,6 +545,7 @@ Public Class frmStockTransferRequest
             End If
         Next
         UpdateDecisionButtons()
+        LoadRequestLinesAsync()
     End Sub
 
     Private Function SelectedRequest() As DataRow
@@ -570,6 +572,8 @@ Public Class frmStockTransferRequest
     End Function
 
     Private Async Function LoadRequestLinesAsync() As Task
+        _linesLoadVersion += 1
+        Dim version As Integer = _linesLoadVersion
         gridRequestLines.Rows.Clear()
         _requestLineUnits.Clear()
         Dim req As DataRow = SelectedRequest()
@@ -583,7 +587,7 @@ Public Class frmStockTransferRequest
             ' The selection may change while the lines load in the background. If a different
             ' request is now selected, this result is dropped so it cannot fill the grid for the
             ' wrong request.
-            If SelectedRequest() IsNot req Then Return
+            If SelectedRequest() IsNot req OrElse version <> _linesLoadVersion Then Return
             For Each r As DataRow In lines.Rows
                 Dim pid As Integer = Convert.ToInt32(r("ProductID"))
                 Dim requested As Decimal = Convert.ToDecimal(r("RequestedBaseQty"))
