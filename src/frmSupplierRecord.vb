@@ -184,7 +184,7 @@ Public Class frmSupplierRecord
                 Case SupplierSearchField.City
                     sql &= " AND City LIKE @search ORDER BY City"
                 Case SupplierSearchField.ContactNo
-                    sql &= " AND ContactNo LIKE @search ORDER BY City"
+                    sql &= " AND ContactNo LIKE @search ORDER BY ContactNo"
                 Case Else
                     sql &= " ORDER BY [Name]"
             End Select
@@ -214,6 +214,9 @@ Public Class frmSupplierRecord
             con.Close()
         Catch ex As Exception
             MessageBox.Show(ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            If rdr IsNot Nothing AndAlso Not rdr.IsClosed Then rdr.Close()
+            If con IsNot Nothing Then con.Close()
         End Try
     End Sub
 
