@@ -435,6 +435,7 @@ Public Class frmSuspendedPaymentSaveDialog
         ' example, parts of 100 and 50 against a settlement of 160 fail.
         If Math.Abs(totalPartsAmount - _settlementAmount) > 0.009D Then
             MessageBox.Show("قيمة المدفوع الحالية لا تطابق التوزيع القديم." & vbCrLf & "الرجاء تفعيل تغيير طريقة السداد ثم إعادة توزيع الأجزاء.", "تنبيه", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            chkChangePayment.Checked = True
             CheckBox1.Checked = True
             SetComboValue(cmbPaymentMethod, 8)
             ' Returning Nothing makes the OK handler leave the dialog open.
