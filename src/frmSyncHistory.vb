@@ -33,6 +33,8 @@ Public Class frmSyncHistory
     ''' refilling the grid raises SelectionChanged once per change.
     ''' </summary>
     Private _loading As Boolean
+    ' Incremented on each attempts request; only the latest request may fill the lower grid.
+    Private _attemptsSeq As Integer
 
     ''' <summary>
     ''' Filter entry. Key carries string filters and Value carries the numeric status. ToString
@@ -237,10 +239,14 @@ Public Class frmSyncHistory
             ' later loads.
             _loading = False
         End Try
+        ' The row that became current while the grid was refilled gets its attempts here.
+        Await LoadAttemptsAsync()
     End Function
 
     ''' <summary>يحمّل محاولات الرسالة المحددة في الجدول السفلي.</summary>
     Private Async Function LoadAttemptsAsync() As Task
+        _attemptsSeq += 1
+        Dim seq = _attemptsSeq
         gridAttempts.Rows.Clear()
         ' Skips while a load is refilling the grid. Inbound rows have no send attempts, so only
         ' rows whose hidden colOut is True query them.
@@ -249,14 +255,16 @@ Public Class frmSyncHistory
         Dim cs = ModCS.cs
         Try
             Dim t = Await Task.Run(Function() SyncHistoryHelper.GetSyncDispatchAttempts(cs, rowId))
-            ' Cleared again after the await, because another selection may have filled the grid
-            ' meanwhile. Each completion then replaces the whole content.
+            ' A newer selection may have started its own request meanwhile; only the latest one
+            ' replaces the content.
+            If seq <> _attemptsSeq Then Return
             gridAttempts.Rows.Clear()
             For Each r As DataRow In t.Rows
                 gridAttempts.Rows.Add(Convert.ToDateTime(r("CreatedAt")).ToString("yyyy/MM/dd hh:mm:ss tt"),
                     r("AttemptNo"), If(CBool(r("IsSuccess")), "وصلت", "فشلت"), r("Target"), r("ErrorMessage"))
             Next
-        Catch
+        Catch ex As Exception
+            If seq = _attemptsSeq Then lblStatus.Text = "تعذر تحميل المحاولات: " & ex.Message
         End Try
     End Function
 
