@@ -19,6 +19,7 @@ Partial Public Class frmTotalsReport
     ''' the report.
     ''' </summary>
     Private _searched As Boolean
+    Private _printRangeText As String = ""
 
     Private Enum TotalsPrintSection
         Sales = 0
@@ -441,6 +442,8 @@ Partial Public Class frmTotalsReport
 
                 BindSalesGrid(salesInvoices, salesReturns, otherExpensesTotal)
                 BindPurchasesGrid(purchases, purchaseReturns)
+                ' The printed period is the one the grids were loaded for.
+                _printRangeText = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
 
                 Dim salesReturnInvoiceTotal = salesReturns.Where(Function(x) x.IsInvoiceReturn).Sum(Function(x) x.GrandTotal)
                 Dim salesReturnGeneralTotal = salesReturns.Where(Function(x) Not x.IsInvoiceReturn).Sum(Function(x) x.GrandTotal)
@@ -1156,6 +1159,7 @@ Partial Public Class frmTotalsReport
                 previewControl.InvalidatePreview()
                 If previewController IsNot Nothing Then
                     Try
+                        _reportPrintDocument.Print()
                         Dim pageInfos = previewController.GetPreviewPageInfo()
                         If pageInfos IsNot Nothing AndAlso pageInfos.Length > 0 Then
                             totalPages = pageInfos.Length
@@ -1313,7 +1317,7 @@ Partial Public Class frmTotalsReport
         e.Graphics.TextRenderingHint = TextRenderingHint.ClearTypeGridFit
         e.Graphics.SmoothingMode = SmoothingMode.HighQuality
 
-        Dim bounds = CType(e.MarginBounds, RectangleF)
+        Dim bounds = New RectangleF(0, 0, e.MarginBounds.Width, e.MarginBounds.Height)
         ' If the margins leave no printable area, drawing falls back to the page with an 18-unit
         ' inset on every side.
         If bounds.Width <= 0 OrElse bounds.Height <= 0 Then
@@ -1387,7 +1391,7 @@ Partial Public Class frmTotalsReport
             graphics.DrawString("إجماليات", titleFont, spaceBrush, titleRect, CreateCenteredFormat())
             y += 36
 
-            Dim rangeText = BuildDateRangeText(dtpFrom.Value, dtpTo.Value)
+            Dim rangeText = _printRangeText
             graphics.DrawString(rangeText, infoFont, Brushes.Black, New RectangleF(bounds.Left, y, bounds.Width, 18), CreateCenteredRtlFormat())
             y += 22
 
