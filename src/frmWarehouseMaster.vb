@@ -574,12 +574,15 @@ ORDER BY ISNULL(w.LocationWarehouseID, w.WarehouseID), CASE WHEN w.LocationWareh
 
             If Not ValidateInput() Then Return
 
-            ' The old name is read from the selected grid row before any update, because it is the
-            ' key used to find the invoice and stock rows.
+            ' The old name is read from the grid row of the edited warehouse before any update,
+            ' because it is the key used to find the invoice and stock rows.
             Dim oldName As String = ""
-            If dgw.SelectedRows.Count > 0 Then
-                oldName = dgw.SelectedRows(0).Cells(1).Value.ToString()
-            End If
+            For Each row As DataGridViewRow In dgw.Rows
+                If Convert.ToString(row.Cells(0).Value) = txtWarehouseID.Text Then
+                    oldName = Convert.ToString(row.Cells(1).Value)
+                    Exit For
+                End If
+            Next
 
             Using cn As New SqlConnection(cs)
                 cn.Open()
