@@ -83,12 +83,16 @@ Public Class frmWarehouseTransfer
                 Exit Sub
             End If
 
-            LoadWarehouses()
+            If cmbFromWarehouse.Items.Count = 0 OrElse cmbToWarehouse.Items.Count = 0 Then
+                LoadWarehouses()
+            End If
             ' Fewer than two entries only produce a notice. The form still opens.
             If cmbFromWarehouse.Items.Count < 2 OrElse cmbToWarehouse.Items.Count < 2 Then
                 MessageBox.Show(TransferNeedsTwoWarehousesText(), TransferTitleText(), MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
-            ResetForm()
+            If Not _isReviewMode Then
+                ResetForm()
+            End If
         Finally
             _loadingScreen = False
         End Try
@@ -635,7 +639,8 @@ Public Class frmWarehouseTransfer
             ' Full-balance loading overwrites the existing quantity with the batch's available
             ' quantity. A normal add raises it by one instead.
             If useFullAvailableQty Then
-                existingRow.Cells("colTransferQty").Value = Math.Round(batch.AvailableQty, 4)
+                Dim rowUnitInfo As ProductUnitHelper.ProductUnitInfo = ProductUnitHelper.LoadProductUnitInfo(batch.ProductId)
+                existingRow.Cells("colTransferQty").Value = Math.Round(ProductUnitHelper.ConvertSmallQtyToUnitByLevel(rowUnitInfo, batch.AvailableBaseQty, GetRowTransferUnitLevel(existingRow, rowUnitInfo)), 4)
                 RefreshDetailRow(existingRow)
             Else
                 IncrementExistingRowQty(existingRow)
@@ -1734,7 +1739,7 @@ Public Class frmWarehouseTransfer
             End If
         End If
 
-        If e.KeyCode = Keys.Delete AndAlso dgvDetails.CurrentRow IsNot Nothing Then
+        If e.KeyCode = Keys.Delete AndAlso Not _isReviewMode AndAlso dgvDetails.CurrentRow IsNot Nothing Then
             dgvDetails.Rows.Remove(dgvDetails.CurrentRow)
             UpdateTotals()
             e.SuppressKeyPress = True
@@ -1852,7 +1857,7 @@ Public Class frmWarehouseTransfer
         If active Is txtRemarks OrElse active Is cmbFromWarehouse OrElse active Is cmbToWarehouse OrElse active Is dtpTransferDate Then
             Return False
         End If
-        If active Is dgvDetails AndAlso dgvDetails.IsCurrentCellInEditMode Then
+        If (active Is dgvDetails OrElse dgvDetails.Contains(active)) AndAlso dgvDetails.IsCurrentCellInEditMode Then
             Return False
         End If
         Return True
