@@ -127,8 +127,16 @@ Partial Public Class frmWhatsAppSetting
         End If
 
         ' This undoes the Lamma-only changes (texts, ReadOnly code box, password mask, hidden
-        ' counters) before the API/Desktop enable state is applied.
+        ' counters, Lamma field values) before the API/Desktop enable state is applied.
+        Dim wasLamma As Boolean = txtApiKey.UseSystemPasswordChar
         RestoreOriginalTexts()
+        If wasLamma Then
+            txtApiUrl.Text = ReadIniValue("WhatsApp", "ApiUrl", "")
+            txtApiKey.Text = ReadIniValue("WhatsApp", "ApiKey", "")
+            txtSessionId.Text = ReadIniValue("WhatsApp", "SessionId", "")
+            txtMobileNo.Text = ReadIniValue("WhatsApp", "MobileNo", "")
+            txt_Code.Text = ReadIniValue("WhatsApp", "Code", "")
+        End If
         txtSessionId.Enabled = True
         txt_Code.ReadOnly = False
 
@@ -340,7 +348,7 @@ Partial Public Class frmWhatsAppSetting
         '----------------- Start Update Status Text  -----------------
         Dim lower = statusText.ToLower().Trim()
 
-        If lower.Contains("connected") OrElse lower.Contains("متصل") Then
+        If (lower.Contains("connected") AndAlso Not lower.Contains("disconnect")) OrElse lower.Contains("متصل") Then
             'Connected
             lblConnStatus.Text = "● متصل"
             lblConnStatus.ForeColor = Color.Green
