@@ -23,7 +23,9 @@ Partial Public Class frmWhatsAppSetting
             Dim imageBytes = Await response.Content.ReadAsByteArrayAsync()
 
             Using ms As New MemoryStream(imageBytes)
-                picQr.Image = Image.FromStream(ms)
+                Using img As Image = Image.FromStream(ms)
+                    picQr.Image = New Bitmap(img)
+                End Using
             End Using
         End Using
     End Function
