@@ -298,6 +298,32 @@ Public Class OnlineTests
         Assert.Equal("ناقص من المورد", CStr(line("Reason")))
     End Sub
 
+    ' J-D07: a market order picked while the one picked before it is still loading shows its own
+    ' lines once that load ends.
+    <Fact>
+    Public Sub ReceivingShowsTheOrderPickedWhileAnotherStillLoads()
+        Dim first = _fx.PlaceMarketOrder("Congestal 20 tab", "6221111111111", 2D, 9)
+        Dim second = _fx.PlaceMarketOrder("Brufen 400 mg 30 tablets", "6222222222222", 3D, 9)
+        Using answers As New MessageBoxAnswers()
+            Dim history = StockFixture.Click(Of frmPurchaseOrderHistory)(OpenMainMenu(), "طلباتالشراءToolStripMenuItem")
+            ButtonOf(history, "استلام طلبات أوميت").PerformClick()
+            Dim receive = Application.OpenForms.OfType(Of frmAumetOrdersReceive)().Single()
+            Dim orders = StockFixture.Field(Of DataGridView)(receive, "gridOrders")
+            Dim lines = StockFixture.Field(Of DataGridView)(receive, "gridLines")
+            Dim pick = Sub(id As Integer) orders.CurrentCell = orders.Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(r.Cells("colId").Value) = id).Cells("colSeller")
+            Dim settled = Function() lines.Rows.Count > 0 AndAlso Not StockFixture.Field(Of Boolean)(receive, "loadingDetails")
+            MessageBoxAnswers.Pump(Function() orders.Rows.Cast(Of DataGridViewRow)().Any(Function(r) CInt(r.Cells("colId").Value) = second))
+            pick(first)
+            MessageBoxAnswers.Pump(settled)
+            pick(second)
+            pick(first)
+            MessageBoxAnswers.Pump(settled)
+            Assert.StartsWith("Congestal 20 tab", CStr(Assert.Single(lines.Rows.Cast(Of DataGridViewRow)()).Cells("colAumetName").Value))
+            receive.Close()
+            history.Close()
+        End Using
+    End Sub
+
     ' J-D08: the marketplace catalogue downloaded into the local store, two products linked by
     ' their barcodes, and one without, close to two strengths, linked by picking its match.
     <Fact>
