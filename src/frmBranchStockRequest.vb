@@ -239,6 +239,7 @@ Public Class frmBranchStockRequest
         ' close together. A call made while a load is running returns at once and does nothing.
         If _busy Then Exit Function
         _busy = True
+        UpdateButtons()
         lblStatus.ForeColor = Color.DimGray
         lblStatus.Text = "جاري التحميل..."
         Dim cs As String = ModCS.cs
