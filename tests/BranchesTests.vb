@@ -692,6 +692,15 @@ Public Class BranchesTests
         Assert.Equal("التحويل اتعامل معاه قبل كده؛ حدّث الشاشة.", Assert.Throws(Of ApplicationException)(Sub() BranchStockTransferHelper.ReceiveStockTransfer(_fx.BranchCs, transfer, _fx.BranchId, all, "", "admin")).Message)
     End Sub
 
+    ' A role added at the head office, once its sync is running, reaches the branch.
+    <Fact>
+    Public Sub RoleAddedAtTheHeadOfficeReachesTheBranch()
+        _fx.Sync(_fx.HqCs)
+        EmployeeHelper.SaveSecurityRole(_fx.HqCs, New SecurityRoleInfo With {.RoleName = "مراجع الفروع"})
+        _fx.Sync(_fx.HqCs, _fx.BranchCs)
+        Assert.Equal(1, CInt(_fx.Scalar(_fx.BranchCs, "SELECT COUNT(*) FROM dbo.SecurityRole WHERE RoleName=N'مراجع الفروع'")))
+    End Sub
+
     ' A message delivered twice (the sender lost its "sent" mark) is taken in once at the other
     ' side.
     <Fact>
