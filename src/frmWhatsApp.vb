@@ -470,8 +470,7 @@ Partial Public Class frmWhatsApp
     ''' <summary>
     ''' Polls up to 10 times, waiting 900 ms before each try, so the composer gets about 9 seconds
     ''' plus script time to appear. A true result waits another 1200 ms before returning, so the
-    ''' page can act on the Enter. After the tenth miss a DevTools Enter is still sent, but the
-    ''' result stays False because nothing confirms it.
+    ''' page can act on the Enter. After the tenth miss nothing is sent and the result is False.
     ''' </summary>
     Private Async Function TrySendMessageWithEnterAsync(expectedMessage As String) As Task(Of Boolean)
         Await EnsureBrowserReadyAsync()
@@ -539,29 +538,7 @@ Partial Public Class frmWhatsApp
                 Return True
             End If
 
-            If attempt >= 10 Then
-                Await DispatchEnterWithDevToolsAsync()
-                Return False
-            End If
+            If attempt >= 10 Then Return False
         Loop
-    End Function
-
-    ''' <summary>
-    ''' Sends Enter through the DevTools Protocol as rawKeyDown, char and keyUp, mirroring a
-    ''' physical key press, so it goes to whatever element has focus in the page. No result is read
-    ''' back.
-    ''' </summary>
-    Private Async Function DispatchEnterWithDevToolsAsync() As Task
-        If webView.CoreWebView2 Is Nothing Then
-            Return
-        End If
-
-        Dim rawKeyDownParams As String = "{""type"":""rawKeyDown"",""key"":""Enter"",""code"":""Enter"",""windowsVirtualKeyCode"":13,""nativeVirtualKeyCode"":13}"
-        Dim charParams As String = "{""type"":""char"",""key"":""\r"",""text"":""\r"",""unmodifiedText"":""\r"",""windowsVirtualKeyCode"":13,""nativeVirtualKeyCode"":13}"
-        Dim keyUpParams As String = "{""type"":""keyUp"",""key"":""Enter"",""code"":""Enter"",""windowsVirtualKeyCode"":13,""nativeVirtualKeyCode"":13}"
-
-        Await webView.CoreWebView2.CallDevToolsProtocolMethodAsync("Input.dispatchKeyEvent", rawKeyDownParams)
-        Await webView.CoreWebView2.CallDevToolsProtocolMethodAsync("Input.dispatchKeyEvent", charParams)
-        Await webView.CoreWebView2.CallDevToolsProtocolMethodAsync("Input.dispatchKeyEvent", keyUpParams)
     End Function
 End Class
