@@ -305,6 +305,19 @@ Public Class CustomersTests
         card.cmbDeliveryArea.SelectedValue = CInt(_fx.Scalar("SELECT AreaID FROM dbo.DeliveryArea WHERE AreaName=@p0", area))
         card.btnSave.PerformClick()
         Assert.Equal(area, CStr(_fx.Scalar("SELECT RTRIM(c.State) FROM dbo.Customer c JOIN dbo.DeliveryArea a ON a.AreaID=c.DeliveryAreaID WHERE RTRIM(c.CustomerID)=@p0 AND a.AreaName=@p1", code, area)))
+
+        ' Deleting the area leaves a customer of no area without one.
+        Dim other = NewCustomer(Unique("سعاد "))
+        Using New ModalDriver(Of frmDeliveryAreas)(Sub(areas)
+                                                       areas.dgw.ClearSelection()
+                                                       areas.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colAreaName").Value) = area).Selected = True
+                                                       areas.btnDelete.PerformClick()
+                                                       areas.Close()
+                                                   End Sub)
+            StockFixture.Click(Of Form)(menu, "DeliveryAreasToolStripMenuItem")
+        End Using
+        Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.DeliveryArea WHERE AreaName=@p0", area)))
+        Assert.Equal("", CStr(_fx.Scalar("SELECT ISNULL(RTRIM(State),N'') FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", other)))
     End Sub
 
     ' J-B05: a customer asks for 2 of a missing item and leaves a 50 deposit: from the requests
