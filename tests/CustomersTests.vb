@@ -346,6 +346,29 @@ Public Class CustomersTests
         Assert.Contains(CustomerRequestHelper.FormatRequestNo(requestId), Rows(requests.dgw, "RequestNo"))
     End Sub
 
+    ' J-B05: a request taken in strips, edited from the requests screen: tabbing through its
+    ' product code keeps the unit, so the saved quantity stays.
+    <Fact>
+    Public Sub EditedRequestKeepsItsUnit()
+        Dim customer = NewCustomer(Unique("هدى "), "01012342222")
+        Dim product = NewProduct("أقراص زنك")
+        _fx.Exec("UPDATE dbo.Product SET LargeUnitName=N'علبة', MediumUnitName=N'شريط', SmallUnitName=N'شريط', MediumUnitQty=3, SmallUnitQty=3 WHERE PID=@p0", product.Item2)
+        ProductUnitHelper.InvalidateProductUnitCaches(product.Item2)
+        Dim requestId = NewRequest(customer, "هدى", product, "أقراص زنك", 2D)
+        Dim menu = OpenMenu()
+        Dim requests = StockFixture.Click(Of frmCustomerRequests)(menu, "CustomerRequestsToolStripMenuItem")
+        requests.dgw.ClearSelection()
+        requests.dgw.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(r.Cells("ID").Value) = requestId).Selected = True
+        Using New ModalDriver(Of frmCustomerRequestEntry)(Sub(entry)
+                                                              entry.txtProductCode.Focus()
+                                                              entry.numQty.Focus()
+                                                              entry.btnSave.PerformClick()
+                                                          End Sub)
+            requests.btnEdit.PerformClick()
+        End Using
+        Assert.Equal(2D, CDec(_fx.Scalar("SELECT RequestedBaseQty FROM dbo.CustomerRequest WHERE ID=@p0", requestId)))
+    End Sub
+
     ' J-B06: a request's history, opened from the requests screen, lists its steps.
     <Fact>
     Public Sub RequestHistoryListsTheSteps()
