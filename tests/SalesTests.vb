@@ -342,6 +342,35 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(5D, CDec(_fx.Scalar("SELECT SUM(CASE WHEN ToAccountID=@p0 THEN ForeignAmount ELSE -ForeignAmount END) FROM dbo.CurrencyCashMovement WHERE @p0 IN (ToAccountID, FromAccountID) AND CurrencyCode=N'USD'", drawer)))
     End Sub
 
+    ' J-A06 return: seven tablets (70) sold in euros at 40 in whole euros cost 2; their return
+    ' refunds the 2 euros from the drawer, at the euro's step too.
+    <Fact>
+    Public Sub ForeignCurrencyReturn_RefundsAtTheCurrencysStep()
+        _fx.Exec("UPDATE dbo.Currency SET Rate=40, RoundingStep=1, IsActive=1 WHERE CurrencyCode=N'EUR'")
+        CurrencyCashHelper.CreateCurrencyCashAccount(_fx.Cs, "EUR", AppRuntimeSettings.GetDefaultPosPointId(), "درج اليورو")
+        Dim sale = NewSale(0D, 7D)
+        sale.SetSelectedPaymentMethodCode(9)
+        Using New ModalDriver(Of frmCurrencyPayment)(Sub(d)
+                                                          Dim currency = AllControls(d).OfType(Of ComboBox)().First()
+                                                          currency.SelectedIndex = currency.Items.Cast(Of Object)().ToList().FindIndex(Function(i) CStr(i).StartsWith("EUR"))
+                                                          AllControls(d).OfType(Of TextBox)().ElementAt(currency.SelectedIndex).Text = "2"
+                                                          d.AcceptButton.PerformClick()
+                                                      End Sub)
+            Assert.NotNull(sale.BuildPaymentParts(9, interactive:=True))
+        End Using
+        sale.PersistInvoice(True, False, sale.BuildPaymentParts(9, False), 9, "admin")
+        Dim returnId As Integer
+        Using ret As New frmSalesReturn()
+            ret.Show()
+            Application.DoEvents()
+            Assert.True(ret.LoadInvoice(sale.txtInvoiceNo.Text))
+            ret.dgw.Rows(0).Cells("colReturnQty").Value = 7D
+            ret.chkCurrencyRefund.Checked = True
+            returnId = ret.PersistReturn("admin")
+        End Using
+        Assert.Equal("EUR:2.00", CStr(_fx.Scalar("SELECT CurrencyCode+N':'+CAST(CAST(ForeignAmount AS decimal(18,2)) AS nvarchar(20)) FROM dbo.SalesReturn WHERE SR_ID=@p0", returnId)))
+    End Sub
+
     ' J-A08: the old system's invoices of the sale's customer, found by phone in
     ' LegacySalesInvoices.json, with the lines of the chosen one; the screen then closes.
     <Fact>
