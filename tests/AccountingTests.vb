@@ -261,8 +261,8 @@ Public Class AccountingTests
     End Sub
 
     ' Opens the start wizard from the journal screen, saves today as the start day, waits for step 4
-    ' to read readyText, starts accounting and gives the banner it then shows.
-    Private Shared Function StartFromTheWizard(ui As AccountingUi, readyText As String) As String
+    ' to read readyText, does beforeStart, starts accounting and gives the banner it then shows.
+    Private Shared Function StartFromTheWizard(ui As AccountingUi, readyText As String, Optional beforeStart As Action(Of Form) = Nothing) As String
         Dim banner = ""
         ui.OnDialog = Sub(dialog)
                           If TypeOf dialog IsNot frmAccountingStartWizard Then Return
@@ -270,6 +270,7 @@ Public Class AccountingTests
                           AccountingUi.WaitFor(Function() step4.Text <> "" AndAlso Not dialog.UseWaitCursor)
                           AccountingUi.Click(dialog, "حفظ يوم البداية")
                           AccountingUi.WaitFor(Function() step4.Text.StartsWith(readyText) AndAlso Not dialog.UseWaitCursor)
+                          If beforeStart IsNot Nothing Then beforeStart(dialog)
                           AccountingUi.Click(dialog, "ابدأ الحسابات")
                           AccountingUi.WaitFor(Function() AccountingUi.Field(Of Label)(dialog, "banner").Text = "✓ الحسابات شغالة")
                           banner = AccountingUi.Field(Of Label)(dialog, "banner").Text
@@ -291,6 +292,35 @@ Public Class AccountingTests
             Dim opening = AccountingJournalHelper.ReadAccountingTable(cs, "SELECT o.StartDate,a.Code,l.Debit,l.Credit FROM dbo.AccountingOpening o JOIN dbo.AccountingJournalLine l ON l.JournalID=o.JournalID JOIN dbo.AccountingAccount a ON a.AccountID=l.AccountID ORDER BY l.LineID")
             Assert.Equal(Date.Today, CDate(opening.Rows(0)("StartDate")))
             Assert.Equal({"104 300.00/0.00", "OPEN-PENDING 0.00/300.00"}, opening.Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Code")) & " " & CDec(r("Debit")).ToString("0.00") & "/" & CDec(r("Credit")).ToString("0.00")))
+        Finally
+            _fx.Use()
+        End Try
+    End Sub
+
+    ' J-I03 costs: of two counted items without a cost (Aspirin 10, Zyrtec 20), the cost of 4 typed
+    ' in Zyrtec's row of the list sorted by name goes to Zyrtec, whose 80 joins Panadol's 300.
+    <Fact>
+    Public Sub StartWizard_CostTypedInTheSortedListValuesItsOwnItem()
+        Try
+            Dim cs = _fx.Unstarted("AccountingWizardCosts")
+            AccountingFixture.Exec(cs, "INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES(103,N'TAB3',N'Aspirin',N'6220003',0,5,0,0,0,0,1,N''),(104,N'TAB4',N'Zyrtec',N'6220004',0,8,0,0,0,0,1,N'')")
+            Dim warehouse = WarehouseHelper.GetDefaultWarehouseId(cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value
+            For Each item In {({103, 10D}), ({104, 20D})}
+                StockMovementHelper.ApplyStockChange(cs, StockMovementHelper.UnifiedStockChangeType.OpeningBalance, CInt(item(0)), item(1), Date.Now.AddDays(-1), "", "", Nothing, "", "", "OB", Nothing, warehouse)
+            Next
+            Using ui As New AccountingUi()
+                StartFromTheWizard(ui, "جاهز", Sub(dialog)
+                                                   Dim problems = AccountingUi.Field(Of DataGridView)(dialog, "problems")
+                                                   problems.Sort(problems.Columns("Label"), System.ComponentModel.ListSortDirection.Descending)
+                                                   problems.CurrentCell = problems.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("Label").Value).Contains("Zyrtec")).Cells("Cost")
+                                                   problems.BeginEdit(True)
+                                                   problems.EditingControl.Text = "4"
+                                                   problems.EndEdit()
+                                                   AccountingUi.WaitFor(Function() problems.Rows.Count = 1)
+                                               End Sub)
+            End Using
+            Assert.Equal({"104 300.00/0.00", "104 80.00/0.00", "OPEN-PENDING 0.00/380.00"}, AccountingJournalHelper.ReadAccountingTable(cs, "SELECT a.Code,l.Debit,l.Credit FROM dbo.AccountingOpening o JOIN dbo.AccountingJournalLine l ON l.JournalID=o.JournalID JOIN dbo.AccountingAccount a ON a.AccountID=l.AccountID ORDER BY l.LineID").
+                Rows.Cast(Of DataRow)().Select(Function(r) CStr(r("Code")) & " " & CDec(r("Debit")).ToString("0.00") & "/" & CDec(r("Credit")).ToString("0.00")))
         Finally
             _fx.Use()
         End Try
