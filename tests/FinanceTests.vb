@@ -652,4 +652,43 @@ Public Class FinanceTests
         Assert.Equal(120D, CDec(FinanceFixture.Scalar("SELECT SUM(Debit) FROM dbo.SupplierLedgerBook WHERE PartyID = N'S-915'")))
         Assert.Equal(380D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & safeId)))
     End Sub
+
+    ' J-G03 indirect: a cash sale at each of two POS points; at a machine with no point chosen, a
+    ' user allowed only the first point sees its sale among the indirect movements, not the other's.
+    <Fact>
+    Public Sub IndirectMovementsShowARestrictedUserOnlyHisPoints()
+        Try
+            frmPOS.WarmUpRuntimeSchema(FinanceFixture.Cs)
+            FinanceFixture.Scalar("INSERT dbo.Product(PID,ProductCode,ProductName,Barcode,CostPrice,SellingPrice,Discount,VAT,OpeningStock,ReorderPoint,SubCategoryID,Description) VALUES(102,N'TAB1',N'Panadol',N'6220002',6,10,0,0,0,0,1,N'')")
+            StockMovementHelper.ApplyStockChange(FinanceFixture.Cs, StockMovementHelper.UnifiedStockChangeType.OpeningBalance, 102, 10D, Date.Now.AddDays(-1), "", "", Nothing, "", "", "OB", Nothing,
+                                                 WarehouseHelper.GetDefaultWarehouseId(FinanceFixture.Cs, WarehouseHelper.WarehouseDefaultRoleSale, True).Value)
+            Dim points As New List(Of Integer)
+            For Each name In {"درج المسموح", "درج الآخر"}
+                points.Add(FinanceAccountHelper.SaveFinanceAccount(FinanceFixture.Cs, 0, FinanceAccountType.PosPoint, "", name, 0D, True, ""))
+                FinanceRuntimeContext.CurrentPosPointId = points.Last()
+                FinanceRuntimeContext.CurrentPosPointName = name
+                Using sale As New frmPOS()
+                    sale.lblUser.Text = "admin"
+                    sale.lblUserType.Text = "Admin"
+                    sale.Show()
+                    Application.DoEvents()
+                    sale.AddSelectedSaleProductToGrid(102, "TAB1", "Panadol", "6220002", 6D, 10D, 0D, "", 1D, 1, "")
+                    sale.PersistInvoice(True, False, sale.BuildPaymentParts(1, False), 1, "admin")
+                End Using
+            Next
+            FinanceFixture.Scalar("INSERT dbo.Employee(EmployeeCode,FullName,IsProgramUser,ProgramUserID,AllowedPosPointIds) VALUES(N'E-R1',N'كاشير مقيد',1,N'cashier8',N'" & points(0) & "')")
+            FinanceRuntimeContext.ResetFinanceRuntimeContext()
+            Using frm As New frmFinanceMovement("cashier8")
+                frm.Show()
+                Application.DoEvents()
+                frm.rdoIndirect.Checked = True
+                frm.btnLoadMovements.PerformClick()
+                Dim shown = frm.dgvMovements.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colToName").Value)).ToList()
+                Assert.Contains("درج المسموح", shown)
+                Assert.DoesNotContain("درج الآخر", shown)
+            End Using
+        Finally
+            FinanceRuntimeContext.ResetFinanceRuntimeContext()
+        End Try
+    End Sub
 End Class
