@@ -81,6 +81,7 @@ Public Class frmCurrentStock
         If normalized = "" Then Return True
 
         normalized = normalized.Replace("٫", ".").Replace(","c, "."c)
+        normalized = New String(normalized.Select(Function(ch) If(Char.IsDigit(ch), ChrW(AscW("0"c) + CInt(Char.GetNumericValue(ch))), ch)).ToArray())
 
         Dim parsedValue As Decimal
         If Decimal.TryParse(normalized, System.Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture, parsedValue) Then
