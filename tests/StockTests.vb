@@ -897,4 +897,56 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' J-E04: an item sold by the tablet, whose units all carry the name a new card gives them, is
+    ' counted in tablets: the count screen shows its stock in tablets.
+    <Fact>
+    Public Sub CountShowsTheStockInTheSalesUnit()
+        Dim pid = _fx.AddProduct("SU1", "Tablet sold item")
+        _fx.AddStock(pid, 140D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim card = OpenCard(menu)
+                card.LoadProductForEdit(pid)
+                StockFixture.Field(Of ComboBox)(card, "cmbDefaultSalesUnit").SelectedValue = "Small"
+                StockFixture.Field(Of Button)(card, "btnSave").PerformClick()
+                card.Close()
+                Dim screen = StockFixture.Click(Of frmPeriodicInventory)(menu, "جردالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                Dim scan = StockFixture.Field(Of TextBox)(screen, "txtScan")
+                scan.Text = "BSU1"
+                StockFixture.Invoke(screen, "txtScan_KeyDown", scan, New KeyEventArgs(Keys.Enter))
+                Dim row = StockFixture.Field(Of DataGridView)(screen, "dgwAudit").Rows.Cast(Of DataGridViewRow)().First(Function(r) CInt(Val(r.Cells("colProductID").Value)) = pid)
+                Assert.Equal(140D, CDec(Val(row.Cells("colCurrentQty").Value)))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
+    ' J-E08: loading the stock items with their full balance a second time keeps each row at its
+    ' whole balance in the row's unit.
+    <Fact>
+    Public Sub FullBalanceLoadedAgainKeepsTheWholeBalance()
+        Dim pid = _fx.AddProduct("FB1", "Fully moved item")
+        _fx.AddStock(pid, 60D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmWarehouseTransfer)(menu, "تحويلمخزنيToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbFromWarehouse"), 1, _fx.WarehouseName(1))
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbToWarehouse"), 2, _fx.WarehouseName(2))
+                StockFixture.Field(Of CheckBox)(screen, "chkTransferFullBalance").Checked = True
+                Dim load = StockFixture.Field(Of Button)(screen, "btnLoadStockItems")
+                load.PerformClick()
+                load.PerformClick()
+                Dim row = StockFixture.Field(Of DataGridView)(screen, "dgvDetails").Rows.Cast(Of DataGridViewRow)().Single(Function(r) CInt(Val(r.Cells("colTransferProductID").Value)) = pid)
+                ' 60 tablets, in the tablets the full-balance rows are counted in.
+                Assert.Equal(60D, CDec(row.Cells("colTransferQty").Value))
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
 End Class
