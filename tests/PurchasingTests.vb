@@ -269,6 +269,25 @@ Public Class PurchasingTests
         Assert.False(adjustment.btnSaveAdjustments.Enabled)
     End Sub
 
+    ' A line discount percent above 100 takes the whole line, and the percent reads 100.
+    <Fact>
+    Public Sub PurchaseAdjustmentCapsALineDiscountAtTheWholeLine()
+        Dim menu = OpenMainMenu()
+        Dim invoiceNo = Unique("INV")
+        SavePurchase(menu, NewSupplier(), NewProduct(50D, 80D, 10D), "3", "50", "0", invoiceNo)
+        menu.PurchaseInvoiceAdjustmentToolStripMenuItem.PerformClick()
+        Dim adjustment = Application.OpenForms.OfType(Of frmPurchaseInvoiceAdjustment)().Single()
+        adjustment.txtInvoiceNoFilter.Text = invoiceNo
+        adjustment.btnSearch.PerformClick()
+        Dim grid = adjustment.dgvItems
+        grid.CurrentCell = grid.Rows(0).Cells("colItemDiscountPer")
+        grid.BeginEdit(True)
+        grid.EditingControl.Text = "150"
+        grid.EndEdit()
+        Assert.Equal("150", CStr(grid.Rows(0).Cells("colItemDiscountAmount").Value))
+        Assert.Equal("100", CStr(grid.Rows(0).Cells("colItemDiscountPer").Value))
+    End Sub
+
     ' J-D06: a WhatsApp purchase order is listed with its items in the orders history.
     <Fact>
     Public Sub PurchaseOrdersHistoryListsAWhatsAppOrder()
