@@ -244,6 +244,28 @@ Public Class OnlineTests
         Assert.Equal(5D, line.Quantity)
     End Sub
 
+    ' J-D05: a tick still being edited when the online order starts is ordered too.
+    <Fact>
+    Public Sub OnlineOrderTakesATickStillBeingEdited()
+        Dim pid = _fx.AddProduct("OO2", "Reorder tick item", "6221234567891", 30D, 40D, 0D)
+        _fx.AddSale(pid, 9, 2)
+        Dim ordered = -1
+        Using answers As New MessageBoxAnswers()
+            Dim screen = SearchReorder("OO2")
+            Dim grid = screen.dgvReorder
+            grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("colProductCode").Value) = "OO2").Cells("colSelect")
+            grid.BeginEdit(False)
+            CType(grid.CurrentCell, DataGridViewCheckBoxCell).EditingCellFormattedValue = True
+            grid.NotifyCurrentCellDirty(True)
+            WithDialog(Of frmAumetOnlineOrder)(
+                Sub(dlg)
+                    ordered = dlg.dgvProducts.Rows.Count
+                    dlg.Close()
+                End Sub, Sub() StockFixture.Invoke(screen, "OpenAumetBulkOrder", Nothing, EventArgs.Empty))
+        End Using
+        Assert.Equal(1, ordered)
+    End Sub
+
     ' J-D07: a placed marketplace order received from the purchase orders history: the product
     ' found by its barcode, the distributor's supplier suggested by name and linked, the receipt
     ' recorded and a purchase invoice opened with the lines at the order's price.
