@@ -30,6 +30,7 @@ Public Class frmStockTransfersReport
     Private ReadOnly btnPrint, btnExcel, btnClose As Button
 
     Private _lines As New List(Of TransferLine)
+    Private _itemsGridActive As Boolean
     ''' <summary>
     ''' Both caches live as long as the form and are never cleared. A price changed after the first
     ''' lookup shows only in a newly opened form.
@@ -174,8 +175,11 @@ Public Class frmStockTransfersReport
         AcceptButton = btnSearch
         AddHandler btnSearch.Click, Sub() LoadReport()
         AddHandler btnClose.Click, Sub() Close()
+        ' The button takes the focus when clicked, so the grid entered last tells which one to export.
+        AddHandler gridItems.Enter, Sub() _itemsGridActive = True
+        AddHandler grid.Enter, Sub() _itemsGridActive = False
         AddHandler btnExcel.Click, Sub()
-                                       Dim activeGrid = If(tabs.SelectedTab Is tabPrint, gridPrint, If(gridItems.Focused AndAlso gridItems.Rows.Count > 0, gridItems, grid))
+                                       Dim activeGrid = If(tabs.SelectedTab Is tabPrint, gridPrint, If(_itemsGridActive AndAlso gridItems.Rows.Count > 0, gridItems, grid))
                                        If activeGrid.Rows.Count > 0 Then ModFunc.ExportExcel(activeGrid)
                                    End Sub
         AddHandler btnPrint.Click, Sub() PurchaseReportCommon.PrintReportGrid(Me, gridPrint, "تحويلات المخازن في الفترة", BuildSubTitle())
