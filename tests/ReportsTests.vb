@@ -639,6 +639,46 @@ Public Class ReportsTests
         Click(report, "btnExport")
         Assert.Equal("لا توجد بيانات لتصديرها.", Said())
     End Sub
+
+    ' The products ledger ends the period with the chosen last day: yesterday holds no sales.
+    <Fact>
+    Public Sub ProductsLedgerEndsThePeriodWithTheChosenDay()
+        Dim report = Open(Of frmProductsLedger)(_fx.Menu.مبيعاتكلصنفToolStripMenuItem)
+        report.dtpDateFrom.Value = Date.Today.AddDays(-1)
+        report.dtpDateTo.Value = Date.Now.AddDays(-1)
+        Click(report, "btnSalesLedger")
+        Assert.Equal(0, report.dgw.Rows.Count)
+    End Sub
+
+    ' ABC's days of cover stay those of the searched period when the dates move before the class
+    ' filter changes.
+    <Fact>
+    Public Sub AbcDaysOfCoverKeepTheSearchedPeriod()
+        Dim report = Open(Of frmAbcReport)(_fx.Menu.AbcReportMenuItem)
+        Click(report, "btnSearch")
+        Dim grid = Inside(Of DataGridView)(report, "grid")
+        Dim days = Amount(RowOf(grid, "colCode", "PAN").Cells("colDays"))
+        Inside(Of DateTimePicker)(report, "dtpFrom").Value = Date.Today.AddDays(-9)
+        Inside(Of ComboBox)(report, "cmbClass").SelectedItem = "A"
+        Assert.Equal(days, Amount(RowOf(grid, "colCode", "PAN").Cells("colDays")))
+    End Sub
+
+    ' A salesman's documents are those of the searched period, though the dates moved since.
+    <Fact>
+    Public Sub SalesmanDocumentsFollowTheSearchedPeriod()
+        Dim report = Open(Of frmSalesmanSalesReport)(_fx.Menu.SalesmanSalesReportMenuItem)
+        Click(report, "btnSearch")
+        Inside(Of DateTimePicker)(report, "dtpFrom").Value = Date.Now.AddDays(1)
+        Dim grid = Inside(Of DataGridView)(report, "grid")
+        Dim documents As Integer = -1
+        OnDialog(Function(f) f.Text = "فواتير المندوب: Karim",
+                 Sub(dialog)
+                     documents = All(dialog).OfType(Of DataGridView)().Single().Rows.Count
+                     dialog.Close()
+                 End Sub,
+                 Sub() GetType(DataGridView).GetMethod("OnCellDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New DataGridViewCellEventArgs(1, RowOf(grid, "colName", "Karim").Index)}))
+        Assert.Equal(2, documents)
+    End Sub
 #End Region
 
 End Class
