@@ -278,6 +278,46 @@ Public Class EmployeesJobTests
         Assert.Equal("admin", Convert.ToString(_fx.Scalar("SELECT CheckOutByUserID FROM dbo.EmployeeAttendance WHERE EmployeeCode=N'E100' AND CheckOutTime IS NOT NULL")))
     End Sub
 
+    ' J-K02: «تحديد الكل» under a search ticks the screens the search hides too.
+    <Fact>
+    Public Sub SecurityRoles_SelectAllUnderASearchGrantsEveryScreen()
+        Using answers As New MessageBoxAnswers()
+            Dim roles = _fx.Open(Of frmSecurityRoles)(_fx.Menu("admin", "Admin").securityRolesToolStripMenuItem)
+            roles.txtRoleName.Text = "Supervisor"
+            roles.txtRoleScreenFilter.Text = "pos_sales"
+            roles.btnRoleSelectAll.PerformClick()
+            roles.btnRoleSave.PerformClick()
+            Assert.Contains("تم حفظ الدور بنجاح.", answers.Texts)
+        End Using
+        Assert.Equal(EmployeeHelper.GetApplicationScreenDefinitions().Count, EmployeeHelper.GetSecurityRoleByName(_fx.Cs, "Supervisor").AllowedScreenKeys.Count)
+    End Sub
+
+    ' J-K02: after a role is deleted no other role stays chosen, so a second delete asks for one.
+    <Fact>
+    Public Sub SecurityRoles_DeletingARoleLeavesNoneChosen()
+        _fx.AddRole("Night Shift", "pos_sales")
+        Using answers As New MessageBoxAnswers()
+            Dim roles = _fx.Open(Of frmSecurityRoles)(_fx.Menu("admin", "Admin").securityRolesToolStripMenuItem)
+            roles.dgvRolesList.CurrentCell = roles.dgvRolesList.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CStr(r.Cells("RoleName").Value) = "Night Shift").Cells("RoleName")
+            roles.btnRoleDelete.PerformClick()
+            Dim before = Convert.ToInt32(_fx.Scalar("SELECT COUNT(*) FROM dbo.SecurityRole"))
+            roles.btnRoleDelete.PerformClick()
+            Assert.Equal("الرجاء اختيار دور أولاً.", answers.Texts.Last())
+            Assert.Equal(before, Convert.ToInt32(_fx.Scalar("SELECT COUNT(*) FROM dbo.SecurityRole")))
+        End Using
+    End Sub
+
+    ' J-K03: the report beside the check-in lists a session checked in after the screen opened.
+    <Fact>
+    Public Sub Attendance_ReportListsASessionCheckedInAfterTheScreenOpened()
+        _fx.AddEmployee("E110", "Laila Hosny")
+        Dim screen = _fx.Open(Of frmEmployeeAttendance)(_fx.Menu("admin", "Admin").AttendanceToolStripMenuItem)
+        Threading.Thread.Sleep(1000)
+        screen.txtCheckInCode.Text = "E110"
+        PressEnter(screen.txtCheckInCode)
+        Assert.Contains("E110", screen.dgvReport.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colReportEmployeeCode").Value)))
+    End Sub
+
     ' J-K04
     <Fact>
     Public Sub AccountReport_AttendanceSalaryAndFingerprintHours()
