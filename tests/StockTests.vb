@@ -613,6 +613,28 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' With the default unit names (every unit «علبة») the sales, purchase and stock-count lookups
+    ' show the stock in the tablets the user picks, not in boxes.
+    <Fact>
+    Public Sub LookupsShowStockInThePickedUnitWhenUnitNamesAreEqual()
+        _fx.AddStock(_fx.AddProduct("LU1", "Equal names item"), 20D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Using answers As New MessageBoxAnswers()
+                For Each lookup As Form In {New frmProductSalesLookup(), New frmProductPurchaseLookup(), New frmProductAuditLookup()}
+                    lookup.Show(menu)
+                    StockFixture.Field(Of TextBox)(lookup, "txtSearch").Text = "LU1"
+                    StockFixture.Field(Of Button)(lookup, "btnSearch").PerformClick()
+                    MessageBoxAnswers.Pump(Function() StockFixture.Field(Of DataGridView)(lookup, "dgw").Rows.Count > 0)
+                    StockFixture.Field(Of ComboBox)(lookup, If(TypeOf lookup Is frmProductSalesLookup, "txtSelectedUnit", "cmbSelectedUnit")).SelectedValue = 3
+                    Assert.Equal("20", StockFixture.Field(Of TextBox)(lookup, "txtStock").Text)
+                Next
+            End Using
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
     ' The card refuses a code another product has; a product with movements is stopped rather
     ' than deleted; one never dealt with is hidden.
     <Fact>
