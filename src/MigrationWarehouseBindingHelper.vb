@@ -111,10 +111,10 @@ SELECT
         ' Returns the larger of the two units, with the first unit raised to at least 1. For
         ' example, 12 and 6 give 12, 12 and 144 give 144, and 0 with NULL gives 1. NULL falls back
         ' to the first unit, or to 1 when no column is given.
-        Dim unit12 As String = If(String.IsNullOrEmpty(unit12Column), "1", "ISNULL(CAST(p." & Q(unit12Column) & " AS decimal(18,4)),1)")
+        Dim unit12 As String = If(String.IsNullOrEmpty(unit12Column), "1", "ISNULL(CAST(p." & QuoteIdentifier(unit12Column) & " AS decimal(18,4)),1)")
         ' This fallback uses the first unit before it is raised to 1. The final CASE still brings
         ' the result up to at least 1.
-        Dim unit13 As String = If(String.IsNullOrEmpty(unit13Column), unit12, "ISNULL(CAST(p." & Q(unit13Column) & " AS decimal(18,4))," & unit12 & ")")
+        Dim unit13 As String = If(String.IsNullOrEmpty(unit13Column), unit12, "ISNULL(CAST(p." & QuoteIdentifier(unit13Column) & " AS decimal(18,4))," & unit12 & ")")
         unit12 = "(CASE WHEN " & unit12 & "<1 THEN 1 ELSE " & unit12 & " END)"
         Return "(CASE WHEN " & unit13 & "<" & unit12 & " THEN " & unit12 & " ELSE " & unit13 & " END)"
     End Function
@@ -150,7 +150,7 @@ SELECT @@ROWCOUNT;"
     ''' Column and table names are bracket-quoted, and any ']' is doubled so it cannot end the name
     ''' early. For example, a]b becomes [a]]b].
     ''' </summary>
-    Private Function Q(value As String) As String
+    Private Function QuoteIdentifier(value As String) As String
         Return "[" & value.Replace("]", "]]") & "]"
     End Function
 
@@ -174,10 +174,10 @@ SELECT @@ROWCOUNT;"
         ' through the store table's ID and name columns.
         If balanceStoreId <> "" Then
             If storeId = "" OrElse storeName = "" Then Throw New System.ApplicationException("تعذر ربط معرف مخزن الرصيد بجدول المخازن في المصدر؛ لم يتم نقل الأرصدة.")
-            Dim mappingKey As String = "b." & Q(balanceStoreId)
+            Dim mappingKey As String = "b." & QuoteIdentifier(balanceStoreId)
             ' Each distinct balance store ID, including NULL, must match exactly one store row. A
             ' missing ID or a repeated ID stops the migration and reports that ID.
-            Using missingCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 CONVERT(nvarchar(100)," & mappingKey & ") FROM (SELECT DISTINCT " & Q(balanceStoreId) & " FROM " & Q(balances) & ") b LEFT JOIN (SELECT " & Q(storeId) & ", COUNT(*) AS StoreCount FROM " & Q(stores) & " GROUP BY " & Q(storeId) & ") s ON s." & Q(storeId) & "=" & mappingKey & " WHERE " & mappingKey & " IS NULL OR ISNULL(s.StoreCount,0)<>1", cn)
+            Using missingCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 CONVERT(nvarchar(100)," & mappingKey & ") FROM (SELECT DISTINCT " & QuoteIdentifier(balanceStoreId) & " FROM " & QuoteIdentifier(balances) & ") b LEFT JOIN (SELECT " & QuoteIdentifier(storeId) & ", COUNT(*) AS StoreCount FROM " & QuoteIdentifier(stores) & " GROUP BY " & QuoteIdentifier(storeId) & ") s ON s." & QuoteIdentifier(storeId) & "=" & mappingKey & " WHERE " & mappingKey & " IS NULL OR ISNULL(s.StoreCount,0)<>1", cn)
                 missingCmd.CommandTimeout = 300
                 Using r = missingCmd.ExecuteReader()
                     If r.Read() Then Throw New System.ApplicationException("مخزن مصدر مفقود أو مكرر للمعرف: " & System.Convert.ToString(r(0)) & ". راجع جدول المخازن قبل نقل الأرصدة.")
@@ -185,18 +185,18 @@ SELECT @@ROWCOUNT;"
             End Using
             ' Store names that collide only after normalization would merge two stores' balances
             ' into one target warehouse, so the first such name is reported instead.
-            Using duplicateCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 MIN(CONVERT(nvarchar(4000),s." & Q(storeName) & ")) FROM " & Q(stores) & " s GROUP BY " & KeySql("s." & Q(storeName)) & " HAVING COUNT(*)>1", cn)
+            Using duplicateCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 MIN(CONVERT(nvarchar(4000),s." & QuoteIdentifier(storeName) & ")) FROM " & QuoteIdentifier(stores) & " s GROUP BY " & KeySql("s." & QuoteIdentifier(storeName)) & " HAVING COUNT(*)>1", cn)
                 duplicateCmd.CommandTimeout = 300
                 Using r = duplicateCmd.ExecuteReader()
                     If r.Read() Then Throw New System.ApplicationException("أسماء مخازن المصدر متكررة بعد المطابقة: " & System.Convert.ToString(r(0)) & ". يجب تمييز المخازن قبل نقل أرصدتها.")
                 End Using
             End Using
-            warehouseNameSql = "s." & Q(storeName)
+            warehouseNameSql = "s." & QuoteIdentifier(storeName)
             ' Every ID was checked above, so this LEFT JOIN finds one store per balance row. A
             ' NULL name still fails the empty-key check below.
-            joinSql = "LEFT JOIN " & Q(stores) & " s ON s." & Q(storeId) & "=b." & Q(balanceStoreId)
+            joinSql = "LEFT JOIN " & QuoteIdentifier(stores) & " s ON s." & QuoteIdentifier(storeId) & "=b." & QuoteIdentifier(balanceStoreId)
         ElseIf balanceStoreName <> "" Then
-            warehouseNameSql = "b." & Q(balanceStoreName)
+            warehouseNameSql = "b." & QuoteIdentifier(balanceStoreName)
         Else
             ' Balances are never summed or placed on a default warehouse when the source gives no
             ' store.
@@ -204,7 +204,7 @@ SELECT @@ROWCOUNT;"
         End If
         ' Names longer than 100 characters are rejected here because the returned expression
         ' converts to nvarchar(100). Truncation could otherwise make two stores look the same.
-        Using validationCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 1 FROM " & Q(balances) & " b " & joinSql & " WHERE " & KeySql(warehouseNameSql) & "=N'' OR LEN(CONVERT(nvarchar(4000)," & warehouseNameSql & "))>100", cn)
+        Using validationCmd As New System.Data.SqlClient.SqlCommand("SELECT TOP 1 1 FROM " & QuoteIdentifier(balances) & " b " & joinSql & " WHERE " & KeySql(warehouseNameSql) & "=N'' OR LEN(CONVERT(nvarchar(4000)," & warehouseNameSql & "))>100", cn)
             validationCmd.CommandTimeout = 300
             If validationCmd.ExecuteScalar() IsNot Nothing Then Throw New System.ApplicationException("يوجد رصيد باسم مخزن فارغ أو أطول من الحد المدعوم؛ راجع مخزن المصدر قبل النقل.")
         End Using
