@@ -131,7 +131,7 @@ Friend Module AppRuntimeSettings
             Case Else
                 ' Price 5 with cost 7 gives 7. Price 0 with cost 0 gives 0.01, and a negative cost
                 ' still gives a floor of 0.01.
-                Return Math.Max(Math.Max(CDec(0.01D), unitCost), price)
+                Return Math.Max(Math.Max(0.01D, unitCost), price)
         End Select
     End Function
 

@@ -221,12 +221,12 @@ END", cn)
 
         p.EgpTendered = eEgp
 
-        Dim tenderedEgp = CDec(eEgp + fParts.Sum(Function(t) t.Item2 * t.Item1.Rate))
+        Dim tenderedEgp = eEgp + fParts.Sum(Function(t) t.Item2 * t.Item1.Rate)
         p.TenderedEgpEquivalent = Math.Round(tenderedEgp, 2)
 
         ' المطلوب من الأجزاء الأجنبية = المجموع المقرّب × سعر الفاتورة.
-        Dim neededFromForeign = CDec(p.ForeignTotal * invoiceCurrency.Rate)
-        Dim change = CDec(tenderedEgp - neededFromForeign)
+        Dim neededFromForeign = p.ForeignTotal * invoiceCurrency.Rate
+        Dim change = tenderedEgp - neededFromForeign
 
         ' The half-piastre tolerance absorbs decimal noise from multiplying by rates.
         If change < -0.005D Then
@@ -263,8 +263,8 @@ END", cn)
         ' When the EGP change is more than the EGP tendered, the foreign cash pays the shortfall.
         ' Example: 100 EGP tendered and 150 EGP change give EgpKept 0 and 50 here. Otherwise this
         ' is 0.
-        Dim exchangeEgpTotal = CDec(changeEgp - (eEgp - p.EgpKept))
-        Dim egpLeft = CDec(p.NetEgp - p.EgpKept)
+        Dim exchangeEgpTotal = changeEgp - (eEgp - p.EgpKept)
+        Dim egpLeft = p.NetEgp - p.EgpKept
         ' If the EGP alone covers the net total, this is not a currency sale.
         If egpLeft <= 0D Then Return "الجنيه المدفوع مغطي الفاتورة كلها؛ احفظها عادي من غير عملة."
 
@@ -275,11 +275,11 @@ END", cn)
             If changeCurrency <> EgpCode AndAlso f.Item1.CurrencyCode = changeCurrency Then
                 ' Change in a foreign currency comes out of that currency's own tendered amount
                 ' before the split.
-                adjustedForeign = CDec(adjustedForeign - p.ChangeAmount)
+                adjustedForeign = adjustedForeign - p.ChangeAmount
             End If
             eps.Add(Tuple.Create(f.Item1, adjustedForeign))
         Next
-        Dim epsEgpTotal = CDec(eps.Sum(Function(t) t.Item2 * t.Item1.Rate))
+        Dim epsEgpTotal = eps.Sum(Function(t) t.Item2 * t.Item1.Rate)
         ' Guards the weight division below.
         If epsEgpTotal <= 0D Then Return "مفيش عملة أجنبية فاضلة بعد الباقي."
 
@@ -288,7 +288,7 @@ END", cn)
         For i = 0 To eps.Count - 1
             Dim ep = eps(i)
             Dim last = (i = eps.Count - 1)
-            Dim weight = CDec(ep.Item2 * ep.Item1.Rate / epsEgpTotal)
+            Dim weight = ep.Item2 * ep.Item1.Rate / epsEgpTotal
             ' The last part takes whatever is left, so the parts sum exactly to egpLeft and to the
             ' exchange total. Example: currencies worth 500 and 550 EGP sharing 1000 get 476.19,
             ' then 523.81.

@@ -491,7 +491,7 @@ IF COL_LENGTH('dbo.Salesman','EmployeeID') IS NULL ALTER TABLE dbo.Salesman ADD 
     ''' column.
     ''' </summary>
     Private Sub AddEmployeeCommissionParameters(cmd As SqlCommand, employee As EmployeeInfo)
-        cmd.Parameters.AddWithValue("@CommissionPer", If(employee.SellerFixedCommission.HasValue, CType(0D, Decimal), Math.Round(employee.SellerCommissionPer, 4)))
+        cmd.Parameters.AddWithValue("@CommissionPer", If(employee.SellerFixedCommission.HasValue, 0D, Math.Round(employee.SellerCommissionPer, 4)))
         Dim pFixed As SqlParameter = cmd.Parameters.Add("@FixedCommission", SqlDbType.Decimal)
         pFixed.Precision = 18
         pFixed.Scale = 4

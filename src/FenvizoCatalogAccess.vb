@@ -195,7 +195,7 @@ Public Class FenvizoCatalogAccess
     Private Shared Function ErrorMessage(body As String, fallback As String) As String
         Try
             Dim e = JObject.Parse(body)
-            Dim m = CType(e, JToken).SelectToken("error.message")
+            Dim m = e.SelectToken("error.message")
             If m IsNot Nothing Then Return m.ToString()
         Catch
         End Try
