@@ -278,11 +278,11 @@ Public NotInheritable Class AumetMatchEngine
     Public Shared Function NameQueries(ByVal name As String, Optional ByVal maxLen As Integer = 80) As List(Of String)
         Dim v = Regex.Replace(If(name, ""), "[()\[\]{}""'،,;]+", " ").Trim()
         Dim toks = Regex.Split(v, "\s+").Where(Function(t) t <> "").ToArray()
-        Dim larr As New List(Of String)()
+        Dim queries As New List(Of String)()
         Dim push As Action(Of String) = Sub(q)
                                             q = q.Trim()
                                             If q.Length > maxLen Then q = q.Substring(0, maxLen)
-                                            If q.Length >= 3 AndAlso Not larr.Contains(q) Then larr.Add(q)
+                                            If q.Length >= 3 AndAlso Not queries.Contains(q) Then queries.Add(q)
                                         End Sub
         push.Invoke(String.Join(" ", toks))
         ' Prefixes of 3, 2 and 1 words are added only when shorter than the full name. "Panadol
@@ -292,7 +292,7 @@ Public NotInheritable Class AumetMatchEngine
         Next
         ' A one-word query is kept only if it has a run of 4 letters, so "500" or "tab" alone is
         ' dropped.
-        Return larr.Where(Function(q) q.Contains(" ") OrElse Regex.IsMatch(q, "\p{L}{4,}")).ToList()
+        Return queries.Where(Function(q) q.Contains(" ") OrElse Regex.IsMatch(q, "\p{L}{4,}")).ToList()
     End Function
 
     Public Shared Function ItemKey(ByVal name As String, ByVal barcode As String) As String

@@ -21,11 +21,11 @@ Public Module LammaOrderSync
 
     Public Function ToLocalPhone(phone As String) As String
         If phone Is Nothing Then phone = ""
-        Dim diyt As String = New String(phone.Where(Function(c) Char.IsDigit(c)).ToArray())
+        Dim digits As String = New String(phone.Where(Function(c) Char.IsDigit(c)).ToArray())
         ' A 12-digit number starting with 20 loses that prefix and gains a leading zero, e.g. "+20
         ' 100 123 4567" → "201001234567" → "01001234567".
-        If diyt.StartsWith("20") AndAlso diyt.Length = 12 Then Return "0" & diyt.Substring(2)
-        Return diyt
+        If digits.StartsWith("20") AndAlso digits.Length = 12 Then Return "0" & digits.Substring(2)
+        Return digits
     End Function
 
     Public Class PulledOrder

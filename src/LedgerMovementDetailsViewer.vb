@@ -110,12 +110,12 @@ Public Module LedgerMovementDetailsViewer
 
         Select Case movementType
             Case "فاتورة مشتريات"
-                Dim supF As String =
+                Dim supplierFilter As String =
                     " AND st.SupplierID IN (SELECT ID FROM dbo.Supplier WHERE LTRIM(RTRIM(SupplierID))=@Party)"
                 ' Net is GrandTotal minus PreviousDue, and the remainder never goes below zero.
                 ' Example: GrandTotal 1500 and PreviousDue 500 give net 1000. Paying 700 leaves
                 ' 300; paying 1200 shows 0.
-                Dim srcQ As String =
+                Dim invoiceSql As String =
                     "SELECT TOP 1 st.ST_ID AS [__key], st.[Date] AS [تاريخ الفاتورة], st.PurchaseType AS [نوع الفاتورة], st.StoreName AS [المخزن]," & vbCrLf &
                     "       st.SubTotal AS [الإجمالي قبل الخصم], st.Discount AS [الخصم], st.VATAmt AS [الضريبة], st.FreightCharges AS [مصاريف شحن], st.OtherCharges AS [مصاريف أخرى]," & vbCrLf &
                     "       (ISNULL(st.GrandTotal,0)-ISNULL(st.PreviousDue,0)) AS [صافي الفاتورة], st.TotalPayment AS [المدفوع]," & vbCrLf &
@@ -126,8 +126,8 @@ Public Module LedgerMovementDetailsViewer
                 ' The first query is limited to the selected supplier. If nothing matches, the
                 ' same invoice number is looked up for any supplier, so a mismatched code still
                 ' finds an invoice. In both queries the highest ST_ID wins.
-                Dim key As Object = ReadHeader(cn, srcQ & supF & " ORDER BY st.ST_ID DESC", ledgerNo, partyCode, fields)
-                If key Is Nothing Then key = ReadHeader(cn, srcQ & " ORDER BY st.ST_ID DESC", ledgerNo, partyCode, fields)
+                Dim key As Object = ReadHeader(cn, invoiceSql & supplierFilter & " ORDER BY st.ST_ID DESC", ledgerNo, partyCode, fields)
+                If key Is Nothing Then key = ReadHeader(cn, invoiceSql & " ORDER BY st.ST_ID DESC", ledgerNo, partyCode, fields)
                 ' In a single-line If, both statements after Then run only when key is Nothing.
                 If key Is Nothing Then note = "لم يتم العثور على فاتورة الشراء." : Return Nothing
                 ' These columns are optional in the schema, so they are only selected when they
