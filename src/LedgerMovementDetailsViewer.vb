@@ -568,12 +568,12 @@ Public Module LedgerMovementDetailsViewer
             dlg.Controls.Add(lblTitle)
             dlg.Controls.Add(pnlFooter)
             ' Focus can only be set once the form is visible, hence the Shown handler.
-            itemsFocus(dlg, btnClose)
+            FocusCloseButtonWhenShown(dlg, btnClose)
             dlg.ShowDialog(owner)
         End Using
     End Sub
 
-    Private Sub itemsFocus(dlg As Form, closeButton As Button)
+    Private Sub FocusCloseButtonWhenShown(dlg As Form, closeButton As Button)
         AddHandler dlg.Shown, Sub() closeButton.Focus()
     End Sub
 
