@@ -121,7 +121,7 @@ Public Module LedgerMovementDetailsViewer
                     "       (ISNULL(st.GrandTotal,0)-ISNULL(st.PreviousDue,0)) AS [صافي الفاتورة], st.TotalPayment AS [المدفوع]," & vbCrLf &
                     "       CASE WHEN (ISNULL(st.GrandTotal,0)-ISNULL(st.PreviousDue,0))-ISNULL(st.TotalPayment,0) > 0 THEN (ISNULL(st.GrandTotal,0)-ISNULL(st.PreviousDue,0))-ISNULL(st.TotalPayment,0) ELSE 0 END AS [المتبقي من الفاتورة]," & vbCrLf &
                     "       st.PreviousDue AS [رصيد المورد قبل الفاتورة], st.PaymentDue AS [رصيد المورد بعد الفاتورة], st.FinanceAccountName AS [دُفعت من]," & vbCrLf &
-                    "       " & Emp(cn, "Stock", "st", "st.EmployeeSerial") & " AS [أنشأها الموظف], st.CashUserName AS [مستخدم الدفع], st.DeviceName AS [الجهاز (PC)], st.ItemsCount AS [عدد الأصناف], st.Remarks AS [ملاحظات]" & vbCrLf &
+                    "       " & EmployeeDisplaySql(cn, "Stock", "st", "st.EmployeeSerial") & " AS [أنشأها الموظف], st.CashUserName AS [مستخدم الدفع], st.DeviceName AS [الجهاز (PC)], st.ItemsCount AS [عدد الأصناف], st.Remarks AS [ملاحظات]" & vbCrLf &
                     "FROM dbo.Stock st WHERE LTRIM(RTRIM(ISNULL(st.InvoiceNo,'')))=@No AND ISNULL(st.IsDeleted,0)=0"
                 ' The first query is limited to the selected supplier. If nothing matches, the
                 ' same invoice number is looked up for any supplier, so a mismatched code still
@@ -142,7 +142,7 @@ Public Module LedgerMovementDetailsViewer
             Case "مردودات مشتريات"
                 Dim key As Object = ReadHeader(cn,
                     "SELECT TOP 1 pr.PR_ID AS [__key], pr.[Date] AS [تاريخ المرتجع], st.InvoiceNo AS [فاتورة الشراء الأصلية], pr.Total AS [الإجمالي], pr.Discount AS [الخصم]," & vbCrLf &
-                    "       pr.GrandTotal AS [صافي المرتجع], pr.PaymentMode AS [طريقة الاسترداد], pr.FinanceAccountName AS [الحساب], " & Emp(cn, "PurchaseReturn", "pr", "pr.EmployeeSerial") & " AS [الموظف], pr.DeviceName AS [الجهاز (PC)]" & vbCrLf &
+                    "       pr.GrandTotal AS [صافي المرتجع], pr.PaymentMode AS [طريقة الاسترداد], pr.FinanceAccountName AS [الحساب], " & EmployeeDisplaySql(cn, "PurchaseReturn", "pr", "pr.EmployeeSerial") & " AS [الموظف], pr.DeviceName AS [الجهاز (PC)]" & vbCrLf &
                     "FROM dbo.PurchaseReturn pr LEFT JOIN dbo.Stock st ON st.ST_ID=pr.PurchaseID" & vbCrLf &
                     "WHERE LTRIM(RTRIM(ISNULL(pr.PRNo,'')))=@No ORDER BY pr.PR_ID DESC", ledgerNo, partyCode, fields)
                 If key Is Nothing Then note = "لم يتم العثور على المرتجع." : Return Nothing
@@ -152,7 +152,7 @@ Public Module LedgerMovementDetailsViewer
 
             Case "سند دفع"
                 Dim key As Object = ReadHeader(cn,
-                    "SELECT TOP 1 pay.T_ID AS [__key], pay.[Date] AS [تاريخ السند], pay.PaymentMode AS [طريقة الدفع], pay.Amount AS [المبلغ], pay.Remarks AS [ملاحظات], " & Emp(cn, "Payment", "pay", "pay.EmployeeSerial") & " AS [الموظف], pay.DeviceName AS [الجهاز (PC)]" & vbCrLf &
+                    "SELECT TOP 1 pay.T_ID AS [__key], pay.[Date] AS [تاريخ السند], pay.PaymentMode AS [طريقة الدفع], pay.Amount AS [المبلغ], pay.Remarks AS [ملاحظات], " & EmployeeDisplaySql(cn, "Payment", "pay", "pay.EmployeeSerial") & " AS [الموظف], pay.DeviceName AS [الجهاز (PC)]" & vbCrLf &
                     "FROM dbo.Payment pay" & vbCrLf &
                     "WHERE LTRIM(RTRIM(ISNULL(pay.TransactionID,'')))=@No" & vbCrLf &
                     "ORDER BY CASE WHEN pay.SupplierID IN (SELECT ID FROM dbo.Supplier WHERE LTRIM(RTRIM(SupplierID))=@Party) THEN 0 ELSE 1 END, pay.T_ID DESC", ledgerNo, partyCode, fields)
@@ -190,7 +190,7 @@ Public Module LedgerMovementDetailsViewer
             Case "مردودات مبيعات", "مرتجع بيع"
                 Dim key As Object = ReadHeader(cn,
                     "SELECT TOP 1 sr.SR_ID AS [__key], sr.[Date] AS [تاريخ المرتجع], ii.InvoiceNo AS [فاتورة البيع الأصلية], sr.GrandTotal AS [صافي المرتجع]," & vbCrLf &
-                    "       sr.PaymentMode AS [طريقة الاسترداد], sr.FinanceAccountName AS [الحساب], ps.CashPointName AS [نقطة البيع (الدرج)], " & Emp(cn, "SalesReturn", "sr", "sr.EmployeeSerial") & " AS [الموظف], sr.DeviceName AS [الجهاز (PC)]" & vbCrLf &
+                    "       sr.PaymentMode AS [طريقة الاسترداد], sr.FinanceAccountName AS [الحساب], ps.CashPointName AS [نقطة البيع (الدرج)], " & EmployeeDisplaySql(cn, "SalesReturn", "sr", "sr.EmployeeSerial") & " AS [الموظف], sr.DeviceName AS [الجهاز (PC)]" & vbCrLf &
                     "FROM dbo.SalesReturn sr LEFT JOIN dbo.InvoiceInfo ii ON ii.Inv_ID=sr.SalesID LEFT JOIN dbo.PosShift ps ON ps.ShiftID=sr.ShiftID" & vbCrLf &
                     "WHERE LTRIM(RTRIM(ISNULL(sr.SRNo,'')))=@No ORDER BY sr.SR_ID DESC", ledgerNo, "", fields)
                 If key Is Nothing Then note = "لم يتم العثور على المرتجع." : Return Nothing
@@ -216,7 +216,7 @@ Public Module LedgerMovementDetailsViewer
         If Not Integer.TryParse(ledgerNo.Substring(3), mId) Then Exit Sub
         Using cmd As New SqlCommand(
             "SELECT TOP 1 MovementDate AS [تاريخ الحركة], OperationName AS [العملية], FromEntityName AS [من], ToEntityName AS [إلى]," & vbCrLf &
-            "       Reason AS [السبب], Amount AS [المبلغ], Notes AS [ملاحظات], " & Emp(cn, "FinanceMovement", "", "EmployeeSerial") & " AS [الموظف], DeviceName AS [الجهاز (PC)]" & vbCrLf &
+            "       Reason AS [السبب], Amount AS [المبلغ], Notes AS [ملاحظات], " & EmployeeDisplaySql(cn, "FinanceMovement", "", "EmployeeSerial") & " AS [الموظف], DeviceName AS [الجهاز (PC)]" & vbCrLf &
             "FROM dbo.FinanceMovement WHERE MovementID=@ID", cn)
             cmd.Parameters.AddWithValue("@ID", mId)
             Using dr As SqlDataReader = cmd.ExecuteReader()
@@ -325,7 +325,7 @@ Public Module LedgerMovementDetailsViewer
     ''' Returns SQL text that is spliced into the select list, not a value. fallback is the column
     ''' expression handed to the helper.
     ''' </summary>
-    Private Function Emp(cn As SqlConnection, tableName As String, tableAlias As String, fallback As String) As String
+    Private Function EmployeeDisplaySql(cn As SqlConnection, tableName As String, tableAlias As String, fallback As String) As String
         Return AccountingJournalHelper.DisplayEmployeeSql(cn, Nothing, tableName, tableAlias, "ByEmployeeID", fallback)
     End Function
 
@@ -372,7 +372,7 @@ Public Module LedgerMovementDetailsViewer
             "ii.FinalizedByEmployeeSerial", "NULL")
         Dim createEmpExpr As String = If(HasColumn(cn, "InvoiceInfo", "EmployeeSerial"),
             "ii.EmployeeSerial", "NULL")
-        createEmpExpr = Emp(cn, "InvoiceInfo", "ii", createEmpExpr)
+        createEmpExpr = EmployeeDisplaySql(cn, "InvoiceInfo", "ii", createEmpExpr)
         finalizeEmpExpr = AccountingJournalHelper.DisplayEmployeeSql(cn, Nothing, "InvoiceInfo", "ii", "FinalizedByEmployeeID", finalizeEmpExpr)
         Dim deviceExpr As String = If(HasColumn(cn, "InvoiceInfo", "DeviceName"),
             "ii.DeviceName", "NULL")
