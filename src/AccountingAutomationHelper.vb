@@ -208,7 +208,7 @@ Public Module AccountingAutomationHelper
         Return t
     End Function
 
-    Friend Function AutoNumber(ByVal r As DataRow, ByVal name As String) As Decimal
+    Friend Function RequiredNumber(ByVal r As DataRow, ByVal name As String) As Decimal
         ' A missing column or a NULL throws instead of counting as zero.
         If Not r.Table.Columns.Contains(name) OrElse IsDBNull(r(name)) Then Throw New ApplicationException("قيمة غير محددة: " & name)
         Return Convert.ToDecimal(r(name))

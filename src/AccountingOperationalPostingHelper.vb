@@ -116,7 +116,7 @@ Public Module AccountingOperationalPostingHelper
     End Function
 
     Private Sub BuildBranchStock(cmd As SqlClient.SqlCommand, r As DataRow, lines As List(Of AccountingJournalLine))
-        Dim amount = AccountingAutomationHelper.AutoNumber(r, "Amount")
+        Dim amount = AccountingAutomationHelper.RequiredNumber(r, "Amount")
         If amount <= 0 Then Throw New ApplicationException("قيمة تحويل بضاعة غير موجبة.")
         Dim transfer = Convert.ToString(r("TransferNo"))
         ' Both accounts are prepared for every event kind, even when only one is used.
@@ -413,17 +413,17 @@ Public Module AccountingOperationalPostingHelper
                         Case "MOVEMENT" : BuildMovement(cmd, r, lines, snapshots)
                         Case "SHIFT"
                             If CInt(r("Status")) = 1 Then
-                                If AccountingAutomationHelper.AutoNumber(r, "TransferAmount") > 0 Then
+                                If AccountingAutomationHelper.RequiredNumber(r, "TransferAmount") > 0 Then
                                     AccountingAutomationHelper.AutoLine(lines,
                                         AccountingAutomationHelper.AutoFinance(cmd, CInt(r("DestinationAccountID"))),
-                                        AccountingAutomationHelper.AutoNumber(r, "TransferAmount"), "استلام تسليم الوردية")
+                                        AccountingAutomationHelper.RequiredNumber(r, "TransferAmount"), "استلام تسليم الوردية")
                                     AccountingAutomationHelper.AutoLine(lines,
                                         AccountingAutomationHelper.AutoFinance(cmd, CInt(r("CashPointID"))),
-                                        -AccountingAutomationHelper.AutoNumber(r, "TransferAmount"),
+                                        -AccountingAutomationHelper.RequiredNumber(r, "TransferAmount"),
                                         "تسليم الوردية")
                                 End If
                                 Dim shiftDifference = ShiftDifferenceToPost(cmd, id,
-                                    AccountingAutomationHelper.AutoNumber(r, "DifferenceAmount"))
+                                    AccountingAutomationHelper.RequiredNumber(r, "DifferenceAmount"))
                                 ' A shortage is negative. For example −20 credits the cash point
                                 ' 20 and debits the holding account 20.
                                 If shiftDifference <> 0 Then
@@ -482,20 +482,20 @@ Public Module AccountingOperationalPostingHelper
         Dim items = AccountingAutomationHelper.AutoRead(cmd, "SELECT * FROM dbo.Stock_Product WHERE StockID=@id")
         snapshots.Add(items)
         If items.Rows.Count = 0 Then Throw New ApplicationException("شراء بلا أصناف.")
-        Dim gross As Decimal = 0, tax = AccountingAutomationHelper.AutoNumber(h, "VATAmt")
+        Dim gross As Decimal = 0, tax = AccountingAutomationHelper.RequiredNumber(h, "VATAmt")
         For Each p As DataRow In items.Rows
-            If AccountingAutomationHelper.AutoNumber(p, "BaseQty") <= 0 OrElse AccountingAutomationHelper.AutoNumber(p, "UnitQty") <= 0 OrElse AccountingAutomationHelper.AutoNumber(p, "TotalAmount") < 0 Then Throw New ApplicationException("كمية أو قيمة شراء غير صالحة.")
-            gross += AccountingAutomationHelper.AutoNumber(p, "TotalAmount")
-            tax += AccountingAutomationHelper.AutoNumber(p, "VATAmount")
+            If AccountingAutomationHelper.RequiredNumber(p, "BaseQty") <= 0 OrElse AccountingAutomationHelper.RequiredNumber(p, "UnitQty") <= 0 OrElse AccountingAutomationHelper.RequiredNumber(p, "TotalAmount") < 0 Then Throw New ApplicationException("كمية أو قيمة شراء غير صالحة.")
+            gross += AccountingAutomationHelper.RequiredNumber(p, "TotalAmount")
+            tax += AccountingAutomationHelper.RequiredNumber(p, "VATAmount")
         Next
-        Dim net = AccountingAutomationHelper.AutoNumber(h, "GrandTotal") - AccountingAutomationHelper.AutoNumber(h, "PreviousDue")
-        Dim lineTotal = gross - AccountingAutomationHelper.AutoNumber(h, "Discount") + AccountingAutomationHelper.AutoNumber(h, "FreightCharges") + AccountingAutomationHelper.AutoNumber(h, "OtherCharges") + AccountingAutomationHelper.AutoNumber(h, "VATAmt") + AccountingAutomationHelper.AutoNumber(h, "RoundOff")
+        Dim net = AccountingAutomationHelper.RequiredNumber(h, "GrandTotal") - AccountingAutomationHelper.RequiredNumber(h, "PreviousDue")
+        Dim lineTotal = gross - AccountingAutomationHelper.RequiredNumber(h, "Discount") + AccountingAutomationHelper.RequiredNumber(h, "FreightCharges") + AccountingAutomationHelper.RequiredNumber(h, "OtherCharges") + AccountingAutomationHelper.RequiredNumber(h, "VATAmt") + AccountingAutomationHelper.RequiredNumber(h, "RoundOff")
         ' Net is GrandTotal minus PreviousDue and must match the detail within 0.01. For example
         ' gross 1000, discount 50, freight 20 and VAT 30 give 1000, so GrandTotal 1300 with
         ' PreviousDue 300 passes.
         If Math.Abs(net - Decimal.Round(lineTotal, 2, MidpointRounding.AwayFromZero)) > 0.01D Then Throw New ApplicationException("صافي شراء لا يطابق التفاصيل والخصم والشحن والضريبة؛ راجع الفاتورة.")
         If net <= 0 Then Throw New ApplicationException("قيمة شراء غير موجبة؛ راجع البونص وتقييم المخزون.")
-        Dim input = PurchaseRecoverable(cmd, CInt(h("ST_ID")), tax, snapshots), paid = AccountingAutomationHelper.AutoNumber(h, "TotalPayment")
+        Dim input = PurchaseRecoverable(cmd, CInt(h("ST_ID")), tax, snapshots), paid = AccountingAutomationHelper.RequiredNumber(h, "TotalPayment")
         If paid < 0 Then Throw New ApplicationException("دفعة شراء سالبة.")
         ' With net 1000, recoverable 100 and paid 400: inventory +900, input tax +100, finance
         ' −400, supplier −600, summing to zero.
@@ -543,30 +543,30 @@ Public Module AccountingOperationalPostingHelper
         ' Return movements are negative, hence direction −1.
         MatchStock(returnItems, "BaseReturnQty", returnMoves, -1)
         Dim invCredit As Decimal = 0, originalGross As Decimal = 0
-        Dim originalTax = AccountingAutomationHelper.AutoNumber(purchase.Rows(0), "VATAmt")
+        Dim originalTax = AccountingAutomationHelper.RequiredNumber(purchase.Rows(0), "VATAmt")
         For Each row As DataRow In purchaseItems.Rows
-            originalGross += AccountingAutomationHelper.AutoNumber(row, "TotalAmount")
-            originalTax += AccountingAutomationHelper.AutoNumber(row, "VATAmount")
+            originalGross += AccountingAutomationHelper.RequiredNumber(row, "TotalAmount")
+            originalTax += AccountingAutomationHelper.RequiredNumber(row, "VATAmount")
         Next
         Dim recoverable = PurchaseRecoverable(cmd, CInt(h("PurchaseID")), originalTax, snapshots)
-        Dim originalDue = AccountingAutomationHelper.AutoNumber(purchase.Rows(0), "GrandTotal") -
-            AccountingAutomationHelper.AutoNumber(purchase.Rows(0), "PreviousDue")
+        Dim originalDue = AccountingAutomationHelper.RequiredNumber(purchase.Rows(0), "GrandTotal") -
+            AccountingAutomationHelper.RequiredNumber(purchase.Rows(0), "PreviousDue")
         If originalGross <= 0 OrElse originalDue <= 0 Then Throw New ApplicationException("لا يمكن توزيع تكلفة أصل الشراء.")
         Dim returnedCost As Decimal = 0
         For Each r As DataRow In returnItems.Rows
             Dim totalQty As Decimal = 0, totalValue As Decimal = 0
             For Each p As DataRow In purchaseItems.Rows
                 If CInt(p("ProductID")) = CInt(r("ProductID")) AndAlso Equals(p("ExpiryDate"), r("ExpiryDate")) Then
-                    totalQty += AccountingAutomationHelper.AutoNumber(p, "BaseQty")
-                    totalValue += AccountingAutomationHelper.AutoNumber(p, "TotalAmount")
+                    totalQty += AccountingAutomationHelper.RequiredNumber(p, "BaseQty")
+                    totalValue += AccountingAutomationHelper.RequiredNumber(p, "TotalAmount")
                 End If
             Next
-            If totalQty <= 0 OrElse AccountingAutomationHelper.AutoNumber(r, "BaseReturnQty") <= 0 OrElse
-                AccountingAutomationHelper.AutoNumber(r, "BaseReturnQty") > totalQty Then Throw New ApplicationException("كمية المرتجع لا تطابق أصل الشراء.")
+            If totalQty <= 0 OrElse AccountingAutomationHelper.RequiredNumber(r, "BaseReturnQty") <= 0 OrElse
+                AccountingAutomationHelper.RequiredNumber(r, "BaseReturnQty") > totalQty Then Throw New ApplicationException("كمية المرتجع لا تطابق أصل الشراء.")
             ' Share of the original gross carried by this returned quantity, matched on product
             ' and expiry. For example a line worth 600 of a 1000 gross, with 10 of its 30 units
             ' returned, gives 0.6 × 10 / 30 = 0.2.
-            returnedCost += totalValue / originalGross * AccountingAutomationHelper.AutoNumber(r, "BaseReturnQty") / totalQty
+            returnedCost += totalValue / originalGross * AccountingAutomationHelper.RequiredNumber(r, "BaseReturnQty") / totalQty
         Next
         ' No PR_ID filter, so the current return counts too. Cumulative returned quantity per
         ' product and expiry may never exceed what was bought.
@@ -578,7 +578,7 @@ Public Module AccountingOperationalPostingHelper
             Dim originalQty As Decimal = 0
             For Each p As DataRow In purchaseItems.Rows
                 If CInt(p("ProductID")) = CInt(r("ProductID")) AndAlso
-                    Equals(p("ExpiryDate"), r("ExpiryDate")) Then originalQty += AccountingAutomationHelper.AutoNumber(p, "BaseQty")
+                    Equals(p("ExpiryDate"), r("ExpiryDate")) Then originalQty += AccountingAutomationHelper.RequiredNumber(p, "BaseQty")
             Next
             If CDec(r("Qty")) > originalQty Then Throw New ApplicationException(
                 "إجمالي المرتجعات يتجاوز كمية الشراء.")
@@ -595,12 +595,12 @@ Public Module AccountingOperationalPostingHelper
             For Each original As DataRow In purchaseItems.Rows
                 If CInt(original("ProductID")) = CInt(prior("ProductID")) AndAlso _
                     Equals(original("ExpiryDate"), prior("ExpiryDate")) Then
-                    originalQty += AccountingAutomationHelper.AutoNumber(original, "BaseQty")
-                    originalValue += AccountingAutomationHelper.AutoNumber(original, "TotalAmount")
+                    originalQty += AccountingAutomationHelper.RequiredNumber(original, "BaseQty")
+                    originalValue += AccountingAutomationHelper.RequiredNumber(original, "TotalAmount")
                 End If
             Next
             If originalQty <= 0 Then Throw New ApplicationException("مرتجع سابق لا يطابق أصل الشراء.")
-            returnedInput += originalValue / originalGross * AccountingAutomationHelper.AutoNumber(prior, "BaseReturnQty") / originalQty
+            returnedInput += originalValue / originalGross * AccountingAutomationHelper.RequiredNumber(prior, "BaseReturnQty") / originalQty
         Next
         ' Credit is the difference of rounded cumulative shares, so successive returns add up
         ' exactly to the base. With base 1000 and three returns of a third each: 333.33, then
@@ -611,7 +611,7 @@ Public Module AccountingOperationalPostingHelper
         Dim taxCredit = Decimal.Round(recoverable * (returnedInput + returnedCost), 2,
             MidpointRounding.AwayFromZero) - Decimal.Round(recoverable * returnedInput, 2,
             MidpointRounding.AwayFromZero)
-        Dim net = AccountingAutomationHelper.AutoNumber(h, "GrandTotal")
+        Dim net = AccountingAutomationHelper.RequiredNumber(h, "GrandTotal")
         If net <= 0 Then Throw New ApplicationException("صافي مرتجع الشراء غير موجب.")
         Dim mode = Convert.ToString(h("PaymentMode")).Trim, counter As Integer
         ' Credit-mode returns settle against the original purchase's supplier; otherwise a finance
@@ -671,12 +671,12 @@ Public Module AccountingOperationalPostingHelper
         For Each r As DataRow In items.Rows
             Dim product = CInt(r("ProductID"))
             If Not expected.ContainsKey(product) Then expected.Add(product, 0)
-            expected(product) += AccountingAutomationHelper.AutoNumber(r, field) * direction
+            expected(product) += AccountingAutomationHelper.RequiredNumber(r, field) * direction
         Next
         For Each r As DataRow In moves.Rows
             Dim product = CInt(r("ProductID"))
             If Not actual.ContainsKey(product) Then actual.Add(product, 0)
-            actual(product) += AccountingAutomationHelper.AutoNumber(r, "SignedQty")
+            actual(product) += AccountingAutomationHelper.RequiredNumber(r, "SignedQty")
         Next
         If expected.Count <> actual.Count Then Throw New ApplicationException("أصناف المخزون لا تطابق المستند.")
         For Each p In expected
@@ -696,7 +696,7 @@ Public Module AccountingOperationalPostingHelper
         ' through to an expense.
         If Convert.ToString(r("Reason")).StartsWith("فاتورة مشتريات رقم ", StringComparison.Ordinal) Then _
             Throw New ApplicationException("دفعة شراء لم يكتمل ربطها بفاتورتها؛ لن تقيد كمصروف.")
-        Dim amount = AccountingAutomationHelper.AutoNumber(r, "Amount")
+        Dim amount = AccountingAutomationHelper.RequiredNumber(r, "Amount")
         ' Positive with at most two decimals; 10.005 is rejected rather than rounded.
         If amount <= 0 OrElse Decimal.Round(amount, 2) <> amount Then _
             Throw New ApplicationException("مبلغ الحركة يجب أن يكون موجبًا بمنزلتين.")
@@ -752,7 +752,7 @@ Public Module AccountingOperationalPostingHelper
         lines As List(Of AccountingJournalLine), snapshots As List(Of DataTable))
         ' A discount note moves no cash: the discount is debited against the customer's balance.
         If kind = "DISCOUNTNOTE" Then
-            Dim discountAmount = AccountingAutomationHelper.AutoNumber(r, "Amount")
+            Dim discountAmount = AccountingAutomationHelper.RequiredNumber(r, "Amount")
             If discountAmount <= 0 Then Throw New ApplicationException("قيمة إشعار الخصم غير موجبة.")
             ' الخصم المسموح لا يحدث حركة صندوق، فيُقيد مصروقا مقابل تخفيض المديونية.
             AccountingAutomationHelper.AutoLine(lines, AccountingAutomationHelper.AutoRole(cmd, "DISCOUNT"),
@@ -775,7 +775,7 @@ Public Module AccountingOperationalPostingHelper
         snapshots.Add(shift)
         If shift.Rows.Count <> 1 Then Throw New ApplicationException("وردية السند غير موجودة.")
         Dim cash = AccountingAutomationHelper.AutoFinance(cmd, CInt(shift.Rows(0)(0)))
-        Dim amount = AccountingAutomationHelper.AutoNumber(r, If(kind = "VOUCHER", "GrandTotal", "Amount"))
+        Dim amount = AccountingAutomationHelper.RequiredNumber(r, If(kind = "VOUCHER", "GrandTotal", "Amount"))
         If amount <= 0 Then Throw New ApplicationException("مبلغ سند غير موجب.")
         ' Only receipts debit cash; payments and vouchers credit it.
         Dim direction = If(kind = "RECEIPT", 1D, -1D)
@@ -788,7 +788,7 @@ Public Module AccountingOperationalPostingHelper
 
     Private Sub BuildStockValue(cmd As SqlClient.SqlCommand, r As DataRow,
         lines As List(Of AccountingJournalLine), snapshots As List(Of DataTable))
-        If AccountingAutomationHelper.AutoNumber(r, "SignedQty") = 0 Then Return
+        If AccountingAutomationHelper.RequiredNumber(r, "SignedQty") = 0 Then Return
         ' Types 5 and 6 up to LastMovementID and dated within the StartDate day belong to the
         ' counted opening. The one-day DATEADD includes movements timed later that day.
         cmd.CommandText = "IF OBJECT_ID('dbo.AccountingCountOpening','U') IS NULL SELECT 0 ELSE SELECT COUNT(*) " &
@@ -814,7 +814,7 @@ Public Module AccountingOperationalPostingHelper
         If values.Rows.Count <> 1 Then Throw New ApplicationException(
             "حركة مخزون بلا تقييم محفوظ وقت التنفيذ؛ يلزم مراجعة تكلفة التسوية.")
         Dim value = CDec(values.Rows(0)("SignedValue"))
-        If value = 0 OrElse Math.Sign(value) <> Math.Sign(AccountingAutomationHelper.AutoNumber(r, "SignedQty")) Then _
+        If value = 0 OrElse Math.Sign(value) <> Math.Sign(AccountingAutomationHelper.RequiredNumber(r, "SignedQty")) Then _
             Throw New ApplicationException("تقييم المخزون لا يطابق اتجاه الكمية.")
         AccountingAutomationHelper.AutoLine(lines, AccountingAutomationHelper.AutoRole(cmd, "INVENTORY"), value, "تقييم حركة المخزون")
         ' Type 6 goes to CAPITAL; otherwise a negative value is a loss and a positive one a gain.

@@ -63,7 +63,7 @@ Public Module AccountingSaleCycleHelper
                 If Not nonePosted Then
                     ' State 2 and a missing invoice are handled alike: existing postings are
                     ' reversed and nothing is reposted. Any state other than 1 or 2 throws.
-                    Dim ws = AccountingAutomationHelper.AutoNumber(invoice.Rows(0), "WorkflowState") : nonePosted = ws = 2 : If ws <> 1 AndAlso Not nonePosted Then Throw New ApplicationException("البيع غير مكتمل؛ لن تعكس قيوده أثناء التحرير أو التعليق.")
+                    Dim ws = AccountingAutomationHelper.RequiredNumber(invoice.Rows(0), "WorkflowState") : nonePosted = ws = 2 : If ws <> 1 AndAlso Not nonePosted Then Throw New ApplicationException("البيع غير مكتمل؛ لن تعكس قيوده أثناء التحرير أو التعليق.")
                 End If
                 ' The date is the latest of today, every posting and reversal date, the invoice
                 ' date and every return date. Reversals are therefore never dated before what they

@@ -151,7 +151,7 @@ Public Module CurrencyAccountingHelper
         Dim currency As String = Convert.ToString(r("CurrencyCode"))
         ' EgpAmount is the movement's value in pounds at cost. The gain and loss cases compare it
         ' with the pounds actually received or paid.
-        Dim amount As Decimal = AccountingAutomationHelper.AutoNumber(r, "EgpAmount")
+        Dim amount As Decimal = AccountingAutomationHelper.RequiredNumber(r, "EgpAmount")
         Dim fromAccount As Integer = If(IsDBNull(r("FromAccountID")), 0, CInt(r("FromAccountID")))
         Dim toAccount As Integer = If(IsDBNull(r("ToAccountID")), 0, CInt(r("ToAccountID")))
         ' This is null when the column is absent from the row's table or holds DBNull. RETURN,
