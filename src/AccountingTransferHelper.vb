@@ -172,10 +172,10 @@ Module AccountingTransferHelper
         Dim typeKey = Convert.ToString(row(side & "TypeKey"))
         Dim accountType As Integer
         Select Case typeKey
-            Case "SAFE" : accountType = 0
-            Case "POS_POINT" : accountType = 1
-            Case "BANK" : accountType = 2
-            Case "EWALLET" : accountType = 3
+            Case "SAFE" : accountType = FinanceAccountType.Safe
+            Case "POS_POINT" : accountType = FinanceAccountType.PosPoint
+            Case "BANK" : accountType = FinanceAccountType.Bank
+            Case "EWALLET" : accountType = FinanceAccountType.EWallet
             Case Else : Throw New ApplicationException("هذه الحركة ليست تحويلًا بين حسابين ماليين؛ تحتاج قاعدة ترحيل أخرى.")
         End Select
         If IsDBNull(row(side & "EntityID")) Then Throw New ApplicationException("معرف الحساب المالي ناقص.")

@@ -451,7 +451,7 @@ WHERE AccountType = 4 AND LinkedPosPointID = @P AND CurrencyCode = @C AND ISNULL
                 .PaymentMethodCode = PaymentMethodForeignCurrency,
                 .Amount = ep.EgpValue,
                 .FinanceAccountID = ep.DrawerAccountID,
-                .FinanceAccountType = 4,
+                .FinanceAccountType = FinanceAccountType.CurrencyCash,
                 .FinanceAccountName = ep.DrawerName,
                 .PaymentReference = ep.CurrencyCode & " " & ep.ForeignAmount.ToString("0.##") & " @ " & ep.Rate.ToString("0.####"),
                 .CurrencyCode = ep.CurrencyCode,

@@ -459,11 +459,11 @@ ORDER BY ISNULL(IsProgramUser,0) DESC,
             Integer.TryParse(row("AccountType").ToString(), accountType)
 
             Dim isAllowed As Boolean =
-                (accountType = 1 AndAlso (allowedPosPointIds Is Nothing OrElse allowedPosPointIds.Contains(accountId))) OrElse
-                (accountType = 0 AndAlso (allowedSafeIds Is Nothing OrElse allowedSafeIds.Contains(accountId)))
+                (accountType = FinanceAccountType.PosPoint AndAlso (allowedPosPointIds Is Nothing OrElse allowedPosPointIds.Contains(accountId))) OrElse
+                (accountType = FinanceAccountType.Safe AndAlso (allowedSafeIds Is Nothing OrElse allowedSafeIds.Contains(accountId)))
             ' Rows of any type other than sales point (1) or safe (0) are always kept. An
             ' unparsable AccountType stays -1 and is kept too.
-            If accountType <> 1 AndAlso accountType <> 0 Then
+            If accountType <> FinanceAccountType.PosPoint AndAlso accountType <> FinanceAccountType.Safe Then
                 isAllowed = True
             End If
 

@@ -22,7 +22,7 @@ Partial Public Module EmployeeHelper
             ' Rows whose AccountType is not 1 always pass. A type-1 row passes only when its
             ' AccountID is in the allowed set. An unparsable type stays -1 and passes. An
             ' unparsable ID becomes 0.
-            If accountType <> 1 OrElse allowedPosPointAccountIds.Contains(accountId) Then filtered.ImportRow(row)
+            If accountType <> FinanceAccountType.PosPoint OrElse allowedPosPointAccountIds.Contains(accountId) Then filtered.ImportRow(row)
         Next
         Return filtered
     End Function

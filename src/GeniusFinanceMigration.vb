@@ -50,9 +50,9 @@ Public Module GeniusFinanceMigration
             Dim sourceType As String = System.Convert.ToString(row("fcs_type"), System.Globalization.CultureInfo.InvariantCulture).Trim()
             Dim accountType As Integer
             Select Case sourceType
-                Case "1" : accountType = 1
-                Case "2" : accountType = 0
-                Case "3" : accountType = 2 ' بنك
+                Case "1" : accountType = FinanceAccountType.PosPoint
+                Case "2" : accountType = FinanceAccountType.Safe
+                Case "3" : accountType = FinanceAccountType.Bank ' بنك
                 Case Else
                     Throw New System.InvalidOperationException("نوع حساب غير معروف في F_Cash_Store: " & sourceId)
             End Select
@@ -77,7 +77,7 @@ Public Module GeniusFinanceMigration
             End If
 
             Dim notes As String = "Genius / F_Cash_Store / " & sourceId & " | " & System.Convert.ToString(row("fcs_name_en")).Trim()
-            If accountType = 2 Then
+            If accountType = FinanceAccountType.Bank Then
                 ' A nonzero bank ID with both bank names NULL means the LEFT JOIN found no bank
                 ' row.
                 If Not IsDBNull(row("fcs_bank_id")) AndAlso System.Convert.ToInt32(row("fcs_bank_id")) <> 0 AndAlso IsDBNull(row("bnk_name_ar")) AndAlso IsDBNull(row("bnk_name_en")) Then
