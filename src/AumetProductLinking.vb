@@ -105,7 +105,7 @@ ORDER BY p.ProductName"
         row.AumetName = If(match.ProductName, "")
         ' The match's own price wins; otherwise the catalog public price is used, or none if the
         ' product is not in the index.
-        row.AumetPrice = If(match.ProductPrice, If(catalogProduct Is Nothing, CType(Nothing, Decimal?), CType(catalogProduct.PublicPrice, Decimal?)))
+        row.AumetPrice = If(match.ProductPrice, If(catalogProduct Is Nothing, CType(Nothing, Decimal?), catalogProduct.PublicPrice))
         row.AumetBarcode = If(catalogProduct Is Nothing, "", catalogProduct.Barcode)
         row.Score = match.Score
         row.Alternatives = If(match.Alternatives, New List(Of AumetScoredCandidate)())

@@ -115,7 +115,7 @@ Public NotInheritable Class AumetProductMapStore
                 ' AumetProductID is NOT NULL, so a missing id is stored as an empty string.
                 c.Parameters.AddWithValue("@aid", If(match.ProductId, ""))
                 c.Parameters.AddWithValue("@name", Clip(If(match.ProductName, ""), 250))
-                c.Parameters.AddWithValue("@price", If(match.ProductPrice.HasValue, CObj(match.ProductPrice.Value), CObj(DBNull.Value)))
+                c.Parameters.AddWithValue("@price", If(match.ProductPrice.HasValue, CObj(match.ProductPrice.Value), DBNull.Value))
                 c.Parameters.AddWithValue("@state", match.State)
                 ' The score is rounded to fit DECIMAL(9,4). For example, 0.87654 becomes 0.8765.
                 c.Parameters.AddWithValue("@score", CDec(Math.Round(match.Score, 4)))

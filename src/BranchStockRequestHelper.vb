@@ -758,7 +758,7 @@ VALUES (@G, @L, @P, @Code, @Name, @Q, @Have)", cn, tr)
             Using cmd As New SqlCommand("UPDATE dbo.BranchStockRequestLine SET ApprovedBaseQty=@A WHERE RequestGuid=@G AND LineNumber=@L", cn, tr)
                 ' A missing approved quantity is written as 0, so no line stays NULL after any
                 ' decision.
-                cmd.Parameters.AddWithValue("@A", If(line.ApprovedBaseQty.HasValue, CObj(line.ApprovedBaseQty.Value), CObj(0D)))
+                cmd.Parameters.AddWithValue("@A", If(line.ApprovedBaseQty.HasValue, CObj(line.ApprovedBaseQty.Value), 0D))
                 cmd.Parameters.AddWithValue("@G", requestGuid)
                 cmd.Parameters.AddWithValue("@L", line.LineNumber)
                 cmd.ExecuteNonQuery()
@@ -781,7 +781,7 @@ VALUES (@G, @L, @P, @Code, @Name, @Q, @Have)", cn, tr)
                         .ProductName = If(reader.IsDBNull(3), "", reader.GetString(3)),
                         .RequestedBaseQty = reader.GetDecimal(4),
                         .RequesterBaseQty = reader.GetDecimal(5),
-                        .ApprovedBaseQty = If(reader.IsDBNull(6), CType(Nothing, Decimal?), CType(reader.GetDecimal(6), Decimal?))})
+                        .ApprovedBaseQty = If(reader.IsDBNull(6), CType(Nothing, Decimal?), reader.GetDecimal(6))})
                 End While
             End Using
         End Using

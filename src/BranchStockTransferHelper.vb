@@ -516,7 +516,7 @@ SELECT LocalID FROM dbo.BranchStockTransfer WHERE TransferGuid = @G;", cn, tr)
             If take <= 0D Then Continue For
             allocated.Add(New BranchStockTransferDraftLine() With {
                 .ProductID = productId, .ProductCode = productCode, .ProductName = productName,
-                .ExpiryDate = If(IsDBNull(row("ExpiryDate")), CType(Nothing, Date?), CType(Convert.ToDateTime(row("ExpiryDate")), Date?)),
+                .ExpiryDate = If(IsDBNull(row("ExpiryDate")), CType(Nothing, Date?), Convert.ToDateTime(row("ExpiryDate"))),
                 .BaseQty = take})
             remaining -= take
         Next
@@ -947,9 +947,9 @@ VALUES (@G, @L, @P, @Code, @Name, @Exp, @Q, @UC, @LC, @R)", cn, tr)
                         .LineNo = rdr.GetInt32(0), .ProductID = rdr.GetInt32(1),
                         .ProductCode = If(rdr.IsDBNull(2), "", rdr.GetString(2)),
                         .ProductName = If(rdr.IsDBNull(3), "", rdr.GetString(3)),
-                        .ExpiryDate = If(rdr.IsDBNull(4), CType(Nothing, Date?), CType(rdr.GetDateTime(4), Date?)),
+                        .ExpiryDate = If(rdr.IsDBNull(4), CType(Nothing, Date?), rdr.GetDateTime(4)),
                         .BaseQty = rdr.GetDecimal(5), .BaseUnitCost = rdr.GetDecimal(6), .LineCost = rdr.GetDecimal(7),
-                        .ReceivedBaseQty = If(rdr.IsDBNull(8), CType(Nothing, Decimal?), CType(rdr.GetDecimal(8), Decimal?))})
+                        .ReceivedBaseQty = If(rdr.IsDBNull(8), CType(Nothing, Decimal?), rdr.GetDecimal(8))})
                 End While
             End Using
         End Using
