@@ -4,7 +4,7 @@ Imports Newtonsoft.Json
 ''' <summary>
 ''' Section 19: طلب أصناف من الفرع (Phase 4) — فرع يطلب مخزون من فرع تاني بدل ما يبعت
 ''' رسالة على الواتساب. الطلب بيُرسل لسيرفر الإدارة ويتنقل بين السيرفرات. الفكرة المهمة:
-''' كمية الموافقة بـ FEFO (#13) وحركة التحويل بتاعت الاعتماد واحدة — وده محصول من
+''' كمية الموافقة بـ FEFO وحركة التحويل بتاعت الاعتماد واحدة — وده محصول من
 ''' <see cref="BranchStockTransferHelper.AllocateFefo"/> و<see cref="BranchStockTransferHelper.SendStockTransferCore"/>
 ''' اللي بيستخدم موافقة الطلب كأنها تحويل جاهز.
 '''
