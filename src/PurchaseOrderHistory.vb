@@ -57,11 +57,11 @@ Public Module PurchaseOrderHistory
                 Dim line = rawLine.Trim()
                 ' Matches "*(qty unit)* name", e.g. "*(2 box)* Aspirin" gives quantity 2, unit
                 ' "box", name "Aspirin".
-                Dim moidx = System.Text.RegularExpressions.Regex.Match(line, "^\*\((?<qty>[\d.,]+)\s*(?<unit>.*?)\)\*\s*(?<name>.+)$")
+                Dim match = System.Text.RegularExpressions.Regex.Match(line, "^\*\((?<qty>[\d.,]+)\s*(?<unit>.*?)\)\*\s*(?<name>.+)$")
                 ' The fallback "2 × Aspirin" has no unit group, so the unit stays empty. Lines
                 ' matching neither pattern are dropped.
-                If Not moidx.Success Then moidx = System.Text.RegularExpressions.Regex.Match(line, "^(?<qty>[\d.,]+)\s*×\s*(?<name>.+)$")
-                If moidx.Success Then items.Add(New PurchaseOrderItemSnapshot() With {.name = moidx.Groups("name").Value, .unit = moidx.Groups("unit").Value, .quantity = Decimal.Parse(moidx.Groups("qty").Value)})
+                If Not match.Success Then match = System.Text.RegularExpressions.Regex.Match(line, "^(?<qty>[\d.,]+)\s*×\s*(?<name>.+)$")
+                If match.Success Then items.Add(New PurchaseOrderItemSnapshot() With {.name = match.Groups("name").Value, .unit = match.Groups("unit").Value, .quantity = Decimal.Parse(match.Groups("qty").Value)})
             Next
         End If
         For Each item In items
