@@ -1262,8 +1262,8 @@ Public Class frmCurrentStock
                 frmServiceBilling.txtBarcode.Text = TryCast(row.Tag, String) & ""
                 frmServiceBilling.txtCostPrice.Text = row.Cells("Column3").Value.ToString()
                 frmServiceBilling.txtSellingPrice.Text = row.Cells("Column4").Value.ToString()
-                Dim Ass As Double = Val(row.Cells("Column4").Value) - Val(row.Cells("Column3").Value)
-                frmServiceBilling.txtMargin.Text = (Math.Round(Ass, 2).ToString())
+                Dim margin As Double = Val(row.Cells("Column4").Value) - Val(row.Cells("Column3").Value)
+                frmServiceBilling.txtMargin.Text = (Math.Round(margin, 2).ToString())
                 frmServiceBilling.txtDiscountPer.Text = row.Cells("DiscountHidden").Value.ToString()
                 frmServiceBilling.txtVAT.Text = row.Cells("VATHidden").Value.ToString()
                 lblSet.Text = ""
