@@ -91,7 +91,7 @@ Public Class frmCashMovementReview
                                      If transitGrid.CurrentRow Is Nothing Then Throw New ApplicationException("اختر مبلغًا معلقًا من جدول الوسيط.")
                                      ' DirectCast throws if the bound item is not a DataRowView.
                                      ' The Catch below shows that as a warning.
-                                     Dim source = DirectCast(DirectCast(transitGrid.CurrentRow.DataBoundItem, DataRowView).Row, DataRow)
+                                     Dim source = DirectCast(transitGrid.CurrentRow.DataBoundItem, DataRowView).Row
                                      If MessageBox.Show(If(returned, "رد المبلغ إلى رصيد المصدر؟", "اعتماد وصول المبلغ إلى رصيد الجهة المستلمة؟"), "تأكيد حركة نقدية", MessageBoxButtons.YesNo) <> DialogResult.Yes Then Return
                                      Dim movementId = CashTransitHelper.ResolveCashTransit(cs, Convert.ToString(source("SourceKind")), Convert.ToInt32(source("SourceID")), returned, _currentUserId, transitNote.Text)
                                      ' The transit grid and the movement rows are both reloaded
