@@ -193,11 +193,11 @@ Partial Public Class frmDataMigrationCenter
                     Dim profile As New SourceCompanyProfileRow() With {
                         .CompanyName = TrimToLength(FirstNonEmpty(
                             GetOptionalReaderText(reader, nameArColumn),
-                            GetOptionalReaderText(reader, nameEnColumn)), GeniusNamesInsertBatchSize),
+                            GetOptionalReaderText(reader, nameEnColumn)), 200),
                         .Address = TrimToLength(FirstNonEmpty(
                             GetOptionalReaderText(reader, addressColumn),
                             GetOptionalReaderText(reader, ownerAddressColumn),
-                            GetOptionalReaderText(reader, gmAddressColumn)), GeniusNamesInsertBatchSize),
+                            GetOptionalReaderText(reader, gmAddressColumn)), 200),
                         .ContactNo = TrimToLength(FirstNonEmpty(
                             GetOptionalReaderText(reader, ownerMobileColumn),
                             GetOptionalReaderText(reader, gmMobileColumn),
@@ -359,7 +359,7 @@ END", connection, transaction)
                             FirstNonEmpty(
                                 GetOptionalReaderText(reader, nameColumn),
                                 GetOptionalReaderText(reader, englishNameColumn)),
-                            GeniusNamesInsertBatchSize)
+                            200)
                         ' Keys are compared as trimmed, case-insensitive text. No
                         ' NormalizeLookupKey step is applied, unlike the warehouse load.
                         If lookupName = "" OrElse Not exactKeys.Add(lookupName) Then Continue While
@@ -443,7 +443,7 @@ END", connection, transaction)
             transaction,
             tableName,
             nameColumn,
-            GeniusNamesInsertBatchSize)
+            200)
         If idColumn <> "" AndAlso Not hasIdentityId Then
             ' MAX is read once, inside the same transaction, and then advanced in memory for each
             ' insert. Any other writer to this table during the loop would not be seen by that
@@ -515,7 +515,7 @@ END", connection, transaction)
             groupNames = LoadDistinctSourceTextValues(
                 GetActiveSourceItemsTableName(),
                 "product_scientific_name",
-                GeniusNamesInsertBatchSize)
+                200)
         Else
             groupNames = LoadDistinctSourceLookupNames(
                 SourceScientificGroupsTableName,

@@ -51,7 +51,7 @@ Partial Public Class frmDataMigrationCenter
 
         lblStatusValue.Text = "جاري تجهيز المواد الفعالة"
         AppendLog("المواد الفعالة: جاري تحميل القيم المميزة من itm_effictive...", False)
-        Dim activeIngredientNames = LoadDistinctSourceTextValues(SourceItemsTableName, "itm_effictive", GeniusNamesInsertBatchSize)
+        Dim activeIngredientNames = LoadDistinctSourceTextValues(SourceItemsTableName, "itm_effictive", 200)
         If activeIngredientNames.Count = 0 Then
             AppendLog("المواد الفعالة: لا توجد بيانات صالحة للاستيراد من itm_effictive.", False)
             Return
@@ -143,7 +143,7 @@ Partial Public Class frmDataMigrationCenter
                         ' Arabic is preferred, with English as the fallback. The name is cut
                         ' to 200 characters before de-duplication, so names that differ only
                         ' after 200 characters count as one.
-                        Dim companyName = TrimToLength(FirstNonEmpty(GetOptionalReaderText(reader, arabicColumn), GetOptionalReaderText(reader, englishColumn)), GeniusNamesInsertBatchSize)
+                        Dim companyName = TrimToLength(FirstNonEmpty(GetOptionalReaderText(reader, arabicColumn), GetOptionalReaderText(reader, englishColumn)), 200)
                         If companyName = "" OrElse Not seenKeys.Add(companyName) Then
                             Continue While
                         End If

@@ -12,7 +12,7 @@ Partial Public Class frmDataMigrationCenter
         Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         ' Each name is trimmed to this length before it is deduplicated, so two names that become
         ' equal after trimming are inserted once.
-        Dim maxNameLength As Integer = GetTargetCharacterColumnLength(connection, transaction, tableName, nameColumn, GeniusNamesInsertBatchSize)
+        Dim maxNameLength As Integer = GetTargetCharacterColumnLength(connection, transaction, tableName, nameColumn, 200)
 
         If rows IsNot Nothing AndAlso valueSelector IsNot Nothing Then
             For Each sourceRow In rows
@@ -176,8 +176,8 @@ Partial Public Class frmDataMigrationCenter
             ' Each name falls back to the other language, so a product with only one name still
             ' fills both columns. 200 is the width of Productname and ProductNameAr in the stage
             ' table.
-            Dim productNameAr As String = TrimToLength(If(sourceRow.NameAr <> "", sourceRow.NameAr, sourceRow.NameEn), GeniusNamesInsertBatchSize)
-            Dim productName As String = TrimToLength(If(sourceRow.NameEn <> "", sourceRow.NameEn, sourceRow.NameAr), GeniusNamesInsertBatchSize)
+            Dim productNameAr As String = TrimToLength(If(sourceRow.NameAr <> "", sourceRow.NameAr, sourceRow.NameEn), 200)
+            Dim productName As String = TrimToLength(If(sourceRow.NameEn <> "", sourceRow.NameEn, sourceRow.NameAr), 200)
             Dim costPrice As Decimal = ParseFlexibleDecimal(sourceRow.PharmPriceText, 0D)
             Dim unitInfo As ProductUnitHelper.ProductUnitInfo = BuildUnitInfo(sourceRow)
             Dim sellingPrice As Decimal = ParseFlexibleDecimal(sourceRow.SellPriceText, 0D)

@@ -129,7 +129,7 @@ Partial Public Class frmDataMigrationCenter
             ' gives دائن with the absolute amount. A contact of "0" is stored as empty.
             suppliers.Add(New frmDataMigrationCenter.SourceSupplierMigrationRow() With {
                 .SupplierCode = TrimToLength(code, 50),
-                .SupplierName = TrimToLength(name, GeniusNamesInsertBatchSize),
+                .SupplierName = TrimToLength(name, 200),
                 .ContactNo = TrimToLength(If(contact = "0", "", contact), 50),
                 .Address = RxText(row, "Address"),
                 .Remarks = If(RxText(row, "Status") = "Inactive", "موقوف في RX", ""),

@@ -445,7 +445,7 @@ Partial Public Class frmDataMigrationCenter
                         ' NVARCHAR(MAX).
                         rows.Add(New SourceSupplierMigrationRow() With {
                             .SupplierCode = TrimToLength(supplierCode, 50),
-                            .SupplierName = TrimToLength(supplierName, GeniusNamesInsertBatchSize),
+                            .SupplierName = TrimToLength(supplierName, 200),
                             .ContactNo = TrimToLength(GetOptionalReaderText(reader, mobileColumn), 50),
                             .Address = GetOptionalReaderText(reader, addressColumn),
                             .Remarks = GetOptionalReaderText(reader, notesColumn),
@@ -476,7 +476,7 @@ Partial Public Class frmDataMigrationCenter
             Dim dataRow As DataRow = table.NewRow()
             dataRow("SupplierCodeKey") = NormalizeLookupKey(row.SupplierCode)
             dataRow("SupplierID") = TrimToLength(row.SupplierCode, 50)
-            dataRow("SupplierName") = TrimToLength(row.SupplierName, GeniusNamesInsertBatchSize)
+            dataRow("SupplierName") = TrimToLength(row.SupplierName, 200)
             ' An empty contact becomes NULL rather than an empty string.
             dataRow("ContactNo") = If(row.ContactNo <> "", CType(row.ContactNo, Object), DBNull.Value)
             dataRow("Address") = DbStringOrNull(row.Address, -1)

@@ -110,8 +110,8 @@ Partial Public Class frmDataMigrationCenter
                             For i As Integer = 0 To batch.Count - 1
                                 values.Add(String.Format(CultureInfo.InvariantCulture, "(@c{0}, @a{0}, @e{0})", i))
                                 command.Parameters.AddWithValue("@c" & i.ToString(CultureInfo.InvariantCulture), batch(i).Item1)
-                                command.Parameters.AddWithValue("@a" & i.ToString(CultureInfo.InvariantCulture), Strings.Left(batch(i).Item2, GeniusNamesInsertBatchSize))
-                                command.Parameters.AddWithValue("@e" & i.ToString(CultureInfo.InvariantCulture), Strings.Left(batch(i).Item3, GeniusNamesInsertBatchSize))
+                                command.Parameters.AddWithValue("@a" & i.ToString(CultureInfo.InvariantCulture), Strings.Left(batch(i).Item2, 200))
+                                command.Parameters.AddWithValue("@e" & i.ToString(CultureInfo.InvariantCulture), Strings.Left(batch(i).Item3, 200))
                             Next
                             command.CommandText = "INSERT INTO dbo.cat_n (code, name_ar, name_en) VALUES " & String.Join(", ", values) & ";"
                             result.InsertedRows += command.ExecuteNonQuery()
