@@ -942,7 +942,7 @@ Public Class frmCurrentStock
         End Try
     End Sub
 
-    Public Sub Getdata1()
+    Public Sub ReloadCurrentStockData()
         LoadCurrentStockData()
     End Sub
     Dim isFormLoading As Boolean = True
