@@ -643,7 +643,7 @@ Public Class Rewriter
 
     ' ================= emission =================
 
-    Public Shared Function Q(name As String) As String
+    Public Shared Function QuoteIdentifier(name As String) As String
         Return Quote(name)
     End Function
 
