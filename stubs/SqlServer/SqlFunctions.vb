@@ -12,7 +12,7 @@ Public Module SqlFunctions
         Return New Exception($"[{number}] {msg}")
     End Function
 
-    Private Function N(v As Object) As Boolean
+    Private Function IsNull(v As Object) As Boolean
         Return Values.IsNull(v)
     End Function
 
@@ -30,78 +30,78 @@ Public Module SqlFunctions
                 End Sub
         f("tsql_add", Function(a) Add(a(0), a(1)))
         f("tsql_div", Function(a) Div(a(0), a(1)))
-        f("tsql_convert", Function(a) Convert_(a(0), CStr(a(1)), If(N(a(2)), -1, Int(a(2))), If(N(a(3)), "", CStr(a(3))), Not N(a(4)) AndAlso Int(a(4)) = 1))
-        f("tsql_len", Function(a) If(N(a(0)), Nothing, CObj(CLng(Str(a(0)).TrimEnd(" "c).Length))))
+        f("tsql_convert", Function(a) Convert_(a(0), CStr(a(1)), If(IsNull(a(2)), -1, Int(a(2))), If(IsNull(a(3)), "", CStr(a(3))), Not IsNull(a(4)) AndAlso Int(a(4)) = 1))
+        f("tsql_len", Function(a) If(IsNull(a(0)), Nothing, CObj(CLng(Str(a(0)).TrimEnd(" "c).Length))))
         f("tsql_datalength", Function(a) DataLength(a(0), If(a.Length > 1, Str(a(1)), "nvarchar")))
-        f("tsql_left", Function(a) If(N(a(0)) OrElse N(a(1)), Nothing, CObj(Left(Str(a(0)), Int(a(1))))))
-        f("tsql_right", Function(a) If(N(a(0)) OrElse N(a(1)), Nothing, CObj(Right(Str(a(0)), Int(a(1))))))
+        f("tsql_left", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)), Nothing, CObj(Left(Str(a(0)), Int(a(1))))))
+        f("tsql_right", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)), Nothing, CObj(Right(Str(a(0)), Int(a(1))))))
         f("tsql_substring", Function(a) Substring(a))
         f("tsql_charindex", Function(a) CharIndex(a))
-        f("tsql_patindex", Function(a) If(N(a(0)) OrElse N(a(1)), Nothing, CObj(CLng(PatIndex(Str(a(0)), Str(a(1)))))))
-        f("tsql_like", Function(a) If(N(a(0)) OrElse N(a(1)), Nothing, CObj(If(LikeRegex(Str(a(1)), If(a.Length > 2 AndAlso Not N(a(2)), Str(a(2)), Nothing)).IsMatch(Str(a(0))), 1L, 0L))))
+        f("tsql_patindex", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)), Nothing, CObj(CLng(PatIndex(Str(a(0)), Str(a(1)))))))
+        f("tsql_like", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)), Nothing, CObj(If(LikeRegex(Str(a(1)), If(a.Length > 2 AndAlso Not IsNull(a(2)), Str(a(2)), Nothing)).IsMatch(Str(a(0))), 1L, 0L))))
         f("tsql_stuff", Function(a) Stuff(a))
-        f("tsql_replicate", Function(a) If(N(a(0)) OrElse N(a(1)) OrElse Int(a(1)) < 0, Nothing, CObj(String.Concat(Enumerable.Repeat(Str(a(0)), Int(a(1)))))))
-        f("tsql_space", Function(a) If(N(a(0)), Nothing, CObj(New String(" "c, Math.Max(0, Int(a(0)))))))
-        f("tsql_reverse", Function(a) If(N(a(0)), Nothing, CObj(New String(Str(a(0)).Reverse().ToArray()))))
-        f("tsql_concat", Function(a) String.Concat(a.Select(Function(x) If(N(x), "", Str(x)))))
-        f("tsql_concat_ws", Function(a) String.Join(Str(a(0)), a.Skip(1).Where(Function(x) Not N(x)).Select(Function(x) Str(x))))
+        f("tsql_replicate", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)) OrElse Int(a(1)) < 0, Nothing, CObj(String.Concat(Enumerable.Repeat(Str(a(0)), Int(a(1)))))))
+        f("tsql_space", Function(a) If(IsNull(a(0)), Nothing, CObj(New String(" "c, Math.Max(0, Int(a(0)))))))
+        f("tsql_reverse", Function(a) If(IsNull(a(0)), Nothing, CObj(New String(Str(a(0)).Reverse().ToArray()))))
+        f("tsql_concat", Function(a) String.Concat(a.Select(Function(x) If(IsNull(x), "", Str(x)))))
+        f("tsql_concat_ws", Function(a) String.Join(Str(a(0)), a.Skip(1).Where(Function(x) Not IsNull(x)).Select(Function(x) Str(x))))
         f("tsql_quotename", Function(a) QuoteName(a))
         f("tsql_format", Function(a) Format(a))
         f("tsql_str", Function(a) StrFn(a))
-        f("tsql_translate", Function(a) If(N(a(0)), Nothing, CObj(Translate(Str(a(0)), Str(a(1)), Str(a(2))))))
-        f("tsql_string_escape", Function(a) If(N(a(0)), Nothing, CObj(Str(a(0)).Replace("\", "\\").Replace("""", "\"""))))
-        f("tsql_dateadd", Function(a) If(N(a(1)) OrElse N(a(2)), Nothing, CObj(DateText(DateAdd(CStr(a(0)), CLng(Math.Truncate(Values.ToDouble(a(1)))), Values.ToDateTime(a(2))), False))))
-        f("tsql_datediff", Function(a) If(N(a(1)) OrElse N(a(2)), Nothing, CObj(DateDiff(CStr(a(0)), Values.ToDateTime(a(1)), Values.ToDateTime(a(2))))))
-        f("tsql_datediff_big", Function(a) If(N(a(1)) OrElse N(a(2)), Nothing, CObj(DateDiff(CStr(a(0)), Values.ToDateTime(a(1)), Values.ToDateTime(a(2))))))
-        f("tsql_datepart", Function(a) If(N(a(1)), Nothing, CObj(DatePart(CStr(a(0)), Values.ToDateTime(a(1))))))
-        f("tsql_datename", Function(a) If(N(a(1)), Nothing, CObj(DateName(CStr(a(0)), Values.ToDateTime(a(1))))))
-        f("tsql_datetrunc", Function(a) If(N(a(1)), Nothing, CObj(DateText(DateTrunc(CStr(a(0)), Values.ToDateTime(a(1))), False))))
+        f("tsql_translate", Function(a) If(IsNull(a(0)), Nothing, CObj(Translate(Str(a(0)), Str(a(1)), Str(a(2))))))
+        f("tsql_string_escape", Function(a) If(IsNull(a(0)), Nothing, CObj(Str(a(0)).Replace("\", "\\").Replace("""", "\"""))))
+        f("tsql_dateadd", Function(a) If(IsNull(a(1)) OrElse IsNull(a(2)), Nothing, CObj(DateText(DateAdd(CStr(a(0)), CLng(Math.Truncate(Values.ToDouble(a(1)))), Values.ToDateTime(a(2))), False))))
+        f("tsql_datediff", Function(a) If(IsNull(a(1)) OrElse IsNull(a(2)), Nothing, CObj(DateDiff(CStr(a(0)), Values.ToDateTime(a(1)), Values.ToDateTime(a(2))))))
+        f("tsql_datediff_big", Function(a) If(IsNull(a(1)) OrElse IsNull(a(2)), Nothing, CObj(DateDiff(CStr(a(0)), Values.ToDateTime(a(1)), Values.ToDateTime(a(2))))))
+        f("tsql_datepart", Function(a) If(IsNull(a(1)), Nothing, CObj(DatePart(CStr(a(0)), Values.ToDateTime(a(1))))))
+        f("tsql_datename", Function(a) If(IsNull(a(1)), Nothing, CObj(DateName(CStr(a(0)), Values.ToDateTime(a(1))))))
+        f("tsql_datetrunc", Function(a) If(IsNull(a(1)), Nothing, CObj(DateText(DateTrunc(CStr(a(0)), Values.ToDateTime(a(1))), False))))
         f("tsql_eomonth", Function(a)
-                              If N(a(0)) Then Return Nothing
-                              Dim d = Values.ToDateTime(a(0)).AddMonths(If(a.Length > 1 AndAlso Not N(a(1)), Int(a(1)), 0))
+                              If IsNull(a(0)) Then Return Nothing
+                              Dim d = Values.ToDateTime(a(0)).AddMonths(If(a.Length > 1 AndAlso Not IsNull(a(1)), Int(a(1)), 0))
                               Return DateText(New Date(d.Year, d.Month, Date.DaysInMonth(d.Year, d.Month)), True)
                           End Function)
-        f("tsql_datefromparts", Function(a) If(a.Any(Function(x) N(x)), Nothing, CObj(DateText(New Date(Int(a(0)), Int(a(1)), Int(a(2))), True))))
-        f("tsql_datetimefromparts", Function(a) If(a.Take(3).Any(Function(x) N(x)), Nothing, CObj(DateText(New Date(Int(a(0)), Int(a(1)), Int(a(2)), If(a.Length > 3, Int(a(3)), 0), If(a.Length > 4, Int(a(4)), 0), If(a.Length > 5, Int(a(5)), 0), If(a.Length > 6, Int(a(6)), 0)), False))))
+        f("tsql_datefromparts", Function(a) If(a.Any(Function(x) IsNull(x)), Nothing, CObj(DateText(New Date(Int(a(0)), Int(a(1)), Int(a(2))), True))))
+        f("tsql_datetimefromparts", Function(a) If(a.Take(3).Any(Function(x) IsNull(x)), Nothing, CObj(DateText(New Date(Int(a(0)), Int(a(1)), Int(a(2)), If(a.Length > 3, Int(a(3)), 0), If(a.Length > 4, Int(a(4)), 0), If(a.Length > 5, Int(a(5)), 0), If(a.Length > 6, Int(a(6)), 0)), False))))
         f("tsql_smalldatetimefromparts", Function(a) DateText(New Date(Int(a(0)), Int(a(1)), Int(a(2)), Int(a(3)), Int(a(4)), 0), False))
         f("tsql_isdate", Function(a)
                              Dim d As Date
-                             Return If(Not N(a(0)) AndAlso TypeOf a(0) Is String AndAlso Values.TryDate(a(0), d), 1L, 0L)
+                             Return If(Not IsNull(a(0)) AndAlso TypeOf a(0) Is String AndAlso Values.TryDate(a(0), d), 1L, 0L)
                          End Function)
         f("tsql_isnumeric", Function(a)
                                 Dim d As Double
-                                Return If(Not N(a(0)) AndAlso (TypeOf a(0) IsNot String OrElse Double.TryParse(CStr(a(0)).Trim(), NumberStyles.Float Or NumberStyles.AllowThousands, Values.Inv, d)), 1L, 0L)
+                                Return If(Not IsNull(a(0)) AndAlso (TypeOf a(0) IsNot String OrElse Double.TryParse(CStr(a(0)).Trim(), NumberStyles.Float Or NumberStyles.AllowThousands, Values.Inv, d)), 1L, 0L)
                             End Function)
         f("tsql_newid", Function(a) Guid.NewGuid().ToString().ToUpperInvariant())
         f("tsql_newsequentialid", Function(a) Guid.NewGuid().ToString().ToUpperInvariant())
-        f("tsql_ceiling", Function(a) If(N(a(0)), Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Ceiling(Values.ToDouble(a(0)))))))
-        f("tsql_floor", Function(a) If(N(a(0)), Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Floor(Values.ToDouble(a(0)))))))
-        f("tsql_power", Function(a) If(N(a(0)) OrElse N(a(1)), Nothing, CObj(Math.Pow(Values.ToDouble(a(0)), Values.ToDouble(a(1))))))
-        f("tsql_sqrt", Function(a) If(N(a(0)), Nothing, CObj(Math.Sqrt(Values.ToDouble(a(0))))))
-        f("tsql_square", Function(a) If(N(a(0)), Nothing, CObj(Values.ToDouble(a(0)) * Values.ToDouble(a(0)))))
-        f("tsql_log", Function(a) If(N(a(0)), Nothing, CObj(If(a.Length > 1, Math.Log(Values.ToDouble(a(0)), Values.ToDouble(a(1))), Math.Log(Values.ToDouble(a(0)))))))
-        f("tsql_log10", Function(a) If(N(a(0)), Nothing, CObj(Math.Log10(Values.ToDouble(a(0))))))
-        f("tsql_exp", Function(a) If(N(a(0)), Nothing, CObj(Math.Exp(Values.ToDouble(a(0))))))
+        f("tsql_ceiling", Function(a) If(IsNull(a(0)), Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Ceiling(Values.ToDouble(a(0)))))))
+        f("tsql_floor", Function(a) If(IsNull(a(0)), Nothing, If(TypeOf a(0) Is Long, a(0), CObj(Math.Floor(Values.ToDouble(a(0)))))))
+        f("tsql_power", Function(a) If(IsNull(a(0)) OrElse IsNull(a(1)), Nothing, CObj(Math.Pow(Values.ToDouble(a(0)), Values.ToDouble(a(1))))))
+        f("tsql_sqrt", Function(a) If(IsNull(a(0)), Nothing, CObj(Math.Sqrt(Values.ToDouble(a(0))))))
+        f("tsql_square", Function(a) If(IsNull(a(0)), Nothing, CObj(Values.ToDouble(a(0)) * Values.ToDouble(a(0)))))
+        f("tsql_log", Function(a) If(IsNull(a(0)), Nothing, CObj(If(a.Length > 1, Math.Log(Values.ToDouble(a(0)), Values.ToDouble(a(1))), Math.Log(Values.ToDouble(a(0)))))))
+        f("tsql_log10", Function(a) If(IsNull(a(0)), Nothing, CObj(Math.Log10(Values.ToDouble(a(0))))))
+        f("tsql_exp", Function(a) If(IsNull(a(0)), Nothing, CObj(Math.Exp(Values.ToDouble(a(0))))))
         f("tsql_pi", Function(a) Math.PI)
         f("tsql_rand", Function(a) Random.Shared.NextDouble())
-        f("tsql_sign", Function(a) If(N(a(0)), Nothing, If(TypeOf a(0) Is Long, CObj(CLng(Math.Sign(CLng(a(0))))), CObj(CDbl(Math.Sign(Values.ToDouble(a(0))))))))
+        f("tsql_sign", Function(a) If(IsNull(a(0)), Nothing, If(TypeOf a(0) Is Long, CObj(CLng(Math.Sign(CLng(a(0))))), CObj(CDbl(Math.Sign(Values.ToDouble(a(0))))))))
         f("tsql_round", Function(a) Round(a))
-        f("tsql_checksum", Function(a) CLng(String.Join("|", a.Select(Function(x) If(N(x), "", Str(x).ToUpperInvariant()))).GetHashCode()))
+        f("tsql_checksum", Function(a) CLng(String.Join("|", a.Select(Function(x) If(IsNull(x), "", Str(x).ToUpperInvariant()))).GetHashCode()))
         f("tsql_hashbytes", Function(a) HashBytes(a))
-        cn.CreateAggregate(Of Long, Object)("tsql_checksum_agg", 0L, Function(acc As Long, a As Object()) acc Xor If(N(a(0)), 0L, Values.ToLong(a(0))), Function(acc) CObj(acc))
+        cn.CreateAggregate(Of Long, Object)("tsql_checksum_agg", 0L, Function(acc As Long, a As Object()) acc Xor If(IsNull(a(0)), 0L, Values.ToLong(a(0))), Function(acc) CObj(acc))
         ' catalogue and session
         f("tsql_object_id", Function(a) ObjectIdOf(s, a))
         f("tsql_trigger_nestlevel", Function(a) Triggers.NestLevel(s, a))
         f("tsql_object_name", Function(a) ObjectNameOf(s, a))
-        f("tsql_object_schema_name", Function(a) If(N(a(0)), Nothing, "dbo"))
+        f("tsql_object_schema_name", Function(a) If(IsNull(a(0)), Nothing, "dbo"))
         f("tsql_col_length", Function(a) ColLength(s, a))
         f("tsql_col_name", Function(a) ColName(s, a))
-        f("tsql_db_name", Function(a) If(a.Length = 0 OrElse N(a(0)), s.Database, Databases.NameOf_(Values.ToLong(a(0)))))
-        f("tsql_db_id", Function(a) Databases.IdOf(If(a.Length = 0 OrElse N(a(0)), s.Database, Str(a(0)).Trim("["c, "]"c))))
-        f("tsql_schema_id", Function(a) If(a.Length = 0 OrElse N(a(0)) OrElse Str(a(0)).Equals("dbo", StringComparison.OrdinalIgnoreCase), CObj(1L), Nothing))
-        f("tsql_schema_name", Function(a) If(a.Length = 0 OrElse N(a(0)) OrElse Values.ToLong(a(0)) = 1, CObj("dbo"), If(Values.ToLong(a(0)) = 4, CObj("sys"), Nothing)))
-        f("tsql_type_id", Function(a) If(N(a(0)), Nothing, CObj(CLng(If(SqlType.Parse(Str(a(0))), New SqlType("sql_variant")).SystemTypeId()))))
-        f("tsql_type_name", Function(a) If(N(a(0)), Nothing, SqlType.AllTypeNames.FirstOrDefault(Function(x) New SqlType(x).SystemTypeId() = Int(a(0)))))
+        f("tsql_db_name", Function(a) If(a.Length = 0 OrElse IsNull(a(0)), s.Database, Databases.NameOf_(Values.ToLong(a(0)))))
+        f("tsql_db_id", Function(a) Databases.IdOf(If(a.Length = 0 OrElse IsNull(a(0)), s.Database, Str(a(0)).Trim("["c, "]"c))))
+        f("tsql_schema_id", Function(a) If(a.Length = 0 OrElse IsNull(a(0)) OrElse Str(a(0)).Equals("dbo", StringComparison.OrdinalIgnoreCase), CObj(1L), Nothing))
+        f("tsql_schema_name", Function(a) If(a.Length = 0 OrElse IsNull(a(0)) OrElse Values.ToLong(a(0)) = 1, CObj("dbo"), If(Values.ToLong(a(0)) = 4, CObj("sys"), Nothing)))
+        f("tsql_type_id", Function(a) If(IsNull(a(0)), Nothing, CObj(CLng(If(SqlType.Parse(Str(a(0))), New SqlType("sql_variant")).SystemTypeId()))))
+        f("tsql_type_name", Function(a) If(IsNull(a(0)), Nothing, SqlType.AllTypeNames.FirstOrDefault(Function(x) New SqlType(x).SystemTypeId() = Int(a(0)))))
         f("tsql_app_name", Function(a) s.AppName)
         f("tsql_host_name", Function(a) s.HostName)
         f("tsql_suser_sname", Function(a) s.UserName)
@@ -138,7 +138,7 @@ Public Module SqlFunctions
     ' ---------------- arithmetic ----------------
 
     Public Function Add(a As Object, b As Object) As Object
-        If N(a) OrElse N(b) Then Return Nothing
+        If IsNull(a) OrElse IsNull(b) Then Return Nothing
         If TypeOf a Is String OrElse TypeOf b Is String Then Return Str(a) & Str(b)
         If TypeOf a Is Byte() AndAlso TypeOf b Is Byte() Then Return CType(a, Byte()).Concat(CType(b, Byte())).ToArray()
         If TypeOf a Is Long AndAlso TypeOf b Is Long Then Return CLng(a) + CLng(b)
@@ -146,16 +146,16 @@ Public Module SqlFunctions
     End Function
 
     Private Function Div(a As Object, b As Object) As Object
-        If N(a) OrElse N(b) Then Return Nothing
+        If IsNull(a) OrElse IsNull(b) Then Return Nothing
         If Values.ToDouble(b) = 0 Then Throw Fail(8134, "Divide by zero error encountered.")
         If TypeOf a Is Long AndAlso TypeOf b Is Long Then Return CLng(a) \ CLng(b)
         Return Values.ToDouble(a) / Values.ToDouble(b)
     End Function
 
     Private Function Round(a As Object()) As Object
-        If N(a(0)) Then Return Nothing
-        Dim places = If(a.Length > 1 AndAlso Not N(a(1)), Int(a(1)), 0)
-        Dim trunc = a.Length > 2 AndAlso Not N(a(2)) AndAlso Int(a(2)) <> 0
+        If IsNull(a(0)) Then Return Nothing
+        Dim places = If(a.Length > 1 AndAlso Not IsNull(a(1)), Int(a(1)), 0)
+        Dim trunc = a.Length > 2 AndAlso Not IsNull(a(2)) AndAlso Int(a(2)) <> 0
         If TypeOf a(0) Is Long AndAlso places >= 0 Then Return a(0)
         Dim d = Values.ToDecimal(a(0))
         Dim factor = CDec(Math.Pow(10, Math.Abs(places)))
@@ -182,7 +182,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function Substring(a As Object()) As Object
-        If N(a(0)) OrElse N(a(1)) OrElse N(a(2)) Then Return Nothing
+        If IsNull(a(0)) OrElse IsNull(a(1)) OrElse IsNull(a(2)) Then Return Nothing
         Dim isBin = TypeOf a(0) Is Byte()
         Dim start = Int(a(1)), len = Int(a(2))
         If len < 0 Then Throw Fail(537, "Invalid length parameter passed to the LEFT or SUBSTRING function.")
@@ -199,9 +199,9 @@ Public Module SqlFunctions
     End Function
 
     Private Function CharIndex(a As Object()) As Object
-        If N(a(0)) OrElse N(a(1)) Then Return Nothing
+        If IsNull(a(0)) OrElse IsNull(a(1)) Then Return Nothing
         Dim find = Str(a(0)), s = Str(a(1))
-        Dim start = If(a.Length > 2 AndAlso Not N(a(2)), Math.Max(1, Int(a(2))), 1)
+        Dim start = If(a.Length > 2 AndAlso Not IsNull(a(2)), Math.Max(1, Int(a(2))), 1)
         If find = "" OrElse start > s.Length Then Return 0L
         Return CLng(s.IndexOf(find, start - 1, StringComparison.OrdinalIgnoreCase) + 1)
     End Function
@@ -245,16 +245,16 @@ Public Module SqlFunctions
     End Function
 
     Private Function Stuff(a As Object()) As Object
-        If N(a(0)) OrElse N(a(1)) OrElse N(a(2)) Then Return Nothing
+        If IsNull(a(0)) OrElse IsNull(a(1)) OrElse IsNull(a(2)) Then Return Nothing
         Dim s = Str(a(0)), start = Int(a(1)), len = Int(a(2))
         If start < 1 OrElse start > s.Length + 1 OrElse len < 0 Then Return Nothing
-        Dim repl = If(N(a(3)), "", Str(a(3)))
+        Dim repl = If(IsNull(a(3)), "", Str(a(3)))
         Return s.Substring(0, start - 1) & repl & s.Substring(Math.Min(s.Length, start - 1 + len))
     End Function
 
     Private Function QuoteName(a As Object()) As Object
-        If N(a(0)) Then Return Nothing
-        Dim q = If(a.Length > 1 AndAlso Not N(a(1)), Str(a(1)), "[")
+        If IsNull(a(0)) Then Return Nothing
+        Dim q = If(a.Length > 1 AndAlso Not IsNull(a(1)), Str(a(1)), "[")
         Dim s = Str(a(0))
         Select Case q
             Case "'" : Return "'" & s.Replace("'", "''") & "'"
@@ -272,11 +272,11 @@ Public Module SqlFunctions
     End Function
 
     Private Function Format(a As Object()) As Object
-        If N(a(0)) OrElse N(a(1)) Then Return Nothing
+        If IsNull(a(0)) OrElse IsNull(a(1)) Then Return Nothing
         Dim fmt = Str(a(1))
         Dim culture As CultureInfo = CultureInfo.InvariantCulture
         Try
-            If a.Length > 2 AndAlso Not N(a(2)) Then culture = CultureInfo.GetCultureInfo(Str(a(2)))
+            If a.Length > 2 AndAlso Not IsNull(a(2)) Then culture = CultureInfo.GetCultureInfo(Str(a(2)))
         Catch
         End Try
         Dim d As Date
@@ -286,7 +286,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function StrFn(a As Object()) As Object
-        If N(a(0)) Then Return Nothing
+        If IsNull(a(0)) Then Return Nothing
         Dim len = If(a.Length > 1, Int(a(1)), 10), dec = If(a.Length > 2, Int(a(2)), 0)
         Dim s = Math.Round(Values.ToDouble(a(0)), dec, MidpointRounding.AwayFromZero).ToString("F" & dec.ToString(), Values.Inv)
         If s.Length > len Then Return New String("*"c, len)
@@ -294,7 +294,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function DataLength(v As Object, typeName As String) As Object
-        If N(v) Then Return Nothing
+        If IsNull(v) Then Return Nothing
         If TypeOf v Is Byte() Then Return CLng(CType(v, Byte()).Length)
         If TypeOf v Is Long Then Return If(typeName = "bigint", 8L, 4L)
         If TypeOf v Is Double Then Return 8L
@@ -303,7 +303,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function HashBytes(a As Object()) As Object
-        If N(a(1)) Then Return Nothing
+        If IsNull(a(1)) Then Return Nothing
         Dim data = If(TypeOf a(1) Is Byte(), CType(a(1), Byte()), Encoding.Unicode.GetBytes(Str(a(1))))
         Select Case Str(a(0)).ToUpperInvariant()
             Case "MD5" : Return Security.Cryptography.MD5.HashData(data)
@@ -466,7 +466,7 @@ Public Module SqlFunctions
     End Function
 
     Public Function Convert_(v As Object, target As String, style As Integer, src As String, tryIt As Boolean) As Object
-        If N(v) Then Return Nothing
+        If IsNull(v) Then Return Nothing
         Try
             Return ConvertCore(v, SqlType.Parse(target), style, SqlType.Parse(src))
         Catch ex As Exception When tryIt
@@ -585,10 +585,10 @@ Public Module SqlFunctions
     End Function
 
     Private Function ObjectIdOf(s As Session, a As Object()) As Object
-        If N(a(0)) Then Return Nothing
+        If IsNull(a(0)) Then Return Nothing
         Dim sn = SplitName(Str(a(0)))
         Dim name = sn.Item2
-        Dim type = If(a.Length > 1 AndAlso Not N(a(1)), Str(a(1)).Trim().ToUpperInvariant(), Nothing)
+        Dim type = If(a.Length > 1 AndAlso Not IsNull(a(1)), Str(a(1)).Trim().ToUpperInvariant(), Nothing)
         If name.StartsWith("#") Then
             Return If(Catalog.GetTable(s.Cn, s.DbPath, name, "temp") IsNot Nothing, CObj(-Catalog.ObjectId(name)), Nothing)
         End If
@@ -613,7 +613,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function ObjectNameOf(s As Session, a As Object()) As Object
-        If N(a(0)) Then Return Nothing
+        If IsNull(a(0)) Then Return Nothing
         Dim id = Values.ToLong(a(0))
         For Each o In Catalog.Objects(s.Cn)
             If Catalog.ObjectId(o.Name) = id Then Return o.Name
@@ -635,7 +635,7 @@ Public Module SqlFunctions
     End Function
 
     Private Function ColLength(s As Session, a As Object()) As Object
-        If N(a(0)) OrElse N(a(1)) Then Return Nothing
+        If IsNull(a(0)) OrElse IsNull(a(1)) Then Return Nothing
         Dim t = TableFor(s, Str(a(0)))
         Dim c = If(t Is Nothing, Nothing, t.Column(Str(a(1))))
         Return If(c Is Nothing, Nothing, CObj(CLng(c.Type.MaxBytes())))
