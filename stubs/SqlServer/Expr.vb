@@ -2,7 +2,7 @@
 ' and SQLite emission (function mapping, CAST/CONVERT, type-aware '+').
 Imports System.Text
 
-Public Enum NK
+Public Enum NodeKind
     Lit
     Name
     Var
@@ -24,7 +24,7 @@ Public Enum NK
 End Enum
 
 Public Class Node
-    Public Kind As NK
+    Public Kind As NodeKind
     Public Text As String
     Public Tok As Token
     Public Parts As New List(Of Token)
@@ -36,7 +36,7 @@ Public Class Node
     Public CastType As SqlType
     Public Type As SqlType
     Public Typed As Boolean
-    Public Sub New(k As NK)
+    Public Sub New(k As NodeKind)
         Kind = k
     End Sub
 End Class
@@ -138,7 +138,7 @@ Public Class ExprParser
     End Function
 
     Private Function Bin(op As String, l As Node, r As Node) As Node
-        Dim n As New Node(NK.Binary) With {.Text = op}
+        Dim n As New Node(NodeKind.Binary) With {.Text = op}
         n.Args.Add(l) : n.Args.Add(r)
         Return n
     End Function
@@ -162,7 +162,7 @@ Public Class ExprParser
     Private Function ParseNot() As Node
         If PeekWord("NOT") Then
             Pos += 1
-            Dim n As New Node(NK.Unary) With {.Text = "NOT"}
+            Dim n As New Node(NodeKind.Unary) With {.Text = "NOT"}
             n.Args.Add(ParseNot())
             Return n
         End If
@@ -181,14 +181,14 @@ Public Class ExprParser
             If t.IsWord("NOT") AndAlso Peek(1) IsNot Nothing AndAlso Peek(1).IsWord("IN", "LIKE", "BETWEEN") Then neg = True : Pos += 1 : t = Peek()
             If t.IsWord("IS") Then
                 Pos += 1
-                Dim n As New Node(NK.IsNull)
+                Dim n As New Node(NodeKind.IsNull)
                 If PeekWord("NOT") Then n.Neg = True : Pos += 1
                 If PeekWord("NULL") Then Pos += 1
                 n.Args.Add(l) : l = n : Continue Do
             End If
             If t.IsWord("IN") Then
                 Pos += 1
-                Dim n As New Node(NK.InList) With {.Neg = neg}
+                Dim n As New Node(NodeKind.InList) With {.Neg = neg}
                 n.Args.Add(l)
                 If PeekOp("(") Then
                     If Peek(1) IsNot Nothing AndAlso Peek(1).IsWord("SELECT", "WITH") Then
@@ -208,14 +208,14 @@ Public Class ExprParser
             End If
             If t.IsWord("LIKE") Then
                 Pos += 1
-                Dim n As New Node(NK.[Like]) With {.Neg = neg}
+                Dim n As New Node(NodeKind.[Like]) With {.Neg = neg}
                 n.Args.Add(l) : n.Args.Add(ParseAdd())
                 If PeekWord("ESCAPE") Then Pos += 1 : n.Args.Add(ParseAdd())
                 l = n : Continue Do
             End If
             If t.IsWord("BETWEEN") Then
                 Pos += 1
-                Dim n As New Node(NK.Between) With {.Neg = neg}
+                Dim n As New Node(NodeKind.Between) With {.Neg = neg}
                 n.Args.Add(l) : n.Args.Add(ParseAdd())
                 If PeekWord("AND") Then Pos += 1
                 n.Args.Add(ParseAdd())
@@ -259,10 +259,10 @@ Public Class ExprParser
             Pos += 1
             Dim inner = ParseUnary()
             If t.Text = "+" Then Return inner
-            If t.Text = "-" AndAlso inner.Kind = NK.Lit AndAlso inner.Tok IsNot Nothing AndAlso inner.Tok.Kind = TokKind.Num Then
+            If t.Text = "-" AndAlso inner.Kind = NodeKind.Lit AndAlso inner.Tok IsNot Nothing AndAlso inner.Tok.Kind = TokKind.Num Then
                 inner.Text = "-" & inner.Text : Return inner
             End If
-            Dim n As New Node(NK.Unary) With {.Text = t.Text}
+            Dim n As New Node(NodeKind.Unary) With {.Text = t.Text}
             n.Args.Add(inner)
             Return n
         End If
@@ -298,17 +298,17 @@ Public Class ExprParser
         Select Case t.Kind
             Case TokKind.Num, TokKind.Str, TokKind.Bin
                 Pos += 1
-                Return New Node(NK.Lit) With {.Tok = t, .Text = t.Text}
+                Return New Node(NodeKind.Lit) With {.Tok = t, .Text = t.Text}
             Case TokKind.Var
                 Pos += 1
-                Return New Node(NK.Var) With {.Tok = t, .Text = t.Text}
+                Return New Node(NodeKind.Var) With {.Tok = t, .Text = t.Text}
             Case TokKind.SysVar
                 Pos += 1
-                Return New Node(NK.SysVar) With {.Tok = t, .Text = t.Text.Substring(2).ToUpperInvariant()}
+                Return New Node(NodeKind.SysVar) With {.Tok = t, .Text = t.Text.Substring(2).ToUpperInvariant()}
             Case TokKind.Op
                 If t.Text = "(" Then
                     If Peek(1) IsNot Nothing AndAlso Peek(1).IsWord("SELECT", "WITH") Then
-                        Return New Node(NK.Subq) With {.Toks = TakeParenTokens()}
+                        Return New Node(NodeKind.Subq) With {.Toks = TakeParenTokens()}
                     End If
                     Pos += 1
                     Dim items As New List(Of Node)
@@ -318,34 +318,34 @@ Public Class ExprParser
                     Loop
                     If PeekOp(")") Then Pos += 1
                     If items.Count = 1 Then
-                        Dim p As New Node(NK.Paren)
+                        Dim p As New Node(NodeKind.Paren)
                         p.Args.Add(items(0))
                         Return p
                     End If
-                    Dim tu As New Node(NK.Tuple)
+                    Dim tu As New Node(NodeKind.Tuple)
                     tu.Args.AddRange(items)
                     Return tu
                 End If
                 If t.Text = "*" Then
                     Pos += 1
-                    Return New Node(NK.Star)
+                    Return New Node(NodeKind.Star)
                 End If
                 Throw New TsqlError(102, $"Incorrect syntax near '{t.Text}'.", 15)
         End Select
         ' identifiers and keywords
         If t.Kind = TokKind.Ident Then
-            If t.IsWord("NULL") Then Pos += 1 : Return New Node(NK.Lit) With {.Text = "NULL"}
+            If t.IsWord("NULL") Then Pos += 1 : Return New Node(NodeKind.Lit) With {.Text = "NULL"}
             If t.IsWord("CASE") Then Return ParseCase()
             If t.IsWord("EXISTS") Then
                 Pos += 1
-                Dim e As New Node(NK.Exists) With {.Toks = TakeParenTokens()}
+                Dim e As New Node(NodeKind.Exists) With {.Toks = TakeParenTokens()}
                 Return e
             End If
             If t.IsWord("CAST", "TRY_CAST", "CONVERT", "TRY_CONVERT") AndAlso Peek(1) IsNot Nothing AndAlso Peek(1).IsOp("(") Then Return ParseCast()
-            If t.IsWord("CURRENT_TIMESTAMP") Then Pos += 1 : Return New Node(NK.Func) With {.Text = "GETDATE"}
+            If t.IsWord("CURRENT_TIMESTAMP") Then Pos += 1 : Return New Node(NodeKind.Func) With {.Text = "GETDATE"}
         End If
         ' dotted name, maybe a function call
-        Dim n As New Node(NK.Name)
+        Dim n As New Node(NodeKind.Name)
         n.Parts.Add(t) : Pos += 1
         While PeekOp(".")
             Dim nx = Peek(1)
@@ -355,7 +355,7 @@ Public Class ExprParser
             End If
             If nx.IsOp("*") Then
                 Pos += 2
-                Dim s As New Node(NK.Star)
+                Dim s As New Node(NodeKind.Star)
                 s.Parts.AddRange(n.Parts)
                 Return s
             End If
@@ -363,13 +363,13 @@ Public Class ExprParser
             Pos += 2 : n.Parts.Add(nx)
         End While
         If PeekOp("(") AndAlso n.Parts.Count >= 1 AndAlso n.Parts.Last().Kind = TokKind.Ident Then
-            Dim f As New Node(NK.Func) With {.Text = n.Parts.Last().Text.ToUpperInvariant(), .Parts = n.Parts}
+            Dim f As New Node(NodeKind.Func) With {.Text = n.Parts.Last().Text.ToUpperInvariant(), .Parts = n.Parts}
             Dim upper = f.Text
             Pos += 1
             If upper = "DATEADD" OrElse upper = "DATEDIFF" OrElse upper = "DATEPART" OrElse upper = "DATENAME" OrElse upper = "DATEDIFF_BIG" OrElse upper = "DATETRUNC" Then
                 Dim part = Peek()
                 Pos += 1
-                f.Args.Add(New Node(NK.Lit) With {.Tok = New Token(TokKind.Str, If(part.Kind = TokKind.Str, part.Text, part.Text.ToLowerInvariant())), .Text = part.Text})
+                f.Args.Add(New Node(NodeKind.Lit) With {.Tok = New Token(TokKind.Str, If(part.Kind = TokKind.Str, part.Text, part.Text.ToLowerInvariant())), .Text = part.Text})
                 If PeekOp(",") Then Pos += 1
             End If
             If PeekWord("DISTINCT") Then f.Distinct = True : Pos += 1
@@ -377,7 +377,7 @@ Public Class ExprParser
             If Not PeekOp(")") Then
                 Do
                     If PeekOp("*") Then
-                        Pos += 1 : f.Args.Add(New Node(NK.Star))
+                        Pos += 1 : f.Args.Add(New Node(NodeKind.Star))
                     Else
                         f.Args.Add(ParseExpr())
                     End If
@@ -400,7 +400,7 @@ Public Class ExprParser
 
     Private Function ParseCase() As Node
         Pos += 1
-        Dim n As New Node(NK.CaseExpr)
+        Dim n As New Node(NodeKind.CaseExpr)
         If Not PeekWord("WHEN") Then
             n.Text = "SIMPLE"
             n.Args.Add(ParseExpr())
@@ -441,7 +441,7 @@ Public Class ExprParser
     Private Function ParseCast() As Node
         Dim word = Peek().Text.ToUpperInvariant()
         Pos += 2
-        Dim n As New Node(NK.Cast) With {.Text = word}
+        Dim n As New Node(NodeKind.Cast) With {.Text = word}
         If word.EndsWith("CAST") Then
             n.Args.Add(ParseExpr())
             If PeekWord("AS") Then Pos += 1

@@ -155,7 +155,7 @@ Public Class Rewriter
                 Do
                     Dim p As New ExprParser(t, i + 1)
                     Dim n = p.ParseExpr() : i = p.Pos
-                    Dim items = If(n.Kind = NK.Tuple, n.Args, New List(Of Node) From {If(n.Kind = NK.Paren, n.Args(0), n)})
+                    Dim items = If(n.Kind = NodeKind.Tuple, n.Args, New List(Of Node) From {If(n.Kind = NodeKind.Paren, n.Args(0), n)})
                     sb.Append(" (" & String.Join(", ", items.Select(Function(x, j) EmitAs(x, If(j < insertTypes.Count, insertTypes(j), Nothing)))) & ")")
                     If i < t.Count AndAlso t(i).IsOp(",") Then sb.Append(",") Else Exit Do
                 Loop
@@ -179,7 +179,7 @@ Public Class Rewriter
             End If
             If k.IsWord("INTO") AndAlso i > 0 AndAlso t(i - 1).IsWord("INSERT") Then
                 sb.Append(" INTO ")
-                Dim nameNode = New Node(NK.Name)
+                Dim nameNode = New Node(NodeKind.Name)
                 Dim j = i + 1
                 If t(j).Kind = TokKind.Var Then
                     sb.Append(EmitVarTable(t(j))) : j += 1
@@ -284,7 +284,7 @@ Public Class Rewriter
                 Dim p As New ExprParser(t, i + 2)
                 n = p.ParseExpr() : i = p.Pos
             ElseIf k.IsOp("*") Then
-                n = New Node(NK.Star) : i += 1
+                n = New Node(NodeKind.Star) : i += 1
             Else
                 Dim p As New ExprParser(t, i)
                 n = p.ParseExpr() : i = p.Pos
@@ -294,7 +294,7 @@ Public Class Rewriter
             ElseIf i < t.Count AndAlso (t(i).Kind = TokKind.QIdent OrElse (t(i).Kind = TokKind.Ident AndAlso Not ExprParser.Reserved.Contains(t(i).Text)) OrElse t(i).Kind = TokKind.Str) Then
                 aliasName = t(i).Text : i += 1
             End If
-            If n.Kind = NK.Star Then
+            If n.Kind = NodeKind.Star Then
                 ' expand the types of * / t.* when every source is a known table
                 Dim starTables = If(n.Parts.Count = 0, scope.Sources.ToList(), New List(Of TableInfo) From {scope.TableOf(n.Parts.Last().Text)})
                 If starTables.Count > 0 AndAlso starTables.All(Function(x) x IsNot Nothing) Then
@@ -311,7 +311,7 @@ Public Class Rewriter
                 Dim ty = TypeOf_(n)
                 sb.Append(" " & UnionTypes.Coerce(EmitAs(n, If(targetTypes IsNot Nothing AndAlso hints.Count < targetTypes.Count, targetTypes(hints.Count), Nothing)), coerceTo, hints.Count))
                 hints.Add(ty)
-                names.Add(If(aliasName, If(n.Kind = NK.Name, n.Parts.Last().Text, "")))
+                names.Add(If(aliasName, If(n.Kind = NodeKind.Name, n.Parts.Last().Text, "")))
                 If aliasName IsNot Nothing Then sb.Append(" AS " & Quote(aliasName))
             End If
             If i < t.Count AndAlso t(i).IsOp(",") Then i += 1 Else Exit While
@@ -496,7 +496,7 @@ Public Class Rewriter
 
     Private Function Infer(n As Node) As SqlType
         Select Case n.Kind
-            Case NK.Lit
+            Case NodeKind.Lit
                 If n.Text = "NULL" AndAlso n.Tok Is Nothing Then Return Nothing
                 Select Case n.Tok.Kind
                     Case TokKind.Str : Return SqlType.NVarChar(Math.Max(1, n.Tok.Text.Length))
@@ -512,29 +512,29 @@ Public Class Rewriter
                         If Long.TryParse(txt, l) AndAlso l <= Integer.MaxValue Then Return SqlType.Int
                         Return SqlType.Dec(Math.Min(38, txt.Length), 0)
                 End Select
-            Case NK.Var
+            Case NodeKind.Var
                 Dim v As Variable = Nothing
                 If s.Vars.TryGetValue(n.Text, v) Then Return v.Type
                 Return Nothing
-            Case NK.SysVar
+            Case NodeKind.SysVar
                 Select Case n.Text
                     Case "IDENTITY" : Return SqlType.Identity
                     Case "VERSION", "SERVERNAME", "SERVICENAME", "LANGUAGE" : Return SqlType.NVarChar(128)
                     Case Else : Return SqlType.Int
                 End Select
-            Case NK.Name
+            Case NodeKind.Name
                 If n.Parts.Count >= 2 Then Return scope.Resolve(n.Parts(n.Parts.Count - 2).Text, n.Parts.Last().Text)
                 Return scope.Resolve(Nothing, n.Parts(0).Text)
-            Case NK.Paren : Return TypeOf_(n.Args(0))
-            Case NK.Cast : Return n.CastType
-            Case NK.CaseExpr
+            Case NodeKind.Paren : Return TypeOf_(n.Args(0))
+            Case NodeKind.Cast : Return n.CastType
+            Case NodeKind.CaseExpr
                 Dim t As SqlType = Nothing
                 For i = 2 To n.Args.Count - 1 Step 2
                     t = SqlType.Higher(t, TypeOf_(n.Args(i)))
                 Next
                 If n.Neg Then t = SqlType.Higher(t, TypeOf_(n.Args.Last()))
                 Return t
-            Case NK.Subq
+            Case NodeKind.Subq
                 If ForXml.IsForXmlPath(n.Toks) Then Return SqlType.NVarCharMax
                 Try
                     Dim r As New Rewriter(s, scope) With {.recordTop = True}
@@ -543,11 +543,11 @@ Public Class Rewriter
                 Catch
                 End Try
                 Return Nothing
-            Case NK.Exists, NK.InList, NK.Between, NK.[Like], NK.IsNull : Return SqlType.Bit
-            Case NK.Unary
+            Case NodeKind.Exists, NodeKind.InList, NodeKind.Between, NodeKind.[Like], NodeKind.IsNull : Return SqlType.Bit
+            Case NodeKind.Unary
                 If n.Text = "NOT" Then Return SqlType.Bit
                 Return TypeOf_(n.Args(0))
-            Case NK.Binary
+            Case NodeKind.Binary
                 Dim l = TypeOf_(n.Args(0)), r = TypeOf_(n.Args(1))
                 Select Case n.Text
                     Case "+", "-", "*", "/", "%"
@@ -575,7 +575,7 @@ Public Class Rewriter
                     Case "||" : Return SqlType.NVarCharMax
                     Case Else : Return SqlType.Bit
                 End Select
-            Case NK.Func : Return FuncType(n)
+            Case NodeKind.Func : Return FuncType(n)
         End Select
         Return Nothing
     End Function
@@ -624,7 +624,7 @@ Public Class Rewriter
             Case "HASHBYTES" : Return New SqlType("varbinary", 8000)
             Case "LEFT", "RIGHT", "SUBSTRING"
                 Dim len = 4000
-                If n.Args.Count >= 2 AndAlso n.Args.Last().Kind = NK.Lit Then Integer.TryParse(n.Args.Last().Text, len)
+                If n.Args.Count >= 2 AndAlso n.Args.Last().Kind = NodeKind.Lit Then Integer.TryParse(n.Args.Last().Text, len)
                 Return SqlType.NVarChar(If(a0 IsNot Nothing AndAlso a0.IsString AndAlso a0.Length > 0, Math.Min(a0.Length, Math.Max(1, len)), Math.Max(1, len)))
             Case "UPPER", "LOWER", "LTRIM", "RTRIM", "TRIM", "REVERSE"
                 Return If(a0 IsNot Nothing AndAlso a0.IsString, SqlType.NVarChar(a0.Length), SqlType.NVarChar(4000))
@@ -674,19 +674,19 @@ Public Class Rewriter
 
     Public Function Emit(n As Node) As String
         Select Case n.Kind
-            Case NK.Lit
+            Case NodeKind.Lit
                 If n.Tok Is Nothing Then Return n.Text
                 If n.Tok.Kind = TokKind.Num Then Return n.Text
                 Return Render(n.Tok)
-            Case NK.Var
+            Case NodeKind.Var
                 Dim v As Variable = Nothing
                 If s.Vars.TryGetValue(n.Text, v) AndAlso v.TableName IsNot Nothing Then Return "temp." & Quote(v.TableName)
                 Return Render(n.Tok)
-            Case NK.SysVar : Return SysVarSql(n.Text)
-            Case NK.Star
+            Case NodeKind.SysVar : Return SysVarSql(n.Text)
+            Case NodeKind.Star
                 If n.Parts.Count = 0 Then Return "*"
                 Return Quote(n.Parts.Last().Text) & ".*"
-            Case NK.Name
+            Case NodeKind.Name
                 Dim p = n.Parts
                 If p.Count = 1 Then
                     If p(0).Kind = TokKind.Ident AndAlso p(0).Text.StartsWith("#") Then Return "temp." & Quote(p(0).Text)
@@ -699,27 +699,27 @@ Public Class Rewriter
                     Return EmitTableName(p)
                 End If
                 Return Quote(p(0).Text) & "." & Quote(p(1).Text)
-            Case NK.Paren : Return "(" & Emit(n.Args(0)) & ")"
-            Case NK.Tuple : Return "(" & String.Join(", ", n.Args.Select(Function(a) Emit(a))) & ")"
-            Case NK.Subq : Return "(" & SubquerySql(n.Toks) & ")"
-            Case NK.Exists : Return "EXISTS (" & SubquerySql(n.Toks) & ")"
-            Case NK.IsNull : Return "(" & Emit(n.Args(0)) & If(n.Neg, " IS NOT NULL)", " IS NULL)")
-            Case NK.InList
+            Case NodeKind.Paren : Return "(" & Emit(n.Args(0)) & ")"
+            Case NodeKind.Tuple : Return "(" & String.Join(", ", n.Args.Select(Function(a) Emit(a))) & ")"
+            Case NodeKind.Subq : Return "(" & SubquerySql(n.Toks) & ")"
+            Case NodeKind.Exists : Return "EXISTS (" & SubquerySql(n.Toks) & ")"
+            Case NodeKind.IsNull : Return "(" & Emit(n.Args(0)) & If(n.Neg, " IS NOT NULL)", " IS NULL)")
+            Case NodeKind.InList
                 Dim items = n.Args.Skip(1).ToList()
-                If items.Count = 1 AndAlso items(0).Kind = NK.Subq Then Return Emit(n.Args(0)) & If(n.Neg, " NOT IN ", " IN ") & Emit(items(0))
+                If items.Count = 1 AndAlso items(0).Kind = NodeKind.Subq Then Return Emit(n.Args(0)) & If(n.Neg, " NOT IN ", " IN ") & Emit(items(0))
                 Return Emit(n.Args(0)) & If(n.Neg, " NOT IN (", " IN (") & String.Join(", ", items.Select(Function(a) Emit(a))) & ")"
-            Case NK.Between
+            Case NodeKind.Between
                 Return "(" & Emit(n.Args(0)) & If(n.Neg, " NOT BETWEEN ", " BETWEEN ") & Emit(n.Args(1)) & " AND " & Emit(n.Args(2)) & ")"
-            Case NK.[Like]
+            Case NodeKind.[Like]
                 Dim pat = n.Args(1)
-                If (pat.Kind = NK.Lit AndAlso pat.Tok IsNot Nothing AndAlso pat.Tok.Kind = TokKind.Str AndAlso pat.Tok.Text.Contains("[")) OrElse pat.Kind <> NK.Lit Then
+                If (pat.Kind = NodeKind.Lit AndAlso pat.Tok IsNot Nothing AndAlso pat.Tok.Kind = TokKind.Str AndAlso pat.Tok.Text.Contains("[")) OrElse pat.Kind <> NodeKind.Lit Then
                     Return If(n.Neg, "NOT ", "") & $"tsql_like({Emit(n.Args(0))}, {Emit(pat)}{If(n.Args.Count > 2, ", " & Emit(n.Args(2)), "")})"
                 End If
                 Return "(" & Emit(n.Args(0)) & If(n.Neg, " NOT LIKE ", " LIKE ") & Emit(pat) & If(n.Args.Count > 2, " ESCAPE " & Emit(n.Args(2)), "") & ")"
-            Case NK.Unary
+            Case NodeKind.Unary
                 If n.Text = "NOT" Then Return "NOT " & Emit(n.Args(0))
                 Return n.Text & Emit(n.Args(0))
-            Case NK.CaseExpr
+            Case NodeKind.CaseExpr
                 Dim sb As New StringBuilder("CASE")
                 If n.Args(0) IsNot Nothing Then sb.Append(" " & Emit(n.Args(0)))
                 Dim last = If(n.Neg, n.Args.Count - 2, n.Args.Count - 1)
@@ -729,9 +729,9 @@ Public Class Rewriter
                 If n.Neg Then sb.Append(" ELSE " & Emit(n.Args.Last()))
                 sb.Append(" END")
                 Return sb.ToString()
-            Case NK.Binary : Return EmitBinary(n)
-            Case NK.Cast : Return EmitCast(n)
-            Case NK.Func : Return EmitFunc(n)
+            Case NodeKind.Binary : Return EmitBinary(n)
+            Case NodeKind.Cast : Return EmitCast(n)
+            Case NodeKind.Func : Return EmitFunc(n)
         End Select
         Return ""
     End Function
@@ -802,8 +802,8 @@ Public Class Rewriter
             Case "AND", "OR" : Return $"({ls} {n.Text} {rs})"
             Case "=", "<>", "!=", "<", ">", "<=", ">="
                 ' compare dates against date strings in the stored text form
-                If lt IsNot Nothing AndAlso lt.IsDate AndAlso r.Kind = NK.Lit AndAlso r.Tok IsNot Nothing AndAlso r.Tok.Kind = TokKind.Str Then rs = $"tsql_convert({rs}, '{lt.Name}', NULL, '', 0)"
-                If rt IsNot Nothing AndAlso rt.IsDate AndAlso l.Kind = NK.Lit AndAlso l.Tok IsNot Nothing AndAlso l.Tok.Kind = TokKind.Str Then ls = $"tsql_convert({ls}, '{rt.Name}', NULL, '', 0)"
+                If lt IsNot Nothing AndAlso lt.IsDate AndAlso r.Kind = NodeKind.Lit AndAlso r.Tok IsNot Nothing AndAlso r.Tok.Kind = TokKind.Str Then rs = $"tsql_convert({rs}, '{lt.Name}', NULL, '', 0)"
+                If rt IsNot Nothing AndAlso rt.IsDate AndAlso l.Kind = NodeKind.Lit AndAlso l.Tok IsNot Nothing AndAlso l.Tok.Kind = TokKind.Str Then ls = $"tsql_convert({ls}, '{rt.Name}', NULL, '', 0)"
                 Return $"({ls} {n.Text} {rs})"
             Case Else : Return $"({ls} {n.Text} {rs})"
         End Select
@@ -861,7 +861,7 @@ Public Class Rewriter
             Case "STRING_AGG" : Return $"group_concat({a(0)}, {a(1)}){over}"
             Case "CHECKSUM_AGG" : Return $"tsql_checksum_agg({Args(n)}){over}"
             Case "BINARY_CHECKSUM"
-                If n.Args.Count = 1 AndAlso n.Args(0).Kind = NK.Star Then Return "0"
+                If n.Args.Count = 1 AndAlso n.Args(0).Kind = NodeKind.Star Then Return "0"
                 Return $"tsql_checksum({Args(n)})"
             Case "IIF" : Return $"(CASE WHEN {a(0)} THEN {a(1)} ELSE {a(2)} END)"
             Case "UPDATE" : Return Triggers.ColumnUpdated(s, n.Args(0).Parts.Last().Text)
