@@ -384,7 +384,7 @@ Partial Public Class frmSalesBasedReorder
         AddHandler dgvReorder.EditingControlShowing, AddressOf OnReorderEditingControlShowing
         AddHandler dgvReorder.CellValidating, AddressOf OnReorderCellValidating
         AddHandler dgvReorder.CellEndEdit, AddressOf OnReorderCellEndEdit
-        AddHandler btnReset.Click, Sub() Try_SearchItems_btnReset_Click()
+        AddHandler btnReset.Click, Sub() ClearEditedRequiredQuantities()
     End Sub
 
     ' only plain digits (and at most one decimal point) ever reach the box while editing

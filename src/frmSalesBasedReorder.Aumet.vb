@@ -11,7 +11,7 @@ Partial Public Class frmSalesBasedReorder
     End Sub
 
     ''' <summary>A reset forgets the quantities the user typed, so a new search shows the computed ones.</summary>
-    Private Sub Try_SearchItems_btnReset_Click()
+    Private Sub ClearEditedRequiredQuantities()
         editedRequiredQty.Clear()
     End Sub
 
