@@ -40,16 +40,16 @@ Partial Public Class frmNewItemsAndPrices
         For Each columnName In columnNames
             grid.Columns.Add(columnName, GetType(String))
         Next
-        Dim scannedPages As Integer = 0, totalRows As Integer = 0, hugeDay As Boolean = False
+        Dim priceRises As Integer = 0, priceFalls As Integer = 0, hugeDay As Boolean = False
         ' استرجاع يوم يوم: JSONScripts بيتعمل منه فهرس باليوم فقط، فالتواريخ الفارغة تتجاهل ولازم ننتقل لكل يوم
-        Dim dayOffset As Date = periodTo
+        Dim changeDay As Date = periodTo
         ' Each day is fetched on its own, walking back from the newest, so grid rows come out
         ' newest day first.
-        While dayOffset >= periodFrom
-            Dim sinceText = dayOffset.ToString("yyyy-MM-dd", culture)
+        While changeDay >= periodFrom
+            Dim sinceText = changeDay.ToString("yyyy-MM-dd", culture)
             Dim pageNumber As Integer = 1
             Do
-                codnaStatus.Text = "جاري قراءة تغييرات " & dayOffset.ToString("dd/MM/yyyy", culture) & " من كودنا درج... (" & grid.Rows.Count.ToString("N0") & " صنف لحد دلوقتي)"
+                codnaStatus.Text = "جاري قراءة تغييرات " & changeDay.ToString("dd/MM/yyyy", culture) & " من كودنا درج... (" & grid.Rows.Count.ToString("N0") & " صنف لحد دلوقتي)"
                 Dim response = Await fetchPage(sinceText, pageNumber)
                 ' The form may close during the await, so stop before touching any control.
                 If Me.IsDisposed Then Exit Function
@@ -57,13 +57,12 @@ Partial Public Class frmNewItemsAndPrices
                 For Each rowToken As JObject In rows
                     Dim oldValue, newValue As Decimal
                     ' Rises and falls are counted only when both prices parse; rows with
-                    ' unparsable prices are still listed. scannedPages counts rises and totalRows
-                    ' counts falls.
+                    ' unparsable prices are still listed.
                     If Decimal.TryParse(CodnaText(rowToken, "old_price"), NumberStyles.Any, culture, oldValue) AndAlso Decimal.TryParse(CodnaText(rowToken, "new_price"), NumberStyles.Any, culture, newValue) Then
-                        If newValue > oldValue Then scannedPages += 1 Else If newValue < oldValue Then totalRows += 1
+                        If newValue > oldValue Then priceRises += 1 Else If newValue < oldValue Then priceFalls += 1
                     End If
                     Codna_rows(grid.Rows.Count) = New JObject From {{"id", CodnaText(rowToken, "product_id")}, {"name", TwoLines(CodnaText(rowToken, "name_ar"), CodnaText(rowToken, "name_en"))}}
-                    grid.Rows.Add(CodnaText(rowToken, "product_id"), dayOffset.ToString("dd/MM/yyyy", culture), TwoLines(CodnaText(rowToken, "name_ar"), CodnaText(rowToken, "name_en")), CodnaText(rowToken, "category"), CodnaText(rowToken, "barcode"), CodnaText(rowToken, "manufacturer"), Money(rowToken, "old_price"), Money(rowToken, "new_price"), CodnaText(rowToken, "pct"), Money(rowToken, "pharmacy_old"), Money(rowToken, "pharmacy_new"), CodnaText(rowToken, "distributors"))
+                    grid.Rows.Add(CodnaText(rowToken, "product_id"), changeDay.ToString("dd/MM/yyyy", culture), TwoLines(CodnaText(rowToken, "name_ar"), CodnaText(rowToken, "name_en")), CodnaText(rowToken, "category"), CodnaText(rowToken, "barcode"), CodnaText(rowToken, "manufacturer"), Money(rowToken, "old_price"), Money(rowToken, "new_price"), CodnaText(rowToken, "pct"), Money(rowToken, "pharmacy_old"), Money(rowToken, "pharmacy_new"), CodnaText(rowToken, "distributors"))
                 Next
                 Dim matching As Integer = CInt(response("total"))
                 ' Assumes 100 rows per page: with total 250, page 3 (300 >= 250) is the last. An
@@ -73,13 +72,13 @@ Partial Public Class frmNewItemsAndPrices
                 If pageNumber >= CodnaMaxPagesPerDay Then hugeDay = True : Exit Do
                 pageNumber += 1
             Loop
-            dayOffset = dayOffset.AddDays(-1)
+            changeDay = changeDay.AddDays(-1)
         End While
         ShowCodnaTable(grid)
         ' The whole range is already in one table, so paging stays off.
         codnaPage = 1 : codnaPrevious.Enabled = False : codnaNext.Enabled = False
         Dim rangeText = If(periodFrom = periodTo, periodFrom.ToString("dd/MM/yyyy", culture), "من " & periodFrom.ToString("dd/MM/yyyy", culture) & " إلى " & periodTo.ToString("dd/MM/yyyy", culture))
-        codnaStatus.Text = "كودنا درج | تغييرات " & rangeText & " | إجمالي " & grid.Rows.Count.ToString("N0") & " | زيادة " & scannedPages.ToString("N0") & " · نقص " & totalRows.ToString("N0") & If(hugeDay, " | يوم أو أكتر فيه تغييرات كتير واتعرض أول " & 5000.ToString("N0") & " منها بس", "") & " | دبل كليك على صنف يعرض عروض المخازن بتاعته."
+        codnaStatus.Text = "كودنا درج | تغييرات " & rangeText & " | إجمالي " & grid.Rows.Count.ToString("N0") & " | زيادة " & priceRises.ToString("N0") & " · نقص " & priceFalls.ToString("N0") & If(hugeDay, " | يوم أو أكتر فيه تغييرات كتير واتعرض أول " & 5000.ToString("N0") & " منها بس", "") & " | دبل كليك على صنف يعرض عروض المخازن بتاعته."
     End Function
     Private Async Sub ExportAumetExcel(sender As Object, e As EventArgs)
         If aumetLoading OrElse aumetCancellation IsNot Nothing OrElse aumetTabs.SelectedIndex > 2 Then Exit Sub
