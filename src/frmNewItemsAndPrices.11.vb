@@ -88,14 +88,14 @@ Partial Public Class frmNewItemsAndPrices
     ' ===== Aumet Live — Paging =====
     Private Async Sub AumetPrevPage()
         If aumetLoading OrElse aumetCancellation IsNot Nothing Then Exit Sub
-        aumetOffset = Math.Max(0, aumetOffset - 100)
+        aumetOffset = Math.Max(0, aumetOffset - aumetPageSize)
         Await BrowseAumet()
     End Sub
 
     Private Async Sub AumetNextPage()
         If aumetLoading OrElse aumetCancellation IsNot Nothing Then Exit Sub
         ' There is no upper bound here; an offset of 200 becomes 300.
-        aumetOffset = aumetOffset + 100
+        aumetOffset = aumetOffset + aumetPageSize
         Await BrowseAumet()
     End Sub
 

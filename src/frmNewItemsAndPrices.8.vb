@@ -156,7 +156,7 @@ Partial Public Class frmNewItemsAndPrices
             aumetNext.Enabled = CBool(root("hasMore"))
             aumetPrevious.Enabled = offset > 0
             ' With 100 records per page, offset 200 shows as page 3.
-            aumetStatus.Text = If(tab = 1, "الأحدث حسب تحديث أوميت أولًا؛ غير المؤرخ في النهاية | ", "") & "صفحة العرض " & offset \ 100 + 1 & " | النتائج: " & records.Count & " | البحث في كل بيانات الدولة المحفوظة"
+            aumetStatus.Text = If(tab = 1, "الأحدث حسب تحديث أوميت أولًا؛ غير المؤرخ في النهاية | ", "") & "صفحة العرض " & offset \ aumetPageSize + 1 & " | النتائج: " & records.Count & " | البحث في كل بيانات الدولة المحفوظة"
         Catch ex As Exception
             If Not Me.IsDisposed Then aumetStatus.Text = "تعذر قراءة الصفحة من SQLite: " & ex.Message
         Finally
