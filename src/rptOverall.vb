@@ -307,7 +307,6 @@ Public Class CachedrptOverall
     
     Public Overridable Function GetCustomizedCacheKey(ByVal request As CrystalDecisions.Shared.RequestContext) As String Implements CrystalDecisions.ReportSource.ICachedReport.GetCustomizedCacheKey
         ' Always returns Nothing, so no request-specific part is added to the cache key.
-        Dim key As String = Nothing
-        Return key
+        Return Nothing
     End Function
 End Class
