@@ -316,9 +316,9 @@ Partial Public Class frmSuspendedSalesInvoices
                 Using cmd As New SqlCommand(query, conn)
                     ' Only the status parameter used by the chosen WHERE branch is added.
                     If useDeliveryInvoiceState Then
-                        cmd.Parameters.AddWithValue("@DeletedStatus", 2)
+                        cmd.Parameters.AddWithValue("@DeletedStatus", InvoiceStatusDeleted)
                     Else
-                        cmd.Parameters.AddWithValue("@DraftStatus", 0)
+                        cmd.Parameters.AddWithValue("@DraftStatus", InvoiceStatusDraft)
                     End If
                     ' Both date parameters are added even when the date filter is off. In that
                     ' case the query text does not reference them.

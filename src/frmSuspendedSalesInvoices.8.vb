@@ -89,7 +89,7 @@ Partial Public Class frmSuspendedSalesInvoices
                     ' Payment method code 2 cannot be finalized without a delivery salesman. Both
                     ' a non-zero id and a non-blank name are required, otherwise the invoice is
                     ' skipped and listed by number in the summary.
-                    If resolvedPaymentMethodCode = 2 AndAlso (deliverySalesmanId = 0 OrElse String.IsNullOrWhiteSpace(deliverySalesmanName)) Then
+                    If resolvedPaymentMethodCode = PaymentMethodHomeDelivery AndAlso (deliverySalesmanId = 0 OrElse String.IsNullOrWhiteSpace(deliverySalesmanName)) Then
                         skippedCount += 1
                         ' The invoice number is taken from the grid for the message. If no row
                         ' matches, the numeric id is listed instead.
@@ -341,7 +341,7 @@ Partial Public Class frmSuspendedSalesInvoices
                 ' Status code 0 is treated as a draft. Drafts enable save, Button2 and delete. Any
                 ' other status enables Button3, update and print instead.
                 Dim invoiceStatusCode As Integer = GetInvoiceStatusCode(selectedInvoiceId)
-                Dim isDraftCode As Boolean = (invoiceStatusCode = 0)
+                Dim isDraftCode As Boolean = (invoiceStatusCode = InvoiceStatusDraft)
 
                 saveForm.btnSave.Enabled = isDraftCode
                 saveForm.Button2.Enabled = isDraftCode
