@@ -8,7 +8,7 @@ Partial Public Class frmWhatsAppSetting
         ' A missing config, a disabled one or one with no key leaves the send method and status
         ' unchanged.
         If _lammaConfig IsNot Nothing AndAlso _lammaConfig.Enabled AndAlso _lammaConfig.HasKey Then
-            cmbSendMethod.SelectedIndex = 2
+            cmbSendMethod.SelectedIndex = LammaModeIndex
             Await RefreshLammaStatusAsync(False)
         End If
     End Function

@@ -11,7 +11,7 @@ Partial Public Class frmWhatsAppSetting
         Try
             ' Linking is given three minutes from _linkPollStartedAt. After that the timer stops
             ' and the user must start again.
-            If (DateTime.Now - _linkPollStartedAt).TotalMinutes > 3 Then
+            If (DateTime.Now - _linkPollStartedAt).TotalMinutes > LinkPollMaxMinutes Then
                 _linkTimer.Stop()
                 lblStatus.Text = "انتهى وقت الربط. اضغط QR تاني لو لسه ما ربطتش."
                 Return
