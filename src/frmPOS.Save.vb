@@ -203,7 +203,7 @@ SELECT ISNULL(TotalPaid,0), ISNULL(Balance,0) FROM dbo.InvoiceInfo WHERE Inv_ID=
         If DataGridView1.Rows.Count = 0 Then Return "أضف صنفًا واحدًا على الأقل."
         If Val(txtCID.Text) <= 0 Then Return "اختر العميل."
         If Not SelectedStore().Item1.HasValue Then Return "اختر المخزن."
-        If _loadedStatus = 1 AndAlso _currencyPlan Is Nothing AndAlso _paymentParts IsNot Nothing AndAlso _paymentParts.Any(Function(p) p.PaymentMethodCode = 9) Then Return "فاتورة العملة الأجنبية لا تُعدّل."
+        If _loadedStatus = 1 AndAlso _currencyPlan Is Nothing AndAlso _paymentParts IsNot Nothing AndAlso _paymentParts.Any(Function(p) p.PaymentMethodCode = CurrencySaleHelper.PaymentMethodForeignCurrency) Then Return "فاتورة العملة الأجنبية لا تُعدّل."
         If CashCustomerHelper.IsPaymentMethodNotAllowedForCashCustomer(code) AndAlso CashCustomerHelper.IsCashCustomerCode(txtCustomerID.Text) Then Return CashCustomerHelper.CashCustomerPaymentBlockedMessage()
         Return WhatsAppOrderClaimHelper.CheckClaimBeforeSave(cs, PendingWhatsAppOrderId)
     End Function
@@ -302,8 +302,8 @@ SELECT ISNULL(TotalPaid,0), ISNULL(Balance,0) FROM dbo.InvoiceInfo WHERE Inv_ID=
         Dim net = NetTotal()
         Dim parts As New List(Of InvoicePaymentPartInfo)()
         Select Case code
-            Case 8, 9
-                If _paymentParts Is Nothing OrElse _paymentParts.Count = 0 OrElse (code = 9 AndAlso _currencyPlan Is Nothing AndAlso interactive) Then
+            Case 8, CurrencySaleHelper.PaymentMethodForeignCurrency
+                If _paymentParts Is Nothing OrElse _paymentParts.Count = 0 OrElse (code = CurrencySaleHelper.PaymentMethodForeignCurrency AndAlso _currencyPlan Is Nothing AndAlso interactive) Then
                     If Not interactive OrElse Not RunPaymentDialog(code, net) Then Return If(interactive, Nothing, parts)
                 End If
                 parts = _paymentParts.Select(Function(p) p.Clone()).ToList()
@@ -609,7 +609,7 @@ VALUES(@ID,GETDATE(),@Amount,@Mode,@Code,@Account,@Type,@AccountName,@Reference,
     ''' by CurrencySaleHelper instead.
     ''' </summary>
     Private Shared Sub ApplyFinancePayments(cn As SqlConnection, tr As SqlTransaction, parts As List(Of InvoicePaymentPartInfo))
-        For Each part In parts.Where(Function(p) p.FinanceAccountID > 0 AndAlso p.Amount <> 0D AndAlso p.PaymentMethodCode <> 9)
+        For Each part In parts.Where(Function(p) p.FinanceAccountID > 0 AndAlso p.Amount <> 0D AndAlso p.PaymentMethodCode <> CurrencySaleHelper.PaymentMethodForeignCurrency)
             Using cmd As New SqlCommand("UPDATE dbo.FinanceAccount SET CurrentBalance=ISNULL(CurrentBalance,0)+@Amount WHERE AccountID=@ID", cn, tr)
                 cmd.Parameters.AddWithValue("@Amount", part.Amount)
                 cmd.Parameters.AddWithValue("@ID", part.FinanceAccountID)
@@ -691,7 +691,7 @@ IF @Commission<>0 INSERT dbo.Salesman_Commission(InvoiceID,CommissionPer,Commiss
 
     Private Sub SaveDirectEdit()
         Dim code = SelectedPaymentMethodCode()
-        Dim parts = If(_paymentParts IsNot Nothing AndAlso _paymentParts.Count > 0 AndAlso (code = 8 OrElse code = 9), _paymentParts, BuildPaymentParts(code, interactive:=False))
+        Dim parts = If(_paymentParts IsNot Nothing AndAlso _paymentParts.Count > 0 AndAlso (code = 8 OrElse code = CurrencySaleHelper.PaymentMethodForeignCurrency), _paymentParts, BuildPaymentParts(code, interactive:=False))
         PersistInvoice(False, _loadedDeliverySuspended, parts, code, lblUser.Text.Trim())
     End Sub
 

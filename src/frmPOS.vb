@@ -802,7 +802,7 @@ ORDER BY o.PromotionID DESC", cn)
             txtNetTotal.Text = net.ToString("0.00")
             Dim code = SelectedPaymentMethodCode()
             Dim paid As Decimal
-            If _paymentParts IsNot Nothing AndAlso _paymentParts.Count > 0 AndAlso (code = 8 OrElse code = 9) Then
+            If _paymentParts IsNot Nothing AndAlso _paymentParts.Count > 0 AndAlso (code = 8 OrElse code = CurrencySaleHelper.PaymentMethodForeignCurrency) Then
                 paid = Math.Min(net, PaidAmount(_paymentParts))
             ElseIf code = 4 OrElse code = 5 Then
                 paid = Math.Min(net, Math.Max(0D, CDec(Val(txtTotalPayment.Text))))
