@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' Section 19: طلب أصناف من الفرع (Phase 4) — فرع يطلب مخزون من فرع تاني بدل ما يبعت
+''' طلب أصناف من الفرع — فرع يطلب مخزون من فرع تاني بدل ما يبعت
 ''' رسالة على الواتساب. الطلب بيُرسل لسيرفر الإدارة ويتنقل بين السيرفرات. الفكرة المهمة:
 ''' كمية الموافقة بـ FEFO وحركة التحويل بتاعت الاعتماد واحدة — وده محصول من
 ''' <see cref="BranchStockTransferHelper.AllocateFefo"/> و<see cref="BranchStockTransferHelper.SendStockTransferCore"/>
@@ -156,7 +156,7 @@ WHERE sm.ProductID = @P", cn, tr)
         End Using
     End Function
 
-    ''' <summary>Section 23 (T3): رصيد الصنف في مخزن معين (للطلب internal المحدّد بالمخزن).</summary>
+    ''' <summary>رصيد الصنف في مخزن معين (للطلب internal المحدّد بالمخزن).</summary>
     Private Function WarehouseBalance(cn As SqlConnection, tr As SqlTransaction, productId As Integer, warehouseId As Integer) As Decimal
         ' Unlike MyPlaceBalance there is no scope filter here. Callers pass a warehouse already
         ' checked by MyWarehouseName.
@@ -167,7 +167,7 @@ WHERE sm.ProductID = @P", cn, tr)
         End Using
     End Function
 
-    ''' <summary>Section 23 (T3): name of my warehouse; proves it belongs to my place so we never
+    ''' <summary>Name of my warehouse; proves it belongs to my place so we never
     ''' take a foreign branch-local warehouse as a source or destination (cross-database reference).</summary>
     Private Function MyWarehouseName(cn As SqlConnection, tr As SqlTransaction, warehouseId As Integer) As String
         ' Only an active Internal-scope warehouse matches. No row or a NULL name throws.
@@ -182,7 +182,7 @@ WHERE sm.ProductID = @P", cn, tr)
         End Using
     End Function
 
-    ''' <summary>Section 23 (T3): a request between two warehouses of the same place. No remote node
+    ''' <summary>A request between two warehouses of the same place. No remote node
     ''' involved (IsInternal, no sync messages); the place has a single stock, so the request only
     ''' carries warehouse provenance and approving it issues an internal voucher.</summary>
     Public Function SendWarehouseStockRequest(connectionString As String, requestingWarehouseId As Integer, supplyingWarehouseId As Integer,
@@ -318,7 +318,7 @@ VALUES (@G, @No, @From, @FromName, @To, @ToName, 'SENT', @Notes, @By, GETDATE(),
                     Next
                     InsertLines(cn, tr, requestGuid, lineEntities)
 
-                    ' Section 23 (T3): no sync message for internal requests.
+                    ' No sync message for internal requests.
                     If Not internal Then
                         ' Queued after the lines are inserted, because QueueRequestMessage reads
                         ' them back into the payload.
@@ -355,7 +355,7 @@ VALUES (@G, @No, @From, @FromName, @To, @ToName, 'SENT', @Notes, @By, GETDATE(),
                     Dim request As DataRow = LockRequest(cn, tr, requestGuid)
                     CheckDecidable(request, myNodeId)
 
-                    ' Section 23 (T3): for internal (same-place) requests, stock comes from the
+                    ' For internal (same-place) requests, stock comes from the
                     ' warehouse the user chose on the requesting side.
                     Dim internal = IsInternalRequest(request)
                     ' For an internal request the stored supplying warehouse wins over the
@@ -434,7 +434,7 @@ VALUES (@G, @No, @From, @FromName, @To, @ToName, 'SENT', @Notes, @By, GETDATE(),
                     UpdateApprovedLines(cn, tr, requestGuid, lines)
                     SetDecision(cn, tr, requestGuid, StockRequestApproved, decidedBy, DateTime.Now, note, transferNo, StockRequestWaiting)
 
-                    ' Section 23 (T3): no DECIDED message when internal (no external side).
+                    ' No DECIDED message when internal (no external side).
                     If Not internal Then
                         ' Head office (node 0) addresses the requester directly; a branch passes
                         ' 0. With no route, the whole approval fails, including the transfer.
@@ -483,7 +483,7 @@ VALUES (@G, @No, @From, @FromName, @To, @ToName, 'SENT', @Notes, @By, GETDATE(),
                     ' The empty transfer number is stored as NULL through Limit.
                     SetDecision(cn, tr, requestGuid, StockRequestRejected, decidedBy, DateTime.Now, reason, "", StockRequestWaiting)
 
-                    ' Section 23 (T3): no DECIDED message when internal.
+                    ' No DECIDED message when internal.
                     If Not IsInternalRequest(request) Then
                         Dim requesterTarget As ExternalWarehouseSyncTarget = BranchCashTransferHelper.ResolveMessageTarget(connectionString, cn, tr, If(myNodeId = 0, Convert.ToInt32(request("FromNodeID")), 0))
                         If requesterTarget Is Nothing Then
@@ -524,7 +524,7 @@ VALUES (@G, @No, @From, @FromName, @To, @ToName, 'SENT', @Notes, @By, GETDATE(),
 
                     SetDecision(cn, tr, requestGuid, StockRequestCancelled, cancelledBy, DateTime.Now, "ألغاه الطالب", "", StockRequestWaiting)
 
-                    ' Section 23 (T3): no CANCELLED message when internal.
+                    ' No CANCELLED message when internal.
                     If Not IsInternalRequest(request) Then
                         ' The cancellation goes to the supplier. Head office addresses it
                         ' directly; a branch passes 0.
@@ -746,7 +746,7 @@ VALUES (@G, @L, @P, @Code, @Name, @Q, @Have)", cn, tr)
                 cmd.Parameters.AddWithValue("@Code", Limit(line.ProductCode, 50))
                 cmd.Parameters.AddWithValue("@Name", Limit(line.ProductName, 200))
                 cmd.Parameters.AddWithValue("@Q", line.RequestedBaseQty)
-                ' Section 23 (T3): requesting place/warehouse available balance
+                ' Requesting place/warehouse available balance
                 cmd.Parameters.AddWithValue("@Have", line.RequesterBaseQty)
                 cmd.ExecuteNonQuery()
             End Using

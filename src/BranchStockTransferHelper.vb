@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports Newtonsoft.Json
 
 ''' <summary>
-''' Section 17 phase B of the branches plan: stock transfers between branches -
+''' Stock transfers between branches -
 ''' the goods move physically and stay valued until they arrive (the handling
 ''' cost carrier, with the capitalisation store as the loading account).
 ''' </summary>
@@ -342,7 +342,7 @@ ORDER BY t.SentAt", cn)
     End Function
 
     ''' <summary>
-    ''' Section 23: an issue voucher between two of my own warehouses - the goods
+    ''' An issue voucher between two of my own warehouses - the goods
     ''' move and report internally only, never travel, never queue a sync message.
     ''' </summary>
     Public Function SendInternalStockTransfer(connectionString As String, fromWarehouseId As Integer, toWarehouseId As Integer,

@@ -1,4 +1,4 @@
-' The branches menu (issue 17): stock requests and transfers between branches, issue vouchers,
+' The branches menu: stock requests and transfers between branches, issue vouchers,
 ' cash transfers, the branches' documents and balances, reconciling with the head office and the
 ' sync history. The catalogue names none of these screens, so each item takes the key EmployeeHelper
 ' derives from its name. The branch setup opens from the warehouses screen. The main menu's branch

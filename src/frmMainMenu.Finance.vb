@@ -1,4 +1,4 @@
-' Finance accounts, cash movements, shifts and currencies (issue 11) joined to the main menu.
+' Finance accounts, cash movements, shifts and currencies joined to the main menu.
 Partial Class frmMainMenu
     ' The drawer hand-over and the financial position have no catalogue item; like other menu
     ' items outside the catalogue, they take the key EmployeeHelper derives from their names.

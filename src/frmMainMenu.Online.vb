@@ -1,4 +1,4 @@
-' Online ordering and the drug catalogues (issue 14) joined to the main menu: the reorder list by
+' Online ordering and the drug catalogues joined to the main menu: the reorder list by
 ' sales, the new items and prices browser (its default instance, which the receiving and reorder
 ' screens also open) and the catalogue's price changes. The catalogue names none of them; like
 ' other menu items outside it, they take the key EmployeeHelper derives from their names. The

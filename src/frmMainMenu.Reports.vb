@@ -1,4 +1,4 @@
-' The sales, purchase and stock reports (issue 13) joined to the reports menu. Items of the
+' The sales, purchase and stock reports joined to the reports menu. Items of the
 ' catalogue check its key; the reports with no catalogue item sit in the same menu and, like other
 ' menu items outside the catalogue, take the key EmployeeHelper derives from their names.
 Partial Class frmMainMenu

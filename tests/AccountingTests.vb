@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Reflection
 Imports Sales_and_Inventory_System
 
-' Double-entry accounting (issue 12) on the SQL Server stand-in. The databases are made by the
+' Double-entry accounting on the SQL Server stand-in. The databases are made by the
 ' program's own first-run setup; the screens open from the main menu's accounting items.
 Public Class AccountingFixture
     Implements IDisposable
@@ -211,7 +211,7 @@ Public Class AccountingTests
         _fx = fx
     End Sub
 
-    ' J-I02: a sale of 3 (30 cash, cost 18), a return of one (10, cost 6) and 40 paid into the safe,
+    ' A sale of 3 (30 cash, cost 18), a return of one (10, cost 6) and 40 paid into the safe,
     ' posted by the automation screen's run button into balanced journals.
     <Fact>
     Public Sub Automation_PostsSaleReturnAndCashMovementIntoBalancedJournals()
@@ -243,7 +243,7 @@ Public Class AccountingTests
         Assert.Equal({"40.00/40.00"}, _fx.JournalTotals("j.JournalID=(SELECT JournalID FROM dbo.AccountingAutoPosting WHERE SourceKind='MOVEMENT' AND SourceID=" & movement.MovementId & ")"))
     End Sub
 
-    ' J-I01: a journal typed into the new-journal tab is posted as one balanced entry.
+    ' A journal typed into the new-journal tab is posted as one balanced entry.
     <Fact>
     Public Sub Journal_ManualEntryIsPostedBalanced()
         Dim cash = CInt(_fx.Scalar("SELECT AccountID FROM dbo.AccountingAccount WHERE Code='101'"))
@@ -280,7 +280,7 @@ Public Class AccountingTests
         Return banner
     End Function
 
-    ' J-I03: the start wizard, opened from the journal screen, starts accounting today with the
+    ' The start wizard, opened from the journal screen, starts accounting today with the
     ' stock counted before it (50 x 6) against the opening differences under review.
     <Fact>
     Public Sub StartWizard_StartsAccountingWithTheStockOnHand()
@@ -297,7 +297,7 @@ Public Class AccountingTests
         End Try
     End Sub
 
-    ' J-I03 costs: of two counted items without a cost (Aspirin 10, Zyrtec 20), the cost of 4 typed
+    ' Of two counted items without a cost (Aspirin 10, Zyrtec 20), the cost of 4 typed
     ' in Zyrtec's row of the list sorted by name goes to Zyrtec, whose 80 joins Panadol's 300.
     <Fact>
     Public Sub StartWizard_CostTypedInTheSortedListValuesItsOwnItem()
@@ -326,7 +326,7 @@ Public Class AccountingTests
         End Try
     End Sub
 
-    ' J-I03: a pharmacy with products but no stock, started from the wizard once its warning is
+    ' A pharmacy with products but no stock, started from the wizard once its warning is
     ' answered Yes, starts from zero, and the automation then posts its cash movement.
     <Fact>
     Public Sub StartWizard_StartsAPharmacyWithoutStockFromZero()
@@ -350,7 +350,7 @@ Public Class AccountingTests
         End Try
     End Sub
 
-    ' J-I04: the new-client start prepares the balances carried in, values the stock, keeps them as a
+    ' The new-client start prepares the balances carried in, values the stock, keeps them as a
     ' draft, exports the review to Excel and starts on a provisional opening.
     <Fact>
     Public Sub ClientStart_DraftIsExportedAndApprovedAsProvisionalOpening()
@@ -395,7 +395,7 @@ Public Class AccountingTests
         End Try
     End Sub
 
-    ' J-I05: the trial balance from the main menu balances and goes to Excel.
+    ' The trial balance from the main menu balances and goes to Excel.
     <Fact>
     Public Sub Reports_TrialBalanceBalancesAndIsExported()
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")

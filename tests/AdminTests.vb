@@ -4,7 +4,7 @@ Imports System.Net
 Imports Sales_and_Inventory_System
 
 ' Settings, company, SQL tools, SQL Server network setup, backup, data migration, the ERP cloud
-' link, the Talabat stock file and the database upgrade (issue 18), on the SQL Server stand-in,
+' link, the Talabat stock file and the database upgrade, on the SQL Server stand-in,
 ' from the main menu.
 Public Class AdminFixture
     Public ReadOnly Cs As String

@@ -164,7 +164,7 @@ Public Class BranchesTests
         Return menu
     End Function
 
-    ' J-J01: from the warehouses screen, the branch setup; adding a branch asks the licence server
+    ' From the warehouses screen, the branch setup; adding a branch asks the licence server
     ' for a support confirmation, which refuses here, so nothing is added. The branch already set
     ' up gets a new data file (its package, a branch database of the same number) and a new server
     ' address.
@@ -230,7 +230,7 @@ Public Class BranchesTests
         Assert.Equal(0, CInt(_fx.Scalar(renewed, "SELECT COUNT(*) FROM dbo.StockMovement")))
     End Sub
 
-    ' J-J03: the head office sends 2 boxes (40 tablets) of an item to the branch; the branch
+    ' The head office sends 2 boxes (40 tablets) of an item to the branch; the branch
     ' receives them into its warehouse and the head office's transfer closes as received.
     <Fact>
     Public Sub StockTransferLeavesTheHeadOfficeAndArrivesAtTheBranch()
@@ -288,7 +288,7 @@ Public Class BranchesTests
         Assert.Equal(60D, _fx.Balance(_fx.HqCs, pid, 1))
     End Sub
 
-    ' J-J05: at the branch, the issue voucher the head office sent (2 boxes) is received in part
+    ' At the branch, the issue voucher the head office sent (2 boxes) is received in part
     ' (1 box) with a reason; the box not received goes back into the head office's warehouse.
     <Fact>
     Public Sub IssueVoucherReceivedInPartReturnsTheRestToTheSender()
@@ -322,7 +322,7 @@ Public Class BranchesTests
         Assert.Equal(80D, _fx.Balance(_fx.HqCs, pid, 1))
     End Sub
 
-    ' J-J02: the branch asks the head office for 1 box of an item; the head office approves it from
+    ' The branch asks the head office for 1 box of an item; the head office approves it from
     ' its main warehouse, which sends the box to the branch as a transfer.
     <Fact>
     Public Sub BranchStockRequestIsApprovedIntoATransfer()
@@ -371,7 +371,7 @@ Public Class BranchesTests
         Assert.Equal(20D, CDec(_fx.Scalar(_fx.BranchCs, "SELECT l.BaseQty FROM dbo.BranchStockTransfer t JOIN dbo.BranchStockTransferLine l ON l.TransferGuid=t.TransferGuid WHERE t.Status='SENT' AND t.ToNodeID=@p1 AND l.ProductID=@p0", pid, _fx.BranchId)))
     End Sub
 
-    ' J-J04: the side warehouse asks the main warehouse for the items the wizard finds under 2
+    ' The side warehouse asks the main warehouse for the items the wizard finds under 2
     ' boxes, 3 boxes each; approving makes an issue voucher that takes the boxes out of the main
     ' warehouse.
     <Fact>
@@ -415,7 +415,7 @@ Public Class BranchesTests
         Assert.Equal(60D, CDec(_fx.Scalar(_fx.HqCs, "SELECT l.BaseQty FROM dbo.BranchStockTransfer t JOIN dbo.BranchStockTransferLine l ON l.TransferGuid=t.TransferGuid WHERE t.IsInternal=1 AND t.Status='SENT' AND t.ToWarehouseID=2 AND l.ProductID=@p0", pid)))
     End Sub
 
-    ' J-J06 and the dispatcher: cash sent at the head office reaches the branch, is received into
+    ' The dispatcher: cash sent at the head office reaches the branch, is received into
     ' the branch's safe there, and the receipt comes back and closes the transfer at the head office.
     <Fact>
     Public Sub CashTransferGoesToTheBranchAndComesBackReceived()
@@ -475,7 +475,7 @@ Public Class BranchesTests
         Return invoiceId
     End Function
 
-    ' J-J07: a sale made at the branch reaches the head office, which lists it among the branches'
+    ' A sale made at the branch reaches the head office, which lists it among the branches'
     ' documents with its item line.
     <Fact>
     Public Sub BranchSaleIsListedAmongTheBranchDocumentsAtTheHeadOffice()
@@ -500,7 +500,7 @@ Public Class BranchesTests
         End Try
     End Sub
 
-    ' J-J07: a sale and its return saved at the branch from the menu reach the head office on the
+    ' A sale and its return saved at the branch from the menu reach the head office on the
     ' next sync, with no resend.
     <Fact>
     Public Sub BranchSaleAndReturnSavedReachTheHeadOffice()
@@ -530,7 +530,7 @@ Public Class BranchesTests
         Assert.Equal(1, CInt(_fx.Scalar(_fx.HqCs, "SELECT COUNT(*) FROM dbo.RepBranchDocHeader WHERE SourceWarehouseID=@p0 AND DocType=N'SalesReturn' AND SourceDocumentID=@p1", _fx.BranchId, returnId)))
     End Sub
 
-    ' J-J10: at the branch, today's sale is missing at the head office; resending the period's
+    ' At the branch, today's sale is missing at the head office; resending the period's
     ' sales and one sync make the day match.
     <Fact>
     Public Sub ReconcileFindsTheMissingDayAndResendingMatchesIt()
@@ -571,7 +571,7 @@ Public Class BranchesTests
         End Try
     End Sub
 
-    ' J-J08: the branch's safe balance reaches the head office's list of branch safes.
+    ' The branch's safe balance reaches the head office's list of branch safes.
     <Fact>
     Public Sub BranchSafeBalanceIsListedAtTheHeadOffice()
         _fx.Scalar(_fx.BranchCs, "UPDATE dbo.FinanceAccount SET CurrentBalance=321.5 WHERE AccountCode=N'SAFE-001'")
@@ -588,7 +588,7 @@ Public Class BranchesTests
         End Try
     End Sub
 
-    ' J-J09: what the branch owes a supplier shows at the head office in the branch's column and
+    ' What the branch owes a supplier shows at the head office in the branch's column and
     ' in the total.
     <Fact>
     Public Sub SupplierBalanceAtTheBranchShowsInAllPlaces()
@@ -612,7 +612,7 @@ Public Class BranchesTests
         End Try
     End Sub
 
-    ' J-J11: a message that could not leave (its target had no address) shows as failed in the
+    ' A message that could not leave (its target had no address) shows as failed in the
     ' sync history with its attempt; once the address is known, retry sends it on the main menu's
     ' next pass.
     <Fact>

@@ -4,7 +4,7 @@ Imports System.Net.Sockets
 Imports ClosedXML.Excel
 Imports Sales_and_Inventory_System
 
-' Customers, customer requests, delivery, incoming calls and SMS (issue 10), on the SQL Server
+' Customers, customer requests, delivery, incoming calls and SMS, on the SQL Server
 ' stand-in, from the main menu. The pharmacy's phone is a device: the tests play its part by
 ' sending the HTTP requests the caller-ID listener parses, on loopback, to the port the settings
 ' give the listener.
@@ -176,7 +176,7 @@ Public Class CustomersTests
 #End Region
 
 #Region "Jobs"
-    ' J-B01: the customer list finds a customer by part of its name, with its balance; the
+    ' The customer list finds a customer by part of its name, with its balance; the
     ' ledger item of its menu opens the customer's statement.
     <Fact>
     Public Sub CustomerListFindsTheCustomerWithItsBalanceAndOpensItsStatement()
@@ -211,7 +211,7 @@ Public Class CustomersTests
         Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.Customer WHERE RTRIM([Name])=@p0", added)))
     End Sub
 
-    ' J-B02: the customer card from the menu saves a customer with a credit opening balance; the
+    ' The customer card from the menu saves a customer with a credit opening balance; the
     ' statement from the menu starts with it.
     <Fact>
     Public Sub CustomerCardSavesTheCustomerAndTheStatementShowsItsOpening()
@@ -241,7 +241,7 @@ Public Class CustomersTests
         Assert.Equal(-250D, CDec(opening("RunningBalance")))
     End Sub
 
-    ' J-B03: delivery addresses entered on the card, then more from an Excel sheet through the
+    ' Delivery addresses entered on the card, then more from an Excel sheet through the
     ' menu: the new address is added, the repeated one and the unknown code are reported.
     <Fact>
     Public Sub DeliveryAddressesOnTheCardAndFromAnExcelSheet()
@@ -283,7 +283,7 @@ Public Class CustomersTests
         Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.CustomerAddress WHERE CustomerDbID=@p0 AND IsDefault=1 AND AddressText=N'5 شارع التحرير'", customerId)))
     End Sub
 
-    ' J-B04: a delivery area saved in the areas screen from the menu is offered on the card, and
+    ' A delivery area saved in the areas screen from the menu is offered on the card, and
     ' the customer's area is stored with its name as the customer's state.
     <Fact>
     Public Sub DeliveryAreaFromTheMenuIsTheCustomersArea()
@@ -320,7 +320,7 @@ Public Class CustomersTests
         Assert.Equal("", CStr(_fx.Scalar("SELECT ISNULL(RTRIM(State),N'') FROM dbo.Customer WHERE RTRIM(CustomerID)=@p0", other)))
     End Sub
 
-    ' J-B05: a customer asks for 2 of a missing item and leaves a 50 deposit: from the requests
+    ' A customer asks for 2 of a missing item and leaves a 50 deposit: from the requests
     ' screen of the menu, the request waits and the deposit goes into the drawer.
     <Fact>
     Public Sub CustomerRequestWithDepositFromTheRequestsScreen()
@@ -346,7 +346,7 @@ Public Class CustomersTests
         Assert.Contains(CustomerRequestHelper.FormatRequestNo(requestId), Rows(requests.dgw, "RequestNo"))
     End Sub
 
-    ' J-B05: a request taken in strips, edited from the requests screen: tabbing through its
+    ' A request taken in strips, edited from the requests screen: tabbing through its
     ' product code keeps the unit, so the saved quantity stays.
     <Fact>
     Public Sub EditedRequestKeepsItsUnit()
@@ -369,7 +369,7 @@ Public Class CustomersTests
         Assert.Equal(2D, CDec(_fx.Scalar("SELECT RequestedBaseQty FROM dbo.CustomerRequest WHERE ID=@p0", requestId)))
     End Sub
 
-    ' J-B06: a request's history, opened from the requests screen, lists its steps.
+    ' A request's history, opened from the requests screen, lists its steps.
     <Fact>
     Public Sub RequestHistoryListsTheSteps()
         Dim customer = NewCustomer(Unique("عادل "), "01012341111")
@@ -393,7 +393,7 @@ Public Class CustomersTests
         Assert.Equal({"تسجيل الطلب", "تم الإبلاغ يدويًا"}, steps.Where(Function(s) Not s.Contains("كشكول")))
     End Sub
 
-    ' J-B05: the requests screen's WhatsApp notice claims the told request with its phone and
+    ' The requests screen's WhatsApp notice claims the told request with its phone and
     ' records the try (no WhatsApp linked here, so it is logged as failed); a request not yet
     ' arrived is skipped.
     <Fact>
@@ -419,7 +419,7 @@ Public Class CustomersTests
         Assert.Equal(0, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.CustomerRequestNotification WHERE RequestID=@p0", waiting)))
     End Sub
 
-    ' J-B07: the purchase of a requested item shows a notice with the customer's name; its button
+    ' The purchase of a requested item shows a notice with the customer's name; its button
     ' opens the requests, where the request has arrived.
     <Fact>
     Public Sub PurchaseOfARequestedItemShowsTheNoticeThatOpensTheRequests()
@@ -456,7 +456,7 @@ Public Class CustomersTests
         Assert.Equal("وصل", CStr(row.Cells("StatusText").Value))
     End Sub
 
-    ' J-B09: a call from a customer's number reaches the listener: the call window names the
+    ' A call from a customer's number reaches the listener: the call window names the
     ' customer and the call log of the menu lists it.
     <Fact>
     Public Sub IncomingCallIsShownWithTheCustomerAndLogged()
@@ -477,7 +477,7 @@ Public Class CustomersTests
         Assert.Equal("يرن", Rows(grid, "CallStatus").First())
     End Sub
 
-    ' J-B10: the calls report of the day counts the answered call, exports the calls to Excel, and
+    ' The calls report of the day counts the answered call, exports the calls to Excel, and
     ' sends a failed SMS again.
     <Fact>
     Public Sub CallReportExportsTheCallsAndResendsAFailedSms()
@@ -515,7 +515,7 @@ Public Class CustomersTests
         Assert.Equal("Pending", CStr(_fx.Scalar("SELECT Status FROM dbo.LocalSmsOutbox WHERE ID=@p0", smsId)))
     End Sub
 
-    ' J-B11: the phone link settings from the menu: the listener restarts on the saved port and
+    ' The phone link settings from the menu: the listener restarts on the saved port and
     ' answers the phone's ping, the phone is registered for calls and SMS, and this computer's ring
     ' is kept.
     <Fact>
@@ -553,7 +553,7 @@ Public Class CustomersTests
         Assert.True(CallerRingtone.IsMuted())
     End Sub
 
-    ' J-B12: an SMS written in the send screen of the menu goes to the pharmacy's phone, which
+    ' An SMS written in the send screen of the menu goes to the pharmacy's phone, which
     ' takes it, sends it and reports it sent.
     <Fact>
     Public Sub SmsFromTheSendScreenIsSentByThePhone()
@@ -582,7 +582,7 @@ Public Class CustomersTests
         Assert.NotNull(_fx.Scalar("SELECT LastSeenAt FROM dbo.MobileLinkDevices WHERE DeviceId=@p0", device))
     End Sub
 
-    ' J-B08: a home-delivery invoice shows in the fleet screen the suspended invoices open from the
+    ' A home-delivery invoice shows in the fleet screen the suspended invoices open from the
     ' main menu; "out for delivery" with a note changes its status and adds a log row.
     <Fact>
     Public Sub FleetScreenSendsADeliveryOrderOutAndLogsIt()

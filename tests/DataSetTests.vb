@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Sales_and_Inventory_System
 
-' The typed DataSets and their table adapters (issue 5) on the SQL Server stand-in: the adapters
+' The typed DataSets and their table adapters on the SQL Server stand-in: the adapters
 ' connect through the working connection and fill and save the restored tables.
 Public Class DataSetTests
     Implements IDisposable

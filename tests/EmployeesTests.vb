@@ -3,7 +3,7 @@ Imports System.Reflection
 Imports ClosedXML.Excel
 Imports Sales_and_Inventory_System
 
-' Employees, roles, attendance and the fingerprint device (issue 16), on the SQL Server stand-in.
+' Employees, roles, attendance and the fingerprint device, on the SQL Server stand-in.
 ' The database is created the way the program creates a client database, and the screens are
 ' opened from the main menu's employee items as the logged-in user.
 Public Class EmployeesFixture
@@ -130,7 +130,6 @@ Public Class EmployeesJobTests
         Return list.grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("FullName").Value)).ToList()
     End Function
 
-    ' J-K01
     <Fact>
     Public Sub EmployeeEditor_SavesTheEmployeeWithUserRoleSalaryAndRelatives()
         Dim role = _fx.AddRole("Pharmacist", "pos_sales")
@@ -178,7 +177,7 @@ Public Class EmployeesJobTests
         Assert.Equal(ModFunc.Encrypt("s1") & "|Pharmacist|" & saved.RegistrationID, Convert.ToString(_fx.Scalar("SELECT RTRIM(Password)+N'|'+RTRIM(UserType)+N'|'+CAST(ID AS nvarchar(10)) FROM dbo.Registration WHERE UserID=N'sara'")))
     End Sub
 
-    ' J-K01: a saved employee is found in the list, opened by a double click and changed, and copied
+    ' A saved employee is found in the list, opened by a double click and changed, and copied
     ' into a new one (the copy keeping the name is refused); the deleted are shown on request and
     ' «المستخدمين» lists the program users only.
     <Fact>
@@ -226,7 +225,6 @@ Public Class EmployeesJobTests
         End Using
     End Sub
 
-    ' J-K02
     <Fact>
     Public Sub SecurityRoles_RoleGrantsItsScreensAndTheMenuRefusesTheRest()
         Using answers As New MessageBoxAnswers()
@@ -252,7 +250,6 @@ Public Class EmployeesJobTests
         End Using
     End Sub
 
-    ' J-K03
     <Fact>
     Public Sub Attendance_CheckInThenCheckOut()
         _fx.AddEmployee("E100", "Hany Adel")
@@ -278,7 +275,7 @@ Public Class EmployeesJobTests
         Assert.Equal("admin", Convert.ToString(_fx.Scalar("SELECT CheckOutByUserID FROM dbo.EmployeeAttendance WHERE EmployeeCode=N'E100' AND CheckOutTime IS NOT NULL")))
     End Sub
 
-    ' J-K02: «تحديد الكل» under a search ticks the screens the search hides too.
+    ' «تحديد الكل» under a search ticks the screens the search hides too.
     <Fact>
     Public Sub SecurityRoles_SelectAllUnderASearchGrantsEveryScreen()
         Using answers As New MessageBoxAnswers()
@@ -292,7 +289,7 @@ Public Class EmployeesJobTests
         Assert.Equal(EmployeeHelper.GetApplicationScreenDefinitions().Count, EmployeeHelper.GetSecurityRoleByName(_fx.Cs, "Supervisor").AllowedScreenKeys.Count)
     End Sub
 
-    ' J-K02: after a role is deleted no other role stays chosen, so a second delete asks for one.
+    ' After a role is deleted no other role stays chosen, so a second delete asks for one.
     <Fact>
     Public Sub SecurityRoles_DeletingARoleLeavesNoneChosen()
         _fx.AddRole("Night Shift", "pos_sales")
@@ -307,7 +304,7 @@ Public Class EmployeesJobTests
         End Using
     End Sub
 
-    ' J-K03: the report beside the check-in lists a session checked in after the screen opened.
+    ' The report beside the check-in lists a session checked in after the screen opened.
     <Fact>
     Public Sub Attendance_ReportListsASessionCheckedInAfterTheScreenOpened()
         _fx.AddEmployee("E110", "Laila Hosny")
@@ -318,7 +315,6 @@ Public Class EmployeesJobTests
         Assert.Contains("E110", screen.dgvReport.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells("colReportEmployeeCode").Value)))
     End Sub
 
-    ' J-K04
     <Fact>
     Public Sub AccountReport_AttendanceSalaryAndFingerprintHours()
         Dim day = New Date(2026, 11, 2)
@@ -371,7 +367,6 @@ Public Class EmployeesJobTests
         IO.File.Delete(path)
     End Sub
 
-    ' J-K05
     <Fact>
     Public Sub DeviceSettings_SavedEncryptedAndTheTestReachesTheSdkCheck()
         Using settings As New frmZkDeviceSettings()
@@ -392,7 +387,6 @@ Public Class EmployeesJobTests
         Assert.NotEqual("1234", Text.Encoding.UTF8.GetString(CType(_fx.Scalar("SELECT CommKey FROM dbo.ZkDeviceSettings"), Byte())))
     End Sub
 
-    ' J-K06
     <Fact>
     Public Sub PunchEdit_ForgottenPunchAddedThenCorrected()
         Dim id = _fx.AddEmployee("E300", "Rana Fathy", biometric:="300")
@@ -501,7 +495,7 @@ Public Class EmployeesTests
         Return table
     End Function
 
-    ' J-K04: the hours sheet pairs each check-in with the next check-out.
+    ' The hours sheet pairs each check-in with the next check-out.
     <Fact>
     Public Sub ZkHoursPairInAndOut()
         Dim day As New Date(2026, 3, 10)
@@ -540,7 +534,7 @@ Public Class EmployeesTests
         Assert.Equal(0, twice.Rows(0)(4))
     End Sub
 
-    ' J-K05: without COM the test button reaches the code's own "SDK not installed" message.
+    ' Without COM the test button reaches the code's own "SDK not installed" message.
     <Fact>
     Public Sub ZkDeviceTestReportsMissingSdk()
         Dim settings As New ZkDeviceSettings With {.Address = "127.0.0.1", .Port = 4370, .MachineNumber = 1}
@@ -562,7 +556,7 @@ Public Class EmployeesTests
         Assert.Throws(Of ArgumentException)(Sub() ZkAttendanceHelper.ReadZkDevice(good, Date.Today, Date.Today, False))
     End Sub
 
-    ' J-K06: a manual punch needs a reason and a user and may not lie in the future.
+    ' A manual punch needs a reason and a user and may not lie in the future.
     <Fact>
     Public Sub ZkManualChangeIsRefusedWithoutReasonUserOrPastTime()
         Dim noDb = "Data Source=127.0.0.1,1;Initial Catalog=none;User ID=x;Password=y"

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Reflection
 Imports Sales_and_Inventory_System
 
-' Finance accounts, cash movements, shifts and currencies (issue 11), on the SQL Server stand-in.
+' Finance accounts, cash movements, shifts and currencies, on the SQL Server stand-in.
 ' The database is created the way the program creates a client database; each job is then run
 ' from its main-menu item the way a user clicks through it.
 Public Class FinanceFixture
@@ -118,7 +118,7 @@ Public Class FinanceTests
         combo.SelectedIndex = combo.Items.Cast(Of DataRowView)().ToList().FindIndex(Function(r) CInt(r("EntityID")) = entityId)
     End Sub
 
-    ' J-G01: a new POS point saved from the accounts screen is stored as account type 1.
+    ' A new POS point saved from the accounts screen is stored as account type 1.
     <Fact>
     Public Sub FinanceAccountsSavesANewPosPoint()
         Using ui As New FinanceUi()
@@ -132,7 +132,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G03: paying a supplier 500 from the main safe records the movement and debits the
+    ' Paying a supplier 500 from the main safe records the movement and debits the
     ' supplier's ledger.
     <Fact>
     Public Sub FinanceMovementPaysASupplierFromTheSafe()
@@ -155,7 +155,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G02: the statement opened from the accounts screen shows what went out of a safe.
+    ' The statement opened from the accounts screen shows what went out of a safe.
     <Fact>
     Public Sub AccountStatementShowsTheSafesOutgoings()
         Using ui As New FinanceUi()
@@ -196,7 +196,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G04: a salary paid from the safe first settles the employee's customer debt in full; the
+    ' A salary paid from the safe first settles the employee's customer debt in full; the
     ' safe pays only the rest.
     <Fact>
     Public Sub SalarySettlementPaysTheNetAfterTheEmployeesDebt()
@@ -232,7 +232,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G05: an expense item defined from the movement screen is offered at once as an expense
+    ' An expense item defined from the movement screen is offered at once as an expense
     ' target.
     <Fact>
     Public Sub OperatingExpenseDefinedFromTheMovementScreenIsOffered()
@@ -252,7 +252,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G06: a deduction notice on a supplier is saved from the entry dialog and listed with its
+    ' A deduction notice on a supplier is saved from the entry dialog and listed with its
     ' total.
     <Fact>
     Public Sub AccountNotificationDeductsFromASupplier()
@@ -292,7 +292,7 @@ Public Class FinanceTests
         Return shiftId
     End Function
 
-    ' J-G07: the details dialog shows 1020 expected in the drawer, counting 1000 shows -20, and
+    ' The details dialog shows 1020 expected in the drawer, counting 1000 shows -20, and
     ' saving closes the shift with that difference once the receiver's password checks.
     <Fact>
     Public Sub PosShiftCloseRecordsTheDrawerShortfall()
@@ -327,7 +327,7 @@ Public Class FinanceTests
         Return shiftId
     End Function
 
-    ' J-G08: the shift report lists a handed-over shift with its difference.
+    ' The shift report lists a handed-over shift with its difference.
     <Fact>
     Public Sub ShiftReportListsTheClosedShift()
         Using ui As New FinanceUi()
@@ -340,7 +340,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G09: a shift line opened from the report's details lists the movements behind it.
+    ' A shift line opened from the report's details lists the movements behind it.
     <Fact>
     Public Sub ShiftDetailsListTheMovementsBehindALine()
         Using ui As New FinanceUi()
@@ -369,7 +369,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G10: a reviewer approves a shift hand-over, and the approval is kept with the row.
+    ' A reviewer approves a shift hand-over, and the approval is kept with the row.
     <Fact>
     Public Sub CashMovementReviewApprovesAShiftHandover()
         Using ui As New FinanceUi()
@@ -387,7 +387,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-G11: a bank balance shows under assets in the financial position and goes into the Excel
+    ' A bank balance shows under assets in the financial position and goes into the Excel
     ' workbook the export writes.
     <Fact>
     Public Sub FinancialPositionExportsItsLinesToExcel()
@@ -415,7 +415,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-H01: two currencies added with their rates are saved and their first rates go into the rate
+    ' Two currencies added with their rates are saved and their first rates go into the rate
     ' log; the screen closed at once, while it reloads, shows nothing more.
     <Fact>
     Public Sub CurrenciesSaveARateAndLogIt()
@@ -439,7 +439,7 @@ Public Class FinanceTests
         End Using
     End Sub
 
-    ' J-H02: a new euro safe with an opening balance of 100 at 52 holds 100 euros costing 5,200.
+    ' A new euro safe with an opening balance of 100 at 52 holds 100 euros costing 5,200.
     <Fact>
     Public Sub CurrencySafeTakesAnOpeningBalance()
         Using ui As New FinanceUi()
@@ -653,7 +653,7 @@ Public Class FinanceTests
         Assert.Equal(380D, CDec(FinanceFixture.Scalar("SELECT CurrentBalance FROM dbo.FinanceAccount WHERE AccountID = " & safeId)))
     End Sub
 
-    ' J-G03 indirect: a cash sale at each of two POS points; at a machine with no point chosen, a
+    ' A cash sale at each of two POS points; at a machine with no point chosen, a
     ' user allowed only the first point sees its sale among the indirect movements, not the other's.
     <Fact>
     Public Sub IndirectMovementsShowARestrictedUserOnlyHisPoints()

@@ -175,7 +175,7 @@ Public Class OnlineTests
     End Function
 
 #Region "Jobs"
-    ' J-D04: 60 boxes sold in the last 30 days (2 a day) against 8 in stock: 15 days' cover needs
+    ' 60 boxes sold in the last 30 days (2 a day) against 8 in stock: 15 days' cover needs
     ' 22 more; the ticked item goes to the shortage notebook.
     <Fact>
     Public Sub ReorderBySalesListsTheShortageAndSendsItToTheNotebook()
@@ -196,7 +196,7 @@ Public Class OnlineTests
         Assert.Equal(1, CInt(_fx.Scalar("SELECT COUNT(*) FROM dbo.ShortageNotebook WHERE ProductID=@p0 AND IsClosed=0", pid)))
     End Sub
 
-    ' J-D05: the ticked reorder item sent as a bulk order: login and profile, the pharmacy's
+    ' The ticked reorder item sent as a bulk order: login and profile, the pharmacy's
     ' distributors, the order to the chosen one, and its tracking row with the redirect URL.
     <Fact>
     Public Sub OnlineOrderLogsInLoadsDistributorsAndTracksTheSentOrder()
@@ -244,7 +244,7 @@ Public Class OnlineTests
         Assert.Equal(5D, line.Quantity)
     End Sub
 
-    ' J-D05: a tick still being edited when the online order starts is ordered too.
+    ' A tick still being edited when the online order starts is ordered too.
     <Fact>
     Public Sub OnlineOrderTakesATickStillBeingEdited()
         Dim pid = _fx.AddProduct("OO2", "Reorder tick item", "6221234567891", 30D, 40D, 0D)
@@ -266,7 +266,7 @@ Public Class OnlineTests
         Assert.Equal(1, ordered)
     End Sub
 
-    ' J-D07: a placed marketplace order received from the purchase orders history: the product
+    ' A placed marketplace order received from the purchase orders history: the product
     ' found by its barcode, the distributor's supplier suggested by name and linked, the receipt
     ' recorded and a purchase invoice opened with the lines at the order's price.
     <Fact>
@@ -289,7 +289,7 @@ Public Class OnlineTests
         Assert.Equal(6D, CDec(lines(0)("ReceivedQty")))
     End Sub
 
-    ' J-D15: 3 of 4 ordered boxes arrived with a bonus box; the purchase invoice the receipt opens
+    ' 3 of 4 ordered boxes arrived with a bonus box; the purchase invoice the receipt opens
     ' is saved on the linked supplier at the platform price, stocking 4 boxes, and the receipt
     ' keeps the shortfall and its reason.
     <Fact>
@@ -320,7 +320,7 @@ Public Class OnlineTests
         Assert.Equal("ناقص من المورد", CStr(line("Reason")))
     End Sub
 
-    ' J-D07: a market order picked while the one picked before it is still loading shows its own
+    ' A market order picked while the one picked before it is still loading shows its own
     ' lines once that load ends.
     <Fact>
     Public Sub ReceivingShowsTheOrderPickedWhileAnotherStillLoads()
@@ -346,7 +346,7 @@ Public Class OnlineTests
         End Using
     End Sub
 
-    ' J-D08: the marketplace catalogue downloaded into the local store, two products linked by
+    ' The marketplace catalogue downloaded into the local store, two products linked by
     ' their barcodes, and one without, close to two strengths, linked by picking its match.
     <Fact>
     Public Sub ProductLinksDownloadTheCatalogueLinkByBarcodeAndByPick()
@@ -387,7 +387,7 @@ Public Class OnlineTests
         Assert.Equal("confirmed|302", CStr(_fx.Scalar("SELECT MatchState + '|' + AumetProductID FROM dbo.FenvizoAumetProductMap WHERE ProductID=@p0", brufen)))
     End Sub
 
-    ' J-D09: a distributor's link moved to another of our suppliers in the supplier links screen
+    ' A distributor's link moved to another of our suppliers in the supplier links screen
     ' of the receiving window.
     <Fact>
     Public Sub SupplierPlatformLinksMoveADistributorToAnotherSupplier()
@@ -415,7 +415,7 @@ Public Class OnlineTests
         Assert.Equal(second, CodnaPlatformReceiving.FindLinkedSupplier("aumet", "id:12"))
     End Sub
 
-    ' J-D10: products that came into the marketplace catalogue after its first download on this
+    ' Products that came into the marketplace catalogue after its first download on this
     ' machine and are linked to nothing here are listed with their cheapest live offer, and go to
     ' Excel; a linked one is not listed.
     <Fact>
@@ -493,7 +493,7 @@ Public Class OnlineTests
         End Using
     End Sub
 
-    ' J-D11: the catalogue key entered on the Codna Items tab; a search lists the catalogue's
+    ' The catalogue key entered on the Codna Items tab; a search lists the catalogue's
     ' items, and a double-click lists one item's offers with each distributor's discount.
     <Fact>
     Public Sub NewItemsAndPricesSearchesTheCatalogueAndListsAnItemsOffers()
@@ -524,7 +524,7 @@ Public Class OnlineTests
         Assert.Equal({"Delta Pharma|35|12.5", "Nile Drug Store|36|10"}, offers.ToArray())
     End Sub
 
-    ' J-D12: the last 7 days of catalogue price changes, asked for day by day, each change on its
+    ' The last 7 days of catalogue price changes, asked for day by day, each change on its
     ' day with its percentage. The screen's own page is a web view, which fails here.
     <Fact>
     Public Sub CodnaPriceChangesListTheWeeksChangesWithTheirPercentage()
@@ -562,7 +562,7 @@ Public Class OnlineTests
                         " ج   ←   الجديد: " & CDec(change("new_price")).ToString("0.##", Globalization.CultureInfo.InvariantCulture) & " ج", canvas.AccessibleName)
     End Sub
 
-    ' J-D13: a pharmacy with no catalogue key sends the join request from the Codna Items tab; it
+    ' A pharmacy with no catalogue key sends the join request from the Codna Items tab; it
     ' stays pending, with no key, until the catalogue activates it, and the key the catalogue
     ' gives is stored for this database when the pharmacy checks the request again.
     <Fact>

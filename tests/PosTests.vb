@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports Sales_and_Inventory_System
 
-' Sales invoice, sales return, quotation and service billing (issue 6), on the SQL Server stand-in.
+' Sales invoice, sales return, quotation and service billing, on the SQL Server stand-in.
 ' The database is created the way the program creates a client database; the tests then save
 ' through the screens' own save steps, which sit behind the licence check (a sale through the
 ' save button is refused on this machine, as the first test shows).

@@ -133,7 +133,7 @@ Public Class PurchasingTests
 #End Region
 
 #Region "Jobs"
-    ' J-D01: a credit purchase of 3 boxes + 1 bonus box puts 40 units in stock and owes the
+    ' A credit purchase of 3 boxes + 1 bonus box puts 40 units in stock and owes the
     ' supplier the invoice less the payment.
     <Fact>
     Public Sub PurchaseInvoiceFromTheMenuStocksTheGoodsAndOwesTheSupplier()
@@ -175,7 +175,7 @@ Public Class PurchasingTests
         Assert.Equal("110.00", nextScreen.txtPreviousDue.Text)
     End Sub
 
-    ' J-D02: the supplier list shows the ledger balance; stopping hides the supplier until
+    ' The supplier list shows the ledger balance; stopping hides the supplier until
     ' "show stopped" is ticked.
     <Fact>
     Public Sub SupplierListShowsTheBalanceAndHidesStoppedSuppliers()
@@ -223,7 +223,7 @@ Public Class PurchasingTests
         End Try
     End Sub
 
-    ' J-D03: raising a line discount of an unpaid credit invoice lowers its total; the save asks
+    ' Raising a line discount of an unpaid credit invoice lowers its total; the save asks
     ' with the new figures and commits the new total and the supplier's lower due (the screen
     ' logs the change on a second connection while its transaction is open).
     <Fact>
@@ -288,7 +288,7 @@ Public Class PurchasingTests
         Assert.Equal("100", CStr(grid.Rows(0).Cells("colItemDiscountPer").Value))
     End Sub
 
-    ' J-D06: a WhatsApp purchase order is listed with its items in the orders history.
+    ' A WhatsApp purchase order is listed with its items in the orders history.
     <Fact>
     Public Sub PurchaseOrdersHistoryListsAWhatsAppOrder()
         Dim supplierName = Unique("مورد ")
@@ -306,7 +306,7 @@ Public Class PurchasingTests
         Assert.Equal(2D, CDec(items.Rows(0)("الكمية المطلوبة")))
     End Sub
 
-    ' J-E17: the purchase lookup hands the chosen unit, quantity and bonus to the purchase screen,
+    ' The purchase lookup hands the chosen unit, quantity and bonus to the purchase screen,
     ' priced for that unit.
     <Fact>
     Public Sub PurchaseLookupHandsTheChosenUnitToThePurchaseScreen()

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports CrystalDecisions.CrystalReports.Engine
 Imports Sales_and_Inventory_System
 
-' The overall profit report (issue 5, J-F16) on the SQL Server stand-in: frmReport gives the
+' The overall profit report on the SQL Server stand-in: frmReport gives the
 ' report's tables the logon of the working connection before the viewer shows it. The Crystal
 ' stand-in reads no .rpt, so a test hands the report the tables its report file would hold.
 Public Class ReportsOverallTests

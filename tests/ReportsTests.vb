@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Reflection
 Imports Sales_and_Inventory_System
 
-' Sales, purchase and stock reports (issue 13) on the SQL Server stand-in. The fixture makes a
+' Sales, purchase and stock reports on the SQL Server stand-in. The fixture makes a
 ' database through the program's first-run setup and puts in today's documents through the
 ' program's own save steps: two purchases from the purchase screen, three sales (cash with a
 ' salesman, credit, suspended) saved by the sales screen behind the licence check, a return of
@@ -247,7 +247,7 @@ Public Class ReportsTests
         Return SheetCell(book, grid.Columns(keyColumn).HeaderText, key, grid.Columns(column).HeaderText)
     End Function
 
-    ' J-F01: the day's totals by payment: cash 130 less the returned 10, credit 50; cost 72 and 30;
+    ' The day's totals by payment: cash 130 less the returned 10, credit 50; cost 72 and 30;
     ' purchases 300 cash and 510 credit.
     <Fact>
     Public Sub TotalsReportGivesThePeriodSalesReturnsAndPurchases()
@@ -268,7 +268,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F02: today's line: two completed invoices worth 180, 130 of it taken in cash.
+    ' Today's line: two completed invoices worth 180, 130 of it taken in cash.
     <Fact>
     Public Sub SalesByDayGivesTheDaysInvoicesAndCash()
         Dim report = Open(Of frmSalesDaysReport)(_fx.Menu.SalesDaysReportMenuItem)
@@ -282,7 +282,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F03: two Amoxil sold for 100; eight Panadol sold, one back, 70 net; totals 170 and cost 102.
+    ' Two Amoxil sold for 100; eight Panadol sold, one back, 70 net; totals 170 and cost 102.
     <Fact>
     Public Sub ItemSalesGivesEachItemNetOfReturns()
         Dim report = Open(Of frmItemSalesReport)(_fx.Menu.itemSalesReportMenuItem)
@@ -299,7 +299,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F04: the day's most sold items from the completed paid sales: three Panadol for 30 (the
+    ' The day's most sold items from the completed paid sales: three Panadol for 30 (the
     ' deleted suspended one is left out) and two Amoxil for 100.
     <Fact>
     Public Sub ProductsLedgerListsTheMostSoldItems()
@@ -315,7 +315,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F05: ABC on net sales: Amoxil 100 (58.82 %) then Panadol 70, both class A.
+    ' ABC on net sales: Amoxil 100 (58.82 %) then Panadol 70, both class A.
     <Fact>
     Public Sub AbcAnalysisRanksTheItemsByNetSales()
         Dim report = Open(Of frmAbcReport)(_fx.Menu.AbcReportMenuItem)
@@ -330,7 +330,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F06: Karim's 130 less the 10 returned, 5 % commission 6; the credit sale had no salesman.
+    ' Karim's 130 less the 10 returned, 5 % commission 6; the credit sale had no salesman.
     <Fact>
     Public Sub SalesmanSalesGivesEachSalesmansNetAndCommission()
         Dim report = Open(Of frmSalesmanSalesReport)(_fx.Menu.SalesmanSalesReportMenuItem)
@@ -345,7 +345,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F07: Karim's statement: the invoice, the return, 120 net and 6 commission.
+    ' Karim's statement: the invoice, the return, 120 net and 6 commission.
     <Fact>
     Public Sub SalesmanStatementListsTheInvoiceAndTheReturn()
         Dim report = Open(Of frmSalesmanStatement)(_fx.Menu.SalesmanLedgerToolStripMenuItem)
@@ -359,7 +359,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F08: the sales return screen's records list the return of 10; a double click opens it back
+    ' The sales return screen's records list the return of 10; a double click opens it back
     ' in the return screen.
     <Fact>
     Public Sub SalesReturnsRecordListsTheReturnAndOpensIt()
@@ -384,7 +384,7 @@ Public Class ReportsTests
         Assert.False(screen.btnSave.Enabled)
     End Sub
 
-    ' J-F09: the two purchase invoices of the day: 300 paid in cash, 510 on credit with 410 due.
+    ' The two purchase invoices of the day: 300 paid in cash, 510 on credit with 410 due.
     <Fact>
     Public Sub PurchaseSummaryListsThePeriodsInvoices()
         Dim report = Open(Of frmPurchaseSummaryReport)(_fx.Menu.purchaseSummaryReportMenuItem)
@@ -400,7 +400,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F10: the credit invoice in detail: 50 Panadol at 6 and 10 Vitamin C at 21.
+    ' The credit invoice in detail: 50 Panadol at 6 and 10 Vitamin C at 21.
     <Fact>
     Public Sub PurchaseDetailedShowsTheInvoiceLines()
         Dim report = Open(Of frmPurchaseDetailedReport)(_fx.Menu.purchaseDetailedReportMenuItem)
@@ -418,7 +418,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F11: the items bought in the period with their quantities and cost, 810 in all.
+    ' The items bought in the period with their quantities and cost, 810 in all.
     <Fact>
     Public Sub ItemPurchaseMovementGivesEachItemsPurchases()
         Dim report = Open(Of frmItemPurchaseMovementReport)(_fx.Menu.ItemPurchaseMovementReportMenuItem)
@@ -432,7 +432,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F12: the supplier's purchases this month, 810.
+    ' The supplier's purchases this month, 810.
     <Fact>
     Public Sub SupplierPurchaseTotalsGivesTheMonthsPurchases()
         Dim report = Open(Of frmSupplierPurchaseTotalsReport)(_fx.Menu.SupplierPurchaseTotalsReportMenuItem)
@@ -445,7 +445,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F13: the purchase invoice moved Vitamin C's card cost from 20 to 21.
+    ' The purchase invoice moved Vitamin C's card cost from 20 to 21.
     <Fact>
     Public Sub PriceChangesListTheCardPriceThePurchaseChanged()
         Dim report = Open(Of frmProductPriceChangeReport)(_fx.Menu.ProductPriceChangeReportToolStripMenuItem)
@@ -458,7 +458,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F14: the deleted suspended sale, one Panadol worth 10, deleted whole by the admin.
+    ' The deleted suspended sale, one Panadol worth 10, deleted whole by the admin.
     <Fact>
     Public Sub SuspendedDeletionsListTheDeletedSaleAndItsItem()
         Dim report = Open(Of frmSuspendedSaleDeletionsReport)(_fx.Menu.SuspendedDeletionsReportMenuItem)
@@ -471,7 +471,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F15: the admin's sales lines of the day, one audit row for each line added to the three
+    ' The admin's sales lines of the day, one audit row for each line added to the three
     ' invoices.
     <Fact>
     Public Sub SalesItemAuditListsTheLineActions()
@@ -487,7 +487,7 @@ Public Class ReportsTests
         End Using
     End Sub
 
-    ' J-F17: this month's electricity, 200 from the safe.
+    ' This month's electricity, 200 from the safe.
     <Fact>
     Public Sub OperatingExpensesGivesThePeriodsExpenses()
         Dim report = Open(Of frmOperatingExpenseReport)(_fx.Menu.OperatingExpenseReportMenuItem)

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports Sales_and_Inventory_System
 
-' The sales screens and dialogs (issue 7) on the SQL Server stand-in, opened from the main menu
+' The sales screens and dialogs on the SQL Server stand-in, opened from the main menu
 ' (or from the sales invoice that opens them) after the admin signs in. Saving a sale passes the
 ' licence check, which refuses here; the tests of what a save writes begin behind it.
 Public Class SalesFixture
@@ -164,7 +164,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         If strips > 0 Then StockMovementHelper.ApplyStockChange(_fx.Cs, StockMovementHelper.UnifiedStockChangeType.OpeningBalance, pid, strips, Date.Now.AddDays(-1), "", "", Nothing, "", "", "OB", Nothing, _fx.WarehouseId)
     End Sub
 
-    ' J-A02, J-A04: delivery sales wait in the suspended list; two ticked and saved go through the
+    ' Delivery sales wait in the suspended list; two ticked and saved go through the
     ' confirmation and are refused by the licence; a deleted one leaves the list with its log row;
     ' the screen then closes.
     <Fact>
@@ -195,7 +195,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         CloseAsAUser(screen)
     End Sub
 
-    ' J-A02 lines: a line deleted from a suspended invoice leaves it and goes back to stock; an
+    ' A line deleted from a suspended invoice leaves it and goes back to stock; an
     ' invoice changed at another station since it was shown refuses the edit.
     <Fact>
     Public Sub SuspendedInvoice_DeletesALineUnlessChangedElsewhere()
@@ -221,7 +221,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(50D, CDec(_fx.Scalar("SELECT GrandTotal FROM dbo.InvoiceInfo WHERE Inv_ID=@p0", id)))
     End Sub
 
-    ' J-A02 open: a double-clicked suspended invoice opens in a new sales invoice with its lines.
+    ' A double-clicked suspended invoice opens in a new sales invoice with its lines.
     <Fact>
     Public Sub SuspendedInvoice_OpensInTheSaleOnDoubleClick()
         Dim id = SuspendDelivery(1D, 2D)
@@ -236,7 +236,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal({101, 102}, sale.DataGridView1.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CInt(r.Cells("colPID").Value)).OrderBy(Function(p) p))
     End Sub
 
-    ' J-A02 auto-search: with the box ticked the shown list takes in a new suspended invoice by
+    ' With the box ticked the shown list takes in a new suspended invoice by
     ' itself, and an invoice ticked before keeps its tick.
     <Fact>
     Public Sub SuspendedInvoices_AutoSearchRefreshesTheList()
@@ -251,7 +251,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         screen.chkAutoSearch.Checked = False
     End Sub
 
-    ' J-A03: saving one suspended delivery invoice asks how it is paid; the payment changed to
+    ' Saving one suspended delivery invoice asks how it is paid; the payment changed to
     ' mixed, cash 50 and visa 30, goes to the save, which the licence refuses.
     <Fact>
     Public Sub SuspendedSave_PaymentDialogSplitsThePayment()
@@ -281,7 +281,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(0, CInt(_fx.Scalar("SELECT InvoiceStatus FROM dbo.InvoiceInfo WHERE Inv_ID=@p0", id)))
     End Sub
 
-    ' J-A05: a mixed payment splits the net over cash and wallet; the save is refused by the
+    ' A mixed payment splits the net over cash and wallet; the save is refused by the
     ' licence, and behind it the invoice keeps the two parts.
     <Fact>
     Public Sub MixedPayment_SplitsTheNetOverTheMethods()
@@ -300,7 +300,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(100D, CDec(_fx.Scalar("SELECT TotalPaid FROM dbo.InvoiceInfo WHERE Inv_ID=@p0", id)))
     End Sub
 
-    ' J-A07: a visa sale asks for the bank and the operation number, which the payment keeps.
+    ' A visa sale asks for the bank and the operation number, which the payment keeps.
     <Fact>
     Public Sub VisaPaymentDetails_KeepTheBankAndReference()
         Dim bank = FinanceAccountHelper.SaveFinanceAccount(_fx.Cs, 0, FinanceAccountType.Bank, "BNK7", "Bank Misr", 0D, True, "")
@@ -319,7 +319,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(bank & ":TX-77", CStr(_fx.Scalar("SELECT CAST(FinanceAccountID AS nvarchar(10))+N':'+PaymentReference FROM dbo.Invoice_Payment WHERE InvoiceID=@p0", id)))
     End Sub
 
-    ' J-A06: a sale paid in dollars: the net of 100 is 2 USD at 50; 5 USD tendered leaves 150
+    ' A sale paid in dollars: the net of 100 is 2 USD at 50; 5 USD tendered leaves 150
     ' change in pounds. Behind the licence the payment and the drawer keep the dollars.
     <Fact>
     Public Sub ForeignCurrencyPayment_TakesDollarsAndGivesChange()
@@ -342,7 +342,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(5D, CDec(_fx.Scalar("SELECT SUM(CASE WHEN ToAccountID=@p0 THEN ForeignAmount ELSE -ForeignAmount END) FROM dbo.CurrencyCashMovement WHERE @p0 IN (ToAccountID, FromAccountID) AND CurrencyCode=N'USD'", drawer)))
     End Sub
 
-    ' J-A06 return: seven tablets (70) sold in euros at 40 in whole euros cost 2; their return
+    ' Seven tablets (70) sold in euros at 40 in whole euros cost 2; their return
     ' refunds the 2 euros from the drawer, at the euro's step too.
     <Fact>
     Public Sub ForeignCurrencyReturn_RefundsAtTheCurrencysStep()
@@ -371,7 +371,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal("EUR:2.00", CStr(_fx.Scalar("SELECT CurrencyCode+N':'+CAST(CAST(ForeignAmount AS decimal(18,2)) AS nvarchar(20)) FROM dbo.SalesReturn WHERE SR_ID=@p0", returnId)))
     End Sub
 
-    ' J-A08: the old system's invoices of the sale's customer, found by phone in
+    ' The old system's invoices of the sale's customer, found by phone in
     ' LegacySalesInvoices.json, with the lines of the chosen one; the screen then closes.
     <Fact>
     Public Sub LegacyInvoices_FindTheCustomersOldInvoices()
@@ -391,7 +391,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         CloseAsAUser(screen)
     End Sub
 
-    ' J-A09: the product card of a sale line: stock and sales of the period in the chosen unit.
+    ' The product card of a sale line: stock and sales of the period in the chosen unit.
     <Fact>
     Public Sub ProductInfo_ShowsStockAndSalesInTheUnit()
         AddProduct(301, "INFO1", 50D, 30D, 100D)
@@ -412,7 +412,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal("8|2|80|20", shown)
     End Sub
 
-    ' J-A10: the sales lookup finds a product by name and sends the chosen quantity to the sale.
+    ' The sales lookup finds a product by name and sends the chosen quantity to the sale.
     <Fact>
     Public Sub ProductLookup_SendsTheChosenItemToTheSale()
         AddProduct(302, "LOOK1", 20D, 12D, 30D)
@@ -432,7 +432,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal("40.00", sale.txtNetTotal.Text)
     End Sub
 
-    ' J-A14: two strips sold with no balance wait in red; once ten arrive the line turns settleable,
+    ' Two strips sold with no balance wait in red; once ten arrive the line turns settleable,
     ' and settling it closes the shortage.
     <Fact>
     Public Sub SaleWithoutStock_WaitsThenSettlesFromNewStock()
@@ -460,7 +460,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Assert.Equal(0, screen.dgvItems.Rows.Count)
     End Sub
 
-    ' J-B08: a suspended delivery order goes out with the representative;
+    ' A suspended delivery order goes out with the representative;
     ' a failure needs a reason, and with one the order closes. Each change leaves a log row.
     <Fact>
     Public Sub Fleet_TracksTheOrderFromOutToFailed()
@@ -493,7 +493,7 @@ VALUES(@p0,@p1,@p2,@p3,@p4,@p5,0,0,0,0,1,N'',N'علبة',N'شريط',N'شريط'
         Return screen.message.Text
     End Function
 
-    ' J-D14: a "buy 2 get 1" offer on a chosen product is saved with its product and switched off;
+    ' A "buy 2 get 1" offer on a chosen product is saved with its product and switched off;
     ' an offer that ends before it starts is refused.
     <Fact>
     Public Sub Promotions_SaveAndToggleAnOffer()

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.Reflection
 Imports Sales_and_Inventory_System
 
-' Products, stock, warehouses and inventory counts (issue 9), on the SQL Server stand-in. The
+' Products, stock, warehouses and inventory counts, on the SQL Server stand-in. The
 ' database is made by the program's own first-run setup; the screens are opened from the main
 ' menu's items.
 Public Class StockFixture
@@ -191,7 +191,7 @@ Public Class StockTests
         _fx = fx
     End Sub
 
-    ' J-E01: the stock screen lists the main warehouse's balance and saves an edited quantity as a
+    ' The stock screen lists the main warehouse's balance and saves an edited quantity as a
     ' stock adjustment with its movement.
     <Fact>
     Public Sub CurrentStockAdjustsAnEditedQuantity()
@@ -218,7 +218,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E02: the bulk dialog sets every listed row's new quantity; saving posts it.
+    ' The bulk dialog sets every listed row's new quantity; saving posts it.
     <Fact>
     Public Sub BulkUpdateSetsTheListedQuantities()
         Dim pid = _fx.AddProduct("BU1", "Bulk item")
@@ -244,7 +244,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E03: item movement lists the product's movements with the running balance.
+    ' Item movement lists the product's movements with the running balance.
     <Fact>
     Public Sub ItemMovementListsMovementsWithRunningBalance()
         Dim pid = _fx.AddProduct("IM1", "Movement item")
@@ -264,7 +264,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E04: a scanned item counted 5 boxes against 7, and an item tracked by expiry counted 4
+    ' A scanned item counted 5 boxes against 7, and an item tracked by expiry counted 4
     ' boxes against 3 with its new expiry, are saved final; both differences are posted and the
     ' screen closes as its close button closes it.
     <Fact>
@@ -321,7 +321,7 @@ Public Class StockTests
         Return screen
     End Function
 
-    ' J-E05: a suspended count is reopened from the count records.
+    ' A suspended count is reopened from the count records.
     <Fact>
     Public Sub SuspendedCountReopensFromTheRecords()
         Dim pid = _fx.AddProduct("PR1", "Suspended count item")
@@ -350,7 +350,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E06: the count report shows the last final count of an item with its value difference.
+    ' The count report shows the last final count of an item with its value difference.
     <Fact>
     Public Sub CountReportShowsTheCountedDifference()
         Dim pid = _fx.AddProduct("RP1", "Reported count item", cost:=20D)
@@ -373,7 +373,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E07: a new warehouse is saved, then locked with a password.
+    ' A new warehouse is saved, then locked with a password.
     <Fact>
     Public Sub WarehouseMasterSavesAndLocksAWarehouse()
         Dim menu = _fx.OpenMainMenu()
@@ -441,7 +441,7 @@ Public Class StockTests
         Return CStr(_fx.Scalar("SELECT TOP 1 TransferNo FROM dbo.BranchStockTransfer ORDER BY 1 DESC"))
     End Function
 
-    ' J-E08: an issue voucher takes the quantity out of the source warehouse.
+    ' An issue voucher takes the quantity out of the source warehouse.
     <Fact>
     Public Sub WarehouseTransferIssuesTheQuantity()
         Dim pid = _fx.AddProduct("WT1", "Transferred item")
@@ -458,7 +458,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E09: the transfer records list today's voucher and open it on the transfer screen.
+    ' The transfer records list today's voucher and open it on the transfer screen.
     <Fact>
     Public Sub TransferRecordsOpenAVoucher()
         Dim pid = _fx.AddProduct("WT2", "Recorded transfer item")
@@ -486,7 +486,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E10: the transfers report lists the voucher's line, and closes.
+    ' The transfers report lists the voucher's line, and closes.
     <Fact>
     Public Sub TransfersReportListsTheVoucherLine()
         Dim pid = _fx.AddProduct("WT3", "Reported transfer item")
@@ -507,7 +507,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E12: a unit is added to the unit master; a unit a product uses cannot be deleted.
+    ' A unit is added to the unit master; a unit a product uses cannot be deleted.
     <Fact>
     Public Sub UnitMasterAddsAUnitAndKeepsUsedOnes()
         Dim menu = _fx.OpenMainMenu()
@@ -544,7 +544,7 @@ Public Class StockTests
         Return StockFixture.Click(Of frmProduct)(menu, "ProductToolStripMenuItem2")
     End Function
 
-    ' J-E18: a new product saved on the card; a price change on it is logged.
+    ' A new product saved on the card; a price change on it is logged.
     <Fact>
     Public Sub ProductCardSavesAndLogsAPriceChange()
         Dim menu = _fx.OpenMainMenu()
@@ -664,7 +664,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E13: a second code added on the card's barcodes list finds the product.
+    ' A second code added on the card's barcodes list finds the product.
     <Fact>
     Public Sub ProductBarcodesAddACode()
         Dim pid = _fx.AddProduct("PB1", "Coded item")
@@ -692,7 +692,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E21: changing a product's pack size on the card re-settles its stock: the base quantity
+    ' Changing a product's pack size on the card re-settles its stock: the base quantity
     ' stays, now counted in the new boxes.
     <Fact>
     Public Sub UnitChangeResettlesTheStock()
@@ -714,7 +714,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E14: a scanned item's labels (one a box in stock) go to the print preview and render.
+    ' A scanned item's labels (one a box in stock) go to the print preview and render.
     <Fact>
     Public Sub BarcodeLabelsPrintToThePreview()
         Dim pid = _fx.AddProduct("BL1", "Labelled item")
@@ -749,7 +749,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E15: an item sold out lately is listed in the shortage notebook; saving its follow-up
+    ' An item sold out lately is listed in the shortage notebook; saving its follow-up
     ' records the requested quantity.
     <Fact>
     Public Sub ShortageNotebookListsASoldOutItem()
@@ -776,7 +776,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E16: the product lookup picks an item by name into the count screen.
+    ' The product lookup picks an item by name into the count screen.
     <Fact>
     Public Sub ProductLookupPicksAnItemIntoTheCount()
         Dim pid = _fx.AddProduct("AL1", "Lookup pick item")
@@ -805,7 +805,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E19: the place balance lists the item's balance in each warehouse of this place.
+    ' The place balance lists the item's balance in each warehouse of this place.
     <Fact>
     Public Sub PlaceBalanceListsEachWarehouse()
         Dim pid = _fx.AddProduct("PP1", "Placed item")
@@ -834,7 +834,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E20: stock expiring next month is in the expiry report and on the main window's ticker.
+    ' Stock expiring next month is in the expiry report and on the main window's ticker.
     <Fact>
     Public Sub ExpiringStockShowsInTheReportAndTheTicker()
         Dim pid = _fx.AddProduct("EX1", "Expiring item")
@@ -861,7 +861,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E11: the change-place list shows this place as current and probes the other place's
+    ' The change-place list shows this place as current and probes the other place's
     ' server (here the same stand-in); choosing the current place is refused.
     <Fact>
     Public Sub ChangePlaceListsAndProbesPlaces()
@@ -919,7 +919,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E04: an item sold by the tablet, whose units all carry the name a new card gives them, is
+    ' An item sold by the tablet, whose units all carry the name a new card gives them, is
     ' counted in tablets: the count screen shows its stock in tablets.
     <Fact>
     Public Sub CountShowsTheStockInTheSalesUnit()
@@ -946,7 +946,7 @@ Public Class StockTests
         End Try
     End Sub
 
-    ' J-E08: loading the stock items with their full balance a second time keeps each row at its
+    ' Loading the stock items with their full balance a second time keeps each row at its
     ' whole balance in the row's unit.
     <Fact>
     Public Sub FullBalanceLoadedAgainKeepsTheWholeBalance()

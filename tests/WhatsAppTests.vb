@@ -5,7 +5,7 @@ Imports Codna.ErpTls.Lamma
 Imports Newtonsoft.Json.Linq
 Imports Sales_and_Inventory_System
 
-' WhatsApp messaging and orders (issue 15), on the SQL Server stand-in and the Lamma service
+' WhatsApp messaging and orders, on the SQL Server stand-in and the Lamma service
 ' stand-in (stubs/LammaService, started here on a free port). The database is the one the
 ' program's first run makes, and the admin signs in as a user does: the WhatsApp jobs use the
 ' working connection the start leaves in the settings.
@@ -157,7 +157,7 @@ Public Class WhatsAppTests
             .DailyLimit = dailyLimit, .MinDelaySec = 0, .MaxDelaySec = 0, .QuietFrom = quietFrom, .QuietTo = quietTo})
     End Sub
 
-    ' J-C01: in the settings screen, Lamma: a trial account, the number linked by QR, a test message.
+    ' In the settings screen, Lamma: a trial account, the number linked by QR, a test message.
     <Fact>
     Public Sub SettingsScreenLinksLammaAndSendsTestMessage()
         SetGuard()
@@ -192,7 +192,7 @@ Public Class WhatsAppTests
         Assert.Equal("sent", CStr(_fx.Scalar("SELECT TOP 1 Result FROM dbo.WhatsAppSendLog WHERE Phone = N'201012345678' ORDER BY ID DESC")))
     End Sub
 
-    ' J-C05: the receipt and the welcome message sent after a sale and a new customer are saved.
+    ' The receipt and the welcome message sent after a sale and a new customer are saved.
     <Fact>
     Public Sub SaleAndWelcomeMessagesReachTheCustomer()
         SetGuard()
@@ -239,7 +239,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margi
         Assert.Equal("blocked", CStr(_fx.Scalar("SELECT TOP 1 Result FROM dbo.WhatsAppSendLog WHERE InvoiceNo = N'INV-78' ORDER BY ID DESC")))
     End Sub
 
-    ' J-C02: the WhatsApp Web window. Without the Edge runtime it shows its own failure, and a
+    ' The WhatsApp Web window. Without the Edge runtime it shows its own failure, and a
     ' message sent by the WhatsApp Web method is logged as failed.
     <Fact>
     Public Sub WhatsAppWebWindowAndWebSendTakeTheirFailurePath()
@@ -298,7 +298,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margi
         End Using
     End Sub
 
-    ' J-C04: the orders inbox as the main menu opens it: a line the assistant could not match is
+    ' The orders inbox as the main menu opens it: a line the assistant could not match is
     ' linked to a product from the card, the missing item becomes a customer request, and the
     ' available one is what the sales invoice is filled with.
     <Fact>
@@ -334,7 +334,7 @@ INSERT dbo.Invoice_Product (InvoiceID, ProductID, CostPrice, SellingPrice, Margi
         Assert.Equal("INBOX1", draft.Items.Single().ProductCode)
     End Sub
 
-    ' J-C03: a number put on the opt-out list in the protection screen is refused afterwards.
+    ' A number put on the opt-out list in the protection screen is refused afterwards.
     <Fact>
     Public Sub ProtectionScreenOptOutRefusesLaterSends()
         SetGuard()
