@@ -1,5 +1,5 @@
 ' The sales screens of the main menu: sales invoice, sales return, quotation and its list, service
-' billing. Each item checks its catalogue key (EmployeeHelper.2.vb) first.
+' billing. Each item checks its catalogue key (EmployeeHelper.ScreenCatalogue.vb) first.
 Partial Public Class frmMainMenu
     ''' <summary>The catalogue's «قائمة عروض الأسعار» item, placed under the quotation item.</summary>
     Friend WithEvents QuotationToolStripMenuItem1 As New ToolStripMenuItem("قائمة عروض الأسعار") With {.Name = "QuotationToolStripMenuItem1"}

@@ -1,6 +1,6 @@
 Imports WeifenLuo.WinFormsUI.Docking
 
-' The main window. Its menu items carry the names of the screen catalogue in EmployeeHelper.2.vb;
+' The main window. Its menu items carry the names of the screen catalogue in EmployeeHelper.ScreenCatalogue.vb;
 ' each item's Click handler checks HasScreenPermission with the catalogue's key and opens the
 ' screen through ShowScreen. Screens of an area are joined in that area's frmMainMenu.<Area>.vb.
 Public Class frmMainMenu
