@@ -59,13 +59,13 @@ Public NotInheritable Class AumetNativeClient
         Return If(text.Length > 200, text.Substring(0, 200) & "…", text)
     End Function
 
-    Private Shared Function Q(value As Object) As String
+    Private Shared Function EscapeQueryValue(value As Object) As String
         ' The invariant culture keeps numbers free of locale-specific separators in the query
         ' string.
         Return Uri.EscapeDataString(Convert.ToString(value, CultureInfo.InvariantCulture))
     End Function
 
-    Private Shared Function S(token As JToken) As String
+    Private Shared Function ScalarText(token As JToken) As String
         If token Is Nothing OrElse token.Type = JTokenType.Null Then Return ""
         Dim value = TryCast(token, JValue)
         ' Objects and arrays give "", so only scalar values become text.
@@ -75,14 +75,14 @@ Public NotInheritable Class AumetNativeClient
     Private Shared Sub AddNames(names As List(Of String), x As JObject)
         If x Is Nothing Then Return
         Dim rawNames As New List(Of String) From {
-            S(x("name")), S(x("product_name")), S(x("name_en")), S(x("name_ar"))
+            ScalarText(x("name")), ScalarText(x("product_name")), ScalarText(x("name_en")), ScalarText(x("name_ar"))
         }
         Dim label = TryCast(x("label"), JObject)
-        If label IsNot Nothing Then rawNames.Add(S(label("name")))
+        If label IsNot Nothing Then rawNames.Add(ScalarText(label("name")))
         Dim labels = TryCast(x("labels"), JArray)
         If labels IsNot Nothing Then
             For Each item As JToken In labels
-                If TypeOf item Is JObject Then rawNames.Add(S(item("name")))
+                If TypeOf item Is JObject Then rawNames.Add(ScalarText(item("name")))
             Next
         End If
         For Each n As String In rawNames
@@ -207,7 +207,7 @@ Public NotInheritable Class AumetNativeClient
 
     Public Async Function SearchAsync(query As String, ct As CancellationToken) As Task(Of List(Of AumetCandidate))
         ' result_per_page=5 limits how many products one search can return.
-        Dim root = Await SendAsync(HttpMethod.Get, String.Format(CultureInfo.InvariantCulture, "/api/products?country_id={0}&result_per_page=5&group_by=product_id&spell=1&show_comparison=1&task={1}", CountryEgypt, Q(query)), Nothing, ct)
+        Dim root = Await SendAsync(HttpMethod.Get, String.Format(CultureInfo.InvariantCulture, "/api/products?country_id={0}&result_per_page=5&group_by=product_id&spell=1&show_comparison=1&task={1}", CountryEgypt, EscapeQueryValue(query)), Nothing, ct)
         Dim candidates As New List(Of AumetCandidate)
         Dim dataArray = TryCast(root("data"), JArray)
         If dataArray Is Nothing Then Return candidates
@@ -215,12 +215,12 @@ Public NotInheritable Class AumetNativeClient
             Dim x = TryCast(item, JObject)
             If x Is Nothing Then Continue For
             Dim product = TryCast(x("product"), JObject)
-            Dim productId = S(x("product_id"))
-            If productId = "" AndAlso product IsNot Nothing Then productId = S(product("id"))
+            Dim productId = ScalarText(x("product_id"))
+            If productId = "" AndAlso product IsNot Nothing Then productId = ScalarText(product("id"))
             If productId = "" Then Continue For
-            Dim barcode = S(x("bar_code"))
-            If barcode = "" AndAlso product IsNot Nothing Then barcode = S(product("bar_code"))
-            If barcode = "" Then barcode = S(x("barcode"))
+            Dim barcode = ScalarText(x("bar_code"))
+            If barcode = "" AndAlso product IsNot Nothing Then barcode = ScalarText(product("bar_code"))
+            If barcode = "" Then barcode = ScalarText(x("barcode"))
             Dim names As New List(Of String)
             AddNames(names, x)
             AddNames(names, product)
@@ -252,7 +252,7 @@ Public NotInheritable Class AumetNativeClient
         Dim collected As New List(Of JObject)
         Dim totalPages = 1, page = 1
         Do
-            Dim root = Await SendAsync(HttpMethod.Get, String.Format(CultureInfo.InvariantCulture, "/api/products?country_id={0}&is_published=1&entity_status=1&show_offline=0&payment_method_id=2&sort_by=bestPrice_asc&result_per_page=20&pharmacy_id={1}&coverage_area={2}&product_id={3}&page={4}", CountryEgypt, pharmacyId, Q(coverageArea), Q(productId), page), Nothing, ct)
+            Dim root = Await SendAsync(HttpMethod.Get, String.Format(CultureInfo.InvariantCulture, "/api/products?country_id={0}&is_published=1&entity_status=1&show_offline=0&payment_method_id=2&sort_by=bestPrice_asc&result_per_page=20&pharmacy_id={1}&coverage_area={2}&product_id={3}&page={4}", CountryEgypt, pharmacyId, EscapeQueryValue(coverageArea), EscapeQueryValue(productId), page), Nothing, ct)
             Dim dataArray = TryCast(root("data"), JArray)
             Dim apiInfo = TryCast(root("additional"), JObject)
             ' A missing "additional" or "numPages" counts as one page, and Math.Max keeps the
@@ -280,7 +280,7 @@ Public NotInheritable Class AumetNativeClient
             If items Is Nothing Then Continue For
             For Each item As JToken In items
                 Dim entityProduct = TryCast(item("entityProduct"), JObject)
-                Dim offerId = If(entityProduct Is Nothing, "", S(entityProduct("id")))
+                Dim offerId = If(entityProduct Is Nothing, "", ScalarText(entityProduct("id")))
                 If offerId = "" Then Continue For
                 ' A missing quantity adds 0 but still records the offer as in the cart.
                 Dim qty = AumetMatchEngine.NumOf(item("quantity")).GetValueOrDefault()
@@ -314,7 +314,7 @@ Public NotInheritable Class AumetNativeClient
         ' Only an explicit boolean false counts as a rejection. A missing or non-boolean "success"
         ' is treated as accepted.
         If success IsNot Nothing AndAlso success.Type = JTokenType.Boolean AndAlso Not success.ToObject(Of Boolean)() Then
-            Throw New AumetNativeException("cart_rejected", "أوميت رفض الإضافة: " & S(root("message")))
+            Throw New AumetNativeException("cart_rejected", "أوميت رفض الإضافة: " & ScalarText(root("message")))
         End If
     End Function
 
