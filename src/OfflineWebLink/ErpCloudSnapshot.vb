@@ -45,30 +45,30 @@ Public Class ErpCloudSnapshot
         ReadRows(cn, "SELECT " & barcodeExpr & " primary_barcode,p.PID,p.ProductCode,p.ProductName,p.CostPrice,p.SellingPrice,sm.WarehouseID,ISNULL(sm.WarehouseName,N'') WarehouseName,CAST(N'' AS nvarchar(100)) Barcode,ISNULL(sm.BatchNo,N'') BatchNo,CONVERT(date,sm.ExpiryDate) ExpiryDate,CAST(SUM(sm.SignedQty)/" & quantityUnit & " AS decimal(18,4)) quantity FROM dbo.StockMovement sm JOIN dbo.Product p ON p.PID=sm.ProductID GROUP BY p.PID,p.ProductCode,p.ProductName,p.CostPrice,p.SellingPrice,sm.WarehouseID,ISNULL(sm.WarehouseName,N''),ISNULL(sm.BatchNo,N''),CONVERT(date,sm.ExpiryDate)," & quantityUnit, historyFrom, Sub(r)
             ' The Id is ErpCloudSettings.Hash over a compact JSON array of the grouping values.
             ' ExpiryDate enters as yyyy-MM-dd or null, so its time part never changes the Id.
-            Dim key = ErpCloudSettings.Hash(New JArray(r("PID").ToString(), r("WarehouseID").ToString(), r("WarehouseName").ToString(), r("Barcode").ToString(), r("BatchNo").ToString(), D(r("ExpiryDate"))).ToString(Newtonsoft.Json.Formatting.None))
+            Dim key = ErpCloudSettings.Hash(New JArray(r("PID").ToString(), r("WarehouseID").ToString(), r("WarehouseName").ToString(), r("Barcode").ToString(), r("BatchNo").ToString(), DateText(r("ExpiryDate"))).ToString(Newtonsoft.Json.Formatting.None))
             ' cost_value is computed here from the already cast decimal(18,4) quantity times
             ' CostPrice. It is checked against the 1e12 limit, not the quantity limit.
             Dim data = New JObject From {
-                {"code", T(r("ProductCode"), 100)},
-                {"name", T(r("ProductName"))},
-                {"warehouse", T(r("WarehouseName"))},
-                {"quantity", N(r("quantity"), "quantity")},
-                {"cost_value", N(If(r("quantity") Is DBNull.Value, 0D, Convert.ToDecimal(r("quantity"))) * If(r("CostPrice") Is DBNull.Value, 0D, Convert.ToDecimal(r("CostPrice"))), "cost_value (quantity * CostPrice)")},
-                {"selling_price", N(r("SellingPrice"), "SellingPrice")},
-                {"expiry_date", D(r("ExpiryDate"))}
+                {"code", LimitedText(r("ProductCode"), 100)},
+                {"name", LimitedText(r("ProductName"))},
+                {"warehouse", LimitedText(r("WarehouseName"))},
+                {"quantity", DecimalText(r("quantity"), "quantity")},
+                {"cost_value", DecimalText(If(r("quantity") Is DBNull.Value, 0D, Convert.ToDecimal(r("quantity"))) * If(r("CostPrice") Is DBNull.Value, 0D, Convert.ToDecimal(r("CostPrice"))), "cost_value (quantity * CostPrice)")},
+                {"selling_price", DecimalText(r("SellingPrice"), "SellingPrice")},
+                {"expiry_date", DateText(r("ExpiryDate"))}
             }
-            If includeExtraFields Then data("primary_barcode") = T(r("primary_barcode"), 100, True)
+            If includeExtraFields Then data("primary_barcode") = LimitedText(r("primary_barcode"), 100, True)
             rows.Add(New ErpCloudRow With {.Entity = "stock", .Id = key, .Data = data})
         End Sub)
         progress("جارٍ قراءة العملاء؛ تمت قراءة " & rows.Count & " سجل حتى الآن", -1)
         ' The ledger is matched on trimmed codes so surrounding spaces do not break the link.
         ' Customers with no ledger rows get balance 0.
         ReadRows(cn, "SELECT c.ID,c.CustomerID,c.Name,c.ContactNo,c.Address,COALESCE(b.balance,0) balance FROM dbo.Customer c LEFT JOIN (SELECT LTRIM(RTRIM(PartyID)) code,SUM(Debit-Credit) balance FROM dbo.LedgerBook GROUP BY LTRIM(RTRIM(PartyID))) b ON b.code=LTRIM(RTRIM(c.CustomerID))", historyFrom,
-        Sub(r) rows.Add(New ErpCloudRow With {.Entity = "customers", .Id = r("ID").ToString(), .Data = New JObject From {{"code", T(r("CustomerID"), 100)}, {"name", T(r("Name"))}, {"phone", T(r("ContactNo"), 200, True)}, {"address", T(r("Address"), 200, True)}, {"balance", N(r("balance"), "balance")}}}))
+        Sub(r) rows.Add(New ErpCloudRow With {.Entity = "customers", .Id = r("ID").ToString(), .Data = New JObject From {{"code", LimitedText(r("CustomerID"), 100)}, {"name", LimitedText(r("Name"))}, {"phone", LimitedText(r("ContactNo"), 200, True)}, {"address", LimitedText(r("Address"), 200, True)}, {"balance", DecimalText(r("balance"), "balance")}}}))
         progress("جارٍ قراءة الموردين؛ تمت قراءة " & rows.Count & " سجل حتى الآن", -1)
         ' Credit-Debit, the reverse of the customer sign.
         ReadRows(cn, "SELECT c.ID,c.SupplierID,c.Name,c.ContactNo,COALESCE(b.balance,0) balance FROM dbo.Supplier c LEFT JOIN (SELECT LTRIM(RTRIM(PartyID)) code,SUM(Credit-Debit) balance FROM dbo.SupplierLedgerBook GROUP BY LTRIM(RTRIM(PartyID))) b ON b.code=LTRIM(RTRIM(c.SupplierID))", historyFrom,
-        Sub(r) rows.Add(New ErpCloudRow With {.Entity = "suppliers", .Id = r("ID").ToString(), .Data = New JObject From {{"code", T(r("SupplierID"), 100)}, {"name", T(r("Name"))}, {"phone", T(r("ContactNo"), 200, True)}, {"balance", N(r("balance"), "balance")}}}))
+        Sub(r) rows.Add(New ErpCloudRow With {.Entity = "suppliers", .Id = r("ID").ToString(), .Data = New JObject From {{"code", LimitedText(r("SupplierID"), 100)}, {"name", LimitedText(r("Name"))}, {"phone", LimitedText(r("ContactNo"), 200, True)}, {"balance", DecimalText(r("balance"), "balance")}}}))
         progress("جارٍ قراءة المبيعات؛ تمت قراءة " & rows.Count & " سجل حتى الآن", -1)
         ReadRows(cn, "SELECT i.Inv_ID id,i.InvoiceNo code,i.InvoiceDate date,c.Name party,i.GrandTotal total,i.TotalPaid paid,i.Balance balance FROM dbo.InvoiceInfo i LEFT JOIN dbo.Customer c ON c.ID=i.CustomerID WHERE i.InvoiceDate>=@from" & invoiceStatusFilter, historyFrom, Sub(r) AddDocument(rows, "sales", r, False))
         progress("جارٍ قراءة المشتريات؛ تمت قراءة " & rows.Count & " سجل حتى الآن", -1)
@@ -87,17 +87,17 @@ Public Class ErpCloudSnapshot
         Sub(r)
             rows.Add(New ErpCloudRow With {.Entity = "shifts", .Id = r("ShiftID").ToString(),
             .Data = New JObject From {
-                {"code", r("ShiftID").ToString()}, {"date", D(r("ClosedAt"))},
-                {"cash_point", T(r("CashPointName"))}, {"opened_by", T(r("OpenedByUserName"))},
-                {"closed_by", T(r("ClosedByUserName"), 200, True)}, {"recipient", T(r("RecipientUserName"))},
+                {"code", r("ShiftID").ToString()}, {"date", DateText(r("ClosedAt"))},
+                {"cash_point", LimitedText(r("CashPointName"))}, {"opened_by", LimitedText(r("OpenedByUserName"))},
+                {"closed_by", LimitedText(r("ClosedByUserName"), 200, True)}, {"recipient", LimitedText(r("RecipientUserName"))},
                 {"opened_at", Stamp(r("OpenedAt"))}, {"closed_at", Stamp(r("ClosedAt"))},
-                {"opening_balance", N(r("OpeningBalance"), "OpeningBalance")},
-                {"expected_cash", N(r("ExpectedCashAmount"), "ExpectedCashAmount")},
-                {"actual_cash", N(r("ActualCashAmount"), "ActualCashAmount")},
-                {"difference", N(r("DifferenceAmount"), "DifferenceAmount")},
-                {"transfer", N(r("TransferAmount"), "TransferAmount")},
-                {"remaining", N(r("RemainingAmount"), "RemainingAmount")},
-                {"notes", T(r("Notes"), 1000, True)}}})
+                {"opening_balance", DecimalText(r("OpeningBalance"), "OpeningBalance")},
+                {"expected_cash", DecimalText(r("ExpectedCashAmount"), "ExpectedCashAmount")},
+                {"actual_cash", DecimalText(r("ActualCashAmount"), "ActualCashAmount")},
+                {"difference", DecimalText(r("DifferenceAmount"), "DifferenceAmount")},
+                {"transfer", DecimalText(r("TransferAmount"), "TransferAmount")},
+                {"remaining", DecimalText(r("RemainingAmount"), "RemainingAmount")},
+                {"notes", LimitedText(r("Notes"), 1000, True)}}})
         End Sub)
         progress("جارٍ قراءة الحضور والانصراف؛ تمت قراءة " & rows.Count & " سجل حتى الآن", -1)
         ReadRows(cn, "SELECT AttendanceID,EmployeeCode,FullName,WorkDate,CheckInTime,CheckOutTime FROM dbo.EmployeeAttendance WHERE CheckInTime>=@from", historyFrom,
@@ -107,10 +107,10 @@ Public Class ErpCloudSnapshot
             If r("CheckOutTime") IsNot DBNull.Value Then hours = CDec((CDate(r("CheckOutTime")) - CDate(r("CheckInTime"))).TotalHours)
             rows.Add(New ErpCloudRow With {.Entity = "attendance", .Id = r("AttendanceID").ToString(),
             .Data = New JObject From {
-                {"code", T(r("EmployeeCode"), 100)}, {"name", T(r("FullName"))},
-                {"date", D(If(r("WorkDate") Is DBNull.Value, r("CheckInTime"), r("WorkDate")))},
+                {"code", LimitedText(r("EmployeeCode"), 100)}, {"name", LimitedText(r("FullName"))},
+                {"date", DateText(If(r("WorkDate") Is DBNull.Value, r("CheckInTime"), r("WorkDate")))},
                 {"check_in", Stamp(r("CheckInTime"))}, {"check_out", Stamp(r("CheckOutTime"))},
-                {"hours", N(hours, "hours")}}})
+                {"hours", DecimalText(hours, "hours")}}})
         End Sub)
         ReadPurchaseOrders(cn, rows, historyFrom)
         If includeReturns Then
@@ -146,19 +146,19 @@ Public Class ErpCloudSnapshot
             Sub(r)
                 ' Only one specific source name gets the "IS-" prefix; every other source gets
                 ' "WA-".
-                Dim code = If(T(r("SourceName")) = "ابن سينا", "IS-", "WA-") & r("OrderID").ToString()
+                Dim code = If(LimitedText(r("SourceName")) = "ابن سينا", "IS-", "WA-") & r("OrderID").ToString()
                 ' The "local-" and "online-" prefixes keep the two order histories apart within
                 ' one entity.
                 rows.Add(New ErpCloudRow With {.Entity = "purchase_orders", .Id = "local-" & r("OrderID").ToString(),
                 .Data = New JObject From {
-                    {"code", code}, {"date", D(r("CreatedAt"))}, {"occurred_at", Stamp(r("CreatedAt"))},
-                    {"supplier", T(r("SupplierName"), 200, True)}, {"phone", T(r("Mobile"), 200, True)},
-                    {"order_source", T(r("SourceName"))}, {"order_status", T(r("StatusText"))},
-                    {"order_user", T(r("UserName"), 200, True)}, {"item_count", N(r("ItemCount"), "ItemCount")},
-                    {"estimated_total", If(r("EstimatedTotal") Is DBNull.Value, Nothing, N(r("EstimatedTotal"), "EstimatedTotal"))},
-                    {"order_items", T(r("MessageText"), 64000, True)}}})
+                    {"code", code}, {"date", DateText(r("CreatedAt"))}, {"occurred_at", Stamp(r("CreatedAt"))},
+                    {"supplier", LimitedText(r("SupplierName"), 200, True)}, {"phone", LimitedText(r("Mobile"), 200, True)},
+                    {"order_source", LimitedText(r("SourceName"))}, {"order_status", LimitedText(r("StatusText"))},
+                    {"order_user", LimitedText(r("UserName"), 200, True)}, {"item_count", DecimalText(r("ItemCount"), "ItemCount")},
+                    {"estimated_total", If(r("EstimatedTotal") Is DBNull.Value, Nothing, DecimalText(r("EstimatedTotal"), "EstimatedTotal"))},
+                    {"order_items", LimitedText(r("MessageText"), 64000, True)}}})
                 ' The row just added is the last one in the list.
-                If hasJson AndAlso Not r("ItemsJson") Is DBNull.Value Then rows(rows.Count - 1).Data("order_items_json") = T(r("ItemsJson"), 240000, True)
+                If hasJson AndAlso Not r("ItemsJson") Is DBNull.Value Then rows(rows.Count - 1).Data("order_items_json") = LimitedText(r("ItemsJson"), 240000, True)
             End Sub)
         End If
         If HasColumn(cn, "OnlinePurchaseOrderHistory", "Payload") Then
@@ -173,16 +173,16 @@ Public Class ErpCloudSnapshot
                 Dim totalToken = p("EstimatedTotal")
                 rows.Add(New ErpCloudRow With {.Entity = "purchase_orders", .Id = "online-" & CStr(r("HistoryKey")),
                 .Data = New JObject From {
-                    {"code", batchId}, {"date", D(r("CreatedAt"))}, {"occurred_at", Stamp(r("CreatedAt"))},
-                    {"supplier", T(p.Value(Of String)("SupplierNames"), 64000, True, "SupplierNames; HistoryKey=" & CStr(r("HistoryKey")))}, {"phone", Nothing},
-                    {"order_source", "أون لاين"}, {"order_status", T(p.Value(Of String)("StatusText"), 200, False, "StatusText; HistoryKey=" & CStr(r("HistoryKey")))},
-                    {"order_user", T(p.Value(Of String)("UserName"), 200, True, "UserName; HistoryKey=" & CStr(r("HistoryKey")))},
-                    {"item_count", N(p.Value(Of Integer)("ProductCount"), "ProductCount")},
-                    {"estimated_total", If(totalToken IsNot Nothing AndAlso totalToken.Type <> JTokenType.Null, N(totalToken.Value(Of Decimal)(), "EstimatedTotal"), Nothing)},
-                    {"order_items", T(p.Value(Of String)("ItemsText"), 64000, True, "ItemsText; HistoryKey=" & CStr(r("HistoryKey")))}}})
+                    {"code", batchId}, {"date", DateText(r("CreatedAt"))}, {"occurred_at", Stamp(r("CreatedAt"))},
+                    {"supplier", LimitedText(p.Value(Of String)("SupplierNames"), 64000, True, "SupplierNames; HistoryKey=" & CStr(r("HistoryKey")))}, {"phone", Nothing},
+                    {"order_source", "أون لاين"}, {"order_status", LimitedText(p.Value(Of String)("StatusText"), 200, False, "StatusText; HistoryKey=" & CStr(r("HistoryKey")))},
+                    {"order_user", LimitedText(p.Value(Of String)("UserName"), 200, True, "UserName; HistoryKey=" & CStr(r("HistoryKey")))},
+                    {"item_count", DecimalText(p.Value(Of Integer)("ProductCount"), "ProductCount")},
+                    {"estimated_total", If(totalToken IsNot Nothing AndAlso totalToken.Type <> JTokenType.Null, DecimalText(totalToken.Value(Of Decimal)(), "EstimatedTotal"), Nothing)},
+                    {"order_items", LimitedText(p.Value(Of String)("ItemsText"), 64000, True, "ItemsText; HistoryKey=" & CStr(r("HistoryKey")))}}})
                 ' Items is kept only when it is a JSON array.
                 If TypeOf p("Items") Is JArray Then
-                    rows(rows.Count - 1).Data("order_items_json") = T(p("Items").ToString(Newtonsoft.Json.Formatting.None), 240000, True)
+                    rows(rows.Count - 1).Data("order_items_json") = LimitedText(p("Items").ToString(Newtonsoft.Json.Formatting.None), 240000, True)
                 End If
             End Sub)
         End If
@@ -197,7 +197,7 @@ Public Class ErpCloudSnapshot
         ReadRows(cn, "SELECT j.SalesReturnID,p.ProductCode,p.ProductName," & If(HasColumn(cn, "SalesReturn_Join", "UnitName"), "j.UnitName", "CAST(NULL AS nvarchar(50))") & " UnitName,j.ReturnQty,j.Price,j.TotalAmount FROM dbo.SalesReturn_Join j JOIN dbo.SalesReturn r ON r.SR_ID=j.SalesReturnID LEFT JOIN dbo.Product p ON p.PID=j.ProductID WHERE r.[Date]>=@from AND ISNULL(j.ReturnQty,0)<>0 ORDER BY j.SalesReturnID", historyFrom, Sub(r)
             Dim saleReturnId = r("SalesReturnID").ToString()
             If Not items.ContainsKey(saleReturnId) Then items(saleReturnId) = New JArray()
-            items(saleReturnId).Add(New JObject From {{"code", T(r("ProductCode"), 200, True)}, {"name", T(r("ProductName"), 200, True)}, {"unit", T(r("UnitName"), 200, True)}, {"qty", N(r("ReturnQty"), "quantity")}, {"price", N(r("Price"), "price")}, {"total", N(r("TotalAmount"), "total")}})
+            items(saleReturnId).Add(New JObject From {{"code", LimitedText(r("ProductCode"), 200, True)}, {"name", LimitedText(r("ProductName"), 200, True)}, {"unit", LimitedText(r("UnitName"), 200, True)}, {"qty", DecimalText(r("ReturnQty"), "quantity")}, {"price", DecimalText(r("Price"), "price")}, {"total", DecimalText(r("TotalAmount"), "total")}})
         End Sub)
         ' Each fallback is a typed NULL, so every alias exists in the reader whatever the schema.
         Dim optionalReturnColumn As Func(Of String, String, String) = Function(name, fallback) If(HasColumn(cn, "SalesReturn", name), "r." & name, fallback)
@@ -226,15 +226,15 @@ Public Class ErpCloudSnapshot
             ' rows in "sales". Unlike those rows, total here is positive, via Math.Abs.
             rows.Add(New ErpCloudRow With {.Entity = "sales_returns", .Id = "sr-" & sourceCode,
             .Data = New JObject From {
-                {"code", T(r("SRNo"), 100)}, {"date", D(r("Date"))}, {"invoice_no", T(r("InvoiceNo"), 200, True)},
-                {"customer", T(r("CustomerName"), 200, True)}, {"refund_source", refundSource},
-                {"finance_account", T(r("FinanceAccountName"), 200, True)},
-                {"payment_mode", T(refundPaymentMode, 200, True)},
-                {"employee", T(r("EmployeeSerial"), 200, True)}, {"device", T(r("DeviceName"), 200, True)},
+                {"code", LimitedText(r("SRNo"), 100)}, {"date", DateText(r("Date"))}, {"invoice_no", LimitedText(r("InvoiceNo"), 200, True)},
+                {"customer", LimitedText(r("CustomerName"), 200, True)}, {"refund_source", refundSource},
+                {"finance_account", LimitedText(r("FinanceAccountName"), 200, True)},
+                {"payment_mode", LimitedText(refundPaymentMode, 200, True)},
+                {"employee", LimitedText(r("EmployeeSerial"), 200, True)}, {"device", LimitedText(r("DeviceName"), 200, True)},
                 {"shift", If(r("ShiftID") Is DBNull.Value, Nothing, r("ShiftID").ToString())},
                 {"item_count", If(itemArray Is Nothing, "0", itemArray.Count.ToString(System.Globalization.CultureInfo.InvariantCulture))},
-                {"total", N(Math.Abs(Convert.ToDecimal(If(r("GrandTotal") Is DBNull.Value, 0D, r("GrandTotal")))), "total")},
-                {"items_json", If(itemArray Is Nothing, Nothing, T(itemArray.ToString(Newtonsoft.Json.Formatting.None), 240000, True, "items_json; SR_ID=" & sourceCode))}}})
+                {"total", DecimalText(Math.Abs(Convert.ToDecimal(If(r("GrandTotal") Is DBNull.Value, 0D, r("GrandTotal")))), "total")},
+                {"items_json", If(itemArray Is Nothing, Nothing, LimitedText(itemArray.ToString(Newtonsoft.Json.Formatting.None), 240000, True, "items_json; SR_ID=" & sourceCode))}}})
         End Sub)
     End Sub
     ''' <summary>
@@ -287,14 +287,14 @@ Public Class ErpCloudSnapshot
             If(withCard, " OR EXISTS(SELECT 1 FROM dbo.Invoice_Product d JOIN dbo.InvoiceInfo h ON h.Inv_ID=d.InvoiceID WHERE d.ProductID=p.PID AND h.InvoiceDate>=@from) OR EXISTS(SELECT 1 FROM dbo.SalesReturn_Join j JOIN dbo.SalesReturn sr ON sr.SR_ID=j.SalesReturnID WHERE j.ProductID=p.PID AND sr.[Date]>=@from)", "")
         ReadRows(cn, sql, historyFrom, Sub(r)
             Dim data = New JObject From {
-                {"code", T(r("ProductCode"), 100)}, {"name", T(r("ProductName"))},
-                {"primary_barcode", T(r("Barcode"), 100, True)}, {"company", T(r("CompanyName"), 200, True)},
-                {"supplier", T(r("SupplierName"), 200, True)}, {"unit", T(r("UnitName"), 200, True)},
-                {"quantity", N(r("qty"), "quantity")}, {"reorder_point", N(r("ReorderPoint"), "reorder_point")},
-                {"cost_price", N(r("CostPrice"), "cost_price")}, {"selling_price", N(r("SellingPrice"), "selling_price")},
-                {"sales_7", N(r("s7"), "sales_7")}, {"sales_15", N(r("s15"), "sales_15")},
-                {"sales_30", N(r("s30"), "sales_30")}, {"sales_60", N(r("s60"), "sales_60")},
-                {"sales_90", N(r("s90"), "sales_90")}}
+                {"code", LimitedText(r("ProductCode"), 100)}, {"name", LimitedText(r("ProductName"))},
+                {"primary_barcode", LimitedText(r("Barcode"), 100, True)}, {"company", LimitedText(r("CompanyName"), 200, True)},
+                {"supplier", LimitedText(r("SupplierName"), 200, True)}, {"unit", LimitedText(r("UnitName"), 200, True)},
+                {"quantity", DecimalText(r("qty"), "quantity")}, {"reorder_point", DecimalText(r("ReorderPoint"), "reorder_point")},
+                {"cost_price", DecimalText(r("CostPrice"), "cost_price")}, {"selling_price", DecimalText(r("SellingPrice"), "selling_price")},
+                {"sales_7", DecimalText(r("s7"), "sales_7")}, {"sales_15", DecimalText(r("s15"), "sales_15")},
+                {"sales_30", DecimalText(r("s30"), "sales_30")}, {"sales_60", DecimalText(r("s60"), "sales_60")},
+                {"sales_90", DecimalText(r("s90"), "sales_90")}}
             If withCard Then
                 Dim flags As New List(Of String)
                 ' CardColumns always supplies f_service through f_shortage as 0 or 1. No set flag
@@ -302,13 +302,13 @@ Public Class ErpCloudSnapshot
                 For Each flag In {"service", "scheduled", "cold", "short", "shortage"}
                     If Convert.ToInt32(r("f_" & flag)) = 1 Then flags.Add(flag)
                 Next
-                data("producer") = T(r("Producer"), 200, True)
-                data("category") = T(r("Category"), 200, True)
+                data("producer") = LimitedText(r("Producer"), 200, True)
+                data("category") = LimitedText(r("Category"), 200, True)
                 data("product_flags") = If(flags.Count = 0, Nothing, String.Join(",", flags))
-                data("medium_unit") = T(r("MediumUnitName"), 200, True)
-                data("small_unit") = T(r("SmallUnitName"), 200, True)
-                data("medium_per_large") = N(r("MediumPerLarge"), "medium_per_large")
-                data("small_per_large") = N(r("SmallPerLarge"), "small_per_large")
+                data("medium_unit") = LimitedText(r("MediumUnitName"), 200, True)
+                data("small_unit") = LimitedText(r("SmallUnitName"), 200, True)
+                data("medium_per_large") = DecimalText(r("MediumPerLarge"), "medium_per_large")
+                data("small_per_large") = DecimalText(r("SmallPerLarge"), "small_per_large")
             End If
             rows.Add(New ErpCloudRow With {.Entity = "reorder", .Id = "reorder-" & r("PID").ToString(), .Data = data})
         End Sub)
@@ -388,13 +388,13 @@ Public Class ErpCloudSnapshot
             ' GROUP BY ProductID and day make this Id unique within the non-detailed set.
             rows.Add(New ErpCloudRow With {.Entity = "item_sales", .Id = "is-" & r("PID").ToString() & "-" & Convert.ToDateTime(r("day")).ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture),
             .Data = New JObject From {
-                {"code", T(r("ProductCode"), 100)}, {"name", T(r("ProductName"))}, {"date", D(r("day"))},
-                {"primary_barcode", T(r("Barcode"), 100, True)}, {"company", T(r("CompanyName"), 200, True)},
-                {"unit", T(r("UnitName"), 200, True)},
-                {"quantity", N(sold - ret, "quantity")},
-                {"sold_qty", N(sold, "sold_qty")}, {"returned_qty", N(ret, "returned_qty")},
-                {"total", N(r("amount"), "total")}, {"cost", N(r("cost"), "cost")},
-                {"lines", N(r("lines"), "lines")}}})
+                {"code", LimitedText(r("ProductCode"), 100)}, {"name", LimitedText(r("ProductName"))}, {"date", DateText(r("day"))},
+                {"primary_barcode", LimitedText(r("Barcode"), 100, True)}, {"company", LimitedText(r("CompanyName"), 200, True)},
+                {"unit", LimitedText(r("UnitName"), 200, True)},
+                {"quantity", DecimalText(sold - ret, "quantity")},
+                {"sold_qty", DecimalText(sold, "sold_qty")}, {"returned_qty", DecimalText(ret, "returned_qty")},
+                {"total", DecimalText(r("amount"), "total")}, {"cost", DecimalText(r("cost"), "cost")},
+                {"lines", DecimalText(r("lines"), "lines")}}})
         End Sub)
     End Sub
     ''' <summary>
@@ -457,18 +457,18 @@ Public Class ErpCloudSnapshot
             ' collision would be caught by ValidateUniqueRows, not silently merged.
             Dim stateHash = ErpCloudSettings.Hash(New JArray(r("wh").ToString(), r("emp").ToString(), r("sm").ToString(), r("plat").ToString(), r("cust").ToString(), r("pend").ToString()).ToString(Newtonsoft.Json.Formatting.None)).Substring(0, 16)
             Dim data = New JObject From {
-                {"code", T(r("ProductCode"), 100)}, {"name", T(r("ProductName"))}, {"date", D(r("day"))},
-                {"primary_barcode", T(r("Barcode"), 100, True)}, {"company", T(r("CompanyName"), 200, True)},
-                {"unit", T(r("UnitName"), 200, True)},
-                {"quantity", N(sold - ret, "quantity")},
-                {"sold_qty", N(sold, "sold_qty")}, {"returned_qty", N(ret, "returned_qty")},
-                {"total", N(r("amount"), "total")}, {"cost", N(r("cost"), "cost")},
-                {"lines", N(r("lines"), "lines")}, {"gross", N(r("gross"), "gross")},
-                {"store_id", r("wh").ToString()}, {"store", T(r("WarehouseName"), 200, True)},
-                {"seller_id", r("emp").ToString()}, {"seller", T(r("EmployeeName"), 200, True)},
-                {"delegate_id", r("sm").ToString()}, {"delegate", T(r("SalesmanName"), 200, True)},
-                {"platform", T(r("plat"), 200, True)},
-                {"client_code", T(r("CustomerCode"), 100, True)}, {"client", T(r("CustomerName"), 200, True)},
+                {"code", LimitedText(r("ProductCode"), 100)}, {"name", LimitedText(r("ProductName"))}, {"date", DateText(r("day"))},
+                {"primary_barcode", LimitedText(r("Barcode"), 100, True)}, {"company", LimitedText(r("CompanyName"), 200, True)},
+                {"unit", LimitedText(r("UnitName"), 200, True)},
+                {"quantity", DecimalText(sold - ret, "quantity")},
+                {"sold_qty", DecimalText(sold, "sold_qty")}, {"returned_qty", DecimalText(ret, "returned_qty")},
+                {"total", DecimalText(r("amount"), "total")}, {"cost", DecimalText(r("cost"), "cost")},
+                {"lines", DecimalText(r("lines"), "lines")}, {"gross", DecimalText(r("gross"), "gross")},
+                {"store_id", r("wh").ToString()}, {"store", LimitedText(r("WarehouseName"), 200, True)},
+                {"seller_id", r("emp").ToString()}, {"seller", LimitedText(r("EmployeeName"), 200, True)},
+                {"delegate_id", r("sm").ToString()}, {"delegate", LimitedText(r("SalesmanName"), 200, True)},
+                {"platform", LimitedText(r("plat"), 200, True)},
+                {"client_code", LimitedText(r("CustomerCode"), 100, True)}, {"client", LimitedText(r("CustomerName"), 200, True)},
                 {"pending", r("pend").ToString()}, {"no_stock", r("NoStock").ToString()}}
             rows.Add(New ErpCloudRow With {.Entity = "item_sales", .Id = "is-" & r("PID").ToString() & "-" & day & "-" & stateHash, .Data = data})
         End Sub)
@@ -489,10 +489,10 @@ Public Class ErpCloudSnapshot
     ''' "&lt;entity&gt;:return-&lt;id&gt;" forms.
     ''' </summary>
     Private Shared Sub AddDocument(rows As List(Of ErpCloudRow), entity As String, r As SqlDataReader, isReturn As Boolean)
-        Dim data = New JObject From {{"code", T(r("code"), 100)}, {"date", D(r("date"))}, {If(entity = "sales", "customer", "supplier"), T(r("party"), 200, True)}, {"total", N(r("total"), "total")}, {"document_type", If(isReturn, "return", "invoice")}}
+        Dim data = New JObject From {{"code", LimitedText(r("code"), 100)}, {"date", DateText(r("date"))}, {If(entity = "sales", "customer", "supplier"), LimitedText(r("party"), 200, True)}, {"total", DecimalText(r("total"), "total")}, {"document_type", If(isReturn, "return", "invoice")}}
         If Not isReturn Then
-            data("paid") = N(r("paid"), "paid")
-            data("balance") = N(r("balance"), "balance")
+            data("paid") = DecimalText(r("paid"), "paid")
+            data("balance") = DecimalText(r("balance"), "balance")
         End If
         rows.Add(New ErpCloudRow With {.Entity = entity, .Id = If(isReturn, "return-", "invoice-") & r("id").ToString(), .Data = data})
     End Sub
@@ -533,7 +533,7 @@ Public Class ErpCloudSnapshot
             ReadRows(cn, "SELECT i.Inv_ID id,ISNULL(i.InvoiceDiscountAmount,0)+COALESCE(d.amount,0) amount FROM dbo.InvoiceInfo i LEFT JOIN (SELECT InvoiceID,SUM(ISNULL(Discount,0)) amount FROM dbo.Invoice_Product GROUP BY InvoiceID) d ON d.InvoiceID=i.Inv_ID WHERE i.InvoiceDate>=@from", historyFrom,
             Sub(r)
                 Dim row As ErpCloudRow = Nothing
-                If documents.TryGetValue("sales:invoice-" & r("id").ToString(), row) Then row.Data("discount_value") = N(r("amount"), "discount_value")
+                If documents.TryGetValue("sales:invoice-" & r("id").ToString(), row) Then row.Data("discount_value") = DecimalText(r("amount"), "discount_value")
             End Sub)
         End If
         If HasColumn(cn, "Stock_Product", "DiscountAmount") Then
@@ -546,8 +546,8 @@ Public Class ErpCloudSnapshot
                 If documents.TryGetValue("purchases:invoice-" & r("id").ToString(), row) Then
                     ' لا تُرسل القيمة إذا كان خصم أي صنف غير مسجل
                     If Convert.ToInt32(r("missing")) > 0 Then Return
-                    row.Data("item_discount_value") = N(r("amount"), "item_discount_value")
-                    row.Data("item_count") = N(r("item_count"), "item_count")
+                    row.Data("item_discount_value") = DecimalText(r("amount"), "item_discount_value")
+                    row.Data("item_count") = DecimalText(r("item_count"), "item_count")
                 End If
             End Sub)
         End If
@@ -575,14 +575,14 @@ Public Class ErpCloudSnapshot
         Dim addInvoiceAnalytics As Action(Of SqlDataReader, Boolean) = Sub(r, isReturn)
                                                                           Dim row As ErpCloudRow = Nothing
                                                                           If Not documents.TryGetValue("sales:" & If(isReturn, "return-", "invoice-") & r("id").ToString(), row) Then Return
-                                                                          row.Data("party_id") = T(r("party_id"), 100, True)
-                                                                          row.Data("employee_id") = T(r("employee_id"), 100, True)
-                                                                          row.Data("employee") = T(r("employee"), 200, True)
+                                                                          row.Data("party_id") = LimitedText(r("party_id"), 100, True)
+                                                                          row.Data("employee_id") = LimitedText(r("employee_id"), 100, True)
+                                                                          row.Data("employee") = LimitedText(r("employee"), 200, True)
                                                                           row.Data("occurred_at") = Stamp(r("occurred_at"))
                                                                           ' Rates outside 0 to 100, or null, are left out
                                                                           ' instead of stopping the export.
                                                                           If Not isReturn AndAlso ValidRate(r("discount_rate")) Then
-                                                                              row.Data("discount_rate") = N(r("discount_rate"), "discount_rate")
+                                                                              row.Data("discount_rate") = DecimalText(r("discount_rate"), "discount_rate")
                                                                           End If
                                                                           If r("payment") IsNot DBNull.Value Then
                                                                               ' Codes 1 to 8 take the label at that index. Any
@@ -596,12 +596,12 @@ Public Class ErpCloudSnapshot
                                                                                   ' delivery label, other codes 1 to 8 get the
                                                                                   ' in-store label, and the rest get unspecified. When
                                                                                   ' the flag is null, only code 2 sets a channel.
-                                                                                  row.Data("sale_channel") = If(Convert.ToBoolean(r("app")), "تطبيق: " & If(T(r("app_source"), 150, True), "غير محدد"), If(codeValue = 2, "توصيل منزلي", If(codeValue >= 1 AndAlso codeValue <= 8, "داخل الصيدلية", "غير محدد")))
+                                                                                  row.Data("sale_channel") = If(Convert.ToBoolean(r("app")), "تطبيق: " & If(LimitedText(r("app_source"), 150, True), "غير محدد"), If(codeValue = 2, "توصيل منزلي", If(codeValue >= 1 AndAlso codeValue <= 8, "داخل الصيدلية", "غير محدد")))
                                                                               ElseIf codeValue = 2 Then
                                                                                   row.Data("sale_channel") = "توصيل منزلي"
                                                                               End If
                                                                           ElseIf r("app") IsNot DBNull.Value AndAlso Convert.ToBoolean(r("app")) Then
-                                                                              row.Data("sale_channel") = "تطبيق: " & If(T(r("app_source"), 150, True), "غير محدد")
+                                                                              row.Data("sale_channel") = "تطبيق: " & If(LimitedText(r("app_source"), 150, True), "غير محدد")
                                                                           End If
                                                                       End Sub
         ReadRows(cn, "SELECT i.Inv_ID id,i.InvoiceDate occurred_at," & invoiceDiscountPerExpr & " discount_rate" & analyticsContext & " FROM dbo.InvoiceInfo i" & employeeJoin & " WHERE i.InvoiceDate>=@from", historyFrom, Sub(r) addInvoiceAnalytics(r, False))
@@ -612,13 +612,13 @@ Public Class ErpCloudSnapshot
         Sub(r)
             Dim row As ErpCloudRow = Nothing
             If Not documents.TryGetValue("purchases:invoice-" & r("id").ToString(), row) Then Return
-            row.Data("party_id") = T(r("party_id"), 100, True)
-            If ValidRate(r("discount_rate")) Then row.Data("discount_rate") = N(r("discount_rate"), "discount_rate")
+            row.Data("party_id") = LimitedText(r("party_id"), 100, True)
+            If ValidRate(r("discount_rate")) Then row.Data("discount_rate") = DecimalText(r("discount_rate"), "discount_rate")
         End Sub)
         ReadRows(cn, "SELECT r.PR_ID id,i.SupplierID party_id FROM dbo.PurchaseReturn r LEFT JOIN dbo.Stock i ON i.ST_ID=r.PurchaseID WHERE r.[Date]>=@from", historyFrom,
         Sub(r)
             Dim row As ErpCloudRow = Nothing
-            If documents.TryGetValue("purchases:return-" & r("id").ToString(), row) Then row.Data("party_id") = T(r("party_id"), 100, True)
+            If documents.TryGetValue("purchases:return-" & r("id").ToString(), row) Then row.Data("party_id") = LimitedText(r("party_id"), 100, True)
         End Sub)
         ' Category fallback order is ProductClassName, then Category, then a fixed label. Blank or
         ' space-only values count as missing through NULLIF.
@@ -640,7 +640,7 @@ Public Class ErpCloudSnapshot
                 Dim key = "sales:" & If(isReturn, "return-", "invoice-") & r("id").ToString()
                 If Not documents.ContainsKey(key) Then Return
                 If Not totals.ContainsKey(key) Then totals.Add(key, New JArray())
-                totals(key).Add(New JObject From {{"name", T(r("category"))}, {"value", N(r("amount"), "category_amount")}})
+                totals(key).Add(New JObject From {{"name", LimitedText(r("category"))}, {"value", DecimalText(r("amount"), "category_amount")}})
             End Sub)
             For Each pair In totals
                 ' More than 100 categories on one document stops the whole export.
@@ -667,7 +667,7 @@ Public Class ErpCloudSnapshot
     ''' set, otherwise the fixed placeholder. [field] is blank in the error unless a caller passes
     ''' it.
     ''' </summary>
-    Private Shared Function T(value As Object, Optional maximum As Integer = 200, Optional allowEmpty As Boolean = False, Optional [field] As String = "") As String
+    Private Shared Function LimitedText(value As Object, Optional maximum As Integer = 200, Optional allowEmpty As Boolean = False, Optional [field] As String = "") As String
         Dim text = If(value Is DBNull.Value, "", Convert.ToString(value)).Trim()
         If text.Length > maximum Then Throw New InvalidOperationException("الحقل: " & [field] & "؛ طول النص: " & text.Length & " حرف. يوجد نص أطول من الحد المسموح للويب (" & maximum & "). لم يكتمل تجهيز الدفعة؛ راجع أطوال بيانات المصدر.")
         Return If(text = "", If(allowEmpty, Nothing, "غير مسجل"), text)
@@ -685,7 +685,7 @@ Public Class ErpCloudSnapshot
     ''' culture. DBNull becomes 0. Rounding comes before the limit check. For example, 2.00005
     ''' becomes 2.0001, and 3.5000 is sent as "3.5".
     ''' </summary>
-    Public Shared Function N(value As Object, Optional [field] As String = "value") As String
+    Public Shared Function DecimalText(value As Object, Optional [field] As String = "value") As String
         Dim amount = If(value Is DBNull.Value, 0D, Convert.ToDecimal(value, System.Globalization.CultureInfo.InvariantCulture))
         amount = Decimal.Round(amount, 4, MidpointRounding.AwayFromZero)
         ' Only a field label of exactly "quantity" gets the 1e14 limit. Every other label,
@@ -698,7 +698,7 @@ Public Class ErpCloudSnapshot
     ''' <summary>
     ''' Date part only. DBNull gives Nothing.
     ''' </summary>
-    Private Shared Function D(value As Object) As String
+    Private Shared Function DateText(value As Object) As String
         Return If(value Is DBNull.Value, Nothing, Convert.ToDateTime(value).ToString("yyyy-MM-dd", System.Globalization.CultureInfo.InvariantCulture))
     End Function
     ''' <summary>
