@@ -923,13 +923,13 @@ OPTION (RECOMPILE)"
             Return Color.FromArgb(channel(a.R, b.R), channel(a.G, b.G), channel(a.B, b.B))
         End Function
 
-        Private Shared Sub Txt(ByVal g As Graphics, ByVal text As String, ByVal font As Font,
+        Private Shared Sub DrawText(ByVal g As Graphics, ByVal text As String, ByVal font As Font,
                                ByVal color As Color, ByVal r As Rectangle, ByVal flags As TextFormatFlags)
             TextRenderer.DrawText(g, text, font, r, color, flags Or TextFormatFlags.NoPadding)
         End Sub
 
         Private Sub DrawTitle(ByVal g As Graphics, ByVal r As Rectangle, ByVal text As String)
-            Txt(g, text, FTitle, Ink, New Rectangle(r.X + 16, r.Y + 10, r.Width - 32, 26), RtlRight)
+            DrawText(g, text, FTitle, Ink, New Rectangle(r.X + 16, r.Y + 10, r.Width - 32, 26), RtlRight)
         End Sub
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
@@ -945,7 +945,7 @@ OPTION (RECOMPILE)"
             End Using
 
             If _items.Count = 0 Then
-                Txt(g, "اختار الفترة والترتيب واضغط «بحث» علشان تظهر الرسوم.", FMid, Muted, ClientRectangle,
+                DrawText(g, "اختار الفترة والترتيب واضغط «بحث» علشان تظهر الرسوم.", FMid, Muted, ClientRectangle,
                     TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.RightToLeft _
                     Or TextFormatFlags.NoPadding)
                 Return
@@ -1005,13 +1005,13 @@ OPTION (RECOMPILE)"
                     Dim pct As Double = If(total > 0, CDbl(sum / total) * 100, 0)
                     Dim sharePct As Double = members.Count / CDbl(allItems) * 100
                     DrawGradientCard(g, r, c1, Mix(c1, Color.White, 0.35))
-                    Txt(g, cls, FLetter, Color.FromArgb(70, 255, 255, 255),
+                    DrawText(g, cls, FLetter, Color.FromArgb(70, 255, 255, 255),
                         New Rectangle(r.X + 10, r.Y, 80, r.Height), TextFormatFlags.VerticalCenter)
-                    Txt(g, "الفئة " & cls & " — " & meanings(i), FBold, Color.White,
+                    DrawText(g, "الفئة " & cls & " — " & meanings(i), FBold, Color.White,
                         New Rectangle(r.X + 14, r.Y + 8, r.Width - 28, 20), RtlRight)
-                    Txt(g, CInt(members.Count * _progress).ToString("N0") & " صنف", FBig, Color.White,
+                    DrawText(g, CInt(members.Count * _progress).ToString("N0") & " صنف", FBig, Color.White,
                         New Rectangle(r.X + 14, r.Y + 27, r.Width - 28, 32), RtlRight)
-                    Txt(g, (pct * _progress).ToString("0.0") & "% من " & _caption & "  •  " _
+                    DrawText(g, (pct * _progress).ToString("0.0") & "% من " & _caption & "  •  " _
                         & sharePct.ToString("0.0") & "% من الأصناف", FSmall,
                         Color.FromArgb(235, 255, 255, 255),
                         New Rectangle(r.X + 14, r.Y + 59, r.Width - 28, 18), RtlRight)
@@ -1034,13 +1034,13 @@ OPTION (RECOMPILE)"
                     Dim stockC As Decimal = _items.Where(Function(x) x.AbcClass = "C").Sum(Function(x) x.StockCost)
                     Dim stockPct As Double = If(stockTotal > 0, CDbl(stockC / stockTotal) * 100, 0)
                     DrawGradientCard(g, r, Color.FromArgb(109, 40, 217), Color.FromArgb(192, 132, 252))
-                    Txt(g, "₤", FLetter, Color.FromArgb(60, 255, 255, 255),
+                    DrawText(g, "₤", FLetter, Color.FromArgb(60, 255, 255, 255),
                         New Rectangle(r.X + 10, r.Y, 80, r.Height), TextFormatFlags.VerticalCenter)
-                    Txt(g, "فلوس محبوسة في الفئة C", FBold, Color.White,
+                    DrawText(g, "فلوس محبوسة في الفئة C", FBold, Color.White,
                         New Rectangle(r.X + 14, r.Y + 8, r.Width - 28, 20), RtlRight)
-                    Txt(g, (stockC * CDec(_progress)).ToString("N0"), FBig, Color.White,
+                    DrawText(g, (stockC * CDec(_progress)).ToString("N0"), FBig, Color.White,
                         New Rectangle(r.X + 14, r.Y + 27, r.Width - 28, 32), RtlRight)
-                    Txt(g, (stockPct * _progress).ToString("0.0") & "% من تكلفة المخزون (" & stockTotal.ToString("N0") & ")", FSmall,
+                    DrawText(g, (stockPct * _progress).ToString("0.0") & "% من تكلفة المخزون (" & stockTotal.ToString("N0") & ")", FSmall,
                         Color.FromArgb(235, 255, 255, 255),
                         New Rectangle(r.X + 14, r.Y + 59, r.Width - 28, 18), RtlRight)
                     Dim bar As New Rectangle(r.X + 16, r.Bottom - 16, r.Width - 32, 7)
@@ -1105,7 +1105,7 @@ OPTION (RECOMPILE)"
             ' The plot rectangle is stored so OnMouseMove can map x positions to bars.
             _paretoPlot = plot
             If _positive.Count = 0 OrElse plot.Width < 50 OrElse plot.Height < 40 Then
-                Txt(g, "مفيش أصناف بقيمة موجبة في الفترة.", FText, Muted, plot,
+                DrawText(g, "مفيش أصناف بقيمة موجبة في الفترة.", FText, Muted, plot,
                     TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.RightToLeft _
                     Or TextFormatFlags.NoPadding)
                 Return
@@ -1121,7 +1121,7 @@ OPTION (RECOMPILE)"
                     ' separately, to 92% of the tallest bar.
                     Dim y As Single = plot.Bottom - plot.Height * pct / 100.0F
                     g.DrawLine(gridPen, plot.X, y, plot.Right, y)
-                    Txt(g, pct.ToString() & "%", FSmall, Muted,
+                    DrawText(g, pct.ToString() & "%", FSmall, Muted,
                         New Rectangle(plot.Right + 6, CInt(y) - 9, 44, 18), TextFormatFlags.VerticalCenter)
                 Next
             End Using
@@ -1146,7 +1146,7 @@ OPTION (RECOMPILE)"
                     End Using
                 End Using
                 If pill.Width >= 18 Then
-                    Txt(g, cls, FBand, Mix(c, Color.Black, 0.2), Rectangle.Round(pill),
+                    DrawText(g, cls, FBand, Mix(c, Color.Black, 0.2), Rectangle.Round(pill),
                         TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding)
                 End If
             Next
@@ -1216,7 +1216,7 @@ OPTION (RECOMPILE)"
                         g.FillPolygon(b, tri)
                     End Using
                 End Using
-                Txt(g, _limitA.ToString("0") & "%", FBold, Color.FromArgb(alpha, Color.White), Rectangle.Round(tagRect),
+                DrawText(g, _limitA.ToString("0") & "%", FBold, Color.FromArgb(alpha, Color.White), Rectangle.Round(tagRect),
                     TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPadding)
             End If
         End Sub
@@ -1280,7 +1280,7 @@ OPTION (RECOMPILE)"
                 End Using
             End Using
             For i As Integer = 0 To lines.Length - 1
-                Txt(g, lines(i), If(i = 0, FBold, FText), If(i = 0, Color.White, Color.FromArgb(203, 213, 225)),
+                DrawText(g, lines(i), If(i = 0, FBold, FText), If(i = 0, Color.White, Color.FromArgb(203, 213, 225)),
                     New Rectangle(tip.X + 10, tip.Y + 6 + i * 20, tip.Width - 24, 20), RtlRight)
             Next
         End Sub
@@ -1320,7 +1320,7 @@ OPTION (RECOMPILE)"
                 Using sw As New SolidBrush(ClassColor(Classes(i)))
                     g.FillEllipse(sw, x + thirdW - 30, ly + 4, 12, 12)
                 End Using
-                Txt(g, "الفئة " & Classes(i), FBold, Ink,
+                DrawText(g, "الفئة " & Classes(i), FBold, Ink,
                     New Rectangle(x, ly, thirdW - 36, 20), RtlRight)
                 AddHit(New RectangleF(x, ly - 2, thirdW, 24), "class", Classes(i))
             Next
@@ -1363,7 +1363,7 @@ OPTION (RECOMPILE)"
                         Dim rr As Single = arcRect.Width / 2
                         Dim cx As Single = arcRect.X + arcRect.Width / 2 + CSng(Math.Cos(rad)) * rr
                         Dim cy As Single = arcRect.Y + arcRect.Height / 2 + CSng(Math.Sin(rad)) * rr
-                        Txt(g, (values(i) / total * 100).ToString("0") & "%", FBold, Color.White,
+                        DrawText(g, (values(i) / total * 100).ToString("0") & "%", FBold, Color.White,
                             New Rectangle(CInt(cx) - 24, CInt(cy) - 10, 48, 20),
                             TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
                     End If
@@ -1372,10 +1372,10 @@ OPTION (RECOMPILE)"
                 Next
             End If
             Dim centerRect As New Rectangle(box.X + CInt(thick), box.Y + box.Height \ 2 - 24, box.Width - CInt(thick * 2), 28)
-            Txt(g, bigText, FMid, Ink, centerRect, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
-            Txt(g, smallText, FSmall, Muted, New Rectangle(centerRect.X, centerRect.Bottom, centerRect.Width, 18),
+            DrawText(g, bigText, FMid, Ink, centerRect, TextFormatFlags.HorizontalCenter Or TextFormatFlags.VerticalCenter)
+            DrawText(g, smallText, FSmall, Muted, New Rectangle(centerRect.X, centerRect.Bottom, centerRect.Width, 18),
                 TextFormatFlags.HorizontalCenter Or TextFormatFlags.RightToLeft Or TextFormatFlags.VerticalCenter)
-            Txt(g, caption, FBold, Muted, New Rectangle(box.X - 20, box.Bottom + 6, box.Width + 40, 20),
+            DrawText(g, caption, FBold, Muted, New Rectangle(box.X - 20, box.Bottom + 6, box.Width + 40, 20),
                 TextFormatFlags.HorizontalCenter Or TextFormatFlags.RightToLeft Or TextFormatFlags.VerticalCenter)
         End Sub
 
@@ -1404,7 +1404,7 @@ OPTION (RECOMPILE)"
                 Dim item As AbcRow = leaders(i)
                 Dim y As Single = area.Y + i * rowH
                 AddHit(New RectangleF(area.X, y, area.Width, rowH), "product", item.ProductId.ToString())
-                Txt(g, (i + 1).ToString() & ".  " & item.Name, FText, Ink,
+                DrawText(g, (i + 1).ToString() & ".  " & item.Name, FText, Ink,
                     New Rectangle(area.Right - nameW, CInt(y), nameW, CInt(rowH)), RtlRight)
                 ' Each row starts 0.06 later than the one above. With the 1.6 speed-up, even the
                 ' tenth bar is full at progress ≈ 0.96.
@@ -1420,7 +1420,7 @@ OPTION (RECOMPILE)"
                         g.FillPath(brush, path)
                     End Using
                 End Using
-                Txt(g, item.Value.ToString("N0"), FBold, Mix(c, Color.Black, 0.25),
+                DrawText(g, item.Value.ToString("N0"), FBold, Mix(c, Color.Black, 0.25),
                     New Rectangle(CInt(seg.X) - 88, CInt(y), 84, CInt(rowH)),
                     TextFormatFlags.Right Or TextFormatFlags.VerticalCenter)
             Next
@@ -1451,7 +1451,7 @@ OPTION (RECOMPILE)"
                 Using brush As New SolidBrush(c)
                     g.FillEllipse(brush, circle)
                 End Using
-                Txt(g, Classes(i), FBold, Color.White, Rectangle.Round(circle), Center)
+                DrawText(g, Classes(i), FBold, Color.White, Rectangle.Round(circle), Center)
                 Dim pct As Double = If(grand > 0, CDbl(tierValues(i) / grand), 0)
                 Dim track As New RectangleF(area.X + 150, y + rowH / 2 - 7, area.Width - 150 - 44, 14)
                 Using path As GraphicsPath = RoundRect(track, 7)
@@ -1468,7 +1468,7 @@ OPTION (RECOMPILE)"
                         End Using
                     End Using
                 End If
-                Txt(g, tierValues(i).ToString("N0") & "  (" & (pct * 100).ToString("0") & "%)", FBold, Ink,
+                DrawText(g, tierValues(i).ToString("N0") & "  (" & (pct * 100).ToString("0") & "%)", FBold, Ink,
                     New Rectangle(area.X, CInt(y), 146, CInt(rowH)), TextFormatFlags.VerticalCenter)
             Next
 
@@ -1504,7 +1504,7 @@ OPTION (RECOMPILE)"
                     g.FillPath(brush, dot)
                 End Using
             End Using
-            Txt(g, text, FBold, Mix(accent, Color.Black, 0.3), New Rectangle(r.X + 10, r.Y, r.Width - 26, r.Height), RtlRight)
+            DrawText(g, text, FBold, Mix(accent, Color.Black, 0.3), New Rectangle(r.X + 10, r.Y, r.Width - 26, r.Height), RtlRight)
         End Sub
 
 #End Region
