@@ -257,7 +257,7 @@ Public NotInheritable Class GridLayoutStore
         menu.Items.Add("رجوع للترتيب الافتراضي", Nothing, Sub() ResetToDefaults())
 
         Dim note = menu.Items.Add("اسحب عنوان العمود لتغيير ترتيبه · الترتيب بيتحفظ على الجهاز ده")
-        CType(note, ToolStripItem).Enabled = False
+        note.Enabled = False
 
         menu.Show(Cursor.Position)
     End Sub

@@ -283,7 +283,7 @@ VALUES
 
                             Using insertPhotoCommand As New SqlCommand("INSERT INTO dbo.Product_Join(ProductID, Photo) VALUES (@ProductID, @Photo)", connection, transaction)
                                 insertPhotoCommand.Parameters.AddWithValue("@ProductID", payload.PID)
-                                insertPhotoCommand.Parameters.Add("@Photo", SqlDbType.Image).Value = CType(bytes, Object)
+                                insertPhotoCommand.Parameters.Add("@Photo", SqlDbType.Image).Value = bytes
                                 insertPhotoCommand.ExecuteNonQuery()
                             End Using
                         Next

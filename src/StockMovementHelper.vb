@@ -127,7 +127,7 @@ Public Module StockMovementHelper
         Dim cached As Object = Nothing
         If _scopeValueCache.TryGetValue(key, cached) Then Return CType(cached, T)
         Dim value As T = load()
-        _scopeValueCache(key) = CType(value, Object)
+        _scopeValueCache(key) = value
         Return value
     End Function
 

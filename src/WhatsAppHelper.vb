@@ -514,7 +514,7 @@ Module WhatsAppHelper
                     cmd.Parameters.AddWithValue("@InvoiceNo", invoiceNo.Trim())
                     Using reader As SqlDataReader = cmd.ExecuteReader()
                         If reader.Read() Then
-                            If Not reader.IsDBNull(0) Then result.InvoiceDate = CType(reader.GetDateTime(0), Date?)
+                            If Not reader.IsDBNull(0) Then result.InvoiceDate = reader.GetDateTime(0)
                             result.GrandTotal = Convert.ToDecimal(reader.GetValue(1))
                             result.DeliveryCharge = Convert.ToDecimal(reader.GetValue(2))
                             result.ExtraCharges = Convert.ToDecimal(reader.GetValue(2))

@@ -210,7 +210,7 @@ CREATE TABLE dbo.LammaOrderStage (
                     cmd.Parameters.AddWithValue("@A", DbText(address))
                     cmd.Parameters.AddWithValue("@N", DbText(note))
                     ' Stores the whole incoming JSON in compact form.
-                    cmd.Parameters.AddWithValue("@Raw", CType(o, Newtonsoft.Json.Linq.JToken).ToString(Newtonsoft.Json.Formatting.None))
+                    cmd.Parameters.AddWithValue("@Raw", o.ToString(Newtonsoft.Json.Formatting.None))
                     orderId = Convert.ToInt32(cmd.ExecuteScalar())
                 End Using
                 For Each d In drafts

@@ -646,7 +646,7 @@ Public Class ErpCloudSnapshot
                 ' More than 100 categories on one document stops the whole export.
                 If pair.Value.Count > 100 Then Throw New InvalidOperationException("عدد تصنيفات الفاتورة يتجاوز حد التحليلات: " & pair.Key)
                 ' Stored as a compact JSON string, not as a nested array.
-                documents(pair.Key).Data("category_totals") = CType(pair.Value, Newtonsoft.Json.Linq.JToken).ToString(Newtonsoft.Json.Formatting.None)
+                documents(pair.Key).Data("category_totals") = pair.Value.ToString(Newtonsoft.Json.Formatting.None)
             Next
         Next
     End Sub
