@@ -256,7 +256,6 @@ Public Class WhatsAppWebBackgroundSender
 
         Await Task.Delay(2500)
 
-        Dim sentByEnter As Boolean = Await TrySendMessageWithEnterAsync(message)
-        Return sentByEnter
+        Return Await TrySendMessageWithEnterAsync(message)
     End Function
 End Class
