@@ -179,10 +179,10 @@ WHERE ID = @ID AND Status IN (0, 1, 2)
                     Dim statusValue = reader.GetInt32(0)
                     ' Status 3 is reported as delivered and status 4 as cancelled. Any other
                     ' status means someone else holds a live claim.
-                    If statusValue = 3 Then
+                    If statusValue = WhatsAppOrderInbox.StatusDelivered Then
                         message = "الأوردر " & orderNo & " اتسلّم قبل كده" &
                             If(reader.GetString(5) <> "", " بالفاتورة " & reader.GetString(5), "") & "."
-                    ElseIf statusValue = 4 Then
+                    ElseIf statusValue = WhatsAppOrderInbox.StatusCancelled Then
                         message = "الأوردر " & orderNo & " اتلغى."
                     Else
                         ' Date.Now comes from this PC while HandledAt comes from the server clock,
