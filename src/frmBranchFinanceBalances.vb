@@ -49,10 +49,10 @@ Partial Public Class frmBranchFinanceBalances
 
     Private Shared Function TypeName(accountType As Integer) As String
         Select Case accountType
-            Case 0 : Return "خزنة"
-            Case 1 : Return "نقطة بيع"
-            Case 2 : Return "بنك"
-            Case 3 : Return "محفظة"
+            Case CInt(FinanceAccountType.Safe) : Return "خزنة"
+            Case CInt(FinanceAccountType.PosPoint) : Return "نقطة بيع"
+            Case CInt(FinanceAccountType.Bank) : Return "بنك"
+            Case CInt(FinanceAccountType.EWallet) : Return "محفظة"
             Case Else : Return "حساب"
         End Select
     End Function

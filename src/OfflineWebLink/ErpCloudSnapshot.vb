@@ -211,13 +211,13 @@ Public Class ErpCloudSnapshot
             ' to the payment mode text: one of the three listed modes gives the customer-account
             ' label, and anything else, empty included, gives the point-of-sale label.
             Select Case If(r("FinanceAccountType") Is DBNull.Value, -1, Convert.ToInt32(r("FinanceAccountType")))
-                Case 1
+                Case CInt(FinanceAccountType.PosPoint)
                     refundSource = "نقطة بيع"
-                Case 0
+                Case CInt(FinanceAccountType.Safe)
                     refundSource = "خزينة"
-                Case 2
+                Case CInt(FinanceAccountType.Bank)
                     refundSource = "بنك"
-                Case 3
+                Case CInt(FinanceAccountType.EWallet)
                     refundSource = "محفظة"
                 Case Else
                     refundSource = If(refundPaymentMode = "أجل" OrElse refundPaymentMode = "اجل" OrElse refundPaymentMode = "تعاقد", "حساب العميل", "نقطة بيع")
