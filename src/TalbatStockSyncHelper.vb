@@ -129,7 +129,7 @@ Public Module TalbatStockSyncHelper
     End Function
 
     Private Function NormalizeTalbatExclusionMode(value As Integer) As TalbatExclusionMode
-        If value = 1 Then
+        If value = TalbatExclusionMode.SpecificProducts Then
             Return TalbatExclusionMode.SpecificProducts
         End If
         Return TalbatExclusionMode.Category
