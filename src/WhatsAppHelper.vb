@@ -1493,7 +1493,7 @@ Module WhatsAppHelper
 
         Try
 
-            Dim sent As Boolean = False
+            Dim windowFound As Boolean = False
 
             For attempt As Integer = 1 To 10
 
@@ -1504,7 +1504,7 @@ Module WhatsAppHelper
                         ' AppActivate throws when no window has that title, which is how an absent
                         ' window is detected.
                         AppActivate(windowTitle)
-                        sent = True
+                        windowFound = True
                         Exit For
 
                     Catch
@@ -1512,13 +1512,13 @@ Module WhatsAppHelper
 
                 Next
 
-                If sent Then Exit For
+                If windowFound Then Exit For
 
                 Await Task.Delay(400)
 
             Next
 
-            If Not sent Then
+            If Not windowFound Then
 
                 BringCurrentAppToFront(preferredForm)
                 Return
