@@ -877,11 +877,11 @@ Public NotInheritable Class AumetCatalogStore
             Next
             Dim rows As New List(Of String())
             Do
-                Dim step_result = sqlite3_step(statement)
+                Dim stepResult = sqlite3_step(statement)
                 ' 101 is SQLITE_DONE and 100 is SQLITE_ROW. Any other step result goes to Check
                 ' and throws with the connection's error message.
-                If step_result = 101 Then Exit Do
-                If step_result <> 100 Then Check(step_result)
+                If stepResult = 101 Then Exit Do
+                If stepResult <> 100 Then Check(stepResult)
                 Dim row(sqlite3_column_count(statement) - 1) As String
                 For column = 0 To row.Length - 1
                     ' Every column comes back as UTF-16 text, and SQL NULL comes back as Nothing.

@@ -1858,21 +1858,21 @@ ORDER BY s.ProductCode, s.Barcode, s.ProductName;"
             Return True
         End If
 
-        Dim value_str As String = value.ToString().Trim()
-        If value_str = "" Then Return False
+        Dim trimmedValue As String = value.ToString().Trim()
+        If trimmedValue = "" Then Return False
 
         Dim result As DateTime
         ' Text in MM/yyyy or M/yyyy form maps to day 1 of that month and is tried before the
         ' general parse.
-        If DateTime.TryParseExact(value_str, {"MM/yyyy", "M/yyyy"}, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, result) Then
+        If DateTime.TryParseExact(trimmedValue, {"MM/yyyy", "M/yyyy"}, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, result) Then
             normalizedValue = New DateTime(result.Year, result.Month, 1)
             Return True
         End If
 
         ' The invariant culture is tried first, so an ambiguous numeric date is read month first
         ' before the current culture gets a chance.
-        If DateTime.TryParse(value_str, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, result) OrElse
-           DateTime.TryParse(value_str, System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, result) Then
+        If DateTime.TryParse(trimmedValue, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, result) OrElse
+           DateTime.TryParse(trimmedValue, System.Globalization.CultureInfo.CurrentCulture, System.Globalization.DateTimeStyles.None, result) Then
             normalizedValue = result.Date
             Return True
         End If

@@ -457,7 +457,7 @@ Public Class frmAumetOrdersReceive
             End If
             ' Every line with a valid received quantity is recorded, including zero-quantity and
             ' removed lines, so shortfalls and their reasons reach the receipt. Only
-            ' received_lines go to the invoice.
+            ' receivedLines go to the invoice.
             lines.Add(New PlatformReceiptLine() With {
                 .ProductId = If(state?.Product Is Nothing, 0, state.Product.Id),
                 .ProductCode = If(state?.Product Is Nothing, "", state.Product.Code),
@@ -478,15 +478,15 @@ Public Class frmAumetOrdersReceive
             MessageBox.Show("كمّل البيانات دي الأول:" & vbCrLf & String.Join(vbCrLf, problems.Take(12)), Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
             Return
         End If
-        Dim received_lines = lines.Where(Function(l) l.ReceivedQty > 0 OrElse l.BonusQty > 0).ToList()
-        If received_lines.Count = 0 Then
+        Dim receivedLines = lines.Where(Function(l) l.ReceivedQty > 0 OrElse l.BonusQty > 0).ToList()
+        If receivedLines.Count = 0 Then
             MessageBox.Show("مفيش ولا صنف اتاستلم.", Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             Return
         End If
         ' Counted over all lines, so distributor-removed items, which have 0 received, are
         ' included.
         Dim shortCount As Integer = lines.Where(Function(l) l.ReceivedQty < l.OrderedQty).Count()
-        Dim question As String = String.Format("هتتفتح فاتورة شراء على ""{0}"" فيها {1} صنف.", supplier.Name, received_lines.Count)
+        Dim question As String = String.Format("هتتفتح فاتورة شراء على ""{0}"" فيها {1} صنف.", supplier.Name, receivedLines.Count)
         If shortCount > 0 Then question &= vbCrLf & String.Format("{0} صنف وصل أقل من المطلوب (هيفضلوا ناقص في المتابعة).", shortCount)
         If PurchaseEntryManager.GetActivePurchaseEntry() IsNot Nothing Then
             question &= vbCrLf & vbCrLf & "تنبيه: فيه شاشة فاتورة شراء مفتوحة، وهتتفتح على فاتورة جديدة. احفظ أي فاتورة شغال عليها الأول."
@@ -499,7 +499,7 @@ Public Class frmAumetOrdersReceive
             ' stays recorded even if that invoice is never saved.
             CodnaPlatformReceiving.SaveReceipt("aumet", currentOrder.OrderId.ToString(Globalization.CultureInfo.InvariantCulture),
                 supplier.Id, "اتحول لفاتورة شراء", lines)
-            CodnaPlatformReceiving.OpenPurchaseInvoice(supplier, received_lines)
+            CodnaPlatformReceiving.OpenPurchaseInvoice(supplier, receivedLines)
             lblStatus.Text = "بعد ما تحفظ فاتورة الشراء: دوس ""أوردرات أوميت (Received Order)"" وأكّد الاستلام في أوميت."
             lblStatus.ForeColor = Color.DarkOrange
             ' Reloaded so that later order loads see this receipt and show the earlier-receipt
