@@ -169,16 +169,16 @@ AND NOT EXISTS(SELECT 1 FROM dbo.StockMovement r WHERE r.ReversesMovementID=m.Mo
     End Sub
 
     Public Sub SynchronizeInvoiceSales(cn As SqlClient.SqlConnection, tr As SqlClient.SqlTransaction, invoiceId As Integer, Optional forcePost As Boolean = False, Optional actor As String = "")
-        Dim header As New DataTable(), revision As Integer, inv As DataRow, wid As Integer?, store As String, hasExpire As Boolean, wanted As DataTable, exact As Boolean, now As DateTime
+        Dim header As New DataTable(), activeSaleMovements As Integer, inv As DataRow, warehouseId As Integer?, store As String, hasExpire As Boolean, wanted As DataTable, stockDiffers As Boolean, now As DateTime
         Using cmd As New SqlClient.SqlCommand("SELECT EditRevision FROM dbo.InvoiceInfo WITH(UPDLOCK,HOLDLOCK) WHERE Inv_ID=@ID;
 SELECT COUNT(*) FROM dbo.StockMovement m WHERE ReferenceID=@ID AND MovementType=1 AND NOT EXISTS(SELECT 1 FROM dbo.StockMovement r WHERE r.ReversesMovementID=m.MovementID);
 SELECT * FROM dbo.InvoiceInfo WHERE Inv_ID=@ID;", cn, tr)
             cmd.Parameters.AddWithValue("@ID", invoiceId)
             Using r = cmd.ExecuteReader()
-                ' The first result set is skipped, so revision receives the count of unreversed
+                ' The first result set is skipped, so activeSaleMovements receives the count of unreversed
                 ' sale movements, not EditRevision. The first SELECT is there only to take
                 ' UPDLOCK/HOLDLOCK on the invoice row.
-                r.NextResult() : r.Read() : revision = Convert.ToInt32(r.GetValue(0)) : r.NextResult() : header.Load(r)
+                r.NextResult() : r.Read() : activeSaleMovements = Convert.ToInt32(r.GetValue(0)) : r.NextResult() : header.Load(r)
             End Using
         End Using
         If header.Rows.Count <> 1 Then Throw New InvalidOperationException("الفاتورة غير موجودة.")
@@ -186,12 +186,12 @@ SELECT * FROM dbo.InvoiceInfo WHERE Inv_ID=@ID;", cn, tr)
         If inv("InvoiceStatus") IsNot DBNull.Value AndAlso Convert.ToInt32(inv("InvoiceStatus")) = 2 Then Throw New InvalidOperationException("الفاتورة محذوفة.")
         ' Nothing is posted when the caller does not force it, StockPosted is false and no active
         ' sale movement exists.
-        If Not forcePost AndAlso Not Convert.ToBoolean(inv("StockPosted")) AndAlso revision = 0 Then Return
-        wid = If(inv("StoreID") IsNot DBNull.Value, Convert.ToInt32(inv("StoreID")), CType(Nothing, Integer?))
+        If Not forcePost AndAlso Not Convert.ToBoolean(inv("StockPosted")) AndAlso activeSaleMovements = 0 Then Return
+        warehouseId = If(inv("StoreID") IsNot DBNull.Value, Convert.ToInt32(inv("StoreID")), CType(Nothing, Integer?))
         store = Convert.ToString(inv("StoreName"))
         ' A missing or non-positive StoreID falls back to a lookup by store name.
-        If wid Is Nothing OrElse wid <= 0 Then wid = WarehouseHelper.GetWarehouseIdByName(store, cn, tr)
-        If wid Is Nothing OrElse wid <= 0 Then Throw New InvalidOperationException("حدد مخزن الفاتورة قبل حفظ حركة المخزون.")
+        If warehouseId Is Nothing OrElse warehouseId <= 0 Then warehouseId = WarehouseHelper.GetWarehouseIdByName(store, cn, tr)
+        If warehouseId Is Nothing OrElse warehouseId <= 0 Then Throw New InvalidOperationException("حدد مخزن الفاتورة قبل حفظ حركة المخزون.")
         ' A line whose product no longer exists, or whose Qty is NULL or not positive, rejects the
         ' whole invoice.
         Using cmd As New SqlClient.SqlCommand("SELECT COUNT(*) FROM dbo.Invoice_Product d LEFT JOIN dbo.Product p ON p.PID=d.ProductID WHERE d.InvoiceID=@ID AND (p.PID IS NULL OR ISNULL(d.Qty,0)<=0)", cn, tr)
@@ -235,23 +235,23 @@ SELECT CASE WHEN EXISTS(SELECT * FROM wanted EXCEPT SELECT * FROM posted)
  AND ISNULL(m.WarehouseID,0)<>ISNULL(@Warehouse,0)
  AND NOT EXISTS(SELECT 1 FROM dbo.StockMovement r WHERE r.ReversesMovementID=m.MovementID)) THEN 1 ELSE 0 END;", cn, tr)
             cmd.Parameters.AddWithValue("@ID", invoiceId)
-            cmd.Parameters.AddWithValue("@Warehouse", If(wid Is Nothing, DBNull.Value, CType(wid, Object)))
+            cmd.Parameters.AddWithValue("@Warehouse", If(warehouseId Is Nothing, DBNull.Value, CType(warehouseId, Object)))
             ' The query returns 1 when wanted and posted stock differ in either direction, or when
             ' an active sale movement sits in another warehouse. Stock is reversed and re-posted
             ' only in that case.
-            exact = Convert.ToInt32(cmd.ExecuteScalar()) = 1
+            stockDiffers = Convert.ToInt32(cmd.ExecuteScalar()) = 1
         End Using
         ' Server time gives every re-posted movement the same timestamp from the database clock.
         Using cmd As New SqlClient.SqlCommand("SELECT GETDATE()", cn, tr)
             now = Convert.ToDateTime(cmd.ExecuteScalar())
         End Using
-        If exact Then
+        If stockDiffers Then
             ReverseInvoiceSales(cn, tr, invoiceId, "إعادة رصيد بسبب تعديل فاتورة معلقة", actor)
             Dim canSellWithoutStock = EmployeeHelper.UserCanSellWithoutStock(cn, tr, actor)
             For Each item As DataRow In wanted.Rows
                 Dim qty = Convert.ToDecimal(item("Qty"))
                 If qty <= 0 Then Throw New InvalidOperationException("كمية الصنف يجب أن تكون أكبر من صفر.")
-                StockMovementHelper.ApplyStockChange(cn.ConnectionString, StockMovementHelper.UnifiedStockChangeType.Sale, Convert.ToInt32(item("ProductID")), qty, now, store, Convert.ToString(item("Barcode")), item("ExpiryDate"), "", "", Convert.ToString(inv("InvoiceNo")), invoiceId, wid, actor, Nothing, cn, tr, True, False, canSellWithoutStock, False)
+                StockMovementHelper.ApplyStockChange(cn.ConnectionString, StockMovementHelper.UnifiedStockChangeType.Sale, Convert.ToInt32(item("ProductID")), qty, now, store, Convert.ToString(item("Barcode")), item("ExpiryDate"), "", "", Convert.ToString(inv("InvoiceNo")), invoiceId, warehouseId, actor, Nothing, cn, tr, True, False, canSellWithoutStock, False)
             Next
         End If
         ' ReferenceNo is refreshed even when nothing was re-posted, so a renumbered invoice keeps
@@ -260,7 +260,7 @@ SELECT CASE WHEN EXISTS(SELECT * FROM wanted EXCEPT SELECT * FROM posted)
             cmd.Parameters.AddWithValue("@ID", invoiceId) : cmd.Parameters.AddWithValue("@No", Convert.ToString(inv("InvoiceNo")))
             cmd.ExecuteNonQuery()
         End Using
-        If exact Then
+        If stockDiffers Then
             SaleWithoutStockHelper.RecordInvoiceSaleWithoutStock(cn, tr, invoiceId, actor)
         Else
             Using cmd As New SqlClient.SqlCommand("IF OBJECT_ID('dbo.SaleWithoutStock','U') IS NOT NULL UPDATE dbo.SaleWithoutStock SET InvoiceNo=@No WHERE InvoiceID=@ID AND ISNULL(InvoiceNo,N'')<>@No", cn, tr)
