@@ -33,7 +33,7 @@ Public Module SqlAppLoginSetupHelper
 
         Dim sqlAuthEnabled As Boolean
         Dim instanceName As String = ""
-        Dim saysInitialized As Boolean
+        Dim serverIsThisPc As Boolean
         Using conn As New SqlConnection(builder.ConnectionString)
             conn.Open()
 
@@ -53,7 +53,7 @@ Public Module SqlAppLoginSetupHelper
                     instanceName = If(r.IsDBNull(2), "", r.GetString(2))
                     ' True only when the server's physical name equals this machine, meaning SQL
                     ' runs locally and its service can be restarted from here.
-                    saysInitialized = Not r.IsDBNull(3) AndAlso String.Equals(r.GetString(3), Environment.MachineName, StringComparison.OrdinalIgnoreCase)
+                    serverIsThisPc = Not r.IsDBNull(3) AndAlso String.Equals(r.GetString(3), Environment.MachineName, StringComparison.OrdinalIgnoreCase)
                 End Using
             End Using
             ' ============================================
@@ -103,7 +103,7 @@ EXEC master.dbo.xp_instance_regwrite N'HKEY_LOCAL_MACHINE', N'Software\Microsoft
             message = "سيرفر SQL شغال بدخول ويندوز بس، فالبرنامج هيفضل على دخول ويندوز."
             result = False
         Else
-            If Not saysInitialized Then
+            If Not serverIsThisPc Then
                 message = "اتفعّل دخول SQL، لكن لازم تعمل ريستارت لخدمة SQL على جهاز السيرفر عشان يشتغل. لحد كده البرنامج على دخول ويندوز."
                 result = False
             Else
