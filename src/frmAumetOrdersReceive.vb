@@ -297,17 +297,17 @@ Public Class frmAumetOrdersReceive
 
         ' سعر الشراء الاسترشادي: سعر السطر بعد الخصم (الإجمالي ÷ الكمية). لو مفيش إجمالي نحسبه
         ' من سعر الجمهور × (1 - الخصم ÷ 100) على طريقة قد إيه الخصم نسبة.
-        Dim listOrDiscounted As Decimal
+        Dim netUnitPrice As Decimal
         If qty > 0 AndAlso total > 0 Then
             ' Example: total 150 over quantity 12 gives 12.500, shown as "12.50". Without a total,
             ' list price 20 with discount 10 gives 18.000.
-            listOrDiscounted = Math.Round(total / qty, 3)
+            netUnitPrice = Math.Round(total / qty, 3)
         Else
-            listOrDiscounted = Math.Round(unitPrice * (1 - discount / 100D), 3)
+            netUnitPrice = Math.Round(unitPrice * (1 - discount / 100D), 3)
         End If
         ' A non-positive price leaves the cell empty. ConvertToPurchase then insists on a price
         ' for any line that is received.
-        row.Cells("colPrice").Value = If(listOrDiscounted > 0, listOrDiscounted.ToString("0.00", Globalization.CultureInfo.InvariantCulture), "")
+        row.Cells("colPrice").Value = If(netUnitPrice > 0, netUnitPrice.ToString("0.00", Globalization.CultureInfo.InvariantCulture), "")
         row.Cells("colPrice").ToolTipText = String.Format("سعر الجمهور {0:0.00} · خصم {1:0.##}% · الإجمالي {2:0.00}", unitPrice, discount, total)
 
         row.Cells("colExpiry").Value = NormalizeExpiry(JText(raw, "expiry_date"))
