@@ -70,10 +70,10 @@ WHERE InvoiceID = @ID AND CurrencyCode IS NOT NULL AND ExchangeRate > 0 GROUP BY
                 End Using
             End Using
 
-            Dim alwaysToday As Boolean
+            Dim useSaleRate As Boolean
             ' A missing settings row counts as mode 0.
             Using cmdM As New SqlCommand("SELECT ISNULL((SELECT ReturnRateMode FROM dbo.CurrencySettings WHERE ID = 1), 0)", cn)
-                alwaysToday = Convert.ToInt32(cmdM.ExecuteScalar()) = 0
+                useSaleRate = Convert.ToInt32(cmdM.ExecuteScalar()) = 0
             End Using
 
             Dim allowStopped As Boolean
@@ -109,9 +109,9 @@ ORDER BY CASE WHEN c.CurrencyCode = @Inv THEN 0 ELSE 1 END, c.SortOrder", cn)
                             .DrawerBalance = r.GetDecimal(6),
                             .RateSource = "سعر النهارده"}
                         ' Invoice rate replaces today's rate when ReturnRateMode is 0
-                        ' (alwaysToday) or today's rate is zero, and only if a settled rate above
+                        ' (useSaleRate) or today's rate is zero, and only if a settled rate above
                         ' zero exists for this currency. Otherwise today's rate stays.
-                        If (alwaysToday OrElse opt.Rate <= 0D) AndAlso invoiceSettled.ContainsKey(code) AndAlso invoiceSettled(code) > 0D Then
+                        If (useSaleRate OrElse opt.Rate <= 0D) AndAlso invoiceSettled.ContainsKey(code) AndAlso invoiceSettled(code) > 0D Then
                             opt.Rate = invoiceSettled(code)
                             opt.RateSource = "سعر الفاتورة"
                         End If
