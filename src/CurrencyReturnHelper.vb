@@ -73,7 +73,7 @@ WHERE InvoiceID = @ID AND CurrencyCode IS NOT NULL AND ExchangeRate > 0 GROUP BY
             Dim useSaleRate As Boolean
             ' A missing settings row counts as mode 0.
             Using cmdM As New SqlCommand("SELECT ISNULL((SELECT ReturnRateMode FROM dbo.CurrencySettings WHERE ID = 1), 0)", cn)
-                useSaleRate = Convert.ToInt32(cmdM.ExecuteScalar()) = 0
+                useSaleRate = Convert.ToInt32(cmdM.ExecuteScalar()) = CurrencyReturnRateMode.SaleRate
             End Using
 
             Dim allowStopped As Boolean
