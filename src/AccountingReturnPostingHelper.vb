@@ -78,7 +78,7 @@ COMMIT;")
                              accounts.Rows.Add(CInt(found(0)("AccountID")), label, debit, credit)
                          End Sub
 
-        Dim details As Decimal = CDec(allocation.Compute("SUM([مبيعات قبل الخصم])", ""))
+        Dim grossSales As Decimal = CDec(allocation.Compute("SUM([مبيعات قبل الخصم])", ""))
         Dim discount As Decimal = CDec(allocation.Compute("SUM([خصم مردود])", ""))
         Dim tax As Decimal = CDec(allocation.Compute("SUM([ضريبة مردودة])", ""))
         Dim cogs As Decimal = CDec(allocation.Compute("SUM([تكلفة مستردة])", ""))
@@ -88,7 +88,7 @@ COMMIT;")
         If net <> CDec(header("GrandTotal")) Then Throw New ApplicationException("صافي توزيع المرتجع لا يطابق رأس المرتجع.")
         ' Debits are sales + tax + cogs and credits are discount + net + cogs. For example, sales
         ' 100, discount 10 and tax 14 balance only when net is 104.
-        addAccount("SALES", "رد إيراد المبيعات", details, 0D)
+        addAccount("SALES", "رد إيراد المبيعات", grossSales, 0D)
         addAccount("DISCOUNT", "عكس الخصم الخاص بالمرتجع", 0D, discount)
         addAccount("TAX", "رد ضريبة المبيعات", tax, 0D)
         ' Credit payment modes reduce the customer balance. Every other mode refunds from the
