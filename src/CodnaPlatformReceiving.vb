@@ -207,14 +207,14 @@ Public NotInheritable Class CodnaPlatformReceiving
 
     ''' <summary>يفتح شاشة المشتريات الأصلية ويملؤها بمورد محدد وأصناف محددة — كما في الموردين السابقين.</summary>
     Public Shared Function OpenPurchaseInvoice(supplier As PlatformSupplier, lines As IEnumerable(Of PlatformReceiptLine)) As frmPurchaseEntry
-        Dim usr As String = "", utp As String = ""
+        Dim userId As String = "", userType As String = ""
         ' User and user type come from the first open main menu. With no main menu open, empty
         ' strings are passed.
         For Each f As Form In Application.OpenForms
             Dim mm As frmMainMenu = TryCast(f, frmMainMenu)
-            If mm IsNot Nothing Then usr = mm.lblUser.Text.Trim() : utp = mm.lblUserType.Text.Trim() : Exit For
+            If mm IsNot Nothing Then userId = mm.lblUser.Text.Trim() : userType = mm.lblUserType.Text.Trim() : Exit For
         Next
-        Dim pe = PurchaseEntryManager.CreateAndShowPurchaseEntry(usr, utp, True)
+        Dim pe = PurchaseEntryManager.CreateAndShowPurchaseEntry(userId, userType, True)
         pe.ApplySelectedSupplier(supplier.Id.ToString(Globalization.CultureInfo.InvariantCulture), supplier.Code, supplier.Name, supplier.Address, supplier.ContactNo)
         For Each ln In lines
             ' Lines without a product are skipped, as are lines where neither quantity is
