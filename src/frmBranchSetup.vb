@@ -120,7 +120,7 @@ Partial Public Class frmBranchSetup
         ' A support confirmation is needed after the user's Yes. The key includes the branch name.
         If Not frmSupportAuth.Confirm(Me, "إضافة فرع جديد", "add-branch:" & name) Then Return
 
-        Dim server As String = cs
+        Dim connectionString As String = cs
 
         btnCreate.Enabled = False
         btnRenew.Enabled = False
@@ -141,7 +141,7 @@ Partial Public Class frmBranchSetup
                                                                 ' new branch id back through bid. RenewAsync passes
                                                                 ' the selected branch's id instead and gets the same
                                                                 ' number.
-                                                                Dim ok As Boolean = BranchDatabaseProvisionHelper.CreateBranchPackage(server, name, srvBranch, srvHq, folder, p, bid, err, progress, 0)
+                                                                Dim ok As Boolean = BranchDatabaseProvisionHelper.CreateBranchPackage(connectionString, name, srvBranch, srvHq, folder, p, bid, err, progress, 0)
                                                                 ' The ByRef outputs are gathered inside the lambda
                                                                 ' and returned as one anonymous object, because they
                                                                 ' cannot cross the Task.Run boundary directly.
@@ -194,7 +194,7 @@ Partial Public Class frmBranchSetup
                            "بعد ما يخلص، اللي الإدارة استلمته من الفرع القديم (نسخ الفواتير والأرصدة) هيتمسح، والرسايل اللي مستنياه هتتلغي." & vbCrLf &
                            "ولازم ترجّع الملف الجديد على سيرفر الفرع مكان القاعدة القديمة. نكمل؟", Me.Text, Windows.Forms.MessageBoxButtons.YesNo, Windows.Forms.MessageBoxIcon.Warning) <> Windows.Forms.DialogResult.Yes Then Return
 
-        Dim server As String = cs
+        Dim connectionString As String = cs
 
         btnRenew.Enabled = False
         ' Create is also disabled so both operations cannot run at the same time from this screen.
@@ -213,7 +213,7 @@ Partial Public Class frmBranchSetup
                                                                 ' The branch server address is passed empty on
                                                                 ' renew, so the address already stored for the
                                                                 ' branch is left to the helper.
-                                                                Dim ok As Boolean = BranchDatabaseProvisionHelper.CreateBranchPackage(server, name, "", srvHq, folder, p, bid, err, progress, branchId)
+                                                                Dim ok As Boolean = BranchDatabaseProvisionHelper.CreateBranchPackage(connectionString, name, "", srvHq, folder, p, bid, err, progress, branchId)
                                                                 Return New With {.Ok = ok, .Path = p, .Err = err}
                                                             End Function)
             If res.Ok Then
@@ -245,9 +245,9 @@ Partial Public Class frmBranchSetup
         ' one after trimming, ends without saving.
         If String.IsNullOrWhiteSpace(newAddress) OrElse newAddress.Trim() = oldAddress.Trim() Then Return
 
-        Dim server As String = cs
+        Dim connectionString As String = cs
         Try
-            Await System.Threading.Tasks.Task.Run(Sub() BranchDatabaseProvisionHelper.SetBranchServerAddress(server, branchId, newAddress))
+            Await System.Threading.Tasks.Task.Run(Sub() BranchDatabaseProvisionHelper.SetBranchServerAddress(connectionString, branchId, newAddress))
             Await LoadBranchesAsync()
         Catch ex As Exception
             MessageBox.Show(ex.Message, Me.Text, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Warning)
