@@ -910,19 +910,19 @@ END"
                 End Using
                 ' Net cash handed over. Example: gross 5000.00 and debt 1200.00 give 3800.00; a
                 ' debt of 5000.00 gives 0 and no cash movement.
-                Dim netNumber = gross - preview.DebtAmount
+                Dim netAmount = gross - preview.DebtAmount
                 ' The paying account row is locked above, so its balance is checked again here.
-                If Not CheckFinanceAccountCanPay(connectionString, request.FromTypeKey, request.FromEntityId, request.FromEntityName, netNumber, msg) Then Throw New InvalidOperationException(msg)
+                If Not CheckFinanceAccountCanPay(connectionString, request.FromTypeKey, request.FromEntityId, request.FromEntityName, netAmount, msg) Then Throw New InvalidOperationException(msg)
                 ' The "N" GUID format is 32 hex digits without hyphens. This text goes into both
                 ' movements' Notes and, cut to 150 characters, into the ledger rows of the debt
                 ' movement.
-                Dim reference = "مرجع المرتب " & request.PayrollRequestId.ToString("N") & " | المستحق " & gross.ToString("0.00") & " | سداد العميل " & preview.DebtAmount.ToString("0.00") & " | المستلم " & netNumber.ToString("0.00")
+                Dim reference = "مرجع المرتب " & request.PayrollRequestId.ToString("N") & " | المستحق " & gross.ToString("0.00") & " | سداد العميل " & preview.DebtAmount.ToString("0.00") & " | المستلم " & netAmount.ToString("0.00")
                 Dim cashId As Integer = 0 : Dim debtId As Integer = 0
-                If netNumber > 0D Then
-                    Dim cash As New FinanceMovementSaveRequest() With {.MovementDate = request.MovementDate, .OperationName = "صرف", .FromTypeKey = request.FromTypeKey, .FromEntityId = request.FromEntityId, .FromEntityCode = request.FromEntityCode, .FromEntityName = request.FromEntityName, .ToTypeKey = FinanceMovementTypeEmployee, .ToEntityId = preview.EmployeeId, .ToEntityCode = preview.EmployeeCode, .ToEntityName = preview.EmployeeName, .Reason = "صرف مرتب", .Amount = netNumber, .Notes = reference & " | " & request.Notes, .UserId = request.UserId}
+                If netAmount > 0D Then
+                    Dim cash As New FinanceMovementSaveRequest() With {.MovementDate = request.MovementDate, .OperationName = "صرف", .FromTypeKey = request.FromTypeKey, .FromEntityId = request.FromEntityId, .FromEntityCode = request.FromEntityCode, .FromEntityName = request.FromEntityName, .ToTypeKey = FinanceMovementTypeEmployee, .ToEntityId = preview.EmployeeId, .ToEntityCode = preview.EmployeeCode, .ToEntityName = preview.EmployeeName, .Reason = "صرف مرتب", .Amount = netAmount, .Notes = reference & " | " & request.Notes, .UserId = request.UserId}
                     cashId = InsertFinanceMovementRecord(connectionString, cn, tr, cash, shiftId, auditName, auditEmployee)
                     ' Only the net leaves the paying account; the debt part moves no cash.
-                    ApplyFinanceAccountBalanceDelta(cn, tr, cash.FromTypeKey, cash.FromEntityId, -netNumber)
+                    ApplyFinanceAccountBalanceDelta(cn, tr, cash.FromTypeKey, cash.FromEntityId, -netAmount)
                     ' Built the same way as GetFinanceMovementLedgerNo, so audit, repair and
                     ' deletion find these rows.
                     SaveLegacyMovementEntries(cn, tr, cash, "FM-" & cashId.ToString("000000"))
@@ -950,7 +950,7 @@ END"
                     cmd.Parameters.AddWithValue("@Customer", If(preview.CustomerId > 0, CObj(preview.CustomerId), DBNull.Value))
                     cmd.Parameters.AddWithValue("@Gross", gross)
                     cmd.Parameters.AddWithValue("@Debt", preview.DebtAmount)
-                    cmd.Parameters.AddWithValue("@Net", netNumber)
+                    cmd.Parameters.AddWithValue("@Net", netAmount)
                     cmd.Parameters.AddWithValue("@Cash", If(cashId > 0, CObj(cashId), DBNull.Value))
                     cmd.Parameters.AddWithValue("@DebtMovement", If(debtId > 0, CObj(debtId), DBNull.Value))
                     cmd.Parameters.AddWithValue("@User", DbValueOrText(request.UserId, 50))
