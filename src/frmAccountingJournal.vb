@@ -276,7 +276,7 @@ Public Class frmAccountingJournal
     Private Sub BuildReturnReversalTab()
         Dim page As New TabPage("عكس قيد مرتجع بيع")
         Dim bar = Toolbar()
-        Dim postedReturn As Integer, reversalReturn As Integer
+        Dim postedReturn As Integer, journalToReverse As Integer
         Dim clearPreview As Action
         Dim returnNumber As New NumericUpDown() With {.Minimum = 1, .Maximum = Integer.MaxValue, .Width = 130}
         Dim reversalJournalDate As New DateTimePicker() With {.Format = DateTimePickerFormat.Short, .Width = 140}
@@ -286,13 +286,13 @@ Public Class frmAccountingJournal
         Dim postButton As New Button() With {.Text = "اعتماد عكس المرتجع", .AutoSize = True, .Height = 36, .Enabled = False}
         clearPreview = Sub()
                            postButton.Enabled = False
-                           reversalReturn = 0
+                           journalToReverse = 0
                            grid.DataSource = Nothing
                        End Sub
         AddField(bar, "المعرف الداخلي للمرتجع", returnNumber)
         AddButton(bar, "عرض القيد ومعاينة العكس", Sub()
                                                       postButton.Enabled = False
-                                                      reversalReturn = 0
+                                                      journalToReverse = 0
                                                       grid.DataSource = Nothing
                                                       Dim source As DataSet = AccountingReturnReversalHelper.ReadPostedReturn(connectionString, Convert.ToInt32(returnNumber.Value))
                                                       ' Tables(0) must hold exactly one journal row. Zero
@@ -306,16 +306,16 @@ Public Class frmAccountingJournal
                                                       End If
                                                       Dim journal = source.Tables(0).Rows(0)
                                                       postedReturn = Convert.ToInt32(returnNumber.Value)
-                                                      ' reversalReturn holds the id of the posted journal
+                                                      ' journalToReverse holds the id of the posted journal
                                                       ' that a reversal would target. Zero means there is
                                                       ' nothing to post.
-                                                      reversalReturn = CInt(journal("JournalID"))
+                                                      journalToReverse = CInt(journal("JournalID"))
                                                       grid.DataSource = source.Tables(1)
                                                       ' Only a journal with no ReversalJournalID can be
                                                       ' reversed. One that is already reversed just shows
                                                       ' the existing reversal and its reason.
                                                       If IsDBNull(journal("ReversalJournalID")) Then
-                                                          noteLabel.Text = "القيد الأصلي " & reversalReturn.ToString() & " بتاريخ " & CDate(journal("EntryDate")).ToString("yyyy/MM/dd") & ". راجع مبالغ العكس وأدخل السبب والتاريخ. لن يُنشأ قيد بديل."
+                                                          noteLabel.Text = "القيد الأصلي " & journalToReverse.ToString() & " بتاريخ " & CDate(journal("EntryDate")).ToString("yyyy/MM/dd") & ". راجع مبالغ العكس وأدخل السبب والتاريخ. لن يُنشأ قيد بديل."
                                                           postButton.Enabled = True
                                                       Else
                                                           noteLabel.Text = "عُكس المرتجع بالفعل بالقيد " & Convert.ToString(journal("ReversalJournalID")) & ". السبب: " & Convert.ToString(journal("Reason"))
@@ -326,7 +326,7 @@ Public Class frmAccountingJournal
                                                   ' posting is disabled and the target cleared until
                                                   ' the preview is shown again.
                                                   postButton.Enabled = False
-                                                  reversalReturn = 0
+                                                  journalToReverse = 0
                                                   Dim source As DataSet = AccountingReturnReversalHelper.ReadPostedReturn(connectionString, Convert.ToInt32(returnNumber.Value))
                                                   grid.DataSource = source.Tables(2)
                                                   noteLabel.Text = "سجل جميع الإصدارات والعكس وأسباب التصحيح. اعرض معاينة العكس مجددًا قبل الاعتماد."
@@ -339,10 +339,10 @@ Public Class frmAccountingJournal
                                          ' The previewed return must still be the one in the
                                          ' number box. ValueChanged already clears the target;
                                          ' this rechecks at click time.
-                                         If reversalReturn <= 0 OrElse postedReturn <> Convert.ToInt32(returnNumber.Value) Then Exit Sub
+                                         If journalToReverse <= 0 OrElse postedReturn <> Convert.ToInt32(returnNumber.Value) Then Exit Sub
                                          If String.IsNullOrWhiteSpace(reversalJournalReason.Text) Then MessageBox.Show("اكتب سبب عكس المرتجع أولًا.", Text) : Exit Sub
-                                         If MessageBox.Show("سيُحفظ عكس كامل للقيد " & reversalReturn.ToString() & " بتاريخ " & reversalJournalDate.Value.ToString("yyyy/MM/dd") & ". لن يتغير المرتجع أو المخزون أو النقدية. هل تعتمد المبالغ المعروضة؟", "عكس قيد مرتجع", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
-                                         Dim id = postedReturn, journal = reversalReturn, journalDate = reversalJournalDate.Value.Date, reason = reversalJournalReason.Text
+                                         If MessageBox.Show("سيُحفظ عكس كامل للقيد " & journalToReverse.ToString() & " بتاريخ " & reversalJournalDate.Value.ToString("yyyy/MM/dd") & ". لن يتغير المرتجع أو المخزون أو النقدية. هل تعتمد المبالغ المعروضة؟", "عكس قيد مرتجع", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
+                                         Dim id = postedReturn, journal = journalToReverse, journalDate = reversalJournalDate.Value.Date, reason = reversalJournalReason.Text
                                          bar.Enabled = False
                                          Try
                                              Dim reversalId = Await Task.Run(Function() AccountingReturnReversalHelper.ReverseReviewedReturn(connectionString, id, journal, journalDate, reason, userName))
@@ -352,7 +352,7 @@ Public Class frmAccountingJournal
                                          Finally
                                              ' The target is dropped whatever the outcome, so
                                              ' another reversal needs a fresh preview.
-                                             If Not IsDisposed Then bar.Enabled = True : postButton.Enabled = False : reversalReturn = 0
+                                             If Not IsDisposed Then bar.Enabled = True : postButton.Enabled = False : journalToReverse = 0
                                          End Try
                                      End Sub
         page.Controls.Add(grid)
@@ -477,7 +477,7 @@ Public Class frmAccountingJournal
     Private Sub BuildSalesReversalTab()
         Dim page As New TabPage("مراجعة وعكس قيد بيع")
         Dim bar = Toolbar()
-        Dim postedSale As Integer, reversalSale As Integer
+        Dim postedSale As Integer, journalToReverse As Integer
         Dim clearSalePreview As Action
         Dim saleNumber As New NumericUpDown() With {.Minimum = 1, .Maximum = Integer.MaxValue, .Width = 130}
         Dim saleDate As New DateTimePicker() With {.Format = DateTimePickerFormat.Short, .Width = 140}
@@ -487,13 +487,13 @@ Public Class frmAccountingJournal
         Dim postSaleReversal As New Button() With {.Text = "اعتماد قيد العكس", .AutoSize = True, .Height = 36, .Enabled = False}
         clearSalePreview = Sub()
                                postSaleReversal.Enabled = False
-                               reversalSale = 0
+                               journalToReverse = 0
                                saleGrid.DataSource = Nothing
                            End Sub
         AddField(bar, "المعرف الداخلي للفاتورة", saleNumber)
         AddButton(bar, "عرض القيد ومعاينة العكس", Sub()
                                                       postSaleReversal.Enabled = False
-                                                      reversalSale = 0
+                                                      journalToReverse = 0
                                                       saleGrid.DataSource = Nothing
                                                       Dim source = AccountingSalesPostingHelper.ReadPostedSale(connectionString, Convert.ToInt32(saleNumber.Value))
                                                       If source.Tables(0).Rows.Count <> 1 Then
@@ -502,7 +502,7 @@ Public Class frmAccountingJournal
                                                       End If
                                                       Dim journal = source.Tables(0).Rows(0)
                                                       postedSale = Convert.ToInt32(saleNumber.Value)
-                                                      reversalSale = CInt(journal("JournalID"))
+                                                      journalToReverse = CInt(journal("JournalID"))
                                                       Dim mainTab = source.Tables(1)
                                                       ' The reversal columns are computed for display
                                                       ' only, by swapping sides. For example, a line with
@@ -522,7 +522,7 @@ Public Class frmAccountingJournal
                                                       ' reversed. An already reversed one shows its
                                                       ' reversal id and reason.
                                                       If IsDBNull(journal("ReversalJournalID")) Then
-                                                          saleNote.Text = "القيد الأصلي " & reversalSale.ToString() & " بتاريخ " & CDate(journal("EntryDate")).ToString("yyyy/MM/dd") & ". راجع أعمدة العكس وأدخل السبب والتاريخ. العكس كامل ولا يعالج الفاتورة البديلة أو المرتجع تلقائيًا."
+                                                          saleNote.Text = "القيد الأصلي " & journalToReverse.ToString() & " بتاريخ " & CDate(journal("EntryDate")).ToString("yyyy/MM/dd") & ". راجع أعمدة العكس وأدخل السبب والتاريخ. العكس كامل ولا يعالج الفاتورة البديلة أو المرتجع تلقائيًا."
                                                           postSaleReversal.Enabled = True
                                                       Else
                                                           saleNote.Text = "تم العكس بالفعل بالقيد " & Convert.ToString(journal("ReversalJournalID")) & ". السبب: " & Convert.ToString(journal("Reason"))
@@ -534,7 +534,7 @@ Public Class frmAccountingJournal
                                                    ' The history list replaces the preview, so posting
                                                    ' is disabled until the current journal is shown
                                                    ' again.
-                                                   reversalSale = 0
+                                                   journalToReverse = 0
                                                    saleGrid.DataSource = AccountingSalesPostingHelper.ReadPostedSale(connectionString, Convert.ToInt32(saleNumber.Value)).Tables(2)
                                                    saleNote.Text = "سجل الأصل والتصحيحات والعكس؛ كل إصدار محفوظ دون استبدال بياناته. اعرض القيد الحالي مجددًا قبل العكس."
                                                End Sub)
@@ -544,10 +544,10 @@ Public Class frmAccountingJournal
         AddHandler postSaleReversal.Click, Async Sub()
                                                ' The previewed sale must still match the number box
                                                ' at click time.
-                                               If reversalSale <= 0 OrElse postedSale <> Convert.ToInt32(saleNumber.Value) Then Exit Sub
+                                               If journalToReverse <= 0 OrElse postedSale <> Convert.ToInt32(saleNumber.Value) Then Exit Sub
                                                If String.IsNullOrWhiteSpace(saleReason.Text) Then MessageBox.Show("اكتب سبب العكس أولًا.", Text) : Exit Sub
-                                               If MessageBox.Show("سيُحفظ قيد يعكس كامل القيد " & reversalSale.ToString() & " بتاريخ " & saleDate.Value.ToString("yyyy/MM/dd") & ". لا تُعدّل الفاتورة أو المخزون أو النقدية، ولا يُنشأ قيد بديل. هل تعتمد العكس المعروض؟", "اعتماد عكس قيد بيع", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
-                                               Dim sale = postedSale, id = reversalSale, reversalDate = saleDate.Value.Date, reason = saleReason.Text
+                                               If MessageBox.Show("سيُحفظ قيد يعكس كامل القيد " & journalToReverse.ToString() & " بتاريخ " & saleDate.Value.ToString("yyyy/MM/dd") & ". لا تُعدّل الفاتورة أو المخزون أو النقدية، ولا يُنشأ قيد بديل. هل تعتمد العكس المعروض؟", "اعتماد عكس قيد بيع", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
+                                               Dim sale = postedSale, id = journalToReverse, reversalDate = saleDate.Value.Date, reason = saleReason.Text
                                                bar.Enabled = False
                                                Try
                                                    Dim reversalId = Await Task.Run(Function() AccountingSalesPostingHelper.ReverseReviewedSale(connectionString, sale, id, reversalDate, reason, userName))
@@ -557,7 +557,7 @@ Public Class frmAccountingJournal
                                                Finally
                                                    ' The target is dropped after every attempt, so a
                                                    ' new reversal needs a fresh preview.
-                                                   If Not IsDisposed Then bar.Enabled = True : postSaleReversal.Enabled = False : reversalSale = 0
+                                                   If Not IsDisposed Then bar.Enabled = True : postSaleReversal.Enabled = False : journalToReverse = 0
                                                End Try
                                            End Sub
         page.Controls.Add(saleGrid)
