@@ -149,7 +149,7 @@ Public Class frmAccountingJournal
         Dim page As New TabPage("فحص مرتجع بيع")
         Dim bar = Toolbar()
         Dim reviewedReturnId As Integer
-        Dim correctsCurrentReturnId As Integer
+        Dim latestReversalJournalId As Integer
         ' The minimum of 1 means id 0 can never be reviewed.
         Dim reviewNumber As New NumericUpDown() With {.Minimum = 1, .Maximum = Integer.MaxValue, .Width = 140}
         AddField(bar, "المعرف الداخلي للمرتجع", reviewNumber)
@@ -170,7 +170,7 @@ Public Class frmAccountingJournal
         ' correction mode. Posting therefore always uses the id and options of the last completed
         ' review.
         Dim clearCandidate As Action = Sub()
-                                           current = Nothing : postButton.Enabled = False : correctsCurrentReturnId = 0 : postButton.Text = "اعتماد قيد المرتجع" : reversalDate.Enabled = False : reversalReason.Enabled = False
+                                           current = Nothing : postButton.Enabled = False : latestReversalJournalId = 0 : postButton.Text = "اعتماد قيد المرتجع" : reversalDate.Enabled = False : reversalReason.Enabled = False
                                        End Sub
         AddHandler reviewNumber.ValueChanged, Sub() clearCandidate()
         AddHandler includeSaleDistribution.CheckedChanged, Sub() clearCandidate()
@@ -209,14 +209,14 @@ Public Class frmAccountingJournal
                                                 If result.ExtendedProperties.ContainsKey("JournalID") Then
                                                     note.Text = "المرتجع معتمد بالقيد " & Convert.ToString(result.ExtendedProperties("JournalID")) & If(CBool(result.ExtendedProperties("ChangedAfterPosting")), ". البيانات تغيرت؛ يلزم تسوية ولا يتكرر القيد.", ". لا يتكرر القيد عند إعادة الطلب.")
                                                     If result.ExtendedProperties.ContainsKey("ReversalJournalID") Then
-                                                        correctsCurrentReturnId = CInt(result.ExtendedProperties("ReversalJournalID"))
+                                                        latestReversalJournalId = CInt(result.ExtendedProperties("ReversalJournalID"))
                                                         current = CStr(result.ExtendedProperties("SourceHash"))
                                                         reviewedReturnId = returnId
                                                         postButton.Text = "اعتماد قيد المرتجع المصحح"
                                                         postButton.Enabled = True
                                                         reversalDate.Enabled = True
                                                         reversalReason.Enabled = True
-                                                        note.Text = "آخر إصدار معكوس بالقيد " & correctsCurrentReturnId.ToString() & ". راجع المعاينة وأدخل تاريخ وسبب التصحيح؛ سيُحفظ إصدار جديد مع بقاء الإصدارات السابقة."
+                                                        note.Text = "آخر إصدار معكوس بالقيد " & latestReversalJournalId.ToString() & ". راجع المعاينة وأدخل تاريخ وسبب التصحيح؛ سيُحفظ إصدار جديد مع بقاء الإصدارات السابقة."
                                                     End If
                                                 Else
                                                     current = CStr(result.ExtendedProperties("SourceHash"))
@@ -238,11 +238,11 @@ Public Class frmAccountingJournal
                                          If MessageBox.Show("هل راجعت توزيع المرتجع وحساب رد المبلغ أو تخفيض العميل؟ سيُحفظ القيد المعروض والتوزيع المعتمد دون تعديل المرتجع أو المخزون أو النقدية. تسوية أي تعديل لاحق تحتاج مراجعة مستقلة.", "اعتماد مرتجع البيع", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then Exit Sub
                                          ' A reason is required only in correction mode. A first
                                          ' posting takes none.
-                                         If correctsCurrentReturnId > 0 AndAlso String.IsNullOrWhiteSpace(reversalReason.Text) Then MessageBox.Show("اكتب سبب تصحيح المرتجع أولًا.", Text) : Exit Sub
+                                         If latestReversalJournalId > 0 AndAlso String.IsNullOrWhiteSpace(reversalReason.Text) Then MessageBox.Show("اكتب سبب تصحيح المرتجع أولًا.", Text) : Exit Sub
                                          ' These values are copied before clearCandidate, which
-                                         ' zeroes current and correctsCurrentReturnId. The
+                                         ' zeroes current and latestReversalJournalId. The
                                          ' background call uses the copies.
-                                         Dim id = reviewedReturnId, hash = current, reversalToCorrect = correctsCurrentReturnId, correctionDate = reversalDate.Value.Date, correctionReason = reversalReason.Text
+                                         Dim id = reviewedReturnId, hash = current, reversalToCorrect = latestReversalJournalId, correctionDate = reversalDate.Value.Date, correctionReason = reversalReason.Text
                                          ' Clearing before the call stops a second click from
                                          ' posting the same hash twice. Any further post needs a
                                          ' fresh review.
