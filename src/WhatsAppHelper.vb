@@ -1058,17 +1058,17 @@ Module WhatsAppHelper
         End If
 
         Dim msg As String = BuildWelcomeMessageFromTemplate(customerCode, template, custName)
-        Dim saved As Boolean
+        Dim sent As Boolean
 
         Try
             ' A guard refusal, whether blocked or deferred, returns True. The guard has already
             ' logged it, and the after-save flow should not report it as a failure.
-            saved = Await SendGuardedAsync(normalized, msg, "عميل جديد",, "", customerCode)
+            sent = Await SendGuardedAsync(normalized, msg, "عميل جديد",, "", customerCode)
         Catch gex As WhatsAppGuardException
             Return True
         End Try
 
-        Return saved
+        Return sent
     End Function
 
     Public Async Function SendSaleWhatsAppAfterSaveAsync(customerCode As String, invoiceNo As String, netTotal As Decimal, Optional responsibleUserName As String = "") As Task(Of Boolean)
@@ -1104,16 +1104,16 @@ Module WhatsAppHelper
         If msg = "" Then
             msg = BuildRichSaleMessage(invoiceNo, netTotal, custName, ReadSaleMessageTemplate(), responsibleUserName)
         End If
-        Dim saved As Boolean
+        Dim sent As Boolean
 
         Try
             ' Same rule as the welcome send: a guard refusal counts as handled and returns True.
-            saved = Await SendGuardedAsync(normalized, msg, "رسالة بيع",, invoiceNo, customerCode)
+            sent = Await SendGuardedAsync(normalized, msg, "رسالة بيع",, invoiceNo, customerCode)
         Catch gex As WhatsAppGuardException
             Return True
         End Try
 
-        Return saved
+        Return sent
     End Function
 
     Public Async Function SendCustomMessageAsync(recipientMobile As String, message As String, Optional kind As String = "يدوي") As Task(Of Boolean)
