@@ -25,10 +25,10 @@ Partial Public Class frmDataMigrationCenter
             ' Prefers the Arabic description and falls back to the English one when the Arabic is
             ' empty. If both are empty the result is N''.
             Dim program2ProductDescriptionExpression As String = If(info IsNot Nothing AndAlso info.HasItemFormatsTable AndAlso info.HasItemFormatId AndAlso info.Program2ProductDescriptionIdColumn <> "", _
-                                                                    "LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(200), COALESCE(NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameArColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''), NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameEnColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''))), N'')))", _
+                                                                    "LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(200), COALESCE(NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameArColumn, 200) & ", N''), NULLIF(" & Me.BuildSourceTextExpressionByColumn("pd", info.Program2ProductDescriptionNameEnColumn, 200) & ", N''))), N'')))", _
                                                                     "N''")
             Dim program2ProducerCompanyExpression As String = If(info IsNot Nothing AndAlso info.HasProducerCompaniesTable AndAlso info.HasItemProducerCompanyId, _
-                                                                  "LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(200), COALESCE(NULLIF(" & Me.BuildSourceTextExpressionByColumn("pc", info.Program2ProducerCompanyNameArColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''), NULLIF(" & Me.BuildSourceTextExpressionByColumn("pc", info.Program2ProducerCompanyNameEnColumn, frmDataMigrationCenter.GeniusNamesInsertBatchSize) & ", N''))), N'')))", _
+                                                                  "LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(200), COALESCE(NULLIF(" & Me.BuildSourceTextExpressionByColumn("pc", info.Program2ProducerCompanyNameArColumn, 200) & ", N''), NULLIF(" & Me.BuildSourceTextExpressionByColumn("pc", info.Program2ProducerCompanyNameEnColumn, 200) & ", N''))), N'')))", _
                                                                   "N''")
             ' DISTINCT removes only rows that are identical in every column. ProductCode must stay
             ' in the select list for the ORDER BY to be allowed.
@@ -52,7 +52,7 @@ Partial Public Class frmDataMigrationCenter
             sbProgram2.AppendLine("    " & program2BarcodeExpression & " AS IntCodeText,")
             sbProgram2.AppendLine("    " & Me.BuildSourceTextExpressionByColumn("p", If(info Is Nothing, "", info.Program2UserCodeColumn), 255) & " AS UserCodeText,")
             sbProgram2.AppendLine("    " & program2IntCodeExpression & " AS BarcodeText,")
-            sbProgram2.AppendLine("    " & Me.BuildSourceTextExpressionByColumn("p", If(info Is Nothing, "", info.Program2ScientificNameColumn), frmDataMigrationCenter.GeniusNamesInsertBatchSize) & " AS ScientificGroupName,")
+            sbProgram2.AppendLine("    " & Me.BuildSourceTextExpressionByColumn("p", If(info Is Nothing, "", info.Program2ScientificNameColumn), 200) & " AS ScientificGroupName,")
             sbProgram2.AppendLine("    " & program2ProductDescriptionExpression & " AS ProductDescriptionName,")
             sbProgram2.AppendLine("    N'' AS UsageCauseName,")
             sbProgram2.AppendLine("    " & program2ProducerCompanyExpression & " AS ProducerCompanyName,")
@@ -179,7 +179,7 @@ Partial Public Class frmDataMigrationCenter
         sb.Append(".itm_id")
         sb.Append(" AND LTRIM(RTRIM(ISNULL(CONVERT(NVARCHAR(100), io.io_itm_int), N''))) <> N''")
         sb.Append(" AND LTRIM(RTRIM(CONVERT(NVARCHAR(100), io.io_itm_int))) NOT LIKE N'%[^0-9]%'")
-        sb.Append(" AND LEN(LTRIM(RTRIM(CONVERT(NVARCHAR(100), io.io_itm_int)))) >= " & (6).ToString(CultureInfo.InvariantCulture))
+        sb.Append(" AND LEN(LTRIM(RTRIM(CONVERT(NVARCHAR(100), io.io_itm_int)))) >= " & MinImportedBarcodeLength.ToString(CultureInfo.InvariantCulture))
         sb.Append(" ORDER BY ")
         sb.Append(BuildSourceItemObjectsLatestOrderBy(info, "io"))
         sb.Append(")")
