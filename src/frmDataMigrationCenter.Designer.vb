@@ -200,7 +200,7 @@ Partial Public Class frmDataMigrationCenter
         Me.lblStatusValue.ForeColor = System.Drawing.Color.DarkGreen
         Me.lblStatusValue.Location = New System.Drawing.Point(275, 33)
         Me.lblStatusValue.Name = "lblStatusValue"
-        Me.lblStatusValue.Size = New System.Drawing.Size(MigrationResetCommandTimeoutSeconds, 31)
+        Me.lblStatusValue.Size = New System.Drawing.Size(180, 31)
         Me.lblStatusValue.TabIndex = 1
         Me.lblStatusValue.Text = "جاهز"
         Me.lblStatusValue.TextAlign = System.Drawing.ContentAlignment.MiddleCenter
@@ -618,7 +618,7 @@ Partial Public Class frmDataMigrationCenter
         Me.colRelatedTableRole.HeaderText = "الدور"
         Me.colRelatedTableRole.MinimumWidth = 6
         Me.colRelatedTableRole.Name = "colRelatedTableRole"
-        Me.colRelatedTableRole.Width = MigrationResetCommandTimeoutSeconds
+        Me.colRelatedTableRole.Width = 180
         '
         'colRelatedSourceTable
         '
@@ -803,7 +803,7 @@ Partial Public Class frmDataMigrationCenter
         Me.colFieldType.HeaderText = "نوع البيانات"
         Me.colFieldType.MinimumWidth = 6
         Me.colFieldType.Name = "colFieldType"
-        Me.colFieldType.Width = MigrationResetCommandTimeoutSeconds
+        Me.colFieldType.Width = 180
         '
         'colIsRequired
         '

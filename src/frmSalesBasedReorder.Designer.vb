@@ -624,7 +624,7 @@ Partial Class frmSalesBasedReorder
         Me.grpOnlineOrderQtyRounding.Location = New System.Drawing.Point(127, 2)
         Me.grpOnlineOrderQtyRounding.Name = "grpOnlineOrderQtyRounding"
         Me.grpOnlineOrderQtyRounding.RightToLeft = System.Windows.Forms.RightToLeft.Yes
-        Me.grpOnlineOrderQtyRounding.Size = New System.Drawing.Size(279, TrackingDays)
+        Me.grpOnlineOrderQtyRounding.Size = New System.Drawing.Size(279, 45)
         Me.grpOnlineOrderQtyRounding.TabIndex = 6
         Me.grpOnlineOrderQtyRounding.TabStop = False
         Me.grpOnlineOrderQtyRounding.Text = "تقريب كمية الطلب أون لاين"
