@@ -270,7 +270,7 @@ Partial Public Class frmSalesBasedReorder
         Try
             ' Only orders from the last 45 days count. If the lookup fails, an empty map clears
             ' every cell instead of aborting the refresh.
-            aumetTracking = FenvizoAumetOrders.LatestByProduct(Date.Today.AddDays(-45))
+            aumetTracking = FenvizoAumetOrders.LatestByProduct(Date.Today.AddDays(-TrackingDays))
         Catch
             aumetTracking = New Dictionary(Of Integer, FenvizoTrackedLine)
         End Try
