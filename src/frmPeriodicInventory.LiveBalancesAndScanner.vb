@@ -261,7 +261,7 @@ VALUES
         Dim scanCode As String = _scannerBuffer.Trim()
         ' A burst shorter than 3 characters counts as typing. Returning False lets Enter do its
         ' normal job.
-        If scanCode.Length < 3 Then
+        If scanCode.Length < ScannerMinCodeLength Then
             ResetScannerCapture()
             Return False
         End If
@@ -349,13 +349,13 @@ VALUES
         ' A new burst starts when the buffer is empty, when more than 120 ms passed since the last
         ' key, or when focus moved. With keys 20 ms apart, the second key marks a scan. Typing at
         ' 200 ms per key keeps restarting the buffer and is never detected.
-        If _scannerBuffer = "" OrElse elapsedMs > 120 OrElse (_scannerSourceControl IsNot Nothing AndAlso Not focusedControl Is _scannerSourceControl) Then
+        If _scannerBuffer = "" OrElse elapsedMs > ScannerCharThresholdMs OrElse (_scannerSourceControl IsNot Nothing AndAlso Not focusedControl Is _scannerSourceControl) Then
             _scannerBuffer = e.KeyChar.ToString()
             _scannerSourceControl = focusedControl
             _scannerDetected = False
         Else
             _scannerBuffer &= e.KeyChar
-            If elapsedMs <= 120 Then _scannerDetected = True
+            If elapsedMs <= ScannerCharThresholdMs Then _scannerDetected = True
         End If
         _scannerLastInputAt = inputTime
 
