@@ -240,12 +240,12 @@ Partial Public Class frmSuspendedSalesInvoices
                 ' A NULL InvoiceStatus is read as status 1. Any error also returns 1.
                 Using cm As New SqlClient.SqlCommand("SELECT TOP 1 ISNULL(InvoiceStatus,@CompletedStatus) FROM dbo.InvoiceInfo WHERE Inv_ID=@InvID", cn)
                     cm.Parameters.AddWithValue("@InvID", invoiceId)
-                    cm.Parameters.AddWithValue("@CompletedStatus", 1)
+                    cm.Parameters.AddWithValue("@CompletedStatus", InvoiceStatusCompleted)
                     Return CInt(Val(cm.ExecuteScalar()))
                 End Using
             End Using
         Catch
-            Return 1
+            Return InvoiceStatusCompleted
         End Try
     End Function
 
