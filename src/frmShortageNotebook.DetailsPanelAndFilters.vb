@@ -207,9 +207,9 @@ Partial Public Class frmShortageNotebook
         dt.Columns.Add("Value", GetType(Integer))
         dt.Columns.Add("DisplayText", GetType(String))
         ' Value 0 means no stock filter, 1 means with balance, 2 means without.
-        dt.Rows.Add(0, CategoryFilterAllText)
-        dt.Rows.Add(1, "بها رصيد")
-        dt.Rows.Add(2, "بدون رصيد")
+        dt.Rows.Add(StockStateAll, CategoryFilterAllText)
+        dt.Rows.Add(StockStateWithBalance, "بها رصيد")
+        dt.Rows.Add(StockStateWithoutBalance, "بدون رصيد")
 
         ' Items cannot be cleared while a DataSource is bound, so it is detached first.
         cmbStockState.DataSource = Nothing
@@ -217,7 +217,7 @@ Partial Public Class frmShortageNotebook
         cmbStockState.DisplayMember = "DisplayText"
         cmbStockState.ValueMember = "Value"
         cmbStockState.DataSource = dt
-        cmbStockState.SelectedValue = 0
+        cmbStockState.SelectedValue = StockStateAll
     End Sub
 
     ''' <summary>
@@ -243,7 +243,7 @@ Partial Public Class frmShortageNotebook
                 cmbWarehouse.SelectedIndex = 0
             End If
             If cmbStockState.DataSource IsNot Nothing Then
-                cmbStockState.SelectedValue = 0
+                cmbStockState.SelectedValue = StockStateAll
             ElseIf cmbStockState.Items.Count > 0 Then
                 cmbStockState.SelectedIndex = 0
             End If

@@ -201,7 +201,7 @@ Partial Public Class frmShortageNotebook
     Private Function GetOrderedFilter() As Integer
         ' No selection (-1) is treated as 0, which shows all rows.
         If cmbOrderedFilter.SelectedIndex < 0 Then
-            Return 0
+            Return OrderedFilterAll
         End If
 
         Return cmbOrderedFilter.SelectedIndex
@@ -290,7 +290,7 @@ Partial Public Class frmShortageNotebook
         End Try
 
         'لتحديث قيمة عمود «تم طلبه» على الشبكة.
-        If GetOrderedFilter() <> 0 Then
+        If GetOrderedFilter() <> OrderedFilterAll Then
             BeginInvoke(New MethodInvoker(Sub()
                                               SearchData(0, 0)
                                           End Sub))

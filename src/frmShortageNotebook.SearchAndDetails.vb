@@ -29,7 +29,7 @@ Partial Public Class frmShortageNotebook
             ' consumption and also uses it as the look-back window, so 0 would divide by zero.
             Dim salesDays As Integer = Math.Max(1, Convert.ToInt32(nudSalesDays.Value))
             Dim searchText As String = (If(txtSearch.Text, "")).Trim()
-            Dim selectedStockStateValue As Integer = 0
+            Dim selectedStockStateValue As Integer = StockStateAll
             Dim selectedCategoryNames As HashSet(Of String) = GetSelectedCategoryNames()
 
             ' When the combo has no bound value, its index is used instead. 0 means no stock-state
@@ -192,12 +192,12 @@ SELECT *
 FROM Result
 WHERE ((@IncNoStock = 1 AND IsNoStock = 1) OR (@IncReorder = 1 AND IsReachedReorder = 1) OR (@IncManual = 1 AND IsManualEntry = 1))
   AND (CurrentQty IS NULL OR (
-        (@StockState <> " & 1 & " OR CurrentQty > 0)
-    AND (@StockState <> " & 2 & " OR CurrentQty <= 0)
+        (@StockState <> " & StockStateWithBalance & " OR CurrentQty > 0)
+    AND (@StockState <> " & StockStateWithoutBalance & " OR CurrentQty <= 0)
     AND (@BalanceFrom IS NULL OR CurrentQty >= @BalanceFrom)
     AND (@BalanceTo IS NULL OR CurrentQty <= @BalanceTo)))
-  AND (@OrderedFilter <> " & 1 & " OR OrderedFromSupplier = 0)
-  AND (@OrderedFilter <> " & 2 & " OR OrderedFromSupplier = 1)
+  AND (@OrderedFilter <> " & OrderedFilterNotOrdered & " OR OrderedFromSupplier = 0)
+  AND (@OrderedFilter <> " & OrderedFilterOrdered & " OR OrderedFromSupplier = 1)
 ORDER BY ProductName, ProductCode
 OPTION (RECOMPILE)"
 
@@ -274,12 +274,12 @@ OPTION (RECOMPILE)"
                 End If
 
                 Select Case selectedStockStateValue
-                    Case 1
+                    Case StockStateWithBalance
                         If currentQty <= 0 Then
                             dt.Rows.RemoveAt(i)
                             Continue For
                         End If
-                    Case 2
+                    Case StockStateWithoutBalance
                         If currentQty > 0 Then
                             dt.Rows.RemoveAt(i)
                             Continue For
@@ -299,12 +299,12 @@ OPTION (RECOMPILE)"
                 Dim isOrdered As Boolean = Convert.ToBoolean(row("OrderedFromSupplier"))
 
                 Select Case GetOrderedFilter()
-                    Case 1
+                    Case OrderedFilterNotOrdered
                         If isOrdered Then
                             dt.Rows.RemoveAt(i)
                             Continue For
                         End If
-                    Case 2
+                    Case OrderedFilterOrdered
                         If Not isOrdered Then
                             dt.Rows.RemoveAt(i)
                             Continue For
