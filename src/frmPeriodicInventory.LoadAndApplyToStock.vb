@@ -108,7 +108,7 @@ Partial Public Class frmPeriodicInventory
             End Using
 
             ' Only a non-zero status with no detail rows gets a blank row to type into.
-            If CInt(_loadedStatus) <> 0 AndAlso dgwAudit.Rows.Count = 0 Then
+            If _loadedStatus <> PeriodicAuditStatus.FinalSaved AndAlso dgwAudit.Rows.Count = 0 Then
                 AddEmptyAuditRow()
             End If
 
