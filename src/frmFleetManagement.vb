@@ -412,7 +412,7 @@ Public Class frmFleetManagement
 			MessageBoxButtons.YesNo,
 			MessageBoxIcon.Question,
 			MessageBoxDefaultButton.Button2,
-			CType(MessageBoxOptions.RightAlign Or MessageBoxOptions.RtlReading, MessageBoxOptions))
+			MessageBoxOptions.RightAlign Or MessageBoxOptions.RtlReading)
 		If confirm <> DialogResult.Yes Then Exit Sub
 
 		Try

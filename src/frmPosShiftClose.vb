@@ -691,7 +691,7 @@ Friend Class frmPosShiftClose
         If result.RequiresPendingInvoiceConfirmation Then
             Dim answer As DialogResult = MessageBox.Show(result.Message, "تسليم درج نقطة البيع",
                                                          MessageBoxButtons.YesNo, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button2,
-                                                         CType(MessageBoxOptions.RightAlign Or MessageBoxOptions.RtlReading, MessageBoxOptions))
+                                                         MessageBoxOptions.RightAlign Or MessageBoxOptions.RtlReading)
             If answer <> System.Windows.Forms.DialogResult.Yes Then Exit Sub
 
             req.IgnorePendingInvoiceWarnings = True

@@ -89,7 +89,7 @@ Partial Public Class frmWhatsApp
         lblPhone.Location = New Point(12, 12)
         lblPhone.Text = "رقم الموبايل"
 
-        txtPhone.Anchor = CType((AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right), AnchorStyles)
+        txtPhone.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         txtPhone.Font = New Font("Segoe UI", 10.0!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
         txtPhone.Location = New Point(12, 38)
         txtPhone.Size = New Size(252, 30)
@@ -101,7 +101,7 @@ Partial Public Class frmWhatsApp
         lblMessage.Location = New Point(12, 82)
         lblMessage.Text = "الرسالة"
 
-        txtMessage.Anchor = CType((AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right), AnchorStyles)
+        txtMessage.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         txtMessage.Font = New Font("Segoe UI", 10.0!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
         txtMessage.Location = New Point(12, 108)
         txtMessage.Multiline = True
@@ -110,7 +110,7 @@ Partial Public Class frmWhatsApp
         txtMessage.TextAlign = HorizontalAlignment.Right
 
         ConfigurePrimaryButton(btnSend, "إرسال")
-        btnSend.Anchor = CType((AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right), AnchorStyles)
+        btnSend.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
         btnSend.Location = New Point(12, 272)
         btnSend.Size = New Size(252, 44)
 
