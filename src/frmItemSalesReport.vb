@@ -987,9 +987,9 @@ ORDER BY 3", cn)
                 borderPen As New Pen(Color.Black, 0.6F), headerPen As New Pen(Color.Black, 1.2F), headerBrush As New SolidBrush(Color.FromArgb(225, 225, 225))
                 ' ===== header =====
                 Dim y As Single = b.Top
-                g.DrawString(_printCompanyName, headerInfoFont, Brushes.Black, New RectangleF(b.Left, y, b.Width, PrintFooterHeight), cr)
-                g.DrawString(Date.Now.ToString("yyyy/MM/dd HH:mm"), infoFont, Brushes.Black, New RectangleF(b.Left, y, 150, PrintFooterHeight), cl)
-                y += PrintFooterHeight
+                g.DrawString(_printCompanyName, headerInfoFont, Brushes.Black, New RectangleF(b.Left, y, b.Width, 18), cr)
+                g.DrawString(Date.Now.ToString("yyyy/MM/dd HH:mm"), infoFont, Brushes.Black, New RectangleF(b.Left, y, 150, 18), cl)
+                y += 18
                 g.DrawString("مبيعات الأصناف", largeFont, Brushes.Black, New RectangleF(b.Left, y, b.Width, 26), cc)
                 y += 26
                 ' صف التواريخ: "من [تاريخ] إلى [تاريخ]" بدون فاصلة
@@ -1002,12 +1002,12 @@ ORDER BY 3", cn)
                 Dim dateX As Single = b.Left + (b.Width + partWidths.Sum() + gaps.Sum()) / 2.0F
                 For di As Integer = 0 To dateParts.Length - 1
                     dateX -= partWidths(di)
-                    g.DrawString(dateParts(di), headerInfoFont, Brushes.Black, New RectangleF(dateX, y, partWidths(di) + 2.0F, PrintFooterHeight), If(di Mod 2 = 0, cr, cl))
+                    g.DrawString(dateParts(di), headerInfoFont, Brushes.Black, New RectangleF(dateX, y, partWidths(di) + 2.0F, 18), If(di Mod 2 = 0, cr, cl))
                     dateX -= gaps(di)
                 Next
-                y += PrintFooterHeight
+                y += 18
                 g.DrawString(_printFilterText, infoFont, Brushes.Black, New RectangleF(b.Left, y, b.Width, 12), cc)
-                y += PrintFooterHeight
+                y += 18
                 ' ===== grid =====
                 Dim drawRow As Action(Of IList(Of String), Boolean) = Sub(cells, isHeader)
                                                                           ' Columns are drawn from the right margin leftwards
