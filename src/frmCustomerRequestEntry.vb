@@ -61,7 +61,7 @@ FROM dbo.CustomerRequest r LEFT JOIN dbo.Product p ON p.PID = r.ProductID WHERE 
                     If Not rd.Read() Then Throw New InvalidOperationException("الطلب غير موجود.")
                     ' Only statuses 0, 1 and 2 can be edited. These are the same statuses the
                     ' duplicate check treats as open.
-                    If Convert.ToInt32(rd("Status")) > 2 Then Throw New InvalidOperationException("لا يمكن تعديل طلب تم تسليمه أو إلغاؤه.")
+                    If Convert.ToInt32(rd("Status")) > CustomerRequestHelper.RequestNotified Then Throw New InvalidOperationException("لا يمكن تعديل طلب تم تسليمه أو إلغاؤه.")
                     _requestId = requestId
                     lblTitle.Text = "تعديل الطلب " & CustomerRequestHelper.FormatRequestNo(requestId)
                     txtCustomerCode.Text = Convert.ToString(rd("CustomerCode"))
