@@ -72,9 +72,9 @@ Public Class frmSyncHistory
         ' -1 means every status.
         cmbStatus.Items.AddRange(New Object() {
             New Item() With {.Value = -1, .Name = "كل الحالات"},
-            New Item() With {.Value = 0, .Name = "مستني"},
-            New Item() With {.Value = 2, .Name = "تمام"},
-            New Item() With {.Value = 3, .Name = "فشل"}})
+            New Item() With {.Value = BranchSyncHelper.SyncQueueStatusPending, .Name = "مستني"},
+            New Item() With {.Value = BranchSyncHelper.SyncQueueStatusCompleted, .Name = "تمام"},
+            New Item() With {.Value = BranchSyncHelper.SyncQueueStatusFailed, .Name = "فشل"}})
         cmbStatus.SelectedIndex = 0
 
         cmbType.Items.Add(New Item() With {.Key = "", .Name = "كل الأنواع"})
@@ -211,9 +211,9 @@ Public Class frmSyncHistory
                     Txt(r("LastError")), isOut)
                 ' Status 3 is shown dark red, 0 and 1 orange, and any other value in the default
                 ' colour.
-                If st = 3 Then
+                If st = BranchSyncHelper.SyncQueueStatusFailed Then
                     grid.Rows(i).DefaultCellStyle.ForeColor = Color.DarkRed
-                ElseIf st = 0 OrElse st = 1 Then
+                ElseIf st = BranchSyncHelper.SyncQueueStatusPending OrElse st = BranchSyncHelper.SyncQueueStatusProcessing Then
                     grid.Rows(i).DefaultCellStyle.ForeColor = Color.DarkOrange
                 End If
             Next
