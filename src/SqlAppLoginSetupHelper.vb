@@ -114,10 +114,10 @@ EXEC master.dbo.xp_instance_regwrite N'HKEY_LOCAL_MACHINE', N'Software\Microsoft
                 Try
                     ' Pooled connections would still point at the stopped service.
                     SqlConnection.ClearAllPools()
-                    Dim restartLines As New List(Of String) From {"@echo off", "net stop """ & serviceName & """ /y", "net start """ & serviceName & """"}
-                    ' /y also stops dependent services such as the agent; those that were running are
-                    ' started again after the engine.
-                    restartLines.AddRange(SqlNetworkSetupHelper.GetRunningDependents(serviceName).Select(Function(dep) "net start """ & dep & """"))
+                    ' net stop /y also stops dependent services such as the agent; those that were
+                    ' running are started again after the engine.
+                    Dim restartLines As New List(Of String) From {"@echo off"}
+                    restartLines.AddRange(SqlNetworkSetupHelper.ServiceRestartCommands(serviceName))
                     SqlNetworkSetupHelper.RunElevated(restartLines)
                 Catch ex As Exception
                     message = "اتفعّل دخول SQL، لكن ريستارت الخدمة متعملش (" & ex.Message & "). اعمل ريستارت للجهاز أو لخدمة SQL. لحد كده البرنامج على دخول ويندوز."

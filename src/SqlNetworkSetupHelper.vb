@@ -162,20 +162,26 @@ Public Module SqlNetworkSetupHelper
 
         If options.RestartService Then
             lines.Add("echo === Restart " & instance.ServiceName & " ===")
-            ' /y also stops dependent services without prompting.
-            lines.Add("net stop """ & instance.ServiceName & """ /y")
-            lines.Add("net start """ & instance.ServiceName & """")
-            ' Dependent services that were running are started again after the engine.
-            For Each dep In GetRunningDependents(instance.ServiceName)
-                lines.Add("net start """ & dep & """")
-            Next
+            lines.AddRange(ServiceRestartCommands(instance.ServiceName))
         End If
 
         lines.Add("echo === DONE ===")
         Return lines
     End Function
 
-    Public Function GetRunningDependents(serviceName As String) As List(Of String)
+    ''' <summary>
+    ''' The commands that restart a service: /y also stops its dependent services without
+    ''' prompting, and those that were running are started again after it.
+    ''' </summary>
+    Public Function ServiceRestartCommands(serviceName As String) As List(Of String)
+        Dim lines As New List(Of String) From {"net stop """ & serviceName & """ /y", "net start """ & serviceName & """"}
+        For Each dep In GetRunningDependents(serviceName)
+            lines.Add("net start """ & dep & """")
+        Next
+        Return lines
+    End Function
+
+    Private Function GetRunningDependents(serviceName As String) As List(Of String)
         Dim result As New List(Of String)
         Try
             Using sc As New ServiceController(serviceName)
