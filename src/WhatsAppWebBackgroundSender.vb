@@ -123,6 +123,18 @@ Public Class WhatsAppWebBackgroundSender
         End If
     End Function
 
+    ' The page scripts' shared functions: whitespace-collapsed text, and the chat's message box.
+    Private Const ComposerScriptFunctions As String =
+        "  function normalizeText(value) {" &
+        "    return (value || '').replace(/\s+/g, ' ').trim();" &
+        "  }" &
+        "  function findComposer() {" &
+        "    return document.querySelector('footer [contenteditable=""true""][role=""textbox""]') ||" &
+        "           document.querySelector('div[contenteditable=""true""][data-tab][role=""textbox""]') ||" &
+        "           document.querySelector('div[contenteditable=""true""][data-tab]') ||" &
+        "           document.querySelector('div[contenteditable=""true""][role=""textbox""]');" &
+        "  }"
+
     Private Async Function TrySendMessageWithEnterAsync(ByVal expectedMessage As String) As Task(Of Boolean)
         If webView.CoreWebView2 Is Nothing Then
             Return False
@@ -135,15 +147,7 @@ Public Class WhatsAppWebBackgroundSender
         ' collapsed-whitespace text contains the expected text. An empty message skips that check.
         Dim scriptTemplate As String =
             "(function () {" &
-            "  function normalizeText(value) {" &
-            "    return (value || '').replace(/\s+/g, ' ').trim();" &
-            "  }" &
-            "  function findComposer() {" &
-            "    return document.querySelector('footer [contenteditable=""true""][role=""textbox""]') ||" &
-            "           document.querySelector('div[contenteditable=""true""][data-tab][role=""textbox""]') ||" &
-            "           document.querySelector('div[contenteditable=""true""][data-tab]') ||" &
-            "           document.querySelector('div[contenteditable=""true""][role=""textbox""]');" &
-            "  }" &
+            ComposerScriptFunctions &
             "  var composer = findComposer();" &
             "  if (!composer) { return false; }" &
             "  var expectedText = normalizeText(" & serializedMessage & ");" &
@@ -188,13 +192,8 @@ Public Class WhatsAppWebBackgroundSender
         ' caller then gets True. Otherwise nothing is sent and the caller gets False.
         Dim verifyScript As String =
             "(function () {" &
-            "  function normalizeText(value) {" &
-            "    return (value || '').replace(/\s+/g, ' ').trim();" &
-            "  }" &
-            "  var composer = document.querySelector('footer [contenteditable=""true""][role=""textbox""]') ||" &
-            "                 document.querySelector('div[contenteditable=""true""][data-tab][role=""textbox""]') ||" &
-            "                 document.querySelector('div[contenteditable=""true""][data-tab]') ||" &
-            "                 document.querySelector('div[contenteditable=""true""][role=""textbox""]');" &
+            ComposerScriptFunctions &
+            "  var composer = findComposer();" &
             "  if (!composer) { return false; }" &
             "  var expectedText = normalizeText(" & serializedMessage & ");" &
             "  var currentText = normalizeText(composer.innerText || composer.textContent || composer.value || '');" &
