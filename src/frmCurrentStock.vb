@@ -1397,6 +1397,10 @@ Public Class frmCurrentStock
 
     Private Sub BtnSave_Click(sender As Object, e As EventArgs) Handles BtnSave.Click
         If dgw.Rows.Count = 0 Then Exit Sub
+        If Not CurrentUserCanAdjustInventory() Then
+            MessageBox.Show("ليست لديك صلاحية جرد وتعديل الرصيد.", "صلاحيات", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            Return
+        End If
         Dim selectedWarehouseId As Nullable(Of Integer) = GetSelectedWarehouseFilterId()
 
 

@@ -218,6 +218,36 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' A user whose role opens the stock screen but who lacks the inventory adjust right cannot
+    ' save an edited quantity: the balance stays and the screen says why.
+    <Fact>
+    Public Sub CurrentStockRefusesAnAdjustmentWithoutTheAdjustRight()
+        Dim pid = _fx.AddProduct("CS2", "Guarded stock item")
+        _fx.AddStock(pid, 200D)
+        Dim roleId = EmployeeHelper.SaveSecurityRole(_fx.Cs, New SecurityRoleInfo With {.RoleName = "Stock Viewer", .AllowedScreenKeys = {"stock_balance"}.ToList()})
+        EmployeeHelper.SaveEmployee(_fx.Cs, New EmployeeInfo With {.EmployeeCode = "SV1", .FullName = "Stock Viewer One", .IsProgramUser = True,
+            .ProgramUserID = "viewer1", .RoleID = roleId, .RoleName = "Stock Viewer", .ProgramUserType = "Stock Viewer"}, "pw-viewer1")
+        Dim menu As New frmMainMenu()
+        menu.lblUser.Text = "viewer1"
+        menu.lblUserType.Text = "Stock Viewer"
+        menu.Show()
+        Application.DoEvents()
+        Try
+            Using answers As New MessageBoxAnswers()
+                Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+                StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS2"
+                Application.DoEvents()
+                StockFixture.Field(Of DataGridView)(screen, "dgw").Rows(0).Cells("colNewQty").Value = 8D
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+                Assert.Contains("ليست لديك صلاحية جرد وتعديل الرصيد.", answers.Texts)
+            End Using
+            Assert.Equal(200D, _fx.Balance(pid))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
     ' The bulk dialog sets every listed row's new quantity; saving posts it.
     <Fact>
     Public Sub BulkUpdateSetsTheListedQuantities()
