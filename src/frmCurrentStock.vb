@@ -389,17 +389,16 @@ Public Class frmCurrentStock
                                                  ByVal expiryDate As Object) As Decimal
         Using qtyCmd As New SqlCommand("SELECT ISNULL(SUM(SignedQty),0) FROM dbo.StockMovement WITH(UPDLOCK,HOLDLOCK) " &
                                        "WHERE ProductID=@ProductID AND WarehouseID=@WarehouseID" &
-                                       " AND ((@ExpiryMonth IS NULL AND ExpiryDate IS NULL)" &
-                                       " OR (ExpiryDate>=@ExpiryMonth AND ExpiryDate<DATEADD(month,1,@ExpiryMonth)))", connection, transaction)
-            Dim expiryMonth As Object = DBNull.Value
+                                       " AND ((@ExpiryDate IS NULL AND ExpiryDate IS NULL)" &
+                                       " OR ExpiryDate=@ExpiryDate)", connection, transaction)
+            Dim expiryValue As Object = DBNull.Value
             If expiryDate IsNot Nothing AndAlso expiryDate IsNot DBNull.Value Then
-                Dim expiryAsDate As DateTime = Convert.ToDateTime(expiryDate)
-                expiryMonth = New DateTime(expiryAsDate.Year, expiryAsDate.Month, 1)
+                expiryValue = Convert.ToDateTime(expiryDate)
             End If
 
             qtyCmd.Parameters.AddWithValue("@ProductID", productId)
             qtyCmd.Parameters.AddWithValue("@WarehouseID", warehouseId)
-            qtyCmd.Parameters.Add("@ExpiryMonth", SqlDbType.DateTime).Value = expiryMonth
+            qtyCmd.Parameters.Add("@ExpiryDate", SqlDbType.DateTime).Value = expiryValue
             Return Math.Round(Convert.ToDecimal(qtyCmd.ExecuteScalar()), 4, MidpointRounding.AwayFromZero)
         End Using
     End Function

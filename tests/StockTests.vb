@@ -248,6 +248,34 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' Two batches expiring on different days of one month are two rows; an edited quantity on one
+    ' row changes that batch only.
+    <Fact>
+    Public Sub CurrentStockAdjustsOneBatchOfAnExpiryMonth()
+        Dim pid = _fx.AddProduct("CS3", "Two batch item")
+        _fx.Exec("UPDATE dbo.Product SET product_has_expire=1 WHERE PID=@p0", pid)
+        Dim early = New Date(Date.Today.Year + 1, 5, 10), late = New Date(Date.Today.Year + 1, 5, 20)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 40D, Date.Now, _fx.WarehouseName(1), expiryDate:=early, warehouseId:=1, referenceId:=1)
+        StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 60D, Date.Now, _fx.WarehouseName(1), expiryDate:=late, warehouseId:=1, referenceId:=2)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS3"
+            Application.DoEvents()
+            Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgw")
+            Assert.Equal(2, grid.Rows.Count)
+            grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CDate(r.Cells("Column11").Value) = early).Cells("colNewQty").Value = 1D
+            Using answers As New MessageBoxAnswers()
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+            End Using
+            Assert.Equal(20D, CDec(_fx.Scalar("SELECT ISNULL(SUM(SignedQty),0) FROM dbo.StockMovement WHERE ProductID=@p0 AND ExpiryDate=@p1", pid, early)))
+            Assert.Equal(80D, _fx.Balance(pid))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
     ' The bulk dialog sets every listed row's new quantity; saving posts it.
     <Fact>
     Public Sub BulkUpdateSetsTheListedQuantities()
