@@ -910,7 +910,7 @@ Public Class frmCurrentStock
                             row.Cells("colNewCostPriceBase").Value = Math.Round(CDec(ar.Item(3)), 4, MidpointRounding.AwayFromZero)
                             row.Cells("Column3").Value = Math.Round(CDec(ar.Item(3)), 2, MidpointRounding.AwayFromZero)
                             row.Cells("Column4").Value = Math.Round(CDec(ar.Item(4)), 2, MidpointRounding.AwayFromZero)
-                            row.Cells("colNewPrice").Value = Math.Round(CDec(ar.Item(4)), 2, MidpointRounding.AwayFromZero)
+                            row.Cells("colNewPrice").Value = Math.Round(CDec(ar.Item(4)), 4, MidpointRounding.AwayFromZero)
                             row.Cells("colCurrentQtyBase").Value = Math.Round(qtyBase, 4, MidpointRounding.AwayFromZero)
                             row.Cells("colNewQtyBase").Value = Math.Round(qtyBase, 4, MidpointRounding.AwayFromZero)
                             row.Cells("DiscountHidden").Value = If(ar.IsDBNull(5), 0D, Math.Round(CDec(ar.Item(5)), 2))

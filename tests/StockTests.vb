@@ -276,6 +276,30 @@ Public Class StockTests
         End Try
     End Sub
 
+    ' A selling price with three decimals that the user leaves alone is not changed by saving an
+    ' edited quantity, and no price change reason is asked for.
+    <Fact>
+    Public Sub CurrentStockKeepsAnUntouchedThreeDecimalPrice()
+        Dim pid = _fx.AddProduct("CS4", "Fine priced item", 10D, 12.125D)
+        _fx.AddStock(pid, 200D)
+        Dim menu = _fx.OpenMainMenu()
+        Try
+            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS4"
+            Application.DoEvents()
+            StockFixture.Field(Of DataGridView)(screen, "dgw").Rows(0).Cells("colNewQty").Value = 8D
+            Using answers As New MessageBoxAnswers(), reasons As New InputBoxAnswers("x")
+                StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
+                Assert.Empty(reasons.Prompts)
+            End Using
+            Assert.Equal(160D, _fx.Balance(pid))
+            Assert.Equal(12.125D, CDec(_fx.Scalar("SELECT SellingPrice FROM dbo.Product WHERE PID=@p0", pid)))
+        Finally
+            StockFixture.CloseAll()
+        End Try
+    End Sub
+
     ' The bulk dialog sets every listed row's new quantity; saving posts it.
     <Fact>
     Public Sub BulkUpdateSetsTheListedQuantities()
