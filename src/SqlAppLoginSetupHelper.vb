@@ -5,8 +5,13 @@ Imports System.Data.SqlClient
 ''' </summary>
 Public Module SqlAppLoginSetupHelper
 
-    ' باسورد sa اللي بيتحط لما includeSa = True.
-    Public Const SaDefaultPassword As String = "<sa-password>"
+    ' باسورد sa اللي بيتحط لما includeSa = True، بيتقري من [Database] SaPassword في AppSettings.ini.
+    ' لو فاضي، sa بيفضل زي ما هو.
+    Public ReadOnly Property SaDefaultPassword As String
+        Get
+            Return AppRuntimeSettings.GetSettingValue("Database", "SaPassword", "")
+        End Get
+    End Property
 
     ' بيحوّل connection string إلى تسجيل دخول SQL الموحّد (login/password) بدل دخول الويندوز.
     Public Function ToAppLoginConnection(ByVal connectionString As String) As String
@@ -20,7 +25,7 @@ Public Module SqlAppLoginSetupHelper
     End Function
 
     ' بيعمل تسجيل دخول SQL موحّد "dorlezo" (sysadmin) على السيرفر وبيفعّله،
-    ' ولو includeSa = True بيظبط sa كمان وبيفعّل دخول SQL لو السيرفر على دخول ويندوز بس.
+    ' ولو includeSa = True بيفعّل دخول SQL لو السيرفر على دخول ويندوز بس، وبيظبط sa كمان لو SaPassword متحدد.
     Public Function EnsureAppSqlLogins(ByVal workingConnection As String, ByVal includeSa As Boolean,
                                        ByRef message As String) As Boolean
         message = ""
@@ -58,6 +63,8 @@ Public Module SqlAppLoginSetupHelper
             End Using
             ' ============================================
 
+            ' Read once, so the check below and the parameter see the same value.
+            Dim saPassword As String = SaDefaultPassword
             Dim sql As String = "
 IF NOT EXISTS (SELECT 1 FROM sys.server_principals WHERE name = @Login)
     EXEC (N'CREATE LOGIN [' + @Login + N'] WITH PASSWORD = N''' + @Pwd + N''', CHECK_POLICY = OFF, CHECK_EXPIRATION = OFF, DEFAULT_DATABASE = [master]');
@@ -70,7 +77,7 @@ END;
 IF IS_SRVROLEMEMBER('sysadmin', @Login) <> 1
     EXEC (N'ALTER SERVER ROLE [sysadmin] ADD MEMBER [' + @Login + N']');"
 
-            If includeSa Then
+            If includeSa AndAlso saPassword <> "" Then
                 sql += "
 ALTER LOGIN [sa] WITH CHECK_POLICY = OFF, CHECK_EXPIRATION = OFF;
 EXEC (N'ALTER LOGIN [sa] WITH PASSWORD = N''' + @SaPwd + N'''');
@@ -89,7 +96,7 @@ EXEC master.dbo.xp_instance_regwrite N'HKEY_LOCAL_MACHINE', N'Software\Microsoft
                 ' Escape ' الفردي عشان الباسورد جوه الـ dynamic SQL ما يكسّرش الأمر.
                 updateCmd.Parameters.AddWithValue("@Pwd", "<app-login-password>".Replace("'", "''"))
                 ' Same quote doubling as the app password, for the sa statement.
-                updateCmd.Parameters.AddWithValue("@SaPwd", SaDefaultPassword.Replace("'", "''"))
+                updateCmd.Parameters.AddWithValue("@SaPwd", saPassword.Replace("'", "''"))
                 updateCmd.ExecuteNonQuery()
             End Using
         End Using
