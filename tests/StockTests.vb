@@ -191,6 +191,15 @@ Public Class StockTests
         _fx = fx
     End Sub
 
+    ' Opens the stock screen from the menu on the main warehouse, filtered to one barcode.
+    Private Function OpenCurrentStock(menu As frmMainMenu, barcode As String) As frmCurrentStock
+        Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
+        WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
+        StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = barcode
+        Application.DoEvents()
+        Return screen
+    End Function
+
     ' The stock screen lists the main warehouse's balance and saves an edited quantity as a
     ' stock adjustment with its movement.
     <Fact>
@@ -199,11 +208,7 @@ Public Class StockTests
         _fx.AddStock(pid, 200D)
         Dim menu = _fx.OpenMainMenu()
         Try
-            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
-            Dim warehouses = StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse")
-            WarehouseHelper.SelectWarehouseInCombo(warehouses, 1, _fx.WarehouseName(1))
-            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS1"
-            Application.DoEvents()
+            Dim screen = OpenCurrentStock(menu, "CS1")
             Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgw")
             Assert.Equal(1, grid.Rows.Count)
             Assert.Equal(10D, CDec(grid.Rows(0).Cells("Column7").Value))
@@ -234,10 +239,7 @@ Public Class StockTests
         Application.DoEvents()
         Try
             Using answers As New MessageBoxAnswers()
-                Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
-                WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
-                StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS2"
-                Application.DoEvents()
+                Dim screen = OpenCurrentStock(menu, "CS2")
                 StockFixture.Field(Of DataGridView)(screen, "dgw").Rows(0).Cells("colNewQty").Value = 8D
                 StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
                 Assert.Contains("ليست لديك صلاحية جرد وتعديل الرصيد.", answers.Texts)
@@ -259,10 +261,7 @@ Public Class StockTests
         StockMovementHelper.SaveOrReplaceOpeningBalance(_fx.Cs, pid, 60D, Date.Now, _fx.WarehouseName(1), expiryDate:=late, warehouseId:=1, referenceId:=2)
         Dim menu = _fx.OpenMainMenu()
         Try
-            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
-            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
-            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS3"
-            Application.DoEvents()
+            Dim screen = OpenCurrentStock(menu, "CS3")
             Dim grid = StockFixture.Field(Of DataGridView)(screen, "dgw")
             Assert.Equal(2, grid.Rows.Count)
             grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CDate(r.Cells("Column11").Value) = early).Cells("colNewQty").Value = 1D
@@ -284,10 +283,7 @@ Public Class StockTests
         _fx.AddStock(pid, 200D)
         Dim menu = _fx.OpenMainMenu()
         Try
-            Dim screen = StockFixture.Click(Of frmCurrentStock)(menu, "حالةالمخزونToolStripMenuItem")
-            WarehouseHelper.SelectWarehouseInCombo(StockFixture.Field(Of ComboBox)(screen, "cmbWarehouse"), 1, _fx.WarehouseName(1))
-            StockFixture.Field(Of TextBox)(screen, "txtBarcode").Text = "CS4"
-            Application.DoEvents()
+            Dim screen = OpenCurrentStock(menu, "CS4")
             StockFixture.Field(Of DataGridView)(screen, "dgw").Rows(0).Cells("colNewQty").Value = 8D
             Using answers As New MessageBoxAnswers(), reasons As New InputBoxAnswers("x")
                 StockFixture.Field(Of Button)(screen, "BtnSave").PerformClick()
